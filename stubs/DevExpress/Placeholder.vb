@@ -1,0 +1,1 @@
+' Stand-in for the DevExpress library: only the members the program calls.

@@ -1,0 +1,1 @@
+' Stand-in for the FastColoredTextBox library: only the members the program calls.

@@ -1,0 +1,1 @@
+' Stand-in for the TXTextControl library: only the members the program calls.

@@ -101,7 +101,7 @@ Class CDataV
         End Set
     End Property
     Public Property [Cella] As CCella Implements IControlloCampo.Cella
-    Public Property [AltezzaControllo] As Integer = -1
+    Public Property [AltezzaControllo] As Integer = -1 Implements IControlloCampo.AltezzaControllo
     Public Property [ColoreCampo] As Color Implements IControlloCampo.ColoreCampo
         Get
             Return TextEdit1.ForeColor

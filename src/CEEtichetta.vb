@@ -7,7 +7,7 @@ Imports System.Windows.Forms
 Friend Class CEEtichetta
     Inherits System.Windows.Forms.UserControl
     Implements IECampo
-    Public Property Margini As Padding
+    Public Property Margini As Padding Implements IECampo.Margini
         Get
             Return Margin
         End Get
@@ -16,7 +16,7 @@ Friend Class CEEtichetta
         End Set
     End Property
 
-    Public Property DockC As DockStyle
+    Public Property DockC As DockStyle Implements IECampo.DockC
         Get
             Return Dock
         End Get
@@ -29,7 +29,7 @@ Friend Class CEEtichetta
     ''' -1 until a height is assigned.
     ''' </summary>
     Private _AltezzaControllo As Integer = -1
-    Public Property AltezzaControllo As Integer
+    Public Property AltezzaControllo As Integer Implements IECampo.AltezzaControllo
         Set(ByVal value As Integer)
             _AltezzaControllo = value
             _Cella.Allinea()
@@ -128,7 +128,7 @@ Friend Class CEEtichetta
     End Property
 
     Private _Cella As CECella = Nothing
-    Public Property Cella() As CECella
+    Public Property Cella() As CECella Implements IECampo.Cella
         Set(ByVal value As CECella)
             _Cella = value
         End Set

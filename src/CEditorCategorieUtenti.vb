@@ -129,7 +129,7 @@ Class CEditorCategorieUtenti
         Return True
 
     End Function
-    Public ReadOnly Property MODATT As Boolean
+    Public ReadOnly Property MODATT As Boolean Implements IOpzioni.MODATT
 
         Get
             Return _MODATT

@@ -8,7 +8,7 @@ Partial Class CEditorSettaggi
     ''' True when the recalculate-on-sync value in the grid differs from the stored system setting,
     ''' so the caller knows there is a pending change.
     ''' </summary>
-    Public ReadOnly Property MODATT As Boolean
+    Public ReadOnly Property MODATT As Boolean Implements IOpzioni.MODATT
         Get
             If NT.Sistema.RielaboraDatiCloud2 <> row.Properties.Value Then Return True
             Return False

@@ -253,6 +253,10 @@ Partial Class CPocketSell
         PostEliminazioneScheda = 9
         PreStampaScheda = 10
         PostStampaScheda = 11
+        S08_DeleteDefinitivoCard = 8
+        S09_DeleteCard = 9
+        S10_EsecuzioneStampa = 10
+        S11_InvioStampaMail = 11
         AzioneScheda = 12
         ChiudiScheda = 13
         AzioneStampaScheda = 41

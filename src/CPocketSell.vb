@@ -216,7 +216,6 @@ Partial Friend Class CPocketSell
     Public TraduzioniDataBase As Dictionary(Of String, String)
 
 
-    Private Const SKEY As String = "REPLACE_WITH_SECRET_KEY_"
 
 
     Public GlossarioComandiLUA As JObject

@@ -1,6 +1,6 @@
 Friend Class CPosizioneGeografica : Implements IControlloCampo
     Private _PaginaTab As DevExpress.XtraTab.XtraTabPage = Nothing
-    Public Property PaginaTab() As DevExpress.XtraTab.XtraTabPage
+    Public Property PaginaTab() As DevExpress.XtraTab.XtraTabPage Implements IControlloCampo.PaginaTab
         Set(value As DevExpress.XtraTab.XtraTabPage)
             _PaginaTab = value
         End Set
@@ -180,7 +180,7 @@ Friend Class CPosizioneGeografica : Implements IControlloCampo
             Return _Dettaglio
         End Get
     End Property
-    Public Property ColoreSfondoCampo As Color
+    Public Property ColoreSfondoCampo As Color Implements IControlloCampo.ColoreSfondoCampo
         Set(value As Color)
             TextEdit1.BackColor = value
             Me.BackColor = value

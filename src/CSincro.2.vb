@@ -14,10 +14,10 @@ Partial Friend Class CSincro
     ''' syncing each open cloud database along the way. On success the whole account file is saved
     ''' through SalvaSettaggiMCP.
     ''' </summary>
-    Public Function AggiornaAccount(ByRef Settaggi As CQuaraRix.CSettaggi, Sistema As CSistema, ByRef errore As CQuaraRix.CErrore) As Boolean
+    Public Function AggiornaAccount(ByRef Settaggi As CPocketSell.CSettaggi, Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
         Try
             errore.Reset()
-            Dim SettaggiNuovi As CQuaraRix.CSettaggi = LoginServer(Settaggi.TokenAccount, errore)
+            Dim SettaggiNuovi As CPocketSell.CSettaggi = LoginServer(Settaggi.TokenAccount, errore)
             ' A failed login leaves errore as set by LoginServer and changes no local settings.
             If IsNothing(SettaggiNuovi) Then Return False
             For Each SistemaServer In SettaggiNuovi.Sistemi
@@ -190,7 +190,7 @@ Partial Friend Class CSincro
         End Try
         Return True
     End Function
-    Public Function RecuperaServerGPS(Settaggi As CQuaraRix.CSettaggi, Sistema As CSistema, DataInizio As DateTime, Datafine As DateTime, ByRef errore As CQuaraRix.CErrore) As Dictionary(Of String, Object)
+    Public Function RecuperaServerGPS(Settaggi As CPocketSell.CSettaggi, Sistema As CSistema, DataInizio As DateTime, Datafine As DateTime, ByRef errore As CPocketSell.CErrore) As Dictionary(Of String, Object)
         errore.Reset()
         Try
             ' This ServicePointManager setting is process-wide. Requests then send their body
@@ -231,7 +231,7 @@ Partial Friend Class CSincro
             Return Nothing
         End Try
     End Function
-    Public Function RecuperaGPSReverse(Settaggi As CQuaraRix.CSettaggi, Sistema As CSistema, Latitudine As Double, Longitudine As Double, ByRef errore As CQuaraRix.CErrore) As JArray
+    Public Function RecuperaGPSReverse(Settaggi As CPocketSell.CSettaggi, Sistema As CSistema, Latitudine As Double, Longitudine As Double, ByRef errore As CPocketSell.CErrore) As JArray
         errore.Reset()
         Try
             ServicePointManager.Expect100Continue = False
@@ -295,7 +295,7 @@ Partial Friend Class CSincro
             Return Nothing
         End Try
     End Function
-    Public Function RecuperaGPS(Settaggi As CQuaraRix.CSettaggi, Sistema As CSistema, Indirizzo As String, ByRef errore As CQuaraRix.CErrore) As JArray
+    Public Function RecuperaGPS(Settaggi As CPocketSell.CSettaggi, Sistema As CSistema, Indirizzo As String, ByRef errore As CPocketSell.CErrore) As JArray
         errore.Reset()
         Try
             ServicePointManager.Expect100Continue = False
@@ -361,7 +361,7 @@ Partial Friend Class CSincro
             Return Nothing
         End Try
     End Function
-    Public Function InviaInvito(Settaggi As CQuaraRix.CSettaggi, Sistema As CSistema, NomeUtente As String, ByRef password_temporanea As Boolean, ByRef mail_invito As String, ByRef errore As CQuaraRix.CErrore) As Boolean
+    Public Function InviaInvito(Settaggi As CPocketSell.CSettaggi, Sistema As CSistema, NomeUtente As String, ByRef password_temporanea As Boolean, ByRef mail_invito As String, ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
             ' Only the email is URI-escaped. The database name, token and language go into the
@@ -392,7 +392,7 @@ Partial Friend Class CSincro
             Return False
         End Try
     End Function
-    Public Function InviaContatori(Settaggi As CQuaraRix.CSettaggi, Sistema As CSistema, Contatori As List(Of Object), ByRef errore As CQuaraRix.CErrore) As Boolean
+    Public Function InviaContatori(Settaggi As CPocketSell.CSettaggi, Sistema As CSistema, Contatori As List(Of Object), ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
             ServicePointManager.Expect100Continue = False
@@ -448,7 +448,7 @@ Partial Friend Class CSincro
 
         End Try
     End Sub
-    Public Function RecuperaTemplate(ByRef errore As CQuaraRix.CErrore, Optional Lingua As String = "") As Dictionary(Of String, Object)
+    Public Function RecuperaTemplate(ByRef errore As CPocketSell.CErrore, Optional Lingua As String = "") As Dictionary(Of String, Object)
         errore.Reset()
         Dim ritorno As New Dictionary(Of String, Object)
         Try
@@ -485,7 +485,7 @@ Partial Friend Class CSincro
             Return Nothing
         End Try
     End Function
-    Public Function RecuperaValoreContatore(Settaggi As CQuaraRix.CSettaggi, Sistema As CSistema, GGUIDContatore As String, ByRef errore As CQuaraRix.CErrore) As Dictionary(Of String, Object)
+    Public Function RecuperaValoreContatore(Settaggi As CPocketSell.CSettaggi, Sistema As CSistema, GGUIDContatore As String, ByRef errore As CPocketSell.CErrore) As Dictionary(Of String, Object)
         errore.Reset()
         Try
             Dim wc As New WebClient
@@ -517,7 +517,7 @@ Partial Friend Class CSincro
             Return Nothing
         End Try
     End Function
-    Public Function RecuperaContatori(Settaggi As CQuaraRix.CSettaggi, Sistema As CSistema, ByRef errore As CQuaraRix.CErrore) As JArray
+    Public Function RecuperaContatori(Settaggi As CPocketSell.CSettaggi, Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As JArray
         errore.Reset()
         Try
             ServicePointManager.Expect100Continue = False

@@ -52,7 +52,7 @@ Friend Class CTabellaAggiuntiva
         End Set
     End Property
 
-    Public Event CampoLasciato() Implements IControlloCampo.CampoLasciato
+    Public Event CampoLasciato(Campo As CDati.CCampoControllo) Implements IControlloCampo.CampoLasciato
 
     Public Property Visualizzabile As Boolean Implements IControlloCampo.Visualizzabile
         Get
@@ -250,7 +250,7 @@ Friend Class CTabellaAggiuntiva
         End Set
     End Property
 
-    Public Event CambioValore() Implements IControlloCampo.CambioValore
+    Public Event CambioValore(Campo As CDati.CCampoControllo) Implements IControlloCampo.CambioValore
 
     Private _Obbligatorio As Boolean = False
     Public Property Obbligatorio() As Boolean Implements IControlloCampo.Obbligatorio

@@ -68,7 +68,7 @@ Friend Class CVista
         End Set
     End Property
 
-    Friend Property VoceMenu As FMain.CVoceMenu
+    Friend Property VoceMenu As FMain.CVoceMenu Implements IPagina.VoceMenu
         Get
             Return _VoceMenu
         End Get

@@ -17,7 +17,7 @@ Friend Class CWebView
 
     Friend Property PaginaTAB() As DevExpress.XtraTab.XtraTabPage = Nothing
 
-    Friend Property VoceMenu As FMain.CVoceMenu
+    Friend Property VoceMenu As FMain.CVoceMenu Implements IPagina.VoceMenu
         Get
             Return _VoceMenu
         End Get

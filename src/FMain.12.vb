@@ -293,7 +293,7 @@ Partial Class FMain
     ''' stores them. On failure it returns False and fills Errore. The cursor is reset on every
     ''' return path.
     ''' </summary>
-    Public Function ScaricaTuttiIFile(ElencoCampiFileImmagini As Dictionary(Of String, CDati.TipoCampo), ByRef Errore As CErrore) As Boolean
+    Public Function ScaricaTuttiIFile(ElencoCampiFileImmagini As Dictionary(Of String, CDati.TipoCampo), ByRef Errore As CPocketSell.CErrore) As Boolean
         Try
 
             Errore.Reset()

@@ -8,7 +8,7 @@ Imports DevExpress.XtraGrid.Columns
 Imports DevExpress.XtraPivotGrid
 Imports DevExpress.Printing.Native
 
-Partial Public Class FMain
+Partial Friend Class FMain
     Inherits DevExpress.XtraEditors.XtraForm
 
     ''' <summary>

@@ -1,0 +1,5 @@
+''' <summary>
+''' An external mail library (NT.MailEsterna).
+''' </summary>
+Friend Interface IMailE
+End Interface

@@ -1,4 +1,5 @@
 Imports System.Data.OleDb
+Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
 ''' <summary>
@@ -85,7 +86,7 @@ Friend Class CDati
         End Function
     End Class
 
-    ''' <summary>A field of a table (so_fields row).</summary>
+    ''' <summary>A field of a table (so_fields row), or a grid column built in code.</summary>
     Public Class CCampo
         Public Enum TipLarghezza
             Totale = 0
@@ -93,19 +94,121 @@ Friend Class CDati
             Quarto = 2
             Ottavo = 3
         End Enum
+
+        Public Property GGUID As String = ""
+        Public Property NomeCampo As String = ""
+        Public Property NomeTabella As String = ""
+        Public Property EtichettaCampo As String = ""
+        Public Property TipoCampo As TipoCampo = TipoCampo.Testo
+        Public Property ToolTip As String = ""
+        ''' <summary>Permission masks (see NT.NPER).</summary>
+        Public Property Visualizzabile As Double = 0
+        Public Property Editabile As Double = 0
+        Public Property Eliminabile As Double = 0
+        Public Property Indice As Integer = 0
+        Public Property Pannello As String = ""
+        Public Property IndicePannello As Integer = 0
+        Public Property Larghezza As TipLarghezza = TipLarghezza.Totale
+        Public Property Parametri As New Dictionary(Of String, Object)
+        Public Property Stile As New Dictionary(Of String, Object)
+        ''' <summary>Grid column width and colours, for columns built in code.</summary>
+        Public Property LarghezzaColonna As Integer = 100
+        Public Property ColoreTesto As Color = Color.Empty
+        Public Property ColoreSfondo As Color = Color.Empty
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(NomeCampo As String, EtichettaCampo As String, TipoCampo As TipoCampo)
+            Me.NomeCampo = NomeCampo
+            Me.EtichettaCampo = EtichettaCampo
+            Me.TipoCampo = TipoCampo
+        End Sub
+
+        Public Sub New(TipoCampo As TipoCampo, NomeCampo As String, EtichettaCampo As String, LarghezzaColonna As Integer)
+            Me.New(NomeCampo, EtichettaCampo, TipoCampo)
+            Me.LarghezzaColonna = LarghezzaColonna
+        End Sub
+
+        Public Sub New(TipoCampo As TipoCampo, NomeCampo As String, EtichettaCampo As String, LarghezzaColonna As Integer, ColoreTesto As Color, ColoreSfondo As Color)
+            Me.New(TipoCampo, NomeCampo, EtichettaCampo, LarghezzaColonna)
+            Me.ColoreTesto = ColoreTesto
+            Me.ColoreSfondo = ColoreSfondo
+        End Sub
     End Class
 
-    ''' <summary>A field of a record card, with its editor and value.</summary>
+    ''' <summary>A field of a record card: its value, its previous value and its editor.</summary>
     Public Class CCampoControllo
         Inherits CCampo
+
+        Private _Valore As Object = DBNull.Value
+
+        Public Property Controllo As IControlloCampo
+        Public Property ValoreCampoOLD As Object = DBNull.Value
+
+        ''' <summary>The field's value in the record. BloccoMODATT is kept for the callers' form.</summary>
+        Default Public Property Item(BloccoMODATT As Boolean) As Object
+            Get
+                Return _Valore
+            End Get
+            Set(value As Object)
+                _Valore = value
+            End Set
+        End Property
+
+        Public Property ValoreRecord(BloccoMODATT As Boolean) As Object
+            Get
+                Return Item(BloccoMODATT)
+            End Get
+            Set(value As Object)
+                Item(BloccoMODATT) = value
+            End Set
+        End Property
+
+        Public Property ValoreCampo(BloccoMODATT As Boolean) As Object
+            Get
+                Return Item(BloccoMODATT)
+            End Get
+            Set(value As Object)
+                Item(BloccoMODATT) = value
+            End Set
+        End Property
     End Class
 
     ''' <summary>A table (so_tables row) with its fields.</summary>
     Public Class CTabellaDB
+        Public Property GGUID As String = ""
+        Public Property NomeTabella As String = ""
+        Public Property Etichetta As String = ""
+        Public Property EtichettaNuovo As String = ""
+        Public Property TipoTabella As TipoModulo = TipoModulo.Nessuno
+        Public Property Visualizzabile As Double = 0
+        Public Property Editabile As Double = 0
+        Public Property Eliminabile As Double = 0
+        Public Property Scaricabile_SI As Double = 0
+        Public Property Scaricabile_SEL As Double = 0
+        Public Property RecordDerivativi As Boolean = False
+        Public Property Parametri As New Dictionary(Of String, Object)
+        ''' <summary>Fields by name, and their names in so_fields order (ind).</summary>
+        Public Property Campi As New Dictionary(Of String, CCampo)
+        Public Property ListaCampi As New List(Of String)
     End Class
 
     ''' <summary>A module of the side menu (so_forms row).</summary>
     Public Class CModulo
+        Public Property GGUIDModulo As String = ""
+        Public Property TipoModulo As TipoModulo = TipoModulo.Nessuno
+        Public Property NomeTabella As String = ""
+        Public Property EtichettaModulo As String = ""
+        Public Property Gruppo As String = ""
+        Public Property Visualizzabile As Double = 0
+        Public Property IconaBianca As Image
+        Public Property IconaNera As Image
+        Public Property Parametri As New Dictionary(Of String, Object)
+        Public Property TipoClient As Integer = 0
+        Public Property Indice As Integer = 0
+        Public Property TabellaDB As CTabellaDB
+        Public Property Eliminato As Boolean = False
     End Class
 
     ''' <summary>A reminder (so_notifications row).</summary>
@@ -122,6 +225,17 @@ Friend Class CDati
             Giorni2 = 8
             Settimana1 = 9
         End Enum
+
+        Public Property GGUID As String = ""
+        ''' <summary>Table (tap) and record (gguidp) the reminder belongs to.</summary>
+        Public Property NomeTabella As String = ""
+        Public Property GGUIDPadre As String = ""
+        Public Property DataNotifica As Date = Now
+        Public Property Titolo As String = ""
+        Public Property Descrizione As String = ""
+        Public Property TemplateTitolo As String = ""
+        Public Property TemplateDescrizione As String = ""
+        Public Property Archivio As Integer = 0
     End Class
 
     ''' <summary>A file waiting to be stored with a card.</summary>
@@ -130,19 +244,915 @@ Friend Class CDati
             Immagine = 0
             File = 1
         End Enum
+
+        Public Property NomeTabella As String = ""
+        Public Property GGUIDRif As String = ""
+        Public Property NomeFile As String = ""
+        Public Property Tipo As TipoFile = TipoFile.File
+        Public Property Dati As Byte()
     End Class
 
-    ''' <summary>A user category with its bit in the permission masks.</summary>
+    ''' <summary>A user category (so_categories row) with its bit in the permission masks.</summary>
     Public Class DatCategoriaBitWise
+        Public Property NomeCategoria As String = ""
+        Public Property Indicebitwise As Double = 0
     End Class
 
-    ''' <summary>A stock movement of a document state.</summary>
+    ''' <summary>A quantity movement a document state makes on a parent record.</summary>
     Public Class DatMovimentazioni
+        Public Property NomeTabellaPadre As String = ""
+        Public Property CampoQtaPadre As String = ""
+        Public Property GGUID As String = ""
+        Public Property Condizione As String = ""
+        Public Property ValoreQta As Double = 0
     End Class
 
     ''' <summary>A movement of a bill of materials.</summary>
     Public Class DatMovDistinta
+        Public Property NomeTabella As String = ""
+        Public Property CampoQta As String = ""
+        Public Property GGUID As String = ""
+        Public Property ValoreQta As Double = 0
     End Class
+
+#End Region
+
+#Region "State"
+
+    ''' <summary>Table metadata cache, keyed LCase(system name &amp; "|" &amp; table).</summary>
+    Public ElencoTabelleDB As New Dictionary(Of String, CTabellaDB)
+    ''' <summary>Constants ($KEY → value) of so_constant.</summary>
+    Public Costanti As New Dictionary(Of String, Object)
+    ''' <summary>Menu icons by key: (1) white icon, (2) black icon.</summary>
+    Public TipiIconeMenu As New Dictionary(Of String, Object())
+    Public DocumentiInSospesoDaControllare As New List(Of String)
+    ''' <summary>Set when local changes wait for a cloud sync.</summary>
+    Public DASINCRONIZZARE As Boolean = False
+
+    ''' <summary>Empties the caches (a new database was opened).</summary>
+    Public Sub Inizializza()
+        ElencoTabelleDB.Clear()
+        Costanti.Clear()
+        DocumentiInSospesoDaControllare.Clear()
+        DASINCRONIZZARE = False
+    End Sub
+
+#End Region
+
+#Region "Values"
+
+    ''' <summary>A DBNull becomes the empty value of the column's type; other values pass.</summary>
+    Public Function ControllaNull(Colonna As DataColumn, Valore As Object) As Object
+        If Not IsDBNull(Valore) AndAlso Not IsNothing(Valore) Then Return Valore
+        Select Case Type.GetTypeCode(Colonna.DataType)
+            Case TypeCode.String, TypeCode.Char
+                Return ""
+            Case TypeCode.Boolean
+                Return False
+            Case TypeCode.Byte, TypeCode.SByte, TypeCode.Int16, TypeCode.Int32, TypeCode.Int64, TypeCode.UInt16, TypeCode.UInt32, TypeCode.UInt64, TypeCode.Single, TypeCode.Double, TypeCode.Decimal
+                Return 0
+            Case Else
+                Return Nothing
+        End Select
+    End Function
+
+    ''' <summary>As ControllaNull, for the sync server: dates as "yyyy-MM-dd HH:mm:ss", binary as Base64.</summary>
+    Public Function ControllaNullSYNC(Colonna As DataColumn, Valore As Object) As Object
+        Dim V As Object = ControllaNull(Colonna, Valore)
+        If TypeOf V Is Date Then Return CDate(V).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
+        If TypeOf V Is Byte() Then Return Convert.ToBase64String(CType(V, Byte()))
+        Return V
+    End Function
+
+    ''' <summary>The value a new row gets in a column: its default, else the empty value of its type.</summary>
+    Public Function ValoreDefaultRiga(Colonna As DataColumn) As Object
+        If Not IsDBNull(Colonna.DefaultValue) AndAlso Not IsNothing(Colonna.DefaultValue) Then Return Colonna.DefaultValue
+        If Colonna.DataType Is GetType(Date) Then Return DBNull.Value
+        Dim V As Object = ControllaNull(Colonna, DBNull.Value)
+        If IsNothing(V) Then Return DBNull.Value
+        Return V
+    End Function
+
+    ''' <summary>A new record key.</summary>
+    Public Function GGUIDCORTO() As String
+        Return Guid.NewGuid.ToString
+    End Function
+
+    ''' <summary>A value as an SQL literal for a field type.</summary>
+    Public Function PreparaCampoXSQL(Tipo As TipoCampo, TipoDB As TipoDataBase, Valore As Object) As String
+        If IsNothing(Valore) OrElse IsDBNull(Valore) Then Return "NULL"
+        Dim Inv As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
+        Select Case Tipo
+            Case TipoCampo.Valuta, TipoCampo.NumeroIntero, TipoCampo.NumeroVirgola, TipoCampo.Percentuale, TipoCampo.NumeroInteroBIG, TipoCampo.ContatoreGlobale
+                Dim D As Double = 0
+                If Not Double.TryParse(CStr(Valore), Globalization.NumberStyles.Any, Globalization.CultureInfo.CurrentCulture, D) Then
+                    Double.TryParse(CStr(Valore), Globalization.NumberStyles.Any, Inv, D)
+                End If
+                Return D.ToString(Inv)
+            Case TipoCampo.Check
+                Dim B As Boolean = False
+                If TypeOf Valore Is Boolean Then
+                    B = Valore
+                Else
+                    B = (CStr(Valore) = "1" Or LCase(CStr(Valore)) = "true" Or CStr(Valore) = "-1")
+                End If
+                If TipoDB = TipoDataBase.Access Then Return IIf(B, "True", "False") Else Return IIf(B, "1", "0")
+            Case TipoCampo.Data
+                Dim D As Date
+                If TypeOf Valore Is Date Then
+                    D = Valore
+                ElseIf Not Date.TryParse(CStr(Valore), D) Then
+                    Return "NULL"
+                End If
+                If TipoDB = TipoDataBase.Access Then
+                    Return "#" & D.ToString("yyyy-MM-dd HH:mm:ss", Inv) & "#"
+                Else
+                    Return "'" & D.ToString("yyyyMMdd HH:mm:ss", Inv) & "'"
+                End If
+            Case Else
+                Return "'" & Replace(CStr(Valore), "'", "''") & "'"
+        End Select
+    End Function
+
+    ''' <summary>As PreparaCampoXSQL, for a value received from the sync server.</summary>
+    Public Function PreparaCampoDaSincronizzatore(Tipo As TipoCampo, TipoDB As TipoDataBase, Valore As JToken) As String
+        If IsNothing(Valore) OrElse Valore.Type = JTokenType.Null Then Return "NULL"
+        If Tipo = TipoCampo.Data AndAlso Valore.Type = JTokenType.Date Then
+            Return PreparaCampoXSQL(Tipo, TipoDB, Valore.ToObject(Of Date))
+        End If
+        If Valore.Type = JTokenType.Float Or Valore.Type = JTokenType.Integer Then
+            Return PreparaCampoXSQL(Tipo, TipoDB, Valore.ToObject(Of Double).ToString(Globalization.CultureInfo.InvariantCulture))
+        End If
+        If Valore.Type = JTokenType.Boolean Then Return PreparaCampoXSQL(Tipo, TipoDB, Valore.ToObject(Of Boolean))
+        Return PreparaCampoXSQL(Tipo, TipoDB, Valore.ToString)
+    End Function
+
+    ''' <summary>A counter value in its mask: the run of '#' takes the number, zero-padded to its length.</summary>
+    Public Function FormattaMascheraContatore(Valore As Single, Maschera As String) As String
+        Dim Numero As String = CLng(Valore).ToString
+        If IsNothing(Maschera) OrElse InStr(Maschera, "#") = 0 Then Return Maschera & Numero
+        Dim Inizio As Integer = InStr(Maschera, "#")
+        Dim Fine As Integer = Inizio
+        While Fine < Len(Maschera) AndAlso Mid(Maschera, Fine + 1, 1) = "#"
+            Fine += 1
+        End While
+        Return Mid(Maschera, 1, Inizio - 1) & Numero.PadLeft(Fine - Inizio + 1, "0"c) & Mid(Maschera, Fine + 1)
+    End Function
+
+    ''' <summary>A field value as text, for templates.</summary>
+    Public Function ConvertiValoreCampoInStringa(Sistema As CSistema, Campo As CCampoControllo, Valore As Object, Formattato As Boolean) As String
+        If IsNothing(Valore) OrElse IsDBNull(Valore) Then Return ""
+        Select Case Campo.TipoCampo
+            Case TipoCampo.Data
+                If TypeOf Valore Is Date Then Return IIf(Formattato, CDate(Valore).ToShortDateString, CDate(Valore).ToString)
+            Case TipoCampo.Check
+                Return IIf(CBool(Valore), MMain.NT.TR("YES"), MMain.NT.TR("NO"))
+            Case TipoCampo.Valuta, TipoCampo.NumeroVirgola, TipoCampo.Percentuale
+                If IsNumeric(Valore) And Formattato Then Return CDbl(Valore).ToString("N2")
+        End Select
+        Return CStr(Valore)
+    End Function
+
+    ''' <summary>A row value as text, for templates.</summary>
+    Public Function ConvertiValoreRigaInStringa(Sistema As CSistema, Colonna As DataColumn, Valore As Object, Formattato As Boolean) As String
+        If IsNothing(Valore) OrElse IsDBNull(Valore) Then Return ""
+        If TypeOf Valore Is Date Then Return IIf(Formattato, CDate(Valore).ToShortDateString, CDate(Valore).ToString)
+        If TypeOf Valore Is Boolean Then Return IIf(CBool(Valore), MMain.NT.TR("YES"), MMain.NT.TR("NO"))
+        If (TypeOf Valore Is Double Or TypeOf Valore Is Single Or TypeOf Valore Is Decimal) And Formattato Then Return CDbl(Valore).ToString("N2")
+        Return CStr(Valore)
+    End Function
+
+    ''' <summary>The currencies: culture name → {currency name, symbol}.</summary>
+    Public Function ElencoTipoValute() As Dictionary(Of String, Object())
+        Dim Elenco As New Dictionary(Of String, Object())
+        For Each C As Globalization.CultureInfo In Globalization.CultureInfo.GetCultures(Globalization.CultureTypes.SpecificCultures)
+            Try
+                Dim R As New Globalization.RegionInfo(C.Name)
+                If Not Elenco.ContainsKey(C.Name) Then Elenco.Add(C.Name, New Object() {R.CurrencyEnglishName & " (" & C.Name & ")", C.NumberFormat.CurrencySymbol})
+            Catch ex As Exception
+            End Try
+        Next
+        Return Elenco
+    End Function
+
+    ''' <summary>The field types: key = type number, value = {type, label, group}.</summary>
+    Public Function ElencoTipoCampi(Tutti As Boolean) As Dictionary(Of String, Object())
+        Dim Elenco As New Dictionary(Of String, Object())
+        For Each T As TipoCampo In [Enum].GetValues(GetType(TipoCampo))
+            If Not Tutti And (T = TipoCampo.Separatore Or T = TipoCampo.Pulsante Or T = TipoCampo.Html Or T = TipoCampo.TabellaAggiuntiva) Then Continue For
+            Elenco.Add(CInt(T).ToString, New Object() {T, MMain.NT.TR(UCase(T.ToString)), GruppoTipo(T)})
+        Next
+        Return Elenco
+    End Function
+
+    Private Function GruppoTipo(T As TipoCampo) As String
+        Select Case T
+            Case TipoCampo.Valuta, TipoCampo.NumeroIntero, TipoCampo.NumeroVirgola, TipoCampo.Percentuale, TipoCampo.NumeroInteroBIG, TipoCampo.ContatoreGlobale
+                Return "N"
+            Case TipoCampo.Data
+                Return "D"
+            Case TipoCampo.Check
+                Return "B"
+            Case TipoCampo.Immagine, TipoCampo.Firma
+                Return "I"
+            Case TipoCampo.File
+                Return "F"
+            Case TipoCampo.SottoTabella, TipoCampo.Albero
+                Return "S"
+            Case TipoCampo.PosizioneGeografica
+                Return "G"
+            Case TipoCampo.Separatore, TipoCampo.Pulsante, TipoCampo.Html, TipoCampo.TabellaAggiuntiva
+                Return "X"
+            Case Else
+                Return "T"
+        End Select
+    End Function
+
+    ''' <summary>The group of a field type: values copy only between types of one group.</summary>
+    Public Function GruppoCampo(Tipo As TipoCampo, ElencoTipi As Dictionary(Of String, Object())) As String
+        Dim K As String = CInt(Tipo).ToString
+        If ElencoTipi.ContainsKey(K) Then Return CStr(ElencoTipi(K)(2))
+        Return GruppoTipo(Tipo)
+    End Function
+
+    ''' <summary>Placeholders [field] and $KEY of a template filled from a row.</summary>
+    Public Function CreaAbbinamenti(Sistema As CSistema, Riga As DataRow, Abbinamento As String, Formattato As Boolean) As String
+        If IsNothing(Abbinamento) Then Return ""
+        Dim Testo As String = Abbinamento
+        For Each C As String In MMain.NT.EstraiListaCondizioni(Abbinamento)
+            If Mid(C, 1, 1) = "$" Then
+                If Costanti.ContainsKey(C) Then
+                    Testo = Replace(Testo, C, CStr(Costanti(C)))
+                Else
+                    Testo = Replace(Testo, C, MMain.NT.CPARAMETRO(C))
+                End If
+            ElseIf Mid(C, 1, 1) = "[" Then
+                Dim NomeCampo As String = Mid(C, 2, Len(C) - 2)
+                If Not IsNothing(Riga) AndAlso Riga.Table.Columns.Contains(NomeCampo) Then
+                    Testo = Replace(Testo, C, ConvertiValoreRigaInStringa(Sistema, Riga.Table.Columns(NomeCampo), Riga(NomeCampo), Formattato))
+                End If
+            End If
+        Next
+        Return Testo
+    End Function
+
+    Public Function CreaAbbinamenti(Sistema As CSistema, Tabella As CTabella, Riga As DataRow, Abbinamento As String) As String
+        Return CreaAbbinamenti(Sistema, Riga, Abbinamento, True)
+    End Function
+
+    ''' <summary>Placeholders [field] and $KEY of a template filled from a card.</summary>
+    Public Function CreaAbbinamenti(Sistema As CSistema, Dettaglio As IDettaglio, Abbinamento As String) As String
+        If IsNothing(Abbinamento) Then Return ""
+        Dim Testo As String = Abbinamento
+        For Each C As String In MMain.NT.EstraiListaCondizioni(Abbinamento)
+            If Mid(C, 1, 1) = "$" Then
+                If Costanti.ContainsKey(C) Then
+                    Testo = Replace(Testo, C, CStr(Costanti(C)))
+                Else
+                    Testo = Replace(Testo, C, MMain.NT.CPARAMETRO(C))
+                End If
+            ElseIf Mid(C, 1, 1) = "[" Then
+                Dim NomeCampo As String = Mid(C, 2, Len(C) - 2)
+                If Not IsNothing(Dettaglio) AndAlso Dettaglio.ElencoCampi.ContainsKey(NomeCampo) Then
+                    Dim Campo As CCampoControllo = Dettaglio.ElencoCampi(NomeCampo)
+                    Testo = Replace(Testo, C, ConvertiValoreCampoInStringa(Sistema, Campo, Campo(False), True))
+                End If
+            End If
+        Next
+        Return Testo
+    End Function
+
+    ''' <summary>The title of a card: the table's title template (param TITLE) or the table label.</summary>
+    Public Function CreaTitolo(Sistema As CSistema, Dettaglio As IDettaglio) As String
+        Dim TDB As CTabellaDB = Dettaglio.TabellaDB
+        If IsNothing(TDB) Then TDB = CreaCTabellaDB(Sistema, Dettaglio.NomeTabella)
+        If Not IsNothing(TDB) AndAlso TDB.Parametri.ContainsKey("TITLE") AndAlso CStr(TDB.Parametri("TITLE")) <> "" Then
+            Return CreaAbbinamenti(Sistema, Dettaglio, CStr(TDB.Parametri("TITLE")))
+        End If
+        If Not IsNothing(TDB) Then Return MMain.NT.TRD(TDB.Etichetta)
+        Return Dettaglio.NomeTabella
+    End Function
+
+    Public Function CreaTitolo(Sistema As CSistema, NomeTabella As String, Riga As DataRow) As String
+        Dim TDB As CTabellaDB = CreaCTabellaDB(Sistema, NomeTabella)
+        If Not IsNothing(TDB) AndAlso TDB.Parametri.ContainsKey("TITLE") AndAlso CStr(TDB.Parametri("TITLE")) <> "" Then
+            Return CreaAbbinamenti(Sistema, Riga, CStr(TDB.Parametri("TITLE")), True)
+        End If
+        If Not IsNothing(TDB) Then Return MMain.NT.TRD(TDB.Etichetta)
+        Return NomeTabella
+    End Function
+
+#End Region
+
+#Region "Schema"
+
+    Public Function EsisteTabella(NomeTabella As String, Sistema As CSistema) As Boolean
+        Try
+            Dim T As DataTable = Sistema.CN.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, NomeTabella, "TABLE"})
+            Return T.Rows.Count > 0
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+    Public Function EsisteCampo(NomeTabella As String, NomeCampo As String, Sistema As CSistema) As Boolean
+        Try
+            Dim T As DataTable = Sistema.CN.GetOleDbSchemaTable(OleDbSchemaGuid.Columns, New Object() {Nothing, Nothing, NomeTabella, NomeCampo})
+            Return T.Rows.Count > 0
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>The next row index (ind) of a table.</summary>
+    Public Function RecuperaIND(NomeTabella As String, Sistema As CSistema) As Integer
+        Dim T As DataTable = Sistema.Tabella("SELECT MAX(ind) AS mx FROM " & NomeTabella)
+        If IsNothing(T) OrElse T.Rows.Count = 0 OrElse IsDBNull(T.Rows(0)("mx")) Then Return 1
+        Return CInt(T.Rows(0)("mx")) + 1
+    End Function
+
+    ''' <summary>The columns every data table has, added to a DataTable that lacks them.</summary>
+    Public Sub CreaColonneBase(Tabella As DataTable)
+        If IsNothing(Tabella) Then Exit Sub
+        Dim Base As New List(Of Object()) From {
+            {"gguid", GetType(String)}, {"ind", GetType(Integer)}, {"tid", GetType(Double)}, {"eli", GetType(Integer)},
+            {"arc", GetType(Integer)}, {"ut", GetType(String)}, {"uta", GetType(String)}, {"utc", GetType(String)}, {"tidc", GetType(Double)}}
+        For Each C As Object() In Base
+            If Not Tabella.Columns.Contains(C(0)) Then
+                Dim Col As New DataColumn(C(0), C(1))
+                Col.DefaultValue = ValoreDefaultRiga(New DataColumn("x", C(1)))
+                Tabella.Columns.Add(Col)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>The metadata of a table (so_tables, so_fields), cached per system.</summary>
+    Public Function CreaCTabellaDB(Sistema As CSistema, NomeTabella As String) As CTabellaDB
+        Dim Chiave As String = LCase(Sistema.NomeSistema & "|" & NomeTabella)
+        If ElencoTabelleDB.ContainsKey(Chiave) Then Return ElencoTabelleDB(Chiave)
+        Dim TT As DataTable = Sistema.Tabella("SELECT * FROM so_tables WHERE tablename='" & Replace(NomeTabella, "'", "''") & "'")
+        If IsNothing(TT) OrElse TT.Rows.Count = 0 Then Return Nothing
+        Dim R As DataRow = TT.Rows(0)
+        Dim T As New CTabellaDB With {.NomeTabella = NomeTabella}
+        T.GGUID = CStr(ControllaNull(TT.Columns("gguid"), R("gguid")))
+        If TT.Columns.Contains("tablelabel") Then T.Etichetta = CStr(ControllaNull(TT.Columns("tablelabel"), R("tablelabel")))
+        If TT.Columns.Contains("displayable") Then T.Visualizzabile = CDbl(ControllaNull(TT.Columns("displayable"), R("displayable")))
+        If TT.Columns.Contains("editable") Then T.Editabile = CDbl(ControllaNull(TT.Columns("editable"), R("editable")))
+        If TT.Columns.Contains("eliminable") Then T.Eliminabile = CDbl(ControllaNull(TT.Columns("eliminable"), R("eliminable")))
+        If TT.Columns.Contains("syncyes") Then T.Scaricabile_SI = CDbl(ControllaNull(TT.Columns("syncyes"), R("syncyes")))
+        If TT.Columns.Contains("syncsel") Then T.Scaricabile_SEL = CDbl(ControllaNull(TT.Columns("syncsel"), R("syncsel")))
+        If TT.Columns.Contains("tabletype") Then T.TipoTabella = CInt(ControllaNull(TT.Columns("tabletype"), R("tabletype")))
+        If TT.Columns.Contains("param") Then T.Parametri = MMain.NT.ConvertiInDizionario(ControllaNull(TT.Columns("param"), R("param")))
+        If IsNothing(T.Parametri) Then T.Parametri = New Dictionary(Of String, Object)
+        If T.Parametri.ContainsKey("LABELNEW") Then T.EtichettaNuovo = MMain.NT.TRD(CStr(T.Parametri("LABELNEW"))) Else T.EtichettaNuovo = MMain.NT.TRD(T.Etichetta)
+        If T.Parametri.ContainsKey("DERIVATIVE") Then T.RecordDerivativi = MMain.NT.CONVBO(CStr(T.Parametri("DERIVATIVE")))
+        Dim TF As DataTable = Sistema.Tabella("SELECT * FROM so_fields WHERE tablename='" & Replace(NomeTabella, "'", "''") & "' AND eli=0 ORDER BY ind")
+        If Not IsNothing(TF) Then
+            For Each RF As DataRow In TF.Rows
+                Dim C As CCampo = CreaCCampoDaRiga(TF, RF)
+                If Not T.Campi.ContainsKey(C.NomeCampo) Then
+                    T.Campi.Add(C.NomeCampo, C)
+                    T.ListaCampi.Add(C.NomeCampo)
+                End If
+            Next
+        End If
+        ElencoTabelleDB(Chiave) = T
+        Return T
+    End Function
+
+    Private Function CreaCCampoDaRiga(TF As DataTable, RF As DataRow) As CCampo
+        Dim C As New CCampo
+        C.GGUID = CStr(ControllaNull(TF.Columns("gguid"), RF("gguid")))
+        C.NomeTabella = CStr(ControllaNull(TF.Columns("tablename"), RF("tablename")))
+        C.NomeCampo = CStr(ControllaNull(TF.Columns("fieldname"), RF("fieldname")))
+        If TF.Columns.Contains("fieldlabel") Then C.EtichettaCampo = CStr(ControllaNull(TF.Columns("fieldlabel"), RF("fieldlabel")))
+        If TF.Columns.Contains("fieldtype") Then C.TipoCampo = CInt(ControllaNull(TF.Columns("fieldtype"), RF("fieldtype")))
+        If TF.Columns.Contains("displayable") Then C.Visualizzabile = CDbl(ControllaNull(TF.Columns("displayable"), RF("displayable")))
+        If TF.Columns.Contains("editable") Then C.Editabile = CDbl(ControllaNull(TF.Columns("editable"), RF("editable")))
+        If TF.Columns.Contains("eliminable") Then C.Eliminabile = CDbl(ControllaNull(TF.Columns("eliminable"), RF("eliminable")))
+        If TF.Columns.Contains("ind") Then C.Indice = CInt(ControllaNull(TF.Columns("ind"), RF("ind")))
+        If TF.Columns.Contains("param") Then C.Parametri = MMain.NT.ConvertiInDizionario(ControllaNull(TF.Columns("param"), RF("param")))
+        If IsNothing(C.Parametri) Then C.Parametri = New Dictionary(Of String, Object)
+        If C.Parametri.ContainsKey("STYLE") Then C.Stile = MMain.NT.ConvertiInDizionario(C.Parametri("STYLE"))
+        If IsNothing(C.Stile) Then C.Stile = New Dictionary(Of String, Object)
+        If C.Parametri.ContainsKey("PANEL") Then C.Pannello = CStr(C.Parametri("PANEL"))
+        If C.Parametri.ContainsKey("IPANEL") Then C.IndicePannello = CInt(C.Parametri("IPANEL"))
+        If C.Parametri.ContainsKey("TOOLTIP") Then C.ToolTip = CStr(C.Parametri("TOOLTIP"))
+        Return C
+    End Function
+
+    ''' <summary>One field of a table.</summary>
+    Public Function CreaCCampo(Sistema As CSistema, NomeTabella As String, NomeCampo As String) As CCampo
+        Dim T As CTabellaDB = CreaCTabellaDB(Sistema, NomeTabella)
+        If Not IsNothing(T) AndAlso T.Campi.ContainsKey(NomeCampo) Then Return T.Campi(NomeCampo)
+        Return Nothing
+    End Function
+
+    ''' <summary>Loads the metadata of every table of the system into the cache.</summary>
+    Public Function CaricaTabelleBase(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
+        errore.Reset()
+        Try
+            Dim Chiavi As New List(Of String)(ElencoTabelleDB.Keys)
+            For Each K As String In Chiavi
+                If K.StartsWith(LCase(Sistema.NomeSistema & "|")) Then ElencoTabelleDB.Remove(K)
+            Next
+            Dim T As DataTable = Sistema.Tabella("SELECT tablename FROM so_tables WHERE eli=0 ORDER BY ind")
+            If IsNothing(T) Then Throw New Exception(MMain.NT.TR("NODBCORRECT"))
+            For Each R As DataRow In T.Rows
+                CreaCTabellaDB(Sistema, CStr(R("tablename")))
+            Next
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB01"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
+    End Function
+
+    ''' <summary>The encrypted fields of the system, as "table|field" (param CRYPT of so_fields).</summary>
+    Public Function RecuperaCampiCriptati(Sistema As CSistema) As List(Of String)
+        Dim Lista As New List(Of String)
+        Dim T As DataTable = Sistema.Tabella("SELECT tablename,fieldname,param FROM so_fields WHERE eli=0")
+        If IsNothing(T) Then Return Lista
+        For Each R As DataRow In T.Rows
+            Dim P As Dictionary(Of String, Object) = MMain.NT.ConvertiInDizionario(ControllaNull(T.Columns("param"), R("param")))
+            If Not IsNothing(P) AndAlso P.ContainsKey("CRYPT") AndAlso MMain.NT.CONVBO(CStr(P("CRYPT"))) Then
+                Lista.Add(R("tablename") & "|" & R("fieldname"))
+            End If
+        Next
+        Return Lista
+    End Function
+
+#End Region
+
+#Region "Files"
+
+    ''' <summary>The bytes of a stored file (lo_file), from the database or from the files folder.</summary>
+    Public Function RecuperaFile(Sistema As CSistema, NomeTabella As String, GGUIDFile As String) As Byte()
+        Try
+            Using Cmd As New OleDbCommand("SELECT [file] FROM lo_file WHERE gguidrif=?", Sistema.CN)
+                Cmd.Parameters.AddWithValue("@g", GGUIDFile)
+                Dim V As Object = Cmd.ExecuteScalar()
+                If Not IsNothing(V) AndAlso Not IsDBNull(V) Then Return CType(V, Byte())
+            End Using
+            Dim Percorso As String = Sistema.PercorsoSalvataggioFile & "\" & GGUIDFile & ".filenios4"
+            If Sistema.PercorsoSalvataggioFile <> "" AndAlso IO.File.Exists(Percorso) Then Return IO.File.ReadAllBytes(Percorso)
+        Catch ex As Exception
+        End Try
+        Return Nothing
+    End Function
+
+    ''' <summary>Stores an image (as PNG) in lo_file.</summary>
+    Public Function InserisciFile(Sistema As CSistema, NomeTabella As String, GGUIDRif As String, NomeFile As String, Immagine As Image, Tipo As CTEMPFile.TipoFile, TID As Double, ByRef errore As CPocketSell.CErrore) As Boolean
+        Dim Dati As Byte()
+        Using MS As New IO.MemoryStream
+            Immagine.Save(MS, Imaging.ImageFormat.Png)
+            Dati = MS.ToArray
+        End Using
+        Return InserisciFile(Sistema, NomeTabella, GGUIDRif, NomeFile, Dati, Tipo, TID, errore)
+    End Function
+
+    ''' <summary>Stores a file in lo_file (a row per gguidrif), in the database or in the files folder.</summary>
+    Public Function InserisciFile(Sistema As CSistema, NomeTabella As String, GGUIDRif As String, NomeFile As String, Dati As Byte(), Tipo As CTEMPFile.TipoFile, TID As Double, ByRef errore As CPocketSell.CErrore) As Boolean
+        errore.Reset()
+        Try
+            Using Cmd As New OleDbCommand("DELETE FROM lo_file WHERE gguidrif=?", Sistema.CN)
+                Cmd.Parameters.AddWithValue("@g", GGUIDRif)
+                Cmd.ExecuteNonQuery()
+            End Using
+            Dim NelDB As Boolean = Sistema.SalvaFileInDB Or Sistema.PercorsoSalvataggioFile = ""
+            If Not NelDB Then
+                IO.Directory.CreateDirectory(Sistema.PercorsoSalvataggioFile)
+                IO.File.WriteAllBytes(Sistema.PercorsoSalvataggioFile & "\" & GGUIDRif & ".filenios4", Dati)
+            End If
+            Using Cmd As New OleDbCommand("INSERT INTO lo_file (gguid,gguidrif,tablename,filename,[type],tid,ut,uta,arc,[file]) VALUES (?,?,?,?,?,?,?,?,?,?)", Sistema.CN)
+                Cmd.Parameters.AddWithValue("@gguid", GGUIDCORTO())
+                Cmd.Parameters.AddWithValue("@gguidrif", GGUIDRif)
+                Cmd.Parameters.AddWithValue("@tablename", NomeTabella)
+                Cmd.Parameters.AddWithValue("@filename", NomeFile)
+                Cmd.Parameters.AddWithValue("@type", CInt(Tipo))
+                Cmd.Parameters.AddWithValue("@tid", TID)
+                Cmd.Parameters.AddWithValue("@ut", Sistema.NomeUtente)
+                Cmd.Parameters.AddWithValue("@uta", "")
+                Cmd.Parameters.AddWithValue("@arc", 0)
+                Dim P As OleDbParameter = Cmd.Parameters.Add("@file", OleDbType.LongVarBinary)
+                If NelDB Then P.Value = Dati Else P.Value = DBNull.Value
+                Cmd.ExecuteNonQuery()
+            End Using
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB02"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
+    End Function
+
+    ''' <summary>A stored image as a Bitmap.</summary>
+    Public Function RecuperaEScaricaImmagine(Sistema As CSistema, NomeTabella As String, NomeCampo As String, GGUIDRecord As String, Valore As Object, Predefinita As String) As Bitmap
+        Try
+            Dim J As Dictionary(Of String, Object) = MMain.NT.ConvertiInDizionario(Valore)
+            If IsNothing(J) OrElse Not J.ContainsKey("gguidfile") Then Return Nothing
+            Dim B As Byte() = RecuperaFile(Sistema, NomeTabella, Trim(CStr(J("gguidfile"))))
+            If IsNothing(B) Then Return Nothing
+            Using MS As New IO.MemoryStream(B)
+                Return New Bitmap(Image.FromStream(MS))
+            End Using
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+#End Region
+
+#Region "Sync queue"
+
+    ''' <summary>Queues a changed row (by gguid, or "*table|field" for fields) for the cloud sync.</summary>
+    Public Sub SalvainSyncBOX(Sistema As CSistema, NomeTabella As String, Chiave As String, TipoOperazione As Integer)
+        Try
+            Using Cmd As New OleDbCommand("INSERT INTO lo_syncbox (tablename,gguid,typeoperation) VALUES (?,?,?)", Sistema.CN)
+                Cmd.Parameters.AddWithValue("@t", NomeTabella)
+                Cmd.Parameters.AddWithValue("@g", Chiave)
+                Cmd.Parameters.AddWithValue("@o", TipoOperazione)
+                Cmd.ExecuteNonQuery()
+            End Using
+            DASINCRONIZZARE = True
+        Catch ex As Exception
+            MMain.ScriviErrorLog("SalvainSyncBOX: " & ex.Message, False)
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Users and categories"
+
+    ''' <summary>Reads so_categories into Sistema.CategorieUtenti.</summary>
+    Public Function CaricaCategorieUtenti(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
+        errore.Reset()
+        Try
+            Dim T As DataTable = Sistema.Tabella("SELECT categoryname,bitwiseindex FROM so_categories WHERE eli=0 ORDER BY bitwiseindex")
+            If IsNothing(T) Then Throw New Exception("so_categories")
+            Sistema.CategorieUtenti.Clear()
+            For Each R As DataRow In T.Rows
+                Sistema.CategorieUtenti.Add(New DatCategoriaBitWise With {
+                    .NomeCategoria = CStr(ControllaNull(T.Columns("categoryname"), R("categoryname"))),
+                    .Indicebitwise = 2 ^ CInt(ControllaNull(T.Columns("bitwiseindex"), R("bitwiseindex")))})
+            Next
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB03"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
+    End Function
+
+    ''' <summary>The permission mask of a comma-separated list of category names.</summary>
+    Public Function GeneraBitWiseCategorieUtenti(Sistema As CSistema, Categorie As Object) As Double
+        If IsNothing(Categorie) OrElse IsDBNull(Categorie) Then Return 0
+        If Sistema.CategorieUtenti.Count = 0 Then CaricaCategorieUtenti(Sistema, New CPocketSell.CErrore)
+        Dim Maschera As Long = 0
+        For Each Nome As String In Split(CStr(Categorie), ",")
+            For Each C As DatCategoriaBitWise In Sistema.CategorieUtenti
+                If Trim(C.NomeCategoria) <> "" AndAlso LCase(Trim(C.NomeCategoria)) = LCase(Trim(Nome)) Then Maschera = Maschera Or CLng(C.Indicebitwise)
+            Next
+        Next
+        Return Maschera
+    End Function
+
+    ''' <summary>The comma-separated category names of a permission mask.</summary>
+    Public Function GeneraStringaCategorieUtenti(Sistema As CSistema, Maschera As Object) As String
+        If IsNothing(Maschera) OrElse IsDBNull(Maschera) Then Return ""
+        If Sistema.CategorieUtenti.Count = 0 Then CaricaCategorieUtenti(Sistema, New CPocketSell.CErrore)
+        Dim Nomi As New List(Of String)
+        For Each C As DatCategoriaBitWise In Sistema.CategorieUtenti
+            If (CLng(Maschera) And CLng(C.Indicebitwise)) <> 0 Then Nomi.Add(C.NomeCategoria)
+        Next
+        Return Join(Nomi.ToArray, ",")
+    End Function
+
+#End Region
+
+#Region "Lists and constants"
+
+    ''' <summary>The values of a list (so_lists row by gguid): its param "values" array.</summary>
+    Public Function RecuperaElenco(GGUIDElenco As String, Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As List(Of Dictionary(Of String, Object))
+        errore.Reset()
+        Dim Lista As New List(Of Dictionary(Of String, Object))
+        Try
+            Dim T As DataTable = Sistema.Tabella("SELECT * FROM so_lists WHERE gguid='" & Replace(GGUIDElenco, "'", "''") & "'")
+            If IsNothing(T) OrElse T.Rows.Count = 0 Then Return Lista
+            Dim P As JObject = JObject.Parse(CStr(ControllaNull(T.Columns("param"), T.Rows(0)("param"))))
+            If P.ContainsKey("values") Then
+                For Each V As JObject In P("values")
+                    Lista.Add(V.ToObject(Of Dictionary(Of String, Object)))
+                Next
+            End If
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB04"
+            errore.MessaggioErrore = ex.Message
+        End Try
+        Return Lista
+    End Function
+
+    ''' <summary>The constants of so_constant, keyed "$" &amp; constantkey.</summary>
+    Public Function ElencoCostanti(Sistema As CSistema) As Dictionary(Of String, Object)
+        Dim Elenco As New Dictionary(Of String, Object)
+        Dim T As DataTable = Sistema.Tabella("SELECT constantkey,constantvalue FROM so_constant WHERE eli=0")
+        If IsNothing(T) Then Return Elenco
+        For Each R As DataRow In T.Rows
+            Dim K As String = CStr(ControllaNull(T.Columns("constantkey"), R("constantkey")))
+            If Not K.StartsWith("$") Then K = "$" & K
+            If Not Elenco.ContainsKey(K) Then Elenco.Add(K, ControllaNull(T.Columns("constantvalue"), R("constantvalue")))
+        Next
+        Return Elenco
+    End Function
+
+#End Region
+
+#Region "Rows, archives, trash, notifications"
+
+    ''' <summary>Writes a DataRow back to its table (insert when its gguid is new), queuing it for sync.</summary>
+    Public Function SalvaDatiRiga(NomeTabella As String, Riga As DataRow, Sistema As CSistema, ByRef errore As CPocketSell.CErrore, Colonne As List(Of String), Sincronizza As Boolean) As Boolean
+        errore.Reset()
+        Try
+            Dim Nomi As New List(Of String)
+            For Each C As DataColumn In Riga.Table.Columns
+                If IsNothing(Colonne) OrElse Colonne.Contains(C.ColumnName) Then Nomi.Add(C.ColumnName)
+            Next
+            Dim GGUID As String = CStr(Riga("gguid"))
+            Dim Esiste As Boolean
+            Using Cmd As New OleDbCommand("SELECT COUNT(*) FROM " & NomeTabella & " WHERE gguid=?", Sistema.CN)
+                Cmd.Parameters.AddWithValue("@g", GGUID)
+                Esiste = CInt(Cmd.ExecuteScalar()) > 0
+            End Using
+            Dim SQL As String
+            If Esiste Then
+                SQL = "UPDATE " & NomeTabella & " SET " & Join(Nomi.Select(Function(n) "[" & n & "]=?").ToArray, ",") & " WHERE gguid=?"
+            Else
+                SQL = "INSERT INTO " & NomeTabella & " (" & Join(Nomi.Select(Function(n) "[" & n & "]").ToArray, ",") & ") VALUES (" & Join(Nomi.Select(Function(n) "?").ToArray, ",") & ")"
+            End If
+            Using Cmd As New OleDbCommand(SQL, Sistema.CN)
+                For Each N As String In Nomi
+                    Cmd.Parameters.AddWithValue("@" & N, Riga(N))
+                Next
+                If Esiste Then Cmd.Parameters.AddWithValue("@gguid", GGUID)
+                Cmd.ExecuteNonQuery()
+            End Using
+            If Sincronizza Or Sistema.Cloud Then SalvainSyncBOX(Sistema, NomeTabella, GGUID, 0)
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB05"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
+    End Function
+
+    ''' <summary>A new row of a table with the default values, not yet saved.</summary>
+    Public Function AggiungiRigaVuota(Sistema As CSistema, Tabella As DataTable, ByRef errore As CPocketSell.CErrore) As DataRow
+        errore.Reset()
+        Try
+            Dim R As DataRow = Tabella.NewRow
+            For Each C As DataColumn In Tabella.Columns
+                R(C.ColumnName) = ValoreDefaultRiga(C)
+            Next
+            If Tabella.Columns.Contains("gguid") Then R("gguid") = GGUIDCORTO()
+            If Tabella.Columns.Contains("tid") Then R("tid") = MMain.NT.NTID()
+            If Tabella.Columns.Contains("ind") AndAlso Tabella.TableName <> "" Then R("ind") = RecuperaIND(Tabella.TableName, Sistema)
+            If Tabella.Columns.Contains("ut") Then R("ut") = Sistema.NomeUtente
+            Tabella.Rows.Add(R)
+            Return R
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB06"
+            errore.MessaggioErrore = ex.Message
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>Fills a new row's columns with their default values.</summary>
+    Public Sub RigaConValoriDefault(NomeTabella As String, Riga As DataRow, Sistema As CSistema, ByRef errore As CPocketSell.CErrore)
+        errore.Reset()
+        Try
+            For Each C As DataColumn In Riga.Table.Columns
+                If IsDBNull(Riga(C.ColumnName)) Then Riga(C.ColumnName) = ValoreDefaultRiga(C)
+            Next
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB07"
+            errore.MessaggioErrore = ex.Message
+        End Try
+    End Sub
+
+    ''' <summary>Deletes rows for good by gguid, without scripts.</summary>
+    Public Function EliminaDefinitivamenteLight(Sistema As CSistema, NomeTabella As String, GGUID As String, ByRef errore As CPocketSell.CErrore) As Boolean
+        errore.Reset()
+        Try
+            Using Cmd As New OleDbCommand("DELETE FROM " & NomeTabella & " WHERE gguid=?", Sistema.CN)
+                Cmd.Parameters.AddWithValue("@g", GGUID)
+                Cmd.ExecuteNonQuery()
+            End Using
+            If Sistema.Cloud Then SalvainSyncBOX(Sistema, NomeTabella, GGUID, 2)
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB08"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
+    End Function
+
+    ''' <summary>Deletes for good every row a SELECT gives (by its gguid and table).</summary>
+    Public Function EliminaDefinitivamenteDaSQLLight(Sistema As CSistema, SQL As String, ByRef errore As CPocketSell.CErrore) As Boolean
+        errore.Reset()
+        Dim T As DataTable = Sistema.Tabella(SQL)
+        If IsNothing(T) Then
+            errore.CodiceErrore = "EDB09"
+            errore.MessaggioErrore = SQL
+            Return False
+        End If
+        For Each R As DataRow In T.Rows
+            If Not EliminaDefinitivamenteLight(Sistema, T.TableName, CStr(R("gguid")), errore) Then Return False
+        Next
+        Return True
+    End Function
+
+    Public Function EliminaDefinitivamente(Sistema As CSistema, NomeTabella As String, GGUID As String, ByRef errore As CPocketSell.CErrore) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function EliminaPerCestino(Sistema As CSistema, Dettaglio As IDettaglio, ByRef errore As CPocketSell.CErrore) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function RipristinaDaCestino(Dettaglio As IDettaglio, ByRef errore As CPocketSell.CErrore) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function ControllaDocumentiInSospeso(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function SalvaDettaglio(Sistema As CSistema, Dettaglio As IDettaglio, ByRef errore As CPocketSell.CErrore, Sincronizza As Boolean) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    ''' <summary>The archives of a table: "name|id" → id.</summary>
+    Public Function ElencoArchivi(Sistema As CSistema, NomeTabella As String) As Dictionary(Of String, Object)
+        Dim Elenco As New Dictionary(Of String, Object)
+        Dim T As DataTable = Sistema.Tabella("SELECT * FROM so_archives WHERE tablename='" & Replace(NomeTabella, "'", "''") & "' AND eli=0 ORDER BY ind")
+        If IsNothing(T) Then Return Elenco
+        For Each R As DataRow In T.Rows
+            Dim K As String = R("archivename") & "|" & R("archiveid")
+            If Not Elenco.ContainsKey(K) Then Elenco.Add(K, R("archiveid"))
+        Next
+        Return Elenco
+    End Function
+
+    Public Function CreaArchivio(Sistema As CSistema, NomeTabella As String, ByRef Nome As String, ByRef errore As CPocketSell.CErrore) As Integer
+        Throw New NotImplementedException()
+    End Function
+
+    ''' <summary>Moves a card to archive n (0 = out of archives): its field arc.</summary>
+    Public Function InserisciInArchivio(Sistema As CSistema, Dettaglio As IDettaglio, Archivio As Integer, ByRef errore As CPocketSell.CErrore) As Boolean
+        errore.Reset()
+        Try
+            Using Cmd As New OleDbCommand("UPDATE " & Dettaglio.NomeTabella & " SET arc=?, tid=? WHERE gguid=?", Sistema.CN)
+                Cmd.Parameters.AddWithValue("@a", Archivio)
+                Cmd.Parameters.AddWithValue("@t", MMain.NT.NTID())
+                Cmd.Parameters.AddWithValue("@g", CStr(Dettaglio.ElencoCampi("gguid")(False)))
+                Cmd.ExecuteNonQuery()
+            End Using
+            If Dettaglio.ElencoCampi.ContainsKey("arc") Then Dettaglio.ElencoCampi("arc")(False) = Archivio
+            If Sistema.Cloud Then SalvainSyncBOX(Sistema, Dettaglio.NomeTabella, CStr(Dettaglio.ElencoCampi("gguid")(False)), 0)
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB10"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
+    End Function
+
+    ''' <summary>The prints of a table (so_prints): gguid → {label, kind}.</summary>
+    Public Function ElencoStampe(Sistema As CSistema, NomeTabella As String) As Dictionary(Of String, Object())
+        Dim Elenco As New Dictionary(Of String, Object())
+        Dim T As DataTable = Sistema.Tabella("SELECT * FROM so_prints WHERE tablename='" & Replace(NomeTabella, "'", "''") & "' AND eli=0 ORDER BY ind")
+        If IsNothing(T) Then Return Elenco
+        For Each R As DataRow In T.Rows
+            Dim Tipo As Object = 0
+            If T.Columns.Contains("printtype") Then Tipo = ControllaNull(T.Columns("printtype"), R("printtype"))
+            If Not Elenco.ContainsKey(CStr(R("gguid"))) Then Elenco.Add(CStr(R("gguid")), New Object() {MMain.NT.TRD(CStr(ControllaNull(T.Columns("printname"), R("printname")))), Tipo})
+        Next
+        Return Elenco
+    End Function
+
+    ''' <summary>A reminder from its so_notifications row.</summary>
+    Public Function CreaCNotifica(Riga As DataRow, ByRef errore As CPocketSell.CErrore) As CNotifica
+        errore.Reset()
+        Try
+            Dim N As New CNotifica
+            Dim T As DataTable = Riga.Table
+            N.GGUID = CStr(Riga("gguid"))
+            N.NomeTabella = CStr(ControllaNull(T.Columns("tap"), Riga("tap")))
+            N.GGUIDPadre = CStr(ControllaNull(T.Columns("gguidp"), Riga("gguidp")))
+            If Not IsDBNull(Riga("noticedate")) Then N.DataNotifica = CDate(Riga("noticedate"))
+            N.Titolo = CStr(ControllaNull(T.Columns("notificationtitle"), Riga("notificationtitle")))
+            N.Descrizione = CStr(ControllaNull(T.Columns("notificationdescription"), Riga("notificationdescription")))
+            If T.Columns.Contains("arc") Then N.Archivio = CInt(ControllaNull(T.Columns("arc"), Riga("arc")))
+            N.TemplateTitolo = N.Titolo
+            N.TemplateDescrizione = N.Descrizione
+            Return N
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB11"
+            errore.MessaggioErrore = ex.Message
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>Writes a reminder to so_notifications (insert when new).</summary>
+    Public Function SalvaNotifica(Sistema As CSistema, Notifica As CNotifica, ByRef errore As CPocketSell.CErrore) As Boolean
+        errore.Reset()
+        Try
+            If Notifica.GGUID = "" Then Notifica.GGUID = GGUIDCORTO()
+            Dim Esiste As Boolean
+            Using Cmd As New OleDbCommand("SELECT COUNT(*) FROM so_notifications WHERE gguid=?", Sistema.CN)
+                Cmd.Parameters.AddWithValue("@g", Notifica.GGUID)
+                Esiste = CInt(Cmd.ExecuteScalar()) > 0
+            End Using
+            Dim SQL As String
+            If Esiste Then
+                SQL = "UPDATE so_notifications SET tap=?,gguidp=?,noticedate=?,notificationtitle=?,notificationdescription=?,arc=?,tid=?,ut=? WHERE gguid=?"
+            Else
+                SQL = "INSERT INTO so_notifications (tap,gguidp,noticedate,notificationtitle,notificationdescription,arc,tid,ut,gguid,eli,dsp,ind) VALUES (?,?,?,?,?,?,?,?,?,0,'',?)"
+            End If
+            Using Cmd As New OleDbCommand(SQL, Sistema.CN)
+                Cmd.Parameters.AddWithValue("@tap", Notifica.NomeTabella)
+                Cmd.Parameters.AddWithValue("@gguidp", Notifica.GGUIDPadre)
+                Cmd.Parameters.Add("@d", OleDbType.Date).Value = Notifica.DataNotifica
+                Cmd.Parameters.AddWithValue("@t", Notifica.Titolo)
+                Cmd.Parameters.AddWithValue("@ds", Notifica.Descrizione)
+                Cmd.Parameters.AddWithValue("@arc", Notifica.Archivio)
+                Cmd.Parameters.AddWithValue("@tid", MMain.NT.NTID())
+                Cmd.Parameters.AddWithValue("@ut", Sistema.NomeUtente)
+                Cmd.Parameters.AddWithValue("@g", Notifica.GGUID)
+                If Not Esiste Then Cmd.Parameters.AddWithValue("@ind", RecuperaIND("so_notifications", Sistema))
+                Cmd.ExecuteNonQuery()
+            End Using
+            If Sistema.Cloud Then SalvainSyncBOX(Sistema, "so_notifications", Notifica.GGUID, 0)
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB12"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
+    End Function
+
+#End Region
+
+#Region "Larger jobs (written with their issues)"
+
+    Public Function AggiungiColonnaGriglia(Sistema As CSistema, VistaGriglia As DevExpress.XtraGrid.Views.Grid.GridView, Tabella As CTabella, Campo As CCampo, Editabile As Boolean, ByRef errore As CPocketSell.CErrore, Optional Nascosta As Boolean = False) As DevExpress.XtraGrid.Columns.GridColumn
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function GeneraGrigliaDati(Sistema As CSistema, NomeTabella As String, VistaGriglia As DevExpress.XtraGrid.Views.Grid.GridView, Editabile As Boolean, ByRef errore As CPocketSell.CErrore) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function SalvaCampo(Campo As CCampo, Sistema As CSistema, ByRef errore As CPocketSell.CErrore, Nuovo As Boolean, Sincronizza As Boolean, Ricarica As Boolean) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function CreaDataBaseBase(Sistema As CSistema, NomeUtente As String, PassWordUtente As String, MonoUtente As Boolean, ByRef errore As CPocketSell.CErrore, Cloud As Boolean) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function CreaCategorie(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function crea_so_localusers(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function CreaStringaRicercaUta(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As String
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function EstraiLimitiGratis(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As DataTable
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function RecuperaRipartitore(Sistema As CSistema, GGUIDRipartitore As String, ByRef errore As CPocketSell.CErrore) As JArray
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function EstraiMovimentazione(Parametri As Dictionary(Of String, Object), Valore As Object) As JArray
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function AggiungiMovimenti(Sistema As CSistema, Movimento As JObject, Movimentazioni As List(Of DatMovimentazioni), MovimentiDistinta As List(Of DatMovDistinta), Tabella As DataTable, Inverso As Boolean, Filtro As Object, RigaPadre As DataRow, ByRef errore As CPocketSell.CErrore) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function MovimentaDistintaBase(Sistema As CSistema, Movimento As DatMovDistinta, ByRef errore As CPocketSell.CErrore) As Boolean
+        Throw New NotImplementedException()
+    End Function
 
 #End Region
 

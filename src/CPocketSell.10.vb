@@ -163,7 +163,7 @@ Partial Class CPocketSell
                         End If
 
                         If SIS.TryGetValue("PRUSER", Nothing) Then
-                            SistemaAccount.Prezzo_Per_Utenti = MMain.NT.CONVBO(SIS("PRUSER"))
+                            SistemaAccount.Prezzo_Per_Utenti = MMain.NT.CONVBO(SIS("PRUSER").ToObject(Of Integer))
                         End If
 
                         If SIS.TryGetValue("QTUSER", Nothing) Then

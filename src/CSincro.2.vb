@@ -14,7 +14,7 @@ Partial Friend Class CSincro
     ''' syncing each open cloud database along the way. On success the whole account file is saved
     ''' through SalvaSettaggiMCP.
     ''' </summary>
-    Public Function AggiornaAccount(ByRef Settaggi As CPocketSell.CSettaggi, Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
+    Public Function AggiornaAccount(ByRef Settaggi As CPocketSell.CSettaggi, Optional Sistema As CSistema = Nothing, Optional ByRef errore As CPocketSell.CErrore = Nothing) As Boolean
         Try
             errore.Reset()
             Dim SettaggiNuovi As CPocketSell.CSettaggi = LoginServer(Settaggi.TokenAccount, errore)

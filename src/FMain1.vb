@@ -79,7 +79,7 @@ Partial Friend Class FMain
     ''' description. False closes it only if visible. Exceptions are swallowed, so the wait display
     ''' never interrupts the caller.
     ''' </summary>
-    WriteOnly Property VisualizzaAttesa(Titolo As String, Descrizione As String)
+    Default WriteOnly Property VisualizzaAttesa(Titolo As String, Descrizione As String)
         Set(value)
             Try
                 If value = True Then

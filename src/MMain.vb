@@ -3,6 +3,8 @@
 ''' </summary>
 Friend Module MMain
 
+#Region "Core objects"
+
     Public NT As CPocketSell
     Public FM As FMain
     Public DB As CDati
@@ -10,6 +12,116 @@ Friend Module MMain
     Public CE As CEspressioni
     Public Errore As CPocketSell.CErrore
 
-    ' Sub Main (create NT, read settings and accounts, show FStart or FMain) comes with the start-up issue.
+    ''' <summary>The card windows open (FDettaglioA) and the card that has the focus.</summary>
+    Public FormAttivi As New List(Of FDettaglioA)
+    Public DettaglioAttuale As IDettaglio
+
+#End Region
+
+#Region "Names and codes"
+
+    Public NomeProgramma As String = "Zenrerex"
+    Public SiglaProgramma As String = "zenrerex"
+    Public NomePiccolo As String = "Zenrerex"
+    Public SiglaAccount As String = "Zenrerex"
+    Public Distributore As String = "Zenrerex"
+    ''' <summary>Packet file extension, lower case without the dot.</summary>
+    Public EstensionePacchetto As String = "zrx"
+    Public NomeDatabaseStandard As String = "Zenrerex"
+    Public SuperSEME As CPocketSell.SuperSemi = CPocketSell.SuperSemi.Zenrerex
+    ''' <summary>The AI model offered in the settings.</summary>
+    Public ModelloAI_DONE As String = "zenrerex-ai"
+    ''' <summary>Program script events run on entering and leaving a cloud sync.</summary>
+    Public EventoScriptEntrataSincroCloud As Integer = CPocketSell.TipoScript.InizioSincronizzazione
+    Public EventoScriptUscitaSincroCloud As Integer = CPocketSell.TipoScript.FineSincronizzazione
+
+    ''' <summary>
+    ''' The master passwords are secrets this copy does not hold: each is made at start from random
+    ''' values nobody can type, so no typed password (and no empty one) matches them.
+    ''' </summary>
+    Public ReadOnly SuperPassword As String = Guid.NewGuid.ToString("N") & Guid.NewGuid.ToString("N")
+    Public ReadOnly WhiteLabelPassword As String = Guid.NewGuid.ToString("N") & Guid.NewGuid.ToString("N")
+
+#End Region
+
+#Region "Links"
+
+    Public LinkLicenza As String = "https://www.example/license"
+    Public LinkResetPW As String = "https://www.example/reset-password"
+    Public LinkManuale As String = "https://www.example/manual"
+    Public LinkSupporto As String = "https://www.example/support"
+    Public LinkSupportoOnLine As String = "https://www.example/remote-support"
+    Public LinkCanaleYOUTUBE As String = "https://www.example/videos"
+    Public LinkUpdate As String = "https://www.example/update"
+    ''' <summary>The shop address; callers append "&amp;token=..." to it.</summary>
+    Public LinkEcommerce As String = "https://shop.example/?action=buy"
+
+#End Region
+
+#Region "Flags"
+
+    Public DebugMode As Boolean = False
+    Public PrimaPartenza As Boolean = False
+    Public PresenzaAggiornamentiEXE As Boolean = False
+    Public BloccaPagamenti As Boolean = False
+    Public BloccaNuoviDB As Boolean = False
+    Public DistributoreDOne As Boolean = False
+    Public ControllaMail As Boolean = True
+    Public SaltaControlloGratis As Boolean = False
+    Public OpzioniTotali As Boolean = True
+    ''' <summary>The new account being made by the start wizard.</summary>
+    Public TipoNuovo As Integer = 0
+    Public NuovoUsername As String = ""
+    Public NuovaPassword As String = ""
+
+#End Region
+
+#Region "Appearance"
+
+    Public SkinFinestra As String = "Office 2019 Colorful"
+    Public SkinControllo As String = "Office 2019 Colorful"
+    Public SkinTabella As String = "Office 2019 Colorful"
+    Public FontEtichetta As New Font("Segoe UI", 9)
+    Public FontCampoMobile As New Font("Segoe UI", 10)
+    Public FontEtichettaMobile As New Font("Segoe UI", 8)
+    ''' <summary>Gaps between field controls in a cell, and margins inside a label.</summary>
+    Public GapControlloH As Integer = 3
+    Public GapControlloW As Integer = 3
+    Public MargineControlloH As Integer = 2
+    Public MargineControlloW As Integer = 4
+    Public ColoreSfondoBenvenuto As Color = Color.White
+    ''' <summary>The start slides: how many, and their text (fc) and back (bk) colours.</summary>
+    Public SchermateIniziali As Integer = 3
+    Public SchermataInizialefc1 As Color = Color.White
+    Public SchermataInizialebk1 As Color = Color.FromArgb(0, 122, 204)
+    Public SchermataInizialefc2 As Color = Color.White
+    Public SchermataInizialebk2 As Color = Color.FromArgb(16, 124, 16)
+    Public SchermataInizialefc3 As Color = Color.White
+    Public SchermataInizialebk3 As Color = Color.FromArgb(202, 80, 16)
+
+#End Region
+
+    ''' <summary>Appends a line to the error log in the program folder (ErrorLog.txt).</summary>
+    Public Sub ScriviErrorLog(Testo As String, Mostra As Boolean)
+        Try
+            Dim Cartella As String = AppDomain.CurrentDomain.BaseDirectory
+            If Not IsNothing(NT) AndAlso NT.PercorsoProgramma <> "" Then Cartella = NT.PercorsoProgramma
+            IO.File.AppendAllText(IO.Path.Combine(Cartella, "ErrorLog.txt"), Now.ToString("yyyy-MM-dd HH:mm:ss") & " " & Testo & Environment.NewLine)
+        Catch ex As Exception
+        End Try
+        If Mostra And Not IsNothing(FM) Then FM.VisualizzaErrore(Testo)
+    End Sub
+
+    ''' <summary>Creates the core objects and shows the start window (settings and accounts come with the start-up issue).</summary>
+    Public Sub Main()
+        Application.EnableVisualStyles()
+        Application.SetCompatibleTextRenderingDefault(False)
+        NT = New CPocketSell
+        Errore = New CPocketSell.CErrore
+        DB = New CDati
+        LUA = New CLUA
+        CE = New CEspressioni
+        Application.Run(New FStart)
+    End Sub
 
 End Module

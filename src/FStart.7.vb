@@ -532,7 +532,7 @@ Partial Class FStart
 		End Try
 	End Sub
 
-	Default Private WriteOnly Property VisualizzaAttesa(Titolo As String, Descrizione As String) As Object
+	Default Friend WriteOnly Property VisualizzaAttesa(Titolo As String, Descrizione As String) As Object
 		Set(Value As Object)
 			If Value = True Then
 				If SplashScreenManager1.IsSplashFormVisible = True Then

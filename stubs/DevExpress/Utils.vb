@@ -138,7 +138,7 @@ Namespace DevExpress.Utils
 
     ''' <summary>Colours, font and text options; raises Changed so the owner control applies them.</summary>
     Public Class AppearanceObject
-        Private mBack As Color = Color.Empty, mFore As Color = Color.Empty, mBorder As Color = Color.Empty
+        Private mBack As Color = Color.Empty, mFore As Color = Color.Empty, mBorder As Color = Color.Empty, mLink As Color = Color.Empty
         Private mFont As Font
         Private ReadOnly mOptions As New AppearanceOptions
         Private ReadOnly mText As New TextOptions
@@ -178,6 +178,15 @@ Namespace DevExpress.Utils
             Set(v As Color)
                 mBorder = v
                 mOptions.UseBorderColor = Not v.IsEmpty
+            End Set
+        End Property
+        Public Property LinkColor As Color
+            Get
+                Return mLink
+            End Get
+            Set(v As Color)
+                mLink = v
+                Cambiato()
             End Set
         End Property
         Public Property Font As Font
@@ -326,9 +335,15 @@ Namespace DevExpress.Utils
         Inherits EventArgs
         Public Property Item As Object
         Public Property DataItem As Object
+        ''' <summary>Where the clicked context button is, in screen coordinates.</summary>
+        Public Property ScreenBounds As Rectangle
         Public Sub New(item As Object, dataItem As Object)
             Me.Item = item
             Me.DataItem = dataItem
+        End Sub
+        Public Sub New(item As Object, dataItem As Object, screenBounds As Rectangle)
+            Me.New(item, dataItem)
+            Me.ScreenBounds = screenBounds
         End Sub
     End Class
     Public Delegate Sub ContextItemClickEventHandler(sender As Object, e As ContextItemClickEventArgs)

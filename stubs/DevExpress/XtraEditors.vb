@@ -31,6 +31,8 @@ Namespace DevExpress.XtraEditors
     Public Class LabelControl
         Inherits Label
         Private mModo As LabelAutoSizeMode = LabelAutoSizeMode.Default
+        Private Shared ReadOnly Suggerimenti As New System.Windows.Forms.ToolTip
+        Private mToolTip As String = ""
 
         Public ReadOnly Property Appearance As New AppearanceObject
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
@@ -45,6 +47,16 @@ Namespace DevExpress.XtraEditors
             TextAlign = Appearance.TextOptions.Allineamento()
             AdattaAltezza()
         End Sub
+
+        Public Property ToolTip As String
+            Get
+                Return mToolTip
+            End Get
+            Set(v As String)
+                mToolTip = If(v, "")
+                Suggerimenti.SetToolTip(Me, mToolTip)
+            End Set
+        End Property
 
         Public Property AutoSizeMode As LabelAutoSizeMode
             Get
@@ -86,6 +98,9 @@ Namespace DevExpress.XtraEditors
         Public Sub New()
             Cursor = Cursors.Hand
             ForeColor = Color.RoyalBlue
+            AddHandler Appearance.Changed, Sub(s, e)
+                                               If Not Appearance.LinkColor.IsEmpty Then ForeColor = Appearance.LinkColor
+                                           End Sub
         End Sub
         Protected Overrides Sub OnCreateControl()
             MyBase.OnCreateControl()

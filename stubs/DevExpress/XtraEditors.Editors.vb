@@ -301,8 +301,7 @@ Namespace DevExpress.XtraEditors
             Next
             mBottoni.Clear()
             For Each eb In voluti
-                Dim b As New Button With {.Tag = eb, .FlatStyle = FlatStyle.Flat, .TabStop = False}
-                b.FlatAppearance.BorderSize = 0
+                Dim b As New BottoneEditor With {.Tag = eb, .TabStop = False}
                 b.Dock = If(eb.IsLeft, DockStyle.Left, DockStyle.Right)
                 AggiornaBottone(b, eb)
                 AddHandler b.MouseDown, Sub(s, e)
@@ -321,12 +320,24 @@ Namespace DevExpress.XtraEditors
             b.Width = If(eb.Width > 0, eb.Width, If(eb.Caption <> "" AndAlso eb.Image Is Nothing, TextRenderer.MeasureText(eb.Caption, Font).Width + 8, 20))
             If eb.Image IsNot Nothing AndAlso eb.Kind = ButtonPredefines.Glyph Then
                 b.Image = eb.Image
-                b.Text = ""
+                DirectCast(b, BottoneEditor).Segno = ""
             Else
                 b.Image = Nothing
-                b.Text = eb.TestoMostrato()
+                DirectCast(b, BottoneEditor).Segno = eb.TestoMostrato()
             End If
+            b.Invalidate()
         End Sub
+
+        ''' <summary>A button that draws its sign centred, however small it is.</summary>
+        Private Class BottoneEditor
+            Inherits Button
+            Public Segno As String = ""
+            Protected Overrides Sub OnPaint(e As PaintEventArgs)
+                MyBase.OnPaint(e)
+                TextRenderer.DrawText(e.Graphics, Segno, Font, ClientRectangle, If(Enabled, ForeColor, SystemColors.GrayText),
+                                      TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.NoPadding Or TextFormatFlags.SingleLine)
+            End Sub
+        End Class
 
         ''' <summary>Clicking the text of an editor that takes no typing works as pressing its first button.</summary>
         Private Sub ClicSulTesto(sender As Object, e As MouseEventArgs)

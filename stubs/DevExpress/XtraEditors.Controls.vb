@@ -345,4 +345,41 @@ Namespace DevExpress.XtraEditors.Controls
         End Sub
     End Class
 
+    ''' <summary>A month calendar whose EditValue is the chosen date (keeping the time of day it was given).</summary>
+    Public Class CalendarControl
+        Inherits MonthCalendar
+        Private mOra As TimeSpan
+        Public Event EditValueChanged As EventHandler
+
+        Public Sub New()
+            MaxSelectionCount = 1
+        End Sub
+
+        Public Property EditValue As Object
+            Get
+                Return SelectionStart.Date + mOra
+            End Get
+            Set(v As Object)
+                If v Is Nothing OrElse IsDBNull(v) Then Return
+                Dim d As Date = CDate(v)
+                mOra = d.TimeOfDay
+                SetDate(d.Date)
+            End Set
+        End Property
+
+        Public Property DateTime As Date
+            Get
+                Return CDate(EditValue)
+            End Get
+            Set(v As Date)
+                EditValue = v
+            End Set
+        End Property
+
+        Protected Overrides Sub OnDateChanged(e As DateRangeEventArgs)
+            MyBase.OnDateChanged(e)
+            RaiseEvent EditValueChanged(Me, EventArgs.Empty)
+        End Sub
+    End Class
+
 End Namespace

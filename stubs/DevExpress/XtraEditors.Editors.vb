@@ -193,7 +193,7 @@ Namespace DevExpress.XtraEditors
         ''' <summary>After typing a date or number, shows it in its format.</summary>
         Private Sub MostraValoreSeValido()
             If Properties.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.None Then Return
-            If EditValue Is Nothing OrElse TypeOf EditValue Is String Then Return
+            If TypeOf EditValue Is String Then Return
             Aggiornando = True
             Try
                 MostraValore()
@@ -231,10 +231,15 @@ Namespace DevExpress.XtraEditors
                 Return Casella.Text
             End Get
             Set(v As String)
-                EditValue = Properties.ParseText(If(v, ""))
-                If Casella.Text <> If(v, "") AndAlso TypeOf EditValue Is String Then
+                Dim prima As Boolean = Aggiornando
+                Aggiornando = True
+                Try
                     Casella.Text = If(v, "")
-                End If
+                    ImpostaValore(Properties.ParseText(If(v, "")))
+                Finally
+                    Aggiornando = prima
+                End Try
+                OnTextChanged(EventArgs.Empty)
             End Set
         End Property
 

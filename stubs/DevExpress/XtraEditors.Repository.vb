@@ -132,7 +132,7 @@ Namespace DevExpress.XtraEditors.Repository
             Return valore.ToString
         End Function
 
-        ''' <summary>The value typed text stands for: a date or a number where the mask asks, else the text.</summary>
+        ''' <summary>The value typed text stands for: a date or a number where the mask asks (Nothing while the text is none), else the text.</summary>
         Public Overridable Function ParseText(testo As String) As Object
             Select Case Mask.MaskType
                 Case DevExpress.XtraEditors.Mask.MaskType.DateTime
@@ -140,12 +140,12 @@ Namespace DevExpress.XtraEditors.Repository
                     If testo.Trim = "" Then Return Nothing
                     If Date.TryParse(testo, d) Then Return d
                     If Mask.EditMask <> "" AndAlso Date.TryParseExact(testo, Mask.EditMask, Nothing, Globalization.DateTimeStyles.None, d) Then Return d
-                    Return testo
+                    Return Nothing
                 Case DevExpress.XtraEditors.Mask.MaskType.Numeric
                     Dim n As Decimal
                     If testo.Trim = "" Then Return Nothing
                     If Decimal.TryParse(testo, n) Then Return n
-                    Return testo
+                    Return Nothing
                 Case Else
                     Return testo
             End Select
@@ -263,6 +263,19 @@ Namespace DevExpress.XtraEditors.Repository
                 If Object.Equals(it.Value, valore) OrElse (it.Value IsNot Nothing AndAlso valore IsNot Nothing AndAlso it.Value.ToString = valore.ToString) Then Return it.Description
             Next
             Return MyBase.GetDisplayText(valore)
+        End Function
+
+        ''' <summary>The image of the item holding the value, from SmallImages.</summary>
+        Public Function GetImage(valore As Object) As Image
+            Dim immagini As DevExpress.Utils.ImageCollection = TryCast(SmallImages, DevExpress.Utils.ImageCollection)
+            If immagini Is Nothing Then Return Nothing
+            For Each it In Items
+                If Object.Equals(it.Value, valore) OrElse (it.Value IsNot Nothing AndAlso valore IsNot Nothing AndAlso it.Value.ToString = valore.ToString) Then
+                    If it.ImageIndex >= 0 AndAlso it.ImageIndex < immagini.Images.Count Then Return immagini.Images(it.ImageIndex)
+                    Return Nothing
+                End If
+            Next
+            Return Nothing
         End Function
 
         Public Overrides Function CreateEditor() As BaseEdit

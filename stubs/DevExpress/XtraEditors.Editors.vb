@@ -21,7 +21,7 @@ Namespace DevExpress.XtraEditors
         Public Sub New(proprieta As RepositoryItem)
             mProprieta = proprieta
             MyBase.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-            BackColor = SystemColors.Window
+            MyBase.BackColor = SystemColors.Window
             AddHandler mProprieta.PropertiesChanged, Sub(s, e) ApplicaProprieta()
         End Sub
 
@@ -49,9 +49,36 @@ Namespace DevExpress.XtraEditors
         End Sub
 
         Protected Overridable Sub ImpostaColori(sfondo As Color, testo As Color)
-            BackColor = sfondo
-            ForeColor = testo
+            MyBase.BackColor = sfondo
+            MyBase.ForeColor = testo
         End Sub
+
+        ''' <summary>The editor's colours are those of Properties.Appearance.</summary>
+        Public Overrides Property BackColor As Color
+            Get
+                Return MyBase.BackColor
+            End Get
+            Set(v As Color)
+                If mProprieta Is Nothing Then
+                    MyBase.BackColor = v
+                Else
+                    mProprieta.Appearance.BackColor = v
+                End If
+            End Set
+        End Property
+
+        Public Overrides Property ForeColor As Color
+            Get
+                Return MyBase.ForeColor
+            End Get
+            Set(v As Color)
+                If mProprieta Is Nothing Then
+                    MyBase.ForeColor = v
+                Else
+                    mProprieta.Appearance.ForeColor = v
+                End If
+            End Set
+        End Property
 
         Protected Overrides Sub OnCreateControl()
             MyBase.OnCreateControl()
@@ -631,7 +658,6 @@ Namespace DevExpress.XtraEditors
         Public Sub New(proprieta As RepositoryItem)
             MyBase.New(proprieta)
             MyBase.BorderStyle = BorderStyles.NoBorder
-            BackColor = Color.Transparent
             Controls.Add(Casella)
             Size = New Size(75, 19)
             InoltraEventi(Casella)
@@ -654,15 +680,14 @@ Namespace DevExpress.XtraEditors
         End Property
 
         Protected Overrides Sub ApplicaProprieta()
-            Dim sfondo As Color = BackColor
             MyBase.ApplicaProprieta()
-            BackColor = If(Properties.Appearance.Options.UseBackColor, Properties.Appearance.BackColor, sfondo)
             Casella.AutoCheck = Not Properties.ReadOnly
             If Properties.Caption <> "" Then Casella.Text = Properties.Caption
         End Sub
 
+        ''' <summary>Without a colour of its own the check box shows its parent's background.</summary>
         Protected Overrides Sub ImpostaColori(sfondo As Color, testo As Color)
-            ForeColor = testo
+            MyBase.ImpostaColori(If(Properties.Appearance.Options.UseBackColor, sfondo, Color.Transparent), testo)
         End Sub
 
         Protected Overrides Sub MostraValore()

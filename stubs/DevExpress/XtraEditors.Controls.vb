@@ -262,15 +262,24 @@ Namespace DevExpress.XtraEditors.Controls
     ''' <summary>A choice of a radio group.</summary>
     Public Class RadioGroupItem
         Private mEnabled As Boolean = True
+        Private mDescription As String = ""
         Friend Collezione As RadioGroupItemCollection
         Public Property Value As Object
-        Public Property Description As String = ""
         Public Sub New()
         End Sub
         Public Sub New(value As Object, description As String)
             Me.Value = value
-            Me.Description = If(description, "")
+            mDescription = If(description, "")
         End Sub
+        Public Property Description As String
+            Get
+                Return mDescription
+            End Get
+            Set(v As String)
+                mDescription = If(v, "")
+                If Collezione IsNot Nothing Then Collezione.Cambiato()
+            End Set
+        End Property
         Public Property Enabled As Boolean
             Get
                 Return mEnabled

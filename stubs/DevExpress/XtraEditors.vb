@@ -21,10 +21,15 @@ Namespace DevExpress.XtraEditors
         Vertical
     End Enum
 
-    ''' <summary>A form with a look and feel.</summary>
+    ''' <summary>A form with a look and feel; its Appearance sets its colours and font.</summary>
     Public Class XtraForm
         Inherits Form
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
+        Public ReadOnly Property Appearance As New AppearanceObject
+
+        Public Sub New()
+            AddHandler Appearance.Changed, Sub(s, e) Appearance.Applica(Me)
+        End Sub
     End Class
 
     ''' <summary>A label whose Appearance sets colours, font and text alignment.</summary>

@@ -271,7 +271,13 @@ Namespace DevExpress.Utils
     ''' <summary>Images kept by index and key.</summary>
     Public Class ImageCollection
         Inherits Component
+        Implements ISupportInitialize
         Public ReadOnly Property Images As New ImageCollectionImages
+
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+        End Sub
 
         Public Sub New()
         End Sub
@@ -368,7 +374,12 @@ Namespace DevExpress.Utils.VisualEffects
     ''' <summary>Draws badges and hints over a form's controls: here it only keeps its owner.</summary>
     Public Class AdornerUIManager
         Inherits Component
+        Implements ISupportInitialize
         Public Property Owner As ContainerControl
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+        End Sub
         Public Sub New()
         End Sub
         Public Sub New(container As IContainer)

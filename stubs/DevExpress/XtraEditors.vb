@@ -169,7 +169,13 @@ Namespace DevExpress.XtraEditors
     ''' <summary>A panel with a border style and an Appearance.</summary>
     Public Class PanelControl
         Inherits Panel
+        Implements ISupportInitialize
         Private mBordo As BorderStyles = BorderStyles.Default
+
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+        End Sub
 
         Public ReadOnly Property Appearance As New AppearanceObject
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel

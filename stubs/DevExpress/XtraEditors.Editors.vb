@@ -506,6 +506,22 @@ Namespace DevExpress.XtraEditors
             If (eb.Kind = ButtonPredefines.Combo OrElse eb.Kind = ButtonPredefines.DropDown) AndAlso Not Properties.ReadOnly Then ShowPopup()
         End Sub
 
+        ''' <summary>F4 or Alt+Down drops the list down; Up and Down move the choice.</summary>
+        Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
+            MyBase.OnKeyDown(e)
+            If e.Handled OrElse Properties.ReadOnly Then Return
+            If e.KeyCode = Keys.F4 OrElse (e.Alt AndAlso e.KeyCode = Keys.Down) Then
+                ShowPopup()
+                e.Handled = True
+            ElseIf e.KeyCode = Keys.Down AndAlso mIndice < Voci().Count - 1 Then
+                SelectedIndex = mIndice + 1
+                e.Handled = True
+            ElseIf e.KeyCode = Keys.Up AndAlso mIndice > 0 Then
+                SelectedIndex = mIndice - 1
+                e.Handled = True
+            End If
+        End Sub
+
         ''' <summary>Drops down the list; a click on a voice picks it.</summary>
         Public Overridable Sub ShowPopup()
             Dim voci As IList = Me.Voci()

@@ -288,7 +288,17 @@ Namespace DevExpress.XtraEditors.Repository
         Public Property ValueChecked As Object = True
         Public Property ValueUnchecked As Object = False
         Public Property NullStyle As StyleIndeterminate = StyleIndeterminate.Grayed
-        Public Property Caption As String = ""
+        Private mCaption As String = ""
+
+        Public Property Caption As String
+            Get
+                Return mCaption
+            End Get
+            Set(v As String)
+                mCaption = If(v, "")
+                Cambiato()
+            End Set
+        End Property
 
         ''' <summary>Whether a value stands for checked.</summary>
         Public Function IsChecked(valore As Object) As Boolean

@@ -324,16 +324,11 @@ Namespace DevExpress.Utils
     ''' <summary>Shows tool tips for the controls of a form.</summary>
     Public Class ToolTipController
         Inherits Component
-        Private ReadOnly mTip As New ToolTip
 
         Public Sub New()
         End Sub
         Public Sub New(container As IContainer)
             container.Add(Me)
-        End Sub
-
-        Public Sub SetToolTip(c As Control, testo As String)
-            mTip.SetToolTip(c, testo)
         End Sub
     End Class
 
@@ -361,10 +356,6 @@ Namespace DevExpress.Utils
         Public Sub New(button As MouseButtons, clicks As Integer, x As Integer, y As Integer, delta As Integer)
             MyBase.New(button, clicks, x, y, delta)
         End Sub
-        Public Shared Function GetMouseArgs(e As MouseEventArgs) As DXMouseEventArgs
-            If TypeOf e Is DXMouseEventArgs Then Return DirectCast(e, DXMouseEventArgs)
-            Return New DXMouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta)
-        End Function
     End Class
 
 End Namespace

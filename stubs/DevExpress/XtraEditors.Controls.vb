@@ -376,15 +376,6 @@ Namespace DevExpress.XtraEditors.Controls
             End Set
         End Property
 
-        Public Property DateTime As Date
-            Get
-                Return CDate(EditValue)
-            End Get
-            Set(v As Date)
-                EditValue = v
-            End Set
-        End Property
-
         Protected Overrides Sub OnDateChanged(e As DateRangeEventArgs)
             MyBase.OnDateChanged(e)
             RaiseEvent EditValueChanged(Me, EventArgs.Empty)

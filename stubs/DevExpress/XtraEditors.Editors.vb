@@ -269,19 +269,6 @@ Namespace DevExpress.XtraEditors
                 OnTextChanged(EventArgs.Empty)
             End Set
         End Property
-
-        Public Sub SelectAll()
-            Casella.SelectAll()
-        End Sub
-
-        Public Property SelectionStart As Integer
-            Get
-                Return Casella.SelectionStart
-            End Get
-            Set(v As Integer)
-                Casella.SelectionStart = v
-            End Set
-        End Property
     End Class
 
     ''' <summary>A text editor with buttons beside the text; a button raises ButtonPressed then ButtonClick.</summary>
@@ -857,7 +844,7 @@ Namespace DevExpress.XtraEditors
             End Get
         End Property
 
-        Public Property Value As Decimal
+        Private Property Value As Decimal
             Get
                 Dim n As Decimal
                 If EditValue IsNot Nothing AndAlso Decimal.TryParse(EditValue.ToString, n) Then Return n
@@ -871,10 +858,7 @@ Namespace DevExpress.XtraEditors
         Protected Overrides Sub PremiBottone(eb As EditorButton)
             MyBase.PremiBottone(eb)
             If Properties.ReadOnly Then Return
-            Dim passo As Decimal = If(eb.Index = 1 OrElse eb.Kind = ButtonPredefines.SpinDown, -Properties.Increment, Properties.Increment)
-            Dim n As Decimal = Value + passo
-            If Properties.MaxValue > Properties.MinValue Then n = Math.Min(Properties.MaxValue, Math.Max(Properties.MinValue, n))
-            Value = n
+            Value += If(eb.Index = 1 OrElse eb.Kind = ButtonPredefines.SpinDown, -1D, 1D)
         End Sub
     End Class
 
@@ -889,16 +873,6 @@ Namespace DevExpress.XtraEditors
         Public Sub New(proprieta As RepositoryItem)
             MyBase.New(proprieta)
         End Sub
-
-        Public Property DateTime As Date
-            Get
-                If TypeOf EditValue Is Date Then Return DirectCast(EditValue, Date)
-                Return Date.MinValue
-            End Get
-            Set(v As Date)
-                EditValue = v
-            End Set
-        End Property
 
         Protected Overrides Sub PremiBottone(eb As EditorButton)
             MyBase.PremiBottone(eb)
@@ -926,20 +900,10 @@ Namespace DevExpress.XtraEditors
             MyBase.New(proprieta)
         End Sub
 
-        Public Property Color As Color
-            Get
-                If TypeOf EditValue Is Color Then Return DirectCast(EditValue, Color)
-                Return Color.Empty
-            End Get
-            Set(v As Color)
-                EditValue = v
-            End Set
-        End Property
-
         Protected Overrides Sub PremiBottone(eb As EditorButton)
             MyBase.PremiBottone(eb)
             If Properties.ReadOnly Then Return
-            Using d As New ColorDialog With {.Color = Me.Color}
+            Using d As New ColorDialog With {.Color = If(TypeOf EditValue Is Color, DirectCast(EditValue, Color), Color.Black)}
                 If d.ShowDialog(Me) = DialogResult.OK Then EditValue = d.Color
             End Using
         End Sub

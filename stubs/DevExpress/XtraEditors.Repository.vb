@@ -36,8 +36,6 @@ Namespace DevExpress.XtraEditors.Repository
         Public Property AllowMouseWheel As Boolean = True
         Public ReadOnly Property Appearance As New DevExpress.Utils.AppearanceObject
         Public ReadOnly Property AppearanceFocused As New DevExpress.Utils.AppearanceObject
-        Public ReadOnly Property AppearanceDisabled As New DevExpress.Utils.AppearanceObject
-        Public ReadOnly Property AppearanceReadOnly As New DevExpress.Utils.AppearanceObject
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
 
         Public Property [ReadOnly] As Boolean
@@ -231,7 +229,7 @@ Namespace DevExpress.XtraEditors.Repository
 
         Public ReadOnly Property Items As New CheckedListBoxItemCollection
         Public ReadOnly Property AppearanceDropDown As New DevExpress.Utils.AppearanceObject
-        Public Property SeparatorChar As Char = ","c
+        Friend ReadOnly SeparatorChar As Char = ","c
 
         Public Sub New()
             AddHandler Items.Changed, AddressOf SottoCambiato
@@ -330,9 +328,6 @@ Namespace DevExpress.XtraEditors.Repository
     Public Class RepositoryItemSpinEdit
         Inherits RepositoryItemButtonEdit
         Public Property IsFloatValue As Boolean = True
-        Public Property Increment As Decimal = 1D
-        Public Property MinValue As Decimal
-        Public Property MaxValue As Decimal
 
         Public Sub New()
             Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.Numeric

@@ -164,7 +164,7 @@ Namespace DevExpress.XtraEditors
         End Property
     End Class
 
-    ''' <summary>A one-line text editor (a TextBox inside); masks for dates and numbers, password characters.</summary>
+    ''' <summary>A one-line text editor (a TextBox inside); masks for dates and numbers.</summary>
     Public Class TextEdit
         Inherits BaseEdit
         Protected ReadOnly Casella As New TextBox
@@ -195,9 +195,6 @@ Namespace DevExpress.XtraEditors
             MyBase.ApplicaProprieta()
             Dim p As RepositoryItemTextEdit = Properties
             Casella.ReadOnly = p.ReadOnly OrElse Not TestoModificabile()
-            Casella.UseSystemPasswordChar = p.UseSystemPasswordChar
-            Casella.PasswordChar = p.PasswordChar
-            Casella.MaxLength = If(p.MaxLength > 0, p.MaxLength, 32767)
             Casella.BackColor = BackColor
         End Sub
 

@@ -85,31 +85,7 @@ Namespace DevExpress.XtraEditors.Repository
 
     Public Class RepositoryItemTextEdit
         Inherits RepositoryItem
-        Private mPassword As Char = ChrW(0)
-        Private mSysPassword As Boolean
-
         Public ReadOnly Property Mask As New DevExpress.XtraEditors.Mask.MaskProperties
-        Public Property MaxLength As Integer
-
-        Public Property PasswordChar As Char
-            Get
-                Return mPassword
-            End Get
-            Set(v As Char)
-                mPassword = v
-                Cambiato()
-            End Set
-        End Property
-
-        Public Property UseSystemPasswordChar As Boolean
-            Get
-                Return mSysPassword
-            End Get
-            Set(v As Boolean)
-                mSysPassword = v
-                Cambiato()
-            End Set
-        End Property
 
         Public Overrides Function CreateEditor() As BaseEdit
             Return New TextEdit(Me)

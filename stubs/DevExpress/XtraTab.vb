@@ -1,0 +1,159 @@
+' Stand-in for DevExpress.XtraTab: a tab control on the WinForms TabControl, with pages that can hide their headers.
+Imports System.ComponentModel
+
+Namespace DevExpress.XtraTab
+
+    Public Class XtraTabPage
+        Inherits TabPage
+
+        Public Sub New()
+            MyBase.New()
+            Me.UseVisualStyleBackColor = False
+        End Sub
+
+        Public Sub New(text As String)
+            Me.New()
+            Me.Text = text
+        End Sub
+    End Class
+
+    Public Class XtraTabPageCollection
+        Implements IEnumerable
+
+        Private ReadOnly Owner As XtraTabControl
+
+        Friend Sub New(owner As XtraTabControl)
+            Me.Owner = owner
+        End Sub
+
+        Private ReadOnly Property Pagine As TabControl.TabPageCollection
+            Get
+                Return Owner.PagineBase
+            End Get
+        End Property
+
+        Public Function Add() As XtraTabPage
+            Return Add("")
+        End Function
+
+        Public Function Add(text As String) As XtraTabPage
+            Dim p As New XtraTabPage(text)
+            Pagine.Add(p)
+            Return p
+        End Function
+
+        Public Sub Add(page As XtraTabPage)
+            Pagine.Add(page)
+        End Sub
+
+        Public Sub AddRange(pages As XtraTabPage())
+            Pagine.AddRange(pages)
+        End Sub
+
+        Public Sub Remove(page As XtraTabPage)
+            Pagine.Remove(page)
+        End Sub
+
+        Public Sub Clear()
+            Pagine.Clear()
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return Pagine.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(index As Integer) As XtraTabPage
+            Get
+                Return CType(Pagine(index), XtraTabPage)
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            ' A copy, so a loop may remove pages while it runs.
+            Dim copia As New List(Of TabPage)
+            For Each p As TabPage In Pagine
+                copia.Add(p)
+            Next
+            Return copia.GetEnumerator()
+        End Function
+    End Class
+
+    Public Class TabPageChangedEventArgs
+        Inherits EventArgs
+
+        Public Sub New(prevPage As XtraTabPage, page As XtraTabPage)
+            Me.PrevPage = prevPage
+            Me.Page = page
+        End Sub
+
+        Public ReadOnly Property PrevPage As XtraTabPage
+        Public ReadOnly Property Page As XtraTabPage
+    End Class
+
+    Public Delegate Sub TabPageChangedEventHandler(sender As Object, e As TabPageChangedEventArgs)
+
+    Public Class XtraTabControl
+        Inherits TabControl
+        Implements ISupportInitialize
+
+        Private ReadOnly _TabPages As XtraTabPageCollection
+        Private PaginaPrecedente As XtraTabPage
+
+        Public Event SelectedPageChanged As TabPageChangedEventHandler
+
+        Public Sub New()
+            MyBase.New()
+            _TabPages = New XtraTabPageCollection(Me)
+        End Sub
+
+        Friend ReadOnly Property PagineBase As TabControl.TabPageCollection
+            Get
+                Return MyBase.TabPages
+            End Get
+        End Property
+
+        Public Shadows ReadOnly Property TabPages As XtraTabPageCollection
+            Get
+                Return _TabPages
+            End Get
+        End Property
+
+        Public Property SelectedTabPage As XtraTabPage
+            Get
+                Return TryCast(MyBase.SelectedTab, XtraTabPage)
+            End Get
+            Set(value As XtraTabPage)
+                If value IsNot Nothing Then MyBase.SelectedTab = value
+            End Set
+        End Property
+
+        Protected Overrides Sub OnSelectedIndexChanged(e As EventArgs)
+            MyBase.OnSelectedIndexChanged(e)
+            Dim attuale As XtraTabPage = SelectedTabPage
+            If attuale Is PaginaPrecedente Then Return
+            Dim prima As XtraTabPage = PaginaPrecedente
+            PaginaPrecedente = attuale
+            RaiseEvent SelectedPageChanged(Me, New TabPageChangedEventArgs(prima, attuale))
+        End Sub
+
+        Protected Overrides Sub OnControlAdded(e As ControlEventArgs)
+            MyBase.OnControlAdded(e)
+            ' The first page added becomes the selected one, as TabControl shows it.
+            If PaginaPrecedente Is Nothing AndAlso SelectedTabPage IsNot Nothing Then OnSelectedIndexChanged(EventArgs.Empty)
+        End Sub
+
+        Protected Overrides Sub OnControlRemoved(e As ControlEventArgs)
+            MyBase.OnControlRemoved(e)
+            If e.Control Is PaginaPrecedente Then PaginaPrecedente = Nothing
+        End Sub
+
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+        End Sub
+    End Class
+
+End Namespace

@@ -1,1 +1,0 @@
-' Stand-in for the FastColoredTextBox library: only the members the program calls.

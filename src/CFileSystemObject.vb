@@ -20,7 +20,9 @@ Friend Class CFileSystemObject
             If parti.Length >= 2 Then Return "\\" & parti(0) & "\" & parti(1)
             Return ""
         End If
-        If Path.StartsWith("/") Then Return PuntoDiMontaggio(Path.Replace("\"c, "/"c))
+        If IO.Path.DirectorySeparatorChar = "/"c AndAlso (Path.StartsWith("/") OrElse Path.StartsWith("\")) Then
+            Return PuntoDiMontaggio(Path.Replace("\"c, "/"c))
+        End If
         Return ""
     End Function
 

@@ -20,16 +20,23 @@ Partial Class CDettaglio
         Me.LA = New System.Windows.Forms.TableLayoutPanel()
         Me.Label1 = New System.Windows.Forms.Label()
         Me.ContenitoreTAB = New DevExpress.XtraTab.XtraTabControl()
+        Me.FlowLayoutPanel1 = New System.Windows.Forms.FlowLayoutPanel()
+        Me.SimpleButton1 = New DevExpress.XtraEditors.SimpleButton()
+        Me.SimpleButton2 = New DevExpress.XtraEditors.SimpleButton()
+        Me.SimpleButton3 = New DevExpress.XtraEditors.SimpleButton()
         CType(Me.ContenitoreTAB, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.LA.SuspendLayout()
         Me.SuspendLayout()
         '
         'LA
         '
-        Me.LA.ColumnCount = 1
+        Me.LA.ColumnCount = 2
         Me.LA.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
+        Me.LA.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 360.0!))
         Me.LA.Controls.Add(Me.Label1, 0, 0)
+        Me.LA.Controls.Add(Me.FlowLayoutPanel1, 1, 0)
         Me.LA.Controls.Add(Me.ContenitoreTAB, 0, 1)
+        Me.LA.SetColumnSpan(Me.ContenitoreTAB, 2)
         Me.LA.Dock = System.Windows.Forms.DockStyle.Fill
         Me.LA.Location = New System.Drawing.Point(0, 0)
         Me.LA.Margin = New System.Windows.Forms.Padding(0)
@@ -56,6 +63,38 @@ Partial Class CDettaglio
         Me.ContenitoreTAB.Name = "ContenitoreTAB"
         Me.ContenitoreTAB.TabIndex = 0
         '
+        'FlowLayoutPanel1
+        '
+        Me.FlowLayoutPanel1.Controls.Add(Me.SimpleButton3)
+        Me.FlowLayoutPanel1.Controls.Add(Me.SimpleButton2)
+        Me.FlowLayoutPanel1.Controls.Add(Me.SimpleButton1)
+        Me.FlowLayoutPanel1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.FlowLayoutPanel1.FlowDirection = System.Windows.Forms.FlowDirection.RightToLeft
+        Me.FlowLayoutPanel1.Margin = New System.Windows.Forms.Padding(0)
+        Me.FlowLayoutPanel1.Name = "FlowLayoutPanel1"
+        Me.FlowLayoutPanel1.TabIndex = 2
+        '
+        'SimpleButton1
+        '
+        Me.SimpleButton1.Name = "SimpleButton1"
+        Me.SimpleButton1.Size = New System.Drawing.Size(110, 30)
+        Me.SimpleButton1.TabIndex = 0
+        Me.SimpleButton1.Text = "SAVE"
+        '
+        'SimpleButton2
+        '
+        Me.SimpleButton2.Name = "SimpleButton2"
+        Me.SimpleButton2.Size = New System.Drawing.Size(110, 30)
+        Me.SimpleButton2.TabIndex = 1
+        Me.SimpleButton2.Text = "ACTIONS"
+        '
+        'SimpleButton3
+        '
+        Me.SimpleButton3.Name = "SimpleButton3"
+        Me.SimpleButton3.Size = New System.Drawing.Size(110, 30)
+        Me.SimpleButton3.TabIndex = 2
+        Me.SimpleButton3.Text = "CLOSE"
+        '
         'CDettaglio
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
@@ -73,4 +112,8 @@ Partial Class CDettaglio
     Friend WithEvents LA As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents ContenitoreTAB As DevExpress.XtraTab.XtraTabControl
+    Friend WithEvents FlowLayoutPanel1 As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents SimpleButton1 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SimpleButton2 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SimpleButton3 As DevExpress.XtraEditors.SimpleButton
 End Class

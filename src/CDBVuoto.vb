@@ -1,0 +1,3 @@
+Partial Friend Class CDBVuoto
+
+End Class

@@ -1,0 +1,3 @@
+Friend Class CInviaMail
+
+End Class

@@ -1,0 +1,3 @@
+Friend Module CMes
+    Public Const M_EXITSALVADATI As String = "EXITSAVEDATA"
+End Module

@@ -1,0 +1,3 @@
+Friend Class CStampa
+
+End Class

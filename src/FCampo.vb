@@ -1,0 +1,3 @@
+Partial Friend Class FCampo
+
+End Class

@@ -1,0 +1,3 @@
+Partial Friend Class WaitForm1
+
+End Class

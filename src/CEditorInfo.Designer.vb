@@ -18,9 +18,13 @@ Partial Class CEditorInfo
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
+        Me.ContenitoreTAB = New DevExpress.XtraTab.XtraTabControl()
         Me.SuspendLayout()
+        Me.ContenitoreTAB.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.Controls.Add(Me.ContenitoreTAB)
         Me.Name = "CEditorInfo"
         Me.ResumeLayout(False)
     End Sub
 
+    Friend WithEvents ContenitoreTAB As DevExpress.XtraTab.XtraTabControl
 End Class

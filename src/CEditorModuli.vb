@@ -1,14 +1,23 @@
 Partial Friend Class CEditorModuli
     Implements IOpzioni
 
-    Private _MODATT As Boolean = False
+    Public Sub New()
+        InitializeComponent()
+        Me.BackColor = MMain.NT.ColoreSfondo
+    End Sub
 
     Friend ReadOnly Property MODATT As Boolean Implements IOpzioni.MODATT
         Get
-            Return _MODATT
+            Return CTabella1.MODATT
         End Get
     End Property
 
+    ''' <summary>Loads the modules (so_forms) into the grid.</summary>
+    Friend Function CaricaModuli(ByRef errore As CPocketSell.CErrore) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    ''' <summary>Writes the changed rows back to the database.</summary>
     Friend Function Salva(ByRef errore As CPocketSell.CErrore) As Boolean Implements IOpzioni.Salva
         Throw New NotImplementedException()
     End Function

@@ -1,3 +1,77 @@
 Partial Friend Class COpzioni
+    ''' <summary>The panels whose pending changes FMain asks to save when the page is left.</summary>
+    Friend ReadOnly PannelliOpzioni As New List(Of IOpzioni)
+    Friend Property PaginaTAB As DevExpress.XtraTab.XtraTabPage = Nothing
+    ''' <summary>Set when permissions changed elsewhere: the users panel rebuilds its tree when shown.</summary>
+    Friend Property VotoRicaricaNodiPermessi As Boolean = False
 
+    Public Sub New()
+        InitializeComponent()
+        Me.BackColor = MMain.NT.ColoreSfondo
+        XtraTabPage1.Text = MMain.NT.TR("TABLES")
+        XtraTabPage2.Text = MMain.NT.TR("FIELDS")
+        XtraTabPage3.Text = MMain.NT.TR("MODULES")
+        XtraTabPage4.Text = MMain.NT.TR("LISTS")
+        XtraTabPage5.Text = MMain.NT.TR("USERS")
+        XtraTabPage6.Text = MMain.NT.TR("USERCATEGORIES")
+        XtraTabPage7.Text = MMain.NT.TR("SETTINGS")
+        XtraTabPage8.Text = MMain.NT.TR("CONSTANTS")
+        XtraTabPage9.Text = MMain.NT.TR("SCRIPTLUA")
+        XtraTabPage10.Text = MMain.NT.TR("PRINTS")
+        XtraTabPage11.Text = MMain.NT.TR("DATABASE")
+        XtraTabPage15.Text = MMain.NT.TR("INFO")
+        XtraTabPage21.Text = MMain.NT.TR("IMPORT")
+        PannelliOpzioni.AddRange(New IOpzioni() {CEditorTabelle1, CEditorCampi1, CEditorModuli1, CEditorElenchi1, CEditorUtenti1, CEditorCategorieUtenti1,
+                                  CEditorSettaggi1, CEditorCostanti1, CEditorScriptLUA1, CEditorDataBase1})
+    End Sub
+
+    ''' <summary>Loads every panel and the info pages. Stops at the first panel that fails.</summary>
+    Friend Function CaricaOpzioni(ByRef errore As CPocketSell.CErrore) As Boolean
+        errore.Reset()
+        Try
+            If Not CEditorUtenti1.CaricaUtenti(errore) Then Return False
+            If Not CEditorCategorieUtenti1.CaricaCategorieUtenti(errore) Then Return False
+            If Not CEditorSettaggi1.CaricaSettaggi(errore) Then Return False
+            If Not CEditorCostanti1.CaricaCostanti(errore) Then Return False
+            If Not CEditorTabelle1.CaricaTabelle(errore) Then Return False
+            If Not CEditorCampi1.CaricaCampi(errore) Then Return False
+            If Not CEditorModuli1.CaricaModuli(errore) Then Return False
+            CEditorElenchi1.PrimoCaricamento = True
+            If Not CEditorElenchi1.CaricaElenchi(errore) Then Return False
+            CEditorScriptLUA1.PrimoCaricamento = True
+            If Not CEditorScriptLUA1.CaricaScript(errore) Then Return False
+            If Not CEditorDataBase1.CaricaDataBase(errore) Then Return False
+            If Not CElencoStampe1.CaricaStampe(errore) Then Return False
+            GeneraInfo()
+        Catch ex As Exception
+            errore.CodiceErrore = "E270"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Shows the panels the user may use: administrators see them all, base users their own user
+    ''' row, the settings and the info pages.
+    ''' </summary>
+    Friend Sub ImpostaOpzioni()
+        If MMain.NT.Sistema.OpzioniAdmin Then Exit Sub
+        For Each Pagina As DevExpress.XtraTab.XtraTabPage In {XtraTabPage1, XtraTabPage2, XtraTabPage3, XtraTabPage4, XtraTabPage6, XtraTabPage8,
+                                                              XtraTabPage9, XtraTabPage10, XtraTabPage11, XtraTabPage21}
+            ContenitoreTAB.TabPages.Remove(Pagina)
+        Next
+    End Sub
+
+    ''' <summary>Rebuilds the info pages from the database's info table.</summary>
+    Friend Sub GeneraInfo()
+        If Not Info.CaricaInfo(MMain.Errore) Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+    End Sub
+
+    Private Sub ContenitoreTAB_SelectedPageChanged(sender As Object, e As DevExpress.XtraTab.TabPageChangedEventArgs) Handles ContenitoreTAB.SelectedPageChanged
+        If VotoRicaricaNodiPermessi AndAlso e.Page Is XtraTabPage5 Then
+            VotoRicaricaNodiPermessi = False
+            CEditorUtenti1.CaricaNodiPermessi()
+        End If
+    End Sub
 End Class

@@ -18,9 +18,13 @@ Partial Class CEditorVista
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
+        Me.CTabella3 = New Zenrerex.CTabella()
         Me.SuspendLayout()
+        Me.CTabella3.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.Controls.Add(Me.CTabella3)
         Me.Name = "CEditorVista"
         Me.ResumeLayout(False)
     End Sub
 
+    Friend WithEvents CTabella3 As Zenrerex.CTabella
 End Class

@@ -18,9 +18,13 @@ Partial Class CMyNios
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
+        Me.CTabella1 = New Zenrerex.CTabella()
         Me.SuspendLayout()
+        Me.CTabella1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.Controls.Add(Me.CTabella1)
         Me.Name = "CMyNios"
         Me.ResumeLayout(False)
     End Sub
 
+    Friend WithEvents CTabella1 As Zenrerex.CTabella
 End Class

@@ -18,9 +18,30 @@ Partial Class FSceltaCommenti
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
+        Me.TextBox1 = New System.Windows.Forms.TextBox()
+        Me.PannelloBottoni = New System.Windows.Forms.FlowLayoutPanel()
+        Me.SimpleButtonOK = New System.Windows.Forms.Button()
         Me.SuspendLayout()
+        Me.TextBox1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TextBox1.Multiline = True
+        Me.TextBox1.ReadOnly = True
+        Me.TextBox1.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
+        Me.TextBox1.Font = New System.Drawing.Font("Calibri", 11.0!)
+        Me.PannelloBottoni.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.PannelloBottoni.Height = 44
+        Me.PannelloBottoni.FlowDirection = System.Windows.Forms.FlowDirection.RightToLeft
+        Me.PannelloBottoni.Controls.Add(Me.SimpleButtonOK)
+        Me.SimpleButtonOK.Size = New System.Drawing.Size(100, 32)
+        Me.Controls.Add(Me.TextBox1)
+        Me.Controls.Add(Me.PannelloBottoni)
+        Me.ClientSize = New System.Drawing.Size(520, 420)
+        Me.ShowInTaskbar = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Name = "FSceltaCommenti"
         Me.ResumeLayout(False)
     End Sub
 
+    Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
+    Friend WithEvents PannelloBottoni As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents SimpleButtonOK As System.Windows.Forms.Button
 End Class

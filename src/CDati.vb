@@ -99,7 +99,12 @@ Friend Class CDati
         Public Property NomeCampo As String = ""
         Public Property NomeTabella As String = ""
         Public Property EtichettaCampo As String = ""
+        ''' <summary>The second label of a mobile-schema field (LAB2).</summary>
+        Public Property EtichettaCampo2 As String = ""
         Public Property TipoCampo As TipoCampo = TipoCampo.Testo
+        Public Property Obbligatorio As Boolean = False
+        ''' <summary>The height of the field in a mobile schema (style H); 0 = the section's default.</summary>
+        Public Property Altezza As Integer = 0
         Public Property ToolTip As String = ""
         ''' <summary>Permission masks (see NT.NPER).</summary>
         Public Property Visualizzabile As Double = 0
@@ -574,9 +579,9 @@ Friend Class CDati
     ''' <summary>The columns every data table has, added to a DataTable that lacks them.</summary>
     Public Sub CreaColonneBase(Tabella As DataTable)
         If IsNothing(Tabella) Then Exit Sub
-        Dim Base As New List(Of Object()) From {
-            {"gguid", GetType(String)}, {"ind", GetType(Integer)}, {"tid", GetType(Double)}, {"eli", GetType(Integer)},
-            {"arc", GetType(Integer)}, {"ut", GetType(String)}, {"uta", GetType(String)}, {"utc", GetType(String)}, {"tidc", GetType(Double)}}
+        Dim Base As Object()() = {
+            New Object() {"gguid", GetType(String)}, New Object() {"ind", GetType(Integer)}, New Object() {"tid", GetType(Double)}, New Object() {"eli", GetType(Integer)},
+            New Object() {"arc", GetType(Integer)}, New Object() {"ut", GetType(String)}, New Object() {"uta", GetType(String)}, New Object() {"utc", GetType(String)}, New Object() {"tidc", GetType(Double)}}
         For Each C As Object() In Base
             If Not Tabella.Columns.Contains(C(0)) Then
                 Dim Col As New DataColumn(C(0), C(1))

@@ -440,7 +440,7 @@ Partial Friend Class CLRipartitore
             ' confirmed.
             Dettaglio.ElencoCampi(CampoConferma).Item(False) = ok
             If Not IsNothing(Dettaglio.ElencoCampi(CampoConferma).Controllo) Then
-                Dettaglio.ElencoCampi(CampoConferma).Controllo.Item(False) = ok
+                Dettaglio.ElencoCampi(CampoConferma).Controllo(False) = ok
             End If
             BloccaRicalcolo = False
         End If

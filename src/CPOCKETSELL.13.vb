@@ -52,7 +52,7 @@ Partial Class CPocketSell
                     ' Only rules whose tablename equals the lowercased target table name apply.
                     If fieldsParams("tablename") = LCase(NomeTabella) Then
                         For Each singleField As JObject In fieldsParams("fields")
-                            If singleField("SKIP") = 1 Then
+                            If CInt(singleField("SKIP")) = 1 Then
                                 ' A SKIP rule is stored as "FROM|TO" after NT.NPAR, e.g. FROM
                                 ' "note", TO "note" gives "note|note". The name-by-name copy only
                                 ' looks up "campo|campo", so a SKIP rule with FROM different from
@@ -245,7 +245,7 @@ Partial Class CPocketSell
                             For Each fieldsParams As JObject In Dettaglio.TabelleAggiuntive(NomeTabellaAgg).TabellaDB.Parametri("duplications_fields")
                                 If fieldsParams("tablename") = LCase(tabAggNew) Then
                                     For Each singleField As JObject In fieldsParams("fields")
-                                        If singleField("SKIP") = 1 Then
+                                        If CInt(singleField("SKIP")) = 1 Then
                                             FieldsToSkip.Add(NT.NPAR(singleField("FROM").ToString()) & "|" & NT.NPAR(singleField("TO").ToString()))
                                         Else
                                             FieldsReplaceName.Add(NT.NPAR(singleField("FROM").ToString()))
@@ -341,7 +341,7 @@ Partial Class CPocketSell
                                 FieldsReplace.Clear()
                                 FieldsReplaceName.Clear()
                                 For Each singleField As JObject In fieldsParams("fields")
-                                    If singleField("SKIP") = 1 Then
+                                    If CInt(singleField("SKIP")) = 1 Then
                                         FieldsToSkip.Add(NT.NPAR(singleField("FROM").ToString()) & "|" & NT.NPAR(singleField("TO").ToString()))
                                     Else
                                         FieldsReplaceName.Add(NT.NPAR(singleField("FROM").ToString()))

@@ -237,7 +237,7 @@ Partial Friend Class CPocketSell
 					' table's EtichettaNuovo label.
 					If Schema2.Count = 0 Then
 						If NT.NPER(Dettaglio.TabellaDB.Editabile) Then
-							BottonePOP = FM.AggiungiVocePopMenu(Dettaglio.TabellaDB.EtichettaNuovo, {Dettaglio, "DUPLICA", {Dettaglio.TabellaDB.EtichettaNuovo, Dettaglio.NomeTabella}, ""}, My.Resources.Resources.cms32, False)
+							BottonePOP = FM.AggiungiVocePopMenu(Dettaglio.TabellaDB.EtichettaNuovo, {Dettaglio, "DUPLICA", New Object() {Dettaglio.TabellaDB.EtichettaNuovo, Dettaglio.NomeTabella}, ""}, My.Resources.Resources.cms32, False)
 							AddHandler BottonePOP.ItemClick, AddressOf PremoBottonePOPDettaglio
 							SottoMenuPOP.Add(BottonePOP)
 							TabellaGiaInclusa.Add(Dettaglio.TabellaDB.EtichettaNuovo)
@@ -245,7 +245,7 @@ Partial Friend Class CPocketSell
 					Else
 						Dim SottoMenuPOP1 As New List(Of DevExpress.XtraBars.BarItem)
 						For Each Schema In Schema2
-							BottonePOP = FM.AggiungiVocePopMenu(Schema(1), {Dettaglio, "DUPLICA", {Dettaglio.TabellaDB.EtichettaNuovo, Dettaglio.NomeTabella}, Schema(0)}, My.Resources.Resources.cms32, False)
+							BottonePOP = FM.AggiungiVocePopMenu(Schema(1), {Dettaglio, "DUPLICA", New Object() {Dettaglio.TabellaDB.EtichettaNuovo, Dettaglio.NomeTabella}, Schema(0)}, My.Resources.Resources.cms32, False)
 							AddHandler BottonePOP.ItemClick, AddressOf PremoBottonePOPDettaglio
 							SottoMenuPOP1.Add(BottonePOP)
 						Next

@@ -192,7 +192,7 @@ Partial Friend Class CPocketSell
         NuovaColonna.DataType = System.Type.GetType("System.String")
         NuovaTabella.Columns.Add(NuovaColonna)
         DB.CreaColonneBase(NuovaTabella)
-        Dim col As CDati.CCampo = DB.AggiungiColonnaGriglia(Sistema, FS.CTabella1.VistaGriglia, FS.CTabella1, New CDati.CCampo(CDati.TipoCampo.Testo, "tablename", TR("TABLE"), 150, ColoreTestoColonna, ColoreDisattivatoCampo), False, Errore, False)
+        Dim col As DevExpress.XtraGrid.Columns.GridColumn = DB.AggiungiColonnaGriglia(Sistema, FS.CTabella1.VistaGriglia, FS.CTabella1, New CDati.CCampo(CDati.TipoCampo.Testo, "tablename", TR("TABLE"), 150, ColoreTestoColonna, ColoreDisattivatoCampo), False, Errore, False)
         col.ToolTip = ""
 
 

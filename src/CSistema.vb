@@ -81,7 +81,8 @@ Friend Class CSistema
     Public Property OpzioniAdmin As Boolean = False
     Public Property OpzioniBase As Boolean = False
     Public Property UtenteEasy As Boolean = False
-    Public Property ParametriUtente As New Dictionary(Of String, Object)
+    ''' <summary>The current user's own settings (so_localusers.param): colours CS, CSF ... and more.</summary>
+    Public Property ParametriUtente As New JObject
     Public Property CategorieUtenti As New List(Of CDati.DatCategoriaBitWise)
     ''' <summary>The users of the system: username → display name.</summary>
     Public Property ListaUtenti As New Dictionary(Of String, String)
@@ -437,7 +438,7 @@ Friend Class CSistema
         errore.Reset()
         Try
             Using Cmd As New OleDbCommand("UPDATE so_localusers SET [param]=?, tid=? WHERE username=?", CN)
-                Cmd.Parameters.AddWithValue("@p", JsonConvert.SerializeObject(ParametriUtente))
+                Cmd.Parameters.AddWithValue("@p", ParametriUtente.ToString(Formatting.None))
                 Cmd.Parameters.AddWithValue("@t", MMain.NT.NTID())
                 Cmd.Parameters.AddWithValue("@u", NomeUtente)
                 Cmd.ExecuteNonQuery()
@@ -450,10 +451,52 @@ Friend Class CSistema
         Return True
     End Function
 
-    ''' <summary>The user's colours (ParametriUtente CS, CSF ...) applied to NT.</summary>
+    ''' <summary>The keys of the user's colours in ParametriUtente, in the order of NT.ColoriDefault (1 to 22).</summary>
+    Private Shared ReadOnly ChiaviColori As String() = {"CS", "CSF", "CTF", "CCSF", "CTFF", "CSFF", "CTE", "CBC", "CDI", "CTC", "CSC", "CTFR", "CSFR", "CTSR", "CSSR", "CTI", "CSI", "CFI", "CSM", "CVG", "CVH", "CVS"}
+
+    ''' <summary>The user's colours (ParametriUtente CS, CSF ...) applied to NT; a missing one gets its default.</summary>
     Public Function CaricaColori(ByRef errore As CPocketSell.CErrore) As Boolean
-        Throw New NotImplementedException()
+        errore.Reset()
+        Try
+            Dim N As CPocketSell = MMain.NT
+            For I As Integer = 0 To ChiaviColori.Length - 1
+                Dim C As Color = Color.Empty
+                If N.ColoriDefault.ContainsKey(I + 1) Then C = N.ColoriDefault(I + 1)
+                If Not IsNothing(ParametriUtente) AndAlso ParametriUtente.ContainsKey(ChiaviColori(I)) Then C = Color.FromArgb(ParametriUtente(ChiaviColori(I)).ToObject(Of Integer))
+                If C = Color.Empty Then Continue For
+                Select Case I + 1
+                    Case 1 : N.ColoreSfondo = C
+                    Case 2 : N.ColoreSfondoFinestre = C
+                    Case 3 : N.ColoreTestoCampo = C
+                    Case 4 : N.ColoreSfondoCampo = C
+                    Case 5 : N.ColoreTestoFocusCampo = C
+                    Case 6 : N.ColoreFocusCampo = C
+                    Case 7 : N.ColoreEtichettaCampo = C
+                    Case 8 : N.ColoreBordoControllo = C
+                    Case 9 : N.ColoreDisattivatoCampo = C
+                    Case 10 : N.ColoreTestoColonna = C
+                    Case 11 : N.ColoreSfondoColonna = C
+                    Case 12 : N.ColoreFocusTestoRiga = C
+                    Case 13 : N.ColoreFocusSfondoRiga = C
+                    Case 14 : N.ColoreSelezioneTestoRiga = C
+                    Case 15 : N.ColoreSelezioneSfondoRiga = C
+                    Case 16 : N.ColoreTestoColonnaIND = C
+                    Case 17 : N.ColoreColonnaIND = C
+                    Case 18 : N.ColoreFiltro = C
+                    Case 19 : N.ColoreSfondoMenu = C
+                    Case 20 : N.ColoreVoceGruppo = C
+                    Case 21 : N.ColoreVoceHover = C
+                    Case 22 : N.ColoreVoceSelezionata = C
+                End Select
+            Next
+        Catch ex As Exception
+            errore.CodiceErrore = "ES08"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
     End Function
+
 
     ''' <summary>The database translations (TabellaTraduzioniDataBase) loaded into NT.TraduzioniDataBase.</summary>
     Public Sub CaricaTraduzioneDataBase()
@@ -520,9 +563,9 @@ Friend Class CSistema
             If Not IsNothing(V("opzioni_easy")) Then UtenteEasy = CBool(V("opzioni_easy"))
             If Not IsNothing(V("nome_utente")) Then NomeVisUtente = CStr(V("nome_utente"))
             If Not IsNothing(V("iniziali_utente")) Then InizialiUtente = CStr(V("iniziali_utente"))
-            ParametriUtente = New Dictionary(Of String, Object)
+            ParametriUtente = New JObject
             If Not IsNothing(V("param")) AndAlso CStr(V("param")) <> "" Then
-                Dim P = MMain.NT.ConvertiInDizionario(V("param"))
+                Dim P As JObject = JsonConvert.DeserializeObject(Of JObject)(CStr(V("param")))
                 If Not IsNothing(P) Then ParametriUtente = P
             End If
         Catch ex As Exception

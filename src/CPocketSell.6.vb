@@ -297,8 +297,8 @@ Partial Friend Class CPocketSell
                     ' The JSON has the shape {"data":{SEED,SSEED,TEMPLATE:0},"sync_box":[rows]}.
                     Dim out As String = JsonConvert.SerializeObject(_Property)
                     ' Each package export overwrites the same temp file.
-                    If IO.File.Exists(NT.PercorsoTemp & "estrazione.txt") Then IO.File.Delete(NT.PercorsoTemp & "estrazione.txt")
-                    IO.File.WriteAllText(NT.PercorsoTemp & "estrazione.txt", out)
+                    If System.IO.File.Exists(NT.PercorsoTemp & "estrazione.txt") Then System.IO.File.Delete(NT.PercorsoTemp & "estrazione.txt")
+                    System.IO.File.WriteAllText(NT.PercorsoTemp & "estrazione.txt", out)
 
                     Using zip2 As ZipFile = New ZipFile
                         ' An empty directory path puts the entry at the root of the archive.

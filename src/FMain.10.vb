@@ -382,7 +382,7 @@ Partial Friend Class FMain
                 Dim listavideotuorial As New List(Of BarItem)
                 For Each el As Newtonsoft.Json.Linq.JObject In listavideo
 
-                    Dim bt As BarItem = AggiungiVocePopMenu(el("description"), New Object() {"GUIDA", "https://videos.example/video-player/?code=" & el("key") & "&system=" & LCase(MMain.SiglaProgramma)}, My.Resources.videot32, False)
+                    Dim bt As BarItem = AggiungiVocePopMenu(el("description"), New Object() {"GUIDA", "https://videos.example/video-player/?code=" & el("key").ToString & "&system=" & LCase(MMain.SiglaProgramma)}, My.Resources.videot32, False)
                     AddHandler bt.ItemClick, AddressOf PremoBottonePOP
                     listavideotuorial.Add(bt)
 
@@ -398,7 +398,7 @@ Partial Friend Class FMain
                 Dim listavideoDone As New List(Of BarItem)
                 For Each el As Newtonsoft.Json.Linq.JObject In listavideoLocali
 
-                    Dim bt As BarItem = AggiungiVocePopMenu(el("description"), New Object() {"GUIDA", "https://guides.example/r/" & el("key") & "&system=" & LCase(MMain.SiglaProgramma)}, My.Resources.book32, False)
+                    Dim bt As BarItem = AggiungiVocePopMenu(el("description"), New Object() {"GUIDA", "https://guides.example/r/" & el("key").ToString & "&system=" & LCase(MMain.SiglaProgramma)}, My.Resources.book32, False)
                     AddHandler bt.ItemClick, AddressOf PremoBottonePOP
                     listavideoDone.Add(bt)
 

@@ -333,7 +333,7 @@ Partial Class FMain
                                 If DaSalvare = True
                                     If NT.Sistema.PercorsoSalvataggioFile <> "" Then
                                         If Directory.Exists(NT.Sistema.PercorsoSalvataggioFile) Then
-                                            If IO.File.Exists(NT.Sistema.PercorsoSalvataggioFile & "\" & gguidrif & ".filenios4") Then DaSalvare = False
+                                            If System.IO.File.Exists(NT.Sistema.PercorsoSalvataggioFile & "\" & gguidrif & ".filenios4") Then DaSalvare = False
                                         End If
                                     End If
 

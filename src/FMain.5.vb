@@ -369,7 +369,7 @@ Partial Friend Class FMain
                 Else
                     ResettaPopMenu()
                     AggiungiTestoPopMenu("Apri con", My.Resources.Resources.folder232, True)
-                    For Each Schema In ElencoSchemimiei
+                    For Each Schema As Object() In ElencoSchemimiei
                         AddHandler AggiungiVocePopMenu(Schema(1), {"APRISCHEMA", Schema, Modulo, TabPartenza, GGUID, Oggetto}, My.Resources.Resources.cms32, True).ItemClick, AddressOf PremoBottonePOP
                     Next
                     PM.AddItems(BottoniMenuPop.ToArray)

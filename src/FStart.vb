@@ -59,7 +59,7 @@ Partial Class FStart
     ''' Unlike Timer3 and Timer4, this timer is not declared WithEvents, so a Handles clause cannot
     ''' bind to it. Its Tick handler has to be attached with AddHandler.
     ''' </summary>
-    Private Timer1 As Timer
+    Private Timer1 As System.Windows.Forms.Timer
     Private Prefissi As List(Of Newtonsoft.Json.Linq.JObject)
     ''' <summary>
     ''' These Public fields start as False, Nothing or 0, and any caller can set them before or

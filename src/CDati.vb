@@ -595,7 +595,7 @@ Friend Class CDati
     Public Function CreaCTabellaDB(Sistema As CSistema, NomeTabella As String) As CTabellaDB
         Dim Chiave As String = LCase(Sistema.NomeSistema & "|" & NomeTabella)
         If ElencoTabelleDB.ContainsKey(Chiave) Then Return ElencoTabelleDB(Chiave)
-        Dim TT As DataTable = Sistema.Tabella("SELECT * FROM so_tables WHERE tablename='" & Replace(NomeTabella, "'", "''") & "'")
+        Dim TT As DataTable = Sistema.Tabella("SELECT * FROM so_tables WHERE tablename=?", NomeTabella)
         If IsNothing(TT) OrElse TT.Rows.Count = 0 Then Return Nothing
         Dim R As DataRow = TT.Rows(0)
         Dim T As New CTabellaDB With {.NomeTabella = NomeTabella}
@@ -611,7 +611,7 @@ Friend Class CDati
         If IsNothing(T.Parametri) Then T.Parametri = New Dictionary(Of String, Object)
         If T.Parametri.ContainsKey("LABELNEW") Then T.EtichettaNuovo = MMain.NT.TRD(CStr(T.Parametri("LABELNEW"))) Else T.EtichettaNuovo = MMain.NT.TRD(T.Etichetta)
         If T.Parametri.ContainsKey("DERIVATIVE") Then T.RecordDerivativi = MMain.NT.CONVBO(CStr(T.Parametri("DERIVATIVE")))
-        Dim TF As DataTable = Sistema.Tabella("SELECT * FROM so_fields WHERE tablename='" & Replace(NomeTabella, "'", "''") & "' AND eli=0 ORDER BY ind")
+        Dim TF As DataTable = Sistema.Tabella("SELECT * FROM so_fields WHERE tablename=? AND eli=0 ORDER BY ind", NomeTabella)
         If Not IsNothing(TF) Then
             For Each RF As DataRow In TF.Rows
                 Dim C As CCampo = CreaCCampoDaRiga(TF, RF)
@@ -843,7 +843,7 @@ Friend Class CDati
         errore.Reset()
         Dim Lista As New List(Of Dictionary(Of String, Object))
         Try
-            Dim T As DataTable = Sistema.Tabella("SELECT * FROM so_lists WHERE gguid='" & Replace(GGUIDElenco, "'", "''") & "'")
+            Dim T As DataTable = Sistema.Tabella("SELECT * FROM so_lists WHERE gguid=?", GGUIDElenco)
             If IsNothing(T) OrElse T.Rows.Count = 0 Then Return Lista
             Dim P As JObject = JObject.Parse(CStr(ControllaNull(T.Columns("param"), T.Rows(0)("param"))))
             If P.ContainsKey("values") Then
@@ -953,7 +953,7 @@ Friend Class CDati
                 Cmd.Parameters.AddWithValue("@g", GGUID)
                 Cmd.ExecuteNonQuery()
             End Using
-            If Sistema.Cloud Then SalvainSyncBOX(Sistema, NomeTabella, GGUID, 2)
+            If Sistema.Cloud Then SalvainSyncBOX(Sistema, NomeTabella, GGUID, 1)
         Catch ex As Exception
             errore.CodiceErrore = "EDB08"
             errore.MessaggioErrore = ex.Message
@@ -977,40 +977,161 @@ Friend Class CDati
         Return True
     End Function
 
+    ''' <summary>Deletes a card for good: its row and the rows of its rows table (gguidp).</summary>
     Public Function EliminaDefinitivamente(Sistema As CSistema, NomeTabella As String, GGUID As String, ByRef errore As CPocketSell.CErrore) As Boolean
-        Throw New NotImplementedException()
+        errore.Reset()
+        Try
+            Using Cmd As New OleDbCommand("DELETE FROM " & NomeTabella & " WHERE gguid=?", Sistema.CN)
+                Cmd.Parameters.AddWithValue("@g", GGUID)
+                Cmd.ExecuteNonQuery()
+            End Using
+            If EsisteTabella(NomeTabella & MMain.NT.SuffissoRighe, Sistema) Then
+                Using Cmd As New OleDbCommand("DELETE FROM " & NomeTabella & MMain.NT.SuffissoRighe & " WHERE gguidp=?", Sistema.CN)
+                    Cmd.Parameters.AddWithValue("@g", GGUID)
+                    Cmd.ExecuteNonQuery()
+                End Using
+            End If
+            If Sistema.Cloud Then SalvainSyncBOX(Sistema, NomeTabella, GGUID, 1)
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB15"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
     End Function
 
+    ''' <summary>Moves a card to the trash (eli=1).</summary>
     Public Function EliminaPerCestino(Sistema As CSistema, Dettaglio As IDettaglio, ByRef errore As CPocketSell.CErrore) As Boolean
-        Throw New NotImplementedException()
+        Return ImpostaCestino(Sistema, Dettaglio, 1, errore)
     End Function
 
+    ''' <summary>Takes a card back from the trash (eli=0).</summary>
     Public Function RipristinaDaCestino(Dettaglio As IDettaglio, ByRef errore As CPocketSell.CErrore) As Boolean
-        Throw New NotImplementedException()
+        Return ImpostaCestino(MMain.NT.Sistema, Dettaglio, 0, errore)
+    End Function
+
+    Private Function ImpostaCestino(Sistema As CSistema, Dettaglio As IDettaglio, Eli As Integer, ByRef errore As CPocketSell.CErrore) As Boolean
+        errore.Reset()
+        Try
+            Dim GGUID As String = CStr(Dettaglio.ElencoCampi("gguid")(False))
+            Using Cmd As New OleDbCommand("UPDATE " & Dettaglio.NomeTabella & " SET eli=?, tid=?, ut=? WHERE gguid=?", Sistema.CN)
+                Cmd.Parameters.AddWithValue("@e", Eli)
+                Cmd.Parameters.AddWithValue("@t", MMain.NT.NTID())
+                Cmd.Parameters.AddWithValue("@u", Sistema.NomeUtente)
+                Cmd.Parameters.AddWithValue("@g", GGUID)
+                Cmd.ExecuteNonQuery()
+            End Using
+            If Dettaglio.ElencoCampi.ContainsKey("eli") Then Dettaglio.ElencoCampi("eli")(False) = Eli
+            If Sistema.Cloud Then SalvainSyncBOX(Sistema, Dettaglio.NomeTabella, GGUID, 0)
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB16"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Saves a card: its fields into its row (insert when new), its extra tables' rows (linked by
+    ''' gguidp) and its waiting files; then the card is no longer modified.
+    ''' </summary>
+    Public Function SalvaDettaglio(Sistema As CSistema, Dettaglio As IDettaglio, ByRef errore As CPocketSell.CErrore, Sincronizza As Boolean) As Boolean
+        errore.Reset()
+        Try
+            Dim Schema As DataTable = Sistema.Tabella("SELECT * FROM " & Dettaglio.NomeTabella & " WHERE 1=0")
+            If IsNothing(Schema) Then Throw New Exception(MMain.NT.TR("NOTABLE") & " " & Dettaglio.NomeTabella)
+            If CStr(Dettaglio.ElencoCampi("gguid")(False)) = "" Then Dettaglio.ElencoCampi("gguid")(False) = GGUIDCORTO()
+            Dim GGUID As String = CStr(Dettaglio.ElencoCampi("gguid")(False))
+            Dim Riga As DataRow = Schema.NewRow
+            For Each C As DataColumn In Schema.Columns
+                If Dettaglio.ElencoCampi.ContainsKey(C.ColumnName) Then
+                    Dim V As Object = Dettaglio.ElencoCampi(C.ColumnName)(False)
+                    Riga(C.ColumnName) = If(IsNothing(V), DBNull.Value, V)
+                Else
+                    Riga(C.ColumnName) = ValoreDefaultRiga(C)
+                End If
+            Next
+            Riga("gguid") = GGUID
+            If Schema.Columns.Contains("tid") Then Riga("tid") = MMain.NT.NTID()
+            If Schema.Columns.Contains("ut") Then Riga("ut") = Sistema.NomeUtente
+            Dim Esiste As DataTable = Sistema.Tabella("SELECT gguid FROM " & Dettaglio.NomeTabella & " WHERE gguid=?", GGUID)
+            If (IsNothing(Esiste) OrElse Esiste.Rows.Count = 0) AndAlso Schema.Columns.Contains("ind") AndAlso (IsDBNull(Riga("ind")) OrElse CInt(Riga("ind")) = 0) Then
+                Riga("ind") = RecuperaIND(Dettaglio.NomeTabella, Sistema)
+                If Dettaglio.ElencoCampi.ContainsKey("ind") Then Dettaglio.ElencoCampi("ind")(False) = Riga("ind")
+            End If
+            If Not SalvaDatiRiga(Dettaglio.NomeTabella, Riga, Sistema, errore, Nothing, Sincronizza) Then Return False
+
+            For Each T As CTabella In Dettaglio.TabelleAggiuntive.Values
+                If IsNothing(T.TabellaDati) Then Continue For
+                For Each R As DataRow In T.TabellaDati.Rows
+                    Select Case R.RowState
+                        Case DataRowState.Deleted
+                            If Not EliminaDefinitivamenteLight(Sistema, T.NomeTabella, CStr(R("gguid", DataRowVersion.Original)), errore) Then Return False
+                        Case DataRowState.Added, DataRowState.Modified
+                            If R.Table.Columns.Contains("gguidp") Then R("gguidp") = GGUID
+                            If R.Table.Columns.Contains("tid") Then R("tid") = MMain.NT.NTID()
+                            If Not SalvaDatiRiga(T.NomeTabella, R, Sistema, errore, Nothing, Sincronizza) Then Return False
+                    End Select
+                Next
+                T.TabellaDati.AcceptChanges()
+            Next
+
+            For Each F As CTEMPFile In Dettaglio.ElencoTEMPFile
+                If Not InserisciFile(Sistema, Dettaglio.NomeTabella, F.GGUIDRif, F.NomeFile, F.Dati, F.Tipo, MMain.NT.NTID(), errore) Then Return False
+            Next
+            Dettaglio.ElencoTEMPFile.Clear()
+            Dettaglio.MODATT = False
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB17"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
     End Function
 
     Public Function ControllaDocumentiInSospeso(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
         Throw New NotImplementedException()
     End Function
 
-    Public Function SalvaDettaglio(Sistema As CSistema, Dettaglio As IDettaglio, ByRef errore As CPocketSell.CErrore, Sincronizza As Boolean) As Boolean
-        Throw New NotImplementedException()
-    End Function
-
-    ''' <summary>The archives of a table: "name|id" → id.</summary>
+    ''' <summary>The archives of a table: "name|number" → number (so_archives.arcindex).</summary>
     Public Function ElencoArchivi(Sistema As CSistema, NomeTabella As String) As Dictionary(Of String, Object)
         Dim Elenco As New Dictionary(Of String, Object)
-        Dim T As DataTable = Sistema.Tabella("SELECT * FROM so_archives WHERE tablename='" & Replace(NomeTabella, "'", "''") & "' AND eli=0 ORDER BY ind")
+        Dim T As DataTable = Sistema.Tabella("SELECT * FROM so_archives WHERE tablename=? AND eli=0 ORDER BY archivename", NomeTabella)
         If IsNothing(T) Then Return Elenco
         For Each R As DataRow In T.Rows
-            Dim K As String = R("archivename") & "|" & R("archiveid")
-            If Not Elenco.ContainsKey(K) Then Elenco.Add(K, R("archiveid"))
+            Dim K As String = R("archivename") & "|" & R("arcindex")
+            If Not Elenco.ContainsKey(K) Then Elenco.Add(K, R("arcindex"))
         Next
         Return Elenco
     End Function
 
+    ''' <summary>Asks a name and adds an archive to the table; returns its number, or -1 when cancelled.</summary>
     Public Function CreaArchivio(Sistema As CSistema, NomeTabella As String, ByRef Nome As String, ByRef errore As CPocketSell.CErrore) As Integer
-        Throw New NotImplementedException()
+        errore.Reset()
+        Try
+            Nome = Trim(MMain.NT.CINPUT(MMain.NT.TR("ARCHIVENAME")))
+            If Nome = "" Then Return -1
+            Dim T As DataTable = Sistema.Tabella("SELECT MAX(arcindex) AS mx FROM so_archives WHERE tablename=?", NomeTabella)
+            Dim Numero As Integer = 1
+            If Not IsNothing(T) AndAlso T.Rows.Count > 0 AndAlso Not IsDBNull(T.Rows(0)("mx")) Then Numero = CInt(T.Rows(0)("mx")) + 1
+            Dim GGUID As String = GGUIDCORTO()
+            Using Cmd As New OleDbCommand("INSERT INTO so_archives (gguid,tablename,archivename,arcindex,ind,eli,arc,tid,ut) VALUES (?,?,?,?,?,0,0,?,?)", Sistema.CN)
+                Cmd.Parameters.AddWithValue("@g", GGUID)
+                Cmd.Parameters.AddWithValue("@t", NomeTabella)
+                Cmd.Parameters.AddWithValue("@n", Nome)
+                Cmd.Parameters.AddWithValue("@a", Numero)
+                Cmd.Parameters.AddWithValue("@i", RecuperaIND("so_archives", Sistema))
+                Cmd.Parameters.AddWithValue("@tid", MMain.NT.NTID())
+                Cmd.Parameters.AddWithValue("@u", Sistema.NomeUtente)
+                Cmd.ExecuteNonQuery()
+            End Using
+            If Sistema.Cloud Then SalvainSyncBOX(Sistema, "so_archives", GGUID, 0)
+            Return Numero
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB18"
+            errore.MessaggioErrore = ex.Message
+            Return -1
+        End Try
     End Function
 
     ''' <summary>Moves a card to archive n (0 = out of archives): its field arc.</summary>
@@ -1036,7 +1157,7 @@ Friend Class CDati
     ''' <summary>The prints of a table (so_prints): gguid → {label, kind}.</summary>
     Public Function ElencoStampe(Sistema As CSistema, NomeTabella As String) As Dictionary(Of String, Object())
         Dim Elenco As New Dictionary(Of String, Object())
-        Dim T As DataTable = Sistema.Tabella("SELECT * FROM so_prints WHERE tablename='" & Replace(NomeTabella, "'", "''") & "' AND eli=0 ORDER BY ind")
+        Dim T As DataTable = Sistema.Tabella("SELECT * FROM so_prints WHERE tablename=? AND eli=0 ORDER BY ind", NomeTabella)
         If IsNothing(T) Then Return Elenco
         For Each R As DataRow In T.Rows
             Dim Tipo As Object = 0
@@ -1111,16 +1232,223 @@ Friend Class CDati
 
 #Region "Larger jobs (written with their issues)"
 
+    ''' <summary>
+    ''' Adds a column for a field to a grid view: caption, width, colours, editability, and an editor
+    ''' that fits the field type. The column's Tag is the field.
+    ''' </summary>
     Public Function AggiungiColonnaGriglia(Sistema As CSistema, VistaGriglia As DevExpress.XtraGrid.Views.Grid.GridView, Tabella As CTabella, Campo As CCampo, Editabile As Boolean, ByRef errore As CPocketSell.CErrore, Optional Nascosta As Boolean = False) As DevExpress.XtraGrid.Columns.GridColumn
-        Throw New NotImplementedException()
+        errore.Reset()
+        Try
+            Dim Col As New DevExpress.XtraGrid.Columns.GridColumn
+            Col.FieldName = Campo.NomeCampo
+            Col.Name = "col" & Campo.NomeCampo
+            Col.Caption = MMain.NT.TRD(Campo.EtichettaCampo)
+            Col.ToolTip = Campo.ToolTip
+            Col.Tag = Campo
+            Col.Width = Campo.LarghezzaColonna
+            Col.OptionsColumn.AllowEdit = Editabile
+            Col.OptionsColumn.ReadOnly = Not Editabile
+            If Campo.ColoreTesto <> Color.Empty Then Col.AppearanceCell.ForeColor = Campo.ColoreTesto
+            If Campo.ColoreSfondo <> Color.Empty Then Col.AppearanceCell.BackColor = Campo.ColoreSfondo
+            Select Case Campo.TipoCampo
+                Case TipoCampo.Check
+                    Col.ColumnEdit = New DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit
+                Case TipoCampo.Colore
+                    Col.ColumnEdit = New DevExpress.XtraEditors.Repository.RepositoryItemColorEdit
+                Case TipoCampo.Link, TipoCampo.Email
+                    Col.ColumnEdit = New DevExpress.XtraEditors.Repository.RepositoryItemHyperLinkEdit
+                Case TipoCampo.NumeroIntero, TipoCampo.NumeroInteroBIG, TipoCampo.NumeroVirgola, TipoCampo.Valuta, TipoCampo.Percentuale
+                    Col.ColumnEdit = New DevExpress.XtraEditors.Repository.RepositoryItemSpinEdit
+            End Select
+            VistaGriglia.Columns.Add(Col)
+            Col.Visible = Not Nascosta
+            Return Col
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB13"
+            errore.MessaggioErrore = ex.Message
+            Return Nothing
+        End Try
     End Function
 
+    ''' <summary>The grid view gets a column for every field of the table the user may see, in field order.</summary>
     Public Function GeneraGrigliaDati(Sistema As CSistema, NomeTabella As String, VistaGriglia As DevExpress.XtraGrid.Views.Grid.GridView, Editabile As Boolean, ByRef errore As CPocketSell.CErrore) As Boolean
-        Throw New NotImplementedException()
+        errore.Reset()
+        Dim TDB As CTabellaDB = CreaCTabellaDB(Sistema, NomeTabella)
+        If IsNothing(TDB) Then
+            errore.CodiceErrore = "EDB14"
+            errore.MessaggioErrore = MMain.NT.TR("NOTABLE") & " " & NomeTabella
+            Return False
+        End If
+        VistaGriglia.Columns.Clear()
+        For Each K As String In TDB.ListaCampi
+            Dim C As CCampo = TDB.Campi(K)
+            If Not MMain.NT.NPER(C.Visualizzabile, Sistema) Then Continue For
+            Select Case C.TipoCampo
+                Case TipoCampo.Separatore, TipoCampo.Pulsante, TipoCampo.Html, TipoCampo.TabellaAggiuntiva
+                    Continue For
+            End Select
+            If IsNothing(AggiungiColonnaGriglia(Sistema, VistaGriglia, Nothing, C, Editabile And MMain.NT.NPER(C.Editabile, Sistema), errore)) Then Return False
+        Next
+        Return True
     End Function
 
+    ''' <summary>
+    ''' Writes a field to so_fields (label, type, permissions, param with style, panel and labels);
+    ''' a field not yet in so_fields also gets its column in the table.
+    ''' </summary>
     Public Function SalvaCampo(Campo As CCampo, Sistema As CSistema, ByRef errore As CPocketSell.CErrore, Nuovo As Boolean, Sincronizza As Boolean, Ricarica As Boolean) As Boolean
-        Throw New NotImplementedException()
+        errore.Reset()
+        Try
+            Dim P As New Dictionary(Of String, Object)(If(Campo.Parametri, New Dictionary(Of String, Object)))
+            P("STYLE") = Campo.Stile
+            P("PANEL") = Campo.Pannello
+            P("IPANEL") = Campo.IndicePannello
+            P("TOOLTIP") = Campo.ToolTip
+            P("LAB2") = Campo.EtichettaCampo2
+            P("REQ") = MMain.NT.CONVBO(Campo.Obbligatorio)
+            Dim Param As String = JsonConvert.SerializeObject(P)
+            Dim T As DataTable = Sistema.Tabella("SELECT gguid FROM so_fields WHERE tablename=? AND fieldname=?", Campo.NomeTabella, Campo.NomeCampo)
+            If IsNothing(T) Then Throw New Exception("so_fields")
+            If T.Rows.Count > 0 Then
+                Using Cmd As New OleDbCommand("UPDATE so_fields SET fieldlabel=?, fieldtype=?, displayable=?, editable=?, eliminable=?, [param]=?, tid=?, ut=? WHERE tablename=? AND fieldname=?", Sistema.CN)
+                    Cmd.Parameters.AddWithValue("@l", Campo.EtichettaCampo)
+                    Cmd.Parameters.AddWithValue("@t", CInt(Campo.TipoCampo))
+                    Cmd.Parameters.AddWithValue("@d", Campo.Visualizzabile)
+                    Cmd.Parameters.AddWithValue("@e", Campo.Editabile)
+                    Cmd.Parameters.AddWithValue("@x", Campo.Eliminabile)
+                    Cmd.Parameters.AddWithValue("@p", Param)
+                    Cmd.Parameters.AddWithValue("@tid", MMain.NT.NTID())
+                    Cmd.Parameters.AddWithValue("@u", Sistema.NomeUtente)
+                    Cmd.Parameters.AddWithValue("@tn", Campo.NomeTabella)
+                    Cmd.Parameters.AddWithValue("@fn", Campo.NomeCampo)
+                    Cmd.ExecuteNonQuery()
+                End Using
+            Else
+                For Each Colonna As String() In ColonneCampo(Campo, Sistema.TipoDB)
+                    If Not EsisteCampo(Campo.NomeTabella, Colonna(0), Sistema) Then
+                        If Not Sistema.EseguiSQL("ALTER TABLE " & Campo.NomeTabella & " ADD [" & Colonna(0) & "] " & Colonna(1), errore, "EDB19", True) Then Return False
+                    End If
+                Next
+                If Campo.GGUID = "" Then Campo.GGUID = GGUIDCORTO()
+                Using Cmd As New OleDbCommand("INSERT INTO so_fields (gguid,tablename,fieldname,fieldlabel,fieldtype,displayable,editable,eliminable,[param],ind,eli,arc,tid,ut) VALUES (?,?,?,?,?,?,?,?,?,?,0,0,?,?)", Sistema.CN)
+                    Cmd.Parameters.AddWithValue("@g", Campo.GGUID)
+                    Cmd.Parameters.AddWithValue("@tn", Campo.NomeTabella)
+                    Cmd.Parameters.AddWithValue("@fn", Campo.NomeCampo)
+                    Cmd.Parameters.AddWithValue("@l", Campo.EtichettaCampo)
+                    Cmd.Parameters.AddWithValue("@t", CInt(Campo.TipoCampo))
+                    Cmd.Parameters.AddWithValue("@d", Campo.Visualizzabile)
+                    Cmd.Parameters.AddWithValue("@e", Campo.Editabile)
+                    Cmd.Parameters.AddWithValue("@x", Campo.Eliminabile)
+                    Cmd.Parameters.AddWithValue("@p", Param)
+                    Cmd.Parameters.AddWithValue("@i", RecuperaIND("so_fields", Sistema))
+                    Cmd.Parameters.AddWithValue("@tid", MMain.NT.NTID())
+                    Cmd.Parameters.AddWithValue("@u", Sistema.NomeUtente)
+                    Cmd.ExecuteNonQuery()
+                End Using
+            End If
+            ElencoTabelleDB.Remove(LCase(Sistema.NomeSistema & "|" & Campo.NomeTabella))
+            If Sincronizza Then SalvainSyncBOX(Sistema, "so_fields", "*" & Campo.NomeTabella & "|" & Campo.NomeCampo, 0)
+            If Ricarica Then CreaCTabellaDB(Sistema, Campo.NomeTabella)
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB20"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
+    End Function
+
+    ''' <summary>The columns (name, SQL type) a field type needs in its table.</summary>
+    Private Function ColonneCampo(Campo As CCampo, TipoDB As TipoDataBase) As List(Of String())
+        Dim Access As Boolean = (TipoDB = TipoDataBase.Access)
+        Dim Testo As String = IIf(Access, "TEXT(255)", "NVARCHAR(255)")
+        Dim Memo As String = IIf(Access, "MEMO", "NVARCHAR(MAX)")
+        Dim Binario As String = IIf(Access, "LONGBINARY", "VARBINARY(MAX)")
+        Dim Lista As New List(Of String())
+        Dim N As String = Campo.NomeCampo
+        Select Case Campo.TipoCampo
+            Case TipoCampo.Separatore, TipoCampo.Pulsante, TipoCampo.TabellaAggiuntiva
+            Case TipoCampo.Data
+                Lista.Add({N, "DATETIME"})
+            Case TipoCampo.Check
+                Lista.Add({N, IIf(Access, "YESNO", "BIT")})
+            Case TipoCampo.NumeroIntero, TipoCampo.Colore
+                Lista.Add({N, "INTEGER"})
+            Case TipoCampo.NumeroVirgola, TipoCampo.Valuta, TipoCampo.Percentuale, TipoCampo.NumeroInteroBIG, TipoCampo.CategorieUtenti
+                Lista.Add({N, IIf(Access, "DOUBLE", "FLOAT")})
+            Case TipoCampo.Nota, TipoCampo.Html, TipoCampo.File, TipoCampo.ElencoCheck, TipoCampo.PosizioneGeografica, TipoCampo.RipartitoreValore
+                Lista.Add({N, Memo})
+            Case TipoCampo.Immagine, TipoCampo.Firma
+                Lista.Add({N, Memo})
+                Lista.Add({"thumb_" & N, Binario})
+            Case TipoCampo.SottoTabella, TipoCampo.Albero
+                Lista.Add({N, Testo})
+                Lista.Add({"gguid_" & N, Testo})
+            Case Else
+                Lista.Add({N, Testo})
+        End Select
+        Return Lista
+    End Function
+
+    ''' <summary>
+    ''' The condition the lists add after their WHERE for the records the user may see: none for
+    ''' administrators; otherwise records open to all (uta empty or "0") or naming the user.
+    ''' </summary>
+    Public Function CreaStringaRicercaUta(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As String
+        errore.Reset()
+        If Sistema.Amministratore Or Sistema.OpzioniAdmin Or MMain.NT.SuperU Then Return ""
+        Dim U As String = MMain.NT.CONVAP(Sistema.NomeUtente)
+        Return " AND (uta IS NULL OR uta='' OR uta='0' OR uta LIKE '%" & Replace(Replace(U, "[", "[[]"), "%", "[%]") & "%')"
+    End Function
+
+    ''' <summary>
+    ''' The free-version limits (Sistema.LimitiDati: table → most records) against the records each
+    ''' table holds: rows {tablename, NR, LIM, CC}, CC 1 = over the limit, 4 = at the limit, 0 = under.
+    ''' </summary>
+    Public Function EstraiLimitiGratis(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As DataTable
+        errore.Reset()
+        Dim T As New DataTable
+        T.Columns.Add("tablename", GetType(String))
+        T.Columns.Add("NR", GetType(Integer))
+        T.Columns.Add("LIM", GetType(Integer))
+        T.Columns.Add("CC", GetType(Integer))
+        Try
+            If IsNothing(Sistema.LimitiDati) Then Return T
+            For Each P As JProperty In Sistema.LimitiDati.Properties
+                Dim Limite As Integer
+                If Not Integer.TryParse(P.Value.ToString, Limite) Then Continue For
+                If Not EsisteTabella(P.Name, Sistema) Then Continue For
+                Dim C As DataTable = Sistema.Tabella("SELECT COUNT(*) AS nr FROM " & P.Name & " WHERE eli=0")
+                If IsNothing(C) OrElse C.Rows.Count = 0 Then Continue For
+                Dim NR As Integer = CInt(C.Rows(0)("nr"))
+                Dim CC As Integer = 0
+                If NR > Limite Then CC = 1 Else If NR = Limite Then CC = 4
+                T.Rows.Add(P.Name, NR, Limite, CC)
+            Next
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB21"
+            errore.MessaggioErrore = ex.Message
+            Return Nothing
+        End Try
+        Return T
+    End Function
+
+    ''' <summary>The instalments {P, G, F} of an allocator (so_allocators.param, by allocatorname).</summary>
+    Public Function RecuperaRipartitore(Sistema As CSistema, NomeRipartitore As String, ByRef errore As CPocketSell.CErrore) As JArray
+        errore.Reset()
+        Try
+            Dim T As DataTable = Sistema.Tabella("SELECT [param] FROM so_allocators WHERE allocatorname=? AND eli=0", NomeRipartitore)
+            If IsNothing(T) OrElse T.Rows.Count = 0 OrElse IsDBNull(T.Rows(0)("param")) Then Return Nothing
+            Dim J As JToken = JToken.Parse(CStr(T.Rows(0)("param")))
+            If J.Type = JTokenType.Array Then Return J
+            For Each P As JProperty In CType(J, JObject).Properties
+                If P.Value.Type = JTokenType.Array Then Return P.Value
+            Next
+            Return Nothing
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB22"
+            errore.MessaggioErrore = ex.Message
+            Return Nothing
+        End Try
     End Function
 
     Public Function CreaDataBaseBase(Sistema As CSistema, NomeUtente As String, PassWordUtente As String, MonoUtente As Boolean, ByRef errore As CPocketSell.CErrore, Cloud As Boolean) As Boolean
@@ -1132,18 +1460,6 @@ Friend Class CDati
     End Function
 
     Public Function crea_so_localusers(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
-        Throw New NotImplementedException()
-    End Function
-
-    Public Function CreaStringaRicercaUta(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As String
-        Throw New NotImplementedException()
-    End Function
-
-    Public Function EstraiLimitiGratis(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As DataTable
-        Throw New NotImplementedException()
-    End Function
-
-    Public Function RecuperaRipartitore(Sistema As CSistema, GGUIDRipartitore As String, ByRef errore As CPocketSell.CErrore) As JArray
         Throw New NotImplementedException()
     End Function
 

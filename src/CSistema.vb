@@ -498,11 +498,6 @@ Friend Class CSistema
     End Function
 
 
-    ''' <summary>The database translations (TabellaTraduzioniDataBase) loaded into NT.TraduzioniDataBase.</summary>
-    Public Sub CaricaTraduzioneDataBase()
-        Throw New NotImplementedException()
-    End Sub
-
 #End Region
 
 #Region "Users"
@@ -536,7 +531,7 @@ Friend Class CSistema
             errore.MessaggioErrore = MMain.NT.TR("NODBCORRECT")
             Return False
         End If
-        If T.Rows.Count = 0 OrElse Not MMain.NT.ControllaPassWordPHP(Password, CStr(MMain.DB.ControllaNull(T.Columns("password"), T.Rows(0)("password")))) Then
+        If T.Rows.Count = 0 OrElse Not MMain.NT.ControllaPassWordPHP(Password, CStr(MMain.DB.ControllaNull(T.Columns("password_hash"), T.Rows(0)("password_hash")))) Then
             errore.CodiceErrore = "ES06"
             errore.MessaggioErrore = MMain.NT.TR("WRONGUSERPASS")
             Return False
@@ -563,6 +558,7 @@ Friend Class CSistema
             If Not IsNothing(V("opzioni_easy")) Then UtenteEasy = CBool(V("opzioni_easy"))
             If Not IsNothing(V("nome_utente")) Then NomeVisUtente = CStr(V("nome_utente"))
             If Not IsNothing(V("iniziali_utente")) Then InizialiUtente = CStr(V("iniziali_utente"))
+            If Not IsNothing(V("password_hash")) Then PassWordUtente = CStr(V("password_hash"))
             ParametriUtente = New JObject
             If Not IsNothing(V("param")) AndAlso CStr(V("param")) <> "" Then
                 Dim P As JObject = JsonConvert.DeserializeObject(Of JObject)(CStr(V("param")))
@@ -576,18 +572,180 @@ Friend Class CSistema
 
 #End Region
 
-#Region "Opening (written with their issues)"
+#Region "Opening"
 
+    ''' <summary>
+    ''' Opens the system's database and its user: the connection (the **VOLUME** placeholder becomes
+    ''' the program's volume), the user check (skipped only when UsaUtenteDefault is asked), the
+    ''' user's row, the settings and colours.
+    ''' </summary>
     Public Function ApriSistema(Utente As String, Password As String, ByRef errore As CPocketSell.CErrore, UsaUtenteDefault As Boolean, Silenzioso As Boolean) As Boolean
-        Throw New NotImplementedException()
+        errore.Reset()
+        Try
+            If IsNothing(CN) Then CN = New OleDbConnection
+            If CN.State <> ConnectionState.Closed Then CN.Close()
+            CN.ConnectionString = Replace(StringaDataBase, "**VOLUME**", MMain.NT.VolumeProgramma)
+            CN.Open()
+            If Not UsaUtenteDefault Then
+                If Not ControllaUtente(Utente, Password, errore) Then
+                    CN.Close()
+                    Return False
+                End If
+            End If
+            If Utente = "" Then Utente = UtenteDefault
+            NomeUtente = Utente
+            PassWordUtente = ""
+            RicaricaUtenteCorrente(errore)
+            If errore.CodiceErrore <> "E000" Then Return False
+            LeggiSettaggiSO(errore)
+            If errore.CodiceErrore <> "E000" Then Return False
+            _ElencoTabelle = Nothing
+            If Not CaricaColori(errore) Then Return False
+            CaricaTraduzioneDataBase()
+        Catch ex As Exception
+            errore.CodiceErrore = "ES09"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
     End Function
 
+    ''' <summary>
+    ''' Loads what the open system runs: its tables, constants, compiled scripts (so_scripts) and Lua
+    ''' scripts (so_scriptslua, Windows client only) the user may run (scriptenable; all for SuperU),
+    ''' and the sections and tools of the libraries.
+    ''' </summary>
     Public Sub ProcedureInizio(SuperU As Boolean, ByRef errore As CPocketSell.CErrore)
-        Throw New NotImplementedException()
+        errore.Reset()
+        ListaTabelle.Clear()
+        Dim TT As DataTable = Tabella("SELECT tablename FROM so_tables WHERE eli=0 ORDER BY tablename")
+        If Not IsNothing(TT) Then
+            For Each R As DataRow In TT.Rows
+                ListaTabelle.Add(CStr(R("tablename")))
+            Next
+        End If
+        MMain.DB.Costanti = MMain.DB.ElencoCostanti(Me)
+
+        IndiceScript.Clear()
+        ElencoScript.Clear()
+        Dim TS As DataTable = Tabella("SELECT * FROM so_scripts WHERE eli=0 ORDER BY ind")
+        If Not IsNothing(TS) Then
+            For Each R As DataRow In TS.Rows
+                If TS.Columns.Contains("scriptenable") AndAlso Not SuperU AndAlso Not MMain.NT.NPER(CDbl(MMain.DB.ControllaNull(TS.Columns("scriptenable"), R("scriptenable"))), Me) Then Continue For
+                Dim Tipo As CPocketSell.TipoScript = CInt(R("scripttype"))
+                Dim E As New CPocketSell.CErrore
+                Dim S As IScript = MMain.NT.GeneraScript(CStr(MMain.DB.ControllaNull(TS.Columns("scriptbody"), R("scriptbody"))), False, Tipo, E)
+                If IsNothing(S) Then
+                    If E.CodiceErrore <> "E000" Then MMain.ScriviErrorLog("Script " & R("tablename") & "-" & R("scriptname") & ": " & E.MessaggioErrore, False)
+                    Continue For
+                End If
+                Dim Chiave As String = R("tablename") & "-" & CInt(Tipo)
+                If Not IndiceScript.ContainsKey(Chiave) Then IndiceScript.Add(Chiave, S)
+                ElencoScript.Add(New Object() {CStr(R("tablename")), Tipo, MMain.NT.TRD(CStr(MMain.DB.ControllaNull(TS.Columns("scriptname"), R("scriptname")))), S})
+            Next
+        End If
+
+        IndiceScriptLUA.Clear()
+        ElencoScriptLUA.Clear()
+        Dim TL As DataTable = Tabella("SELECT * FROM so_scriptslua WHERE eli=0 ORDER BY ind")
+        If Not IsNothing(TL) Then
+            For Each R As DataRow In TL.Rows
+                If TL.Columns.Contains("scriptclient") AndAlso (CInt(MMain.DB.ControllaNull(TL.Columns("scriptclient"), R("scriptclient"))) And 1) = 0 Then Continue For
+                Dim Abilitati As Double = 0
+                If TL.Columns.Contains("scriptenable") Then Abilitati = CDbl(MMain.DB.ControllaNull(TL.Columns("scriptenable"), R("scriptenable")))
+                If Not SuperU AndAlso Not MMain.NT.NPER(Abilitati, Me) Then Continue For
+                Dim Tipo As CPocketSell.TipoScript = CInt(R("scripttype"))
+                Dim E As New CPocketSell.CErrore
+                Dim S As CLUA.CScriptLUA = MMain.LUA.GeneraScript(CStr(R("gguid")), CStr(MMain.DB.ControllaNull(TL.Columns("scriptbody"), R("scriptbody"))), Tipo, E)
+                If IsNothing(S) Then Continue For
+                S.Abilitati = Abilitati
+                S.NomeTabella = CStr(R("tablename"))
+                S.NomeScript = MMain.NT.TRD(CStr(MMain.DB.ControllaNull(TL.Columns("scriptname"), R("scriptname"))))
+                Dim Chiave As String = S.NomeTabella & "-" & CInt(Tipo)
+                If Not IndiceScriptLUA.ContainsKey(Chiave) Then IndiceScriptLUA.Add(Chiave, New List(Of CLUA.CScriptLUA))
+                IndiceScriptLUA(Chiave).Add(S)
+                ElencoScriptLUA.Add(S)
+            Next
+        End If
+
+        CaricaSezioniEsterne(errore)
     End Sub
 
+    ''' <summary>
+    ''' The sections (ISectionE) and tools (IToolE) that the program and the libraries in its folder
+    ''' hold: each is created, given the core handle and initialised; one that fails is left out.
+    ''' </summary>
     Public Sub CaricaSezioniEsterne(ByRef errore As CPocketSell.CErrore)
-        Throw New NotImplementedException()
+        errore.Reset()
+        ListaSezioniEsterne.Clear()
+        ListaToolEsterni.Clear()
+        Dim Assembly As New List(Of Reflection.Assembly) From {GetType(CSistema).Assembly}
+        Try
+            If MMain.NT.PercorsoProgramma <> "" AndAlso IO.Directory.Exists(MMain.NT.PercorsoProgramma) Then
+                For Each F As String In IO.Directory.GetFiles(MMain.NT.PercorsoProgramma, "*.dll")
+                    Try
+                        Assembly.Add(Reflection.Assembly.LoadFrom(F))
+                    Catch ex As Exception
+                    End Try
+                Next
+            End If
+        Catch ex As Exception
+        End Try
+        For Each A As Reflection.Assembly In Assembly.Distinct
+            Dim Tipi As Type()
+            Try
+                Tipi = A.GetTypes
+            Catch ex As Reflection.ReflectionTypeLoadException
+                Tipi = ex.Types.Where(Function(t) Not IsNothing(t)).ToArray
+            Catch ex As Exception
+                Continue For
+            End Try
+            For Each T As Type In Tipi
+                If T.IsAbstract OrElse T.IsInterface OrElse IsNothing(T.GetConstructor(Type.EmptyTypes)) Then Continue For
+                Try
+                    If GetType(ISectionE).IsAssignableFrom(T) Then
+                        Dim S As ISectionE = CType(Activator.CreateInstance(T), ISectionE)
+                        S.N4 = New CZenrerex
+                        Dim E As New CZenrerex.CError
+                        If Not S.Initialize(E) Then
+                            MMain.ScriviErrorLog("Section " & T.FullName & ": " & E.Message, False)
+                            Continue For
+                        End If
+                        Dim K As String = IIf(S.GGUID <> "", S.GGUID, S.SectionName)
+                        If Not ListaSezioniEsterne.ContainsKey(K) Then ListaSezioniEsterne.Add(K, S)
+                    ElseIf GetType(IToolE).IsAssignableFrom(T) Then
+                        Dim S As IToolE = CType(Activator.CreateInstance(T), IToolE)
+                        If Not ListaToolEsterni.ContainsKey(S.ToolName) Then ListaToolEsterni.Add(S.ToolName, S)
+                    End If
+                Catch ex As Exception
+                    MMain.ScriviErrorLog("Library type " & T.FullName & ": " & ex.Message, False)
+                End Try
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The database's own translations into NT.TraduzioniDataBase: in TabellaTraduzioniDataBase,
+    ''' the key column CampoChiaveTraduzioniDataBase, the text in the column named as the current
+    ''' language (else in CampoSpecialeTraduzioniDataBase).
+    ''' </summary>
+    Public Sub CaricaTraduzioneDataBase()
+        Dim Elenco As New Dictionary(Of String, String)
+        MMain.NT.TraduzioniDataBase = Elenco
+        If TabellaTraduzioniDataBase = "" Or CampoChiaveTraduzioniDataBase = "" Then Exit Sub
+        Dim T As DataTable = Tabella("SELECT * FROM " & TabellaTraduzioniDataBase & " WHERE eli=0")
+        If IsNothing(T) OrElse Not T.Columns.Contains(CampoChiaveTraduzioniDataBase) Then Exit Sub
+        Dim Colonna As String = ""
+        If T.Columns.Contains(LCase(MMain.NT.Lingua)) Then
+            Colonna = LCase(MMain.NT.Lingua)
+        ElseIf CampoSpecialeTraduzioniDataBase <> "" AndAlso T.Columns.Contains(CampoSpecialeTraduzioniDataBase) Then
+            Colonna = CampoSpecialeTraduzioniDataBase
+        End If
+        If Colonna = "" Then Exit Sub
+        For Each R As DataRow In T.Rows
+            Dim K As String = CStr(MMain.DB.ControllaNull(T.Columns(CampoChiaveTraduzioniDataBase), R(CampoChiaveTraduzioniDataBase)))
+            If K <> "" AndAlso Not Elenco.ContainsKey(K) Then Elenco.Add(K, CStr(MMain.DB.ControllaNull(T.Columns(Colonna), R(Colonna))))
+        Next
     End Sub
 
 #End Region

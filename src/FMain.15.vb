@@ -54,8 +54,8 @@ Partial Friend Class FMain
                 Case "SCRIPTAZIONEPROGRAMMALUA"
                     If Not LUA.Esegui(CType(Tag(1), CLUA.CScriptLUA), Errore, True) Then VisualizzaErrore(Errore.MessaggioErrore)
                 Case "TOOLPROGRAMMA"
-                    Dim E As New CZenrerex.CError
-                    If Not CType(Tag(1), IToolE).ExecuteDetail(New CZenrerex.CDetail, E) Then VisualizzaErrore(E.Message)
+                    Dim ErroreEsterno As New CZenrerex.CError
+                    If Not CType(Tag(1), IToolE).ExecuteDetail(New CZenrerex.CDetail, ErroreEsterno) Then VisualizzaErrore(ErroreEsterno.Message)
                 Case "GUIDAPRINCIPALE"
                     Process.Start(LinkManuale)
                 Case "GUIDADB"
@@ -96,8 +96,8 @@ Partial Friend Class FMain
                         End If
                     Next
                 Case "AGGIUNGIDLL"
-                    Dim E As New CZenrerex.CError
-                    If Not NT.Sistema.ListaSezioniEsterne(CStr(Tag(1))).Add(E) Then VisualizzaErrore(E.Message)
+                    Dim ErroreEsterno As New CZenrerex.CError
+                    If Not NT.Sistema.ListaSezioniEsterne(CStr(Tag(1))).Add(ErroreEsterno) Then VisualizzaErrore(ErroreEsterno.Message)
                 Case "NUOVODATABASE", "NUOVODATABASECLOUD"
                     Dim F As New FStart
                     F.Storia = IIf(CStr(Tag(0)) = "NUOVODATABASE", FStart.TipoStoria.AggiungiDataBase, FStart.TipoStoria.NuovoDataBaseCloud)

@@ -638,11 +638,18 @@ Friend Class CDati
         If TF.Columns.Contains("ind") Then C.Indice = CInt(ControllaNull(TF.Columns("ind"), RF("ind")))
         If TF.Columns.Contains("param") Then C.Parametri = MMain.NT.ConvertiInDizionario(ControllaNull(TF.Columns("param"), RF("param")))
         If IsNothing(C.Parametri) Then C.Parametri = New Dictionary(Of String, Object)
-        If C.Parametri.ContainsKey("STYLE") Then C.Stile = MMain.NT.ConvertiInDizionario(C.Parametri("STYLE"))
+        If C.Parametri.ContainsKey("STYLE") Then
+            Dim St As Object = C.Parametri("STYLE")
+            If TypeOf St Is JObject Then C.Stile = CType(St, JObject).ToObject(Of Dictionary(Of String, Object)) Else C.Stile = MMain.NT.ConvertiInDizionario(St)
+        End If
         If IsNothing(C.Stile) Then C.Stile = New Dictionary(Of String, Object)
-        If C.Parametri.ContainsKey("PANEL") Then C.Pannello = CStr(C.Parametri("PANEL"))
-        If C.Parametri.ContainsKey("IPANEL") Then C.IndicePannello = CInt(C.Parametri("IPANEL"))
+        If C.Stile.ContainsKey("L") Then C.Larghezza = CInt(C.Stile("L"))
+        If C.Stile.ContainsKey("H") Then C.Altezza = CInt(C.Stile("H"))
+        If C.Parametri.ContainsKey("PAN") Then C.Pannello = CStr(C.Parametri("PAN"))
+        If C.Parametri.ContainsKey("INDPA") Then C.IndicePannello = CInt(C.Parametri("INDPA"))
+        If C.Parametri.ContainsKey("LAB2") Then C.EtichettaCampo2 = CStr(C.Parametri("LAB2"))
         If C.Parametri.ContainsKey("TOOLTIP") Then C.ToolTip = CStr(C.Parametri("TOOLTIP"))
+        If C.Parametri.ContainsKey("REQ") Then C.Obbligatorio = MMain.NT.CONVBO(CStr(C.Parametri("REQ")))
         Return C
     End Function
 
@@ -1301,8 +1308,8 @@ Friend Class CDati
         Try
             Dim P As New Dictionary(Of String, Object)(If(Campo.Parametri, New Dictionary(Of String, Object)))
             P("STYLE") = Campo.Stile
-            P("PANEL") = Campo.Pannello
-            P("IPANEL") = Campo.IndicePannello
+            P("PAN") = Campo.Pannello
+            P("INDPA") = Campo.IndicePannello
             P("TOOLTIP") = Campo.ToolTip
             P("LAB2") = Campo.EtichettaCampo2
             P("REQ") = MMain.NT.CONVBO(Campo.Obbligatorio)

@@ -1307,7 +1307,10 @@ Friend Class CDati
         errore.Reset()
         Try
             Dim P As New Dictionary(Of String, Object)(If(Campo.Parametri, New Dictionary(Of String, Object)))
-            P("STYLE") = Campo.Stile
+            Dim Stile As New Dictionary(Of String, Object)(If(Campo.Stile, New Dictionary(Of String, Object)))
+            Stile("L") = CInt(Campo.Larghezza)
+            If Campo.Altezza > 0 Then Stile("H") = Campo.Altezza
+            P("STYLE") = Stile
             P("PAN") = Campo.Pannello
             P("INDPA") = Campo.IndicePannello
             P("TOOLTIP") = Campo.ToolTip

@@ -506,12 +506,17 @@ Friend Class CSistema
     Public Function CaricaListaUtenti(ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
-            Dim T As DataTable = Tabella("SELECT username,nome_utente FROM so_localusers WHERE eli=0 ORDER BY username")
+            Dim T As DataTable = Tabella("SELECT username,[param] FROM so_localusers WHERE eli=0 ORDER BY username")
             If IsNothing(T) Then Throw New Exception("so_localusers")
             ListaUtenti.Clear()
             For Each R As DataRow In T.Rows
                 Dim U As String = CStr(MMain.DB.ControllaNull(T.Columns("username"), R("username")))
-                Dim N As String = CStr(MMain.DB.ControllaNull(T.Columns("nome_utente"), R("nome_utente")))
+                Dim N As String = ""
+                Try
+                    Dim P As JObject = JsonConvert.DeserializeObject(Of JObject)(CStr(MMain.DB.ControllaNull(T.Columns("param"), R("param"))))
+                    If Not IsNothing(P) AndAlso P.ContainsKey("display_name") Then N = P("display_name").ToString
+                Catch ex As Exception
+                End Try
                 If Not ListaUtenti.ContainsKey(U) Then ListaUtenti.Add(U, IIf(N = "", U, N))
             Next
         Catch ex As Exception
@@ -553,17 +558,18 @@ Friend Class CSistema
             If Not IsNothing(V("id")) Then IDUtente = CInt(V("id"))
             GGUIDUtente = CStr(V("gguid"))
             If Not IsNothing(V("categories")) Then CategoriaUtente = CDbl(V("categories"))
-            If Not IsNothing(V("opzioni_admin")) Then OpzioniAdmin = CBool(V("opzioni_admin"))
-            If Not IsNothing(V("opzioni_base")) Then OpzioniBase = CBool(V("opzioni_base"))
-            If Not IsNothing(V("opzioni_easy")) Then UtenteEasy = CBool(V("opzioni_easy"))
-            If Not IsNothing(V("nome_utente")) Then NomeVisUtente = CStr(V("nome_utente"))
-            If Not IsNothing(V("iniziali_utente")) Then InizialiUtente = CStr(V("iniziali_utente"))
+            If Not IsNothing(V("optionsadmin")) Then OpzioniAdmin = CBool(V("optionsadmin"))
+            If Not IsNothing(V("optionsbase")) Then OpzioniBase = CBool(V("optionsbase"))
             If Not IsNothing(V("password_hash")) Then PassWordUtente = CStr(V("password_hash"))
             ParametriUtente = New JObject
             If Not IsNothing(V("param")) AndAlso CStr(V("param")) <> "" Then
                 Dim P As JObject = JsonConvert.DeserializeObject(Of JObject)(CStr(V("param")))
                 If Not IsNothing(P) Then ParametriUtente = P
             End If
+            ' The user's own data live in param: easy, initials, display_name.
+            If ParametriUtente.ContainsKey("easy") Then UtenteEasy = MMain.NT.CONVBO(ParametriUtente("easy").ToString)
+            If ParametriUtente.ContainsKey("initials") Then InizialiUtente = ParametriUtente("initials").ToString
+            If ParametriUtente.ContainsKey("display_name") Then NomeVisUtente = ParametriUtente("display_name").ToString
         Catch ex As Exception
             errore.CodiceErrore = "ES07"
             errore.MessaggioErrore = ex.Message

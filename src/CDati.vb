@@ -1237,6 +1237,153 @@ Friend Class CDati
 
 #End Region
 
+#Region "Base structure"
+
+    ''' <summary>
+    ''' The base structure of a system's database: table → its own columns (name, kind: T text,
+    ''' M memo, I integer, D double, B yes/no, DT date, BIN binary). so_ tables also get the record
+    ''' columns of ColonneRecord.
+    ''' </summary>
+    Private Shared ReadOnly StrutturaBase As New Dictionary(Of String, String()()) From {
+        {"so_tables", {({"tablename", "T"}), ({"tablelabel", "T"}), ({"tabletype", "I"}), ({"displayable", "D"}), ({"editable", "D"}), ({"eliminable", "D"}), ({"syncyes", "D"}), ({"syncsel", "D"})}},
+        {"so_fields", {({"tablename", "T"}), ({"fieldname", "T"}), ({"fieldlabel", "T"}), ({"fieldtype", "I"}), ({"displayable", "D"}), ({"editable", "D"}), ({"eliminable", "D"})}},
+        {"so_forms", {({"tablename", "T"}), ({"formtype", "I"}), ({"formlabel", "T"}), ({"formgroup", "T"}), ({"formicon", "T"}), ({"displayable", "D"}), ({"clienttype", "I"}), ({"barbutton", "I"})}},
+        {"so_settings", {}},
+        {"so_localusers", {({"id", "I"}), ({"username", "T"}), ({"usermail", "T"}), ({"password_hash", "T"}), ({"optionsadmin", "I"}), ({"optionsbase", "I"}), ({"color", "I"}), ({"categories", "D"}), ({"usercloud", "I"})}},
+        {"so_users", {({"id", "I"}), ({"username", "T"}), ({"password_hash", "T"}), ({"admin", "I"}), ({"categories", "D"})}},
+        {"so_categories", {({"categoryname", "T"}), ({"bitwiseindex", "I"})}},
+        {"so_lists", {({"listname", "T"})}},
+        {"so_trees", {({"nodename", "T"})}},
+        {"so_counters", {({"counterlabel", "T"}), ({"countervalue", "D"}), ({"countermask", "T"})}},
+        {"so_constant", {({"constantkey", "T"}), ({"constantvalue", "M"}), ({"constantdescription", "M"})}},
+        {"so_prints", {({"tablename", "T"}), ({"printname", "T"}), ({"printtype", "I"}), ({"displayable", "D"})}},
+        {"so_mails", {({"tablename", "T"}), ({"mailname", "T"}), ({"mailwindows", "I"})}},
+        {"so_notifications", {({"noticedate", "DT"}), ({"notificationtitle", "M"}), ({"notificationdescription", "M"})}},
+        {"so_archives", {({"tablename", "T"}), ({"archivename", "T"}), ({"arcindex", "I"})}},
+        {"so_schemes", {({"tablename", "T"}), ({"schemename", "T"}), ({"schemetype", "I"}), ({"displayable", "D"}), ({"schemetable", "M"})}},
+        {"so_schemesmo", {({"tablename", "T"}), ({"schemename", "T"}), ({"displayable", "D"}), ({"schemetable", "M"})}},
+        {"so_scripts", {({"tablename", "T"}), ({"scriptname", "T"}), ({"scripttype", "I"}), ({"scriptbody", "M"}), ({"scriptenable", "D"})}},
+        {"so_scriptslua", {({"tablename", "T"}), ({"scriptname", "T"}), ({"scripttype", "I"}), ({"scriptbody", "M"}), ({"scriptenable", "D"}), ({"scriptclient", "I"})}},
+        {"so_dashboard", {({"username", "T"})}},
+        {"so_gridusers", {({"username", "T"}), ({"tablename", "T"})}},
+        {"so_allocators", {({"allocatorname", "T"})}},
+        {"so_reports", {({"reportname", "T"})}},
+        {"so_my", {({"name", "T"}), ({"product_code", "T"}), ({"type", "I"}), ({"url", "M"}), ({"seed", "T"}), ({"system", "T"}), ({"installed", "I"}), ({"updated", "I"}), ({"released", "T"}), ({"used", "I"})}},
+        {"so_dbversion", {({"version", "I"})}},
+        {"lo_file", {({"gguid", "T"}), ({"gguidrif", "T"}), ({"tablename", "T"}), ({"filename", "T"}), ({"type", "I"}), ({"file", "BIN"}), ({"tid", "D"}), ({"ut", "T"}), ({"uta", "M"}), ({"arc", "I"})}},
+        {"lo_syncbox", {({"tablename", "T"}), ({"gguid", "T"}), ({"typeoperation", "I"}), ({"hav", "I"})}},
+        {"lo_cleanbox", {({"gguidrif", "T"}), ({"tablename", "T"}), ({"tid", "D"})}}}
+
+    ''' <summary>The record columns every so_ table and every data table has.</summary>
+    Private Shared ReadOnly ColonneRecord As String()() = {({"gguid", "T"}), ({"ind", "I"}), ({"tid", "D"}), ({"eli", "I"}), ({"arc", "I"}), ({"ut", "T"}), ({"uta", "M"}), ({"utc", "T"}), ({"tidc", "D"}), ({"exp", "M"}), ({"gguidp", "T"}), ({"tap", "T"}), ({"dsp", "T"}), ({"dsc", "M"}), ({"dsq1", "D"}), ({"dsq2", "D"}), ({"param", "M"})}
+
+    Private Function TipoSQL(Tipo As String, TipoDB As TipoDataBase) As String
+        Dim Access As Boolean = (TipoDB = TipoDataBase.Access)
+        Select Case Tipo
+            Case "M" : Return IIf(Access, "MEMO", "NVARCHAR(MAX)")
+            Case "I" : Return "INTEGER"
+            Case "D" : Return IIf(Access, "DOUBLE", "FLOAT")
+            Case "B" : Return IIf(Access, "YESNO", "BIT")
+            Case "DT" : Return "DATETIME"
+            Case "BIN" : Return IIf(Access, "LONGBINARY", "VARBINARY(MAX)")
+            Case Else : Return IIf(Access, "TEXT(255)", "NVARCHAR(255)")
+        End Select
+    End Function
+
+    ''' <summary>Creates a table, or adds the columns it lacks.</summary>
+    Private Function CreaTabellaBase(Sistema As CSistema, NomeTabella As String, Colonne As IEnumerable(Of String()), ByRef errore As CPocketSell.CErrore) As Boolean
+        If Not EsisteTabella(NomeTabella, Sistema) Then
+            Dim Elenco As New List(Of String)
+            Dim Fatte As New List(Of String)
+            For Each C As String() In Colonne
+                If Fatte.Contains(C(0)) Then Continue For
+                Fatte.Add(C(0))
+                Elenco.Add("[" & C(0) & "] " & TipoSQL(C(1), Sistema.TipoDB))
+            Next
+            Return Sistema.EseguiSQL("CREATE TABLE " & NomeTabella & " (" & Join(Elenco.ToArray, ", ") & ")", errore, "EDB23", True)
+        End If
+        For Each C As String() In Colonne
+            If Not EsisteCampo(NomeTabella, C(0), Sistema) Then
+                If Not Sistema.EseguiSQL("ALTER TABLE " & NomeTabella & " ADD [" & C(0) & "] " & TipoSQL(C(1), Sistema.TipoDB), errore, "EDB24", True) Then Return False
+            End If
+        Next
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Makes sure the system's database has the base structure (StrutturaBase), and, for a local
+    ''' system, the given user: when so_localusers holds no user yet, the user is created as the
+    ''' administrator (MonoUtente: also the system's default user). A cloud system (Cloud) gets its
+    ''' users from the server.
+    ''' </summary>
+    Public Function CreaDataBaseBase(Sistema As CSistema, NomeUtente As String, PassWordUtente As String, MonoUtente As Boolean, ByRef errore As CPocketSell.CErrore, Cloud As Boolean) As Boolean
+        errore.Reset()
+        Try
+            For Each T As KeyValuePair(Of String, String()()) In StrutturaBase
+                Dim Colonne As IEnumerable(Of String()) = T.Value
+                If T.Key.StartsWith("so_") Then Colonne = ColonneRecord.Concat(T.Value)
+                If Not CreaTabellaBase(Sistema, T.Key, Colonne, errore) Then Return False
+            Next
+            If Not Cloud AndAlso NomeUtente <> "" Then
+                Dim U As DataTable = Sistema.Tabella("SELECT COUNT(*) AS nr FROM so_localusers WHERE eli=0")
+                If Not IsNothing(U) AndAlso CInt(U.Rows(0)("nr")) = 0 Then
+                    Dim GGUID As String = GGUIDCORTO()
+                    Dim Param As New JObject From {{"is_user", 1}, {"is_admin", 1}, {"easy", 0}, {"initials", UCase(Left(NomeUtente, 2))}, {"display_name", NomeUtente}}
+                    Using Cmd As New OleDbCommand("INSERT INTO so_localusers (gguid,ind,tid,eli,arc,ut,uta,utc,tidc,id,username,usermail,password_hash,optionsadmin,optionsbase,color,categories,usercloud,[param]) VALUES (?,1,?,0,0,?,'',?,?,1,?,'',?,1,1,0,?,0,?)", Sistema.CN)
+                        Dim Tid As Double = MMain.NT.NTID()
+                        Cmd.Parameters.AddWithValue("@g", GGUID)
+                        Cmd.Parameters.AddWithValue("@tid", Tid)
+                        Cmd.Parameters.AddWithValue("@ut", NomeUtente)
+                        Cmd.Parameters.AddWithValue("@utc", NomeUtente)
+                        Cmd.Parameters.AddWithValue("@tidc", Tid)
+                        Cmd.Parameters.AddWithValue("@u", NomeUtente)
+                        Cmd.Parameters.AddWithValue("@p", MMain.NT.ConvertiPassWordPHP(PassWordUtente))
+                        Cmd.Parameters.AddWithValue("@c", CDbl(-1))
+                        Cmd.Parameters.AddWithValue("@param", Param.ToString(Formatting.None))
+                        Cmd.ExecuteNonQuery()
+                    End Using
+                    If MonoUtente Then Sistema.UtenteDefault = NomeUtente
+                End If
+            End If
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB25"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
+    End Function
+
+    ''' <summary>Creates so_localusers when the database lacks it.</summary>
+    Public Function crea_so_localusers(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
+        errore.Reset()
+        Return CreaTabellaBase(Sistema, "so_localusers", ColonneRecord.Concat(StrutturaBase("so_localusers")), errore)
+    End Function
+
+    ''' <summary>The first user category of a new system (so_categories), when it has none.</summary>
+    Public Function CreaCategorie(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
+        errore.Reset()
+        Try
+            Dim T As DataTable = Sistema.Tabella("SELECT COUNT(*) AS nr FROM so_categories")
+            If IsNothing(T) Then Throw New Exception("so_categories")
+            If CInt(T.Rows(0)("nr")) > 0 Then Return True
+            Using Cmd As New OleDbCommand("INSERT INTO so_categories (gguid,ind,tid,eli,arc,ut,categoryname,bitwiseindex) VALUES (?,1,?,0,0,?,?,1)", Sistema.CN)
+                Cmd.Parameters.AddWithValue("@g", GGUIDCORTO())
+                Cmd.Parameters.AddWithValue("@t", MMain.NT.NTID())
+                Cmd.Parameters.AddWithValue("@u", Sistema.NomeUtente)
+                Cmd.Parameters.AddWithValue("@n", MMain.NT.TR("ADMINB"))
+                Cmd.ExecuteNonQuery()
+            End Using
+            Sistema.CategorieUtenti.Clear()
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB26"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
+    End Function
+
+#End Region
+
 #Region "Larger jobs (written with their issues)"
 
     ''' <summary>
@@ -1459,18 +1606,6 @@ Friend Class CDati
             errore.MessaggioErrore = ex.Message
             Return Nothing
         End Try
-    End Function
-
-    Public Function CreaDataBaseBase(Sistema As CSistema, NomeUtente As String, PassWordUtente As String, MonoUtente As Boolean, ByRef errore As CPocketSell.CErrore, Cloud As Boolean) As Boolean
-        Throw New NotImplementedException()
-    End Function
-
-    Public Function CreaCategorie(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
-        Throw New NotImplementedException()
-    End Function
-
-    Public Function crea_so_localusers(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
-        Throw New NotImplementedException()
     End Function
 
     Public Function EstraiMovimentazione(Parametri As Dictionary(Of String, Object), Valore As Object) As JArray

@@ -1275,7 +1275,7 @@ Friend Class CDati
         {"lo_cleanbox", {({"gguidrif", "T"}), ({"tablename", "T"}), ({"tid", "D"})}}}
 
     ''' <summary>The record columns every so_ table and every data table has.</summary>
-    Private Shared ReadOnly ColonneRecord As String()() = {({"gguid", "T"}), ({"ind", "I"}), ({"tid", "D"}), ({"eli", "I"}), ({"arc", "I"}), ({"ut", "T"}), ({"uta", "M"}), ({"utc", "T"}), ({"tidc", "D"}), ({"exp", "M"}), ({"gguidp", "T"}), ({"tap", "T"}), ({"dsp", "T"}), ({"dsc", "M"}), ({"dsq1", "D"}), ({"dsq2", "D"}), ({"param", "M"})}
+    Friend Shared ReadOnly ColonneRecord As String()() = {({"gguid", "T"}), ({"ind", "I"}), ({"tid", "D"}), ({"eli", "I"}), ({"arc", "I"}), ({"ut", "T"}), ({"uta", "M"}), ({"utc", "T"}), ({"tidc", "D"}), ({"exp", "M"}), ({"gguidp", "T"}), ({"tap", "T"}), ({"dsp", "T"}), ({"dsc", "M"}), ({"dsq1", "D"}), ({"dsq2", "D"}), ({"param", "M"})}
 
     Private Function TipoSQL(Tipo As String, TipoDB As TipoDataBase) As String
         Dim Access As Boolean = (TipoDB = TipoDataBase.Access)
@@ -1291,7 +1291,7 @@ Friend Class CDati
     End Function
 
     ''' <summary>Creates a table, or adds the columns it lacks.</summary>
-    Private Function CreaTabellaBase(Sistema As CSistema, NomeTabella As String, Colonne As IEnumerable(Of String()), ByRef errore As CPocketSell.CErrore) As Boolean
+    Friend Function CreaTabellaBase(Sistema As CSistema, NomeTabella As String, Colonne As IEnumerable(Of String()), ByRef errore As CPocketSell.CErrore) As Boolean
         If Not EsisteTabella(NomeTabella, Sistema) Then
             Dim Elenco As New List(Of String)
             Dim Fatte As New List(Of String)
@@ -1515,7 +1515,7 @@ Friend Class CDati
     End Function
 
     ''' <summary>The columns (name, SQL type) a field type needs in its table.</summary>
-    Private Function ColonneCampo(Campo As CCampo, TipoDB As TipoDataBase) As List(Of String())
+    Friend Function ColonneCampo(Campo As CCampo, TipoDB As TipoDataBase) As List(Of String())
         Dim Access As Boolean = (TipoDB = TipoDataBase.Access)
         Dim Testo As String = IIf(Access, "TEXT(255)", "NVARCHAR(255)")
         Dim Memo As String = IIf(Access, "MEMO", "NVARCHAR(MAX)")

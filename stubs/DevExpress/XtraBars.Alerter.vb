@@ -127,7 +127,11 @@ Namespace DevExpress.XtraBars.Alerter
 
         Friend Sub Mostra(owner As Form)
             Dim area As Rectangle = If(owner IsNot Nothing, Screen.FromControl(owner), Screen.PrimaryScreen).WorkingArea
-            Location = New Point(area.Right - Width - 8, area.Bottom - Height - 8)
+            Dim y As Integer = area.Bottom - Height - 8
+            For Each altro As AlertForm In Controllo.AlertAperti
+                If altro IsNot Me AndAlso altro.Visible Then y = Math.Min(y, altro.Top - Height - 8)
+            Next
+            Location = New Point(area.Right - Width - 8, y)
             If Controllo.AutoFormDelay > 0 Then
                 Orologio.Interval = Controllo.AutoFormDelay
                 Orologio.Start()
@@ -207,6 +211,12 @@ Namespace DevExpress.XtraBars.Alerter
 
         Private ReadOnly Aperti As New List(Of AlertForm)
 
+        Friend ReadOnly Property AlertAperti As List(Of AlertForm)
+            Get
+                Return Aperti
+            End Get
+        End Property
+
         Public Sub New()
         End Sub
 
@@ -221,12 +231,18 @@ Namespace DevExpress.XtraBars.Alerter
         Public Property FormShowingEffect As AlertFormShowingEffect
         Public Property AllowHotTrack As Boolean = True
         Public Property ShowPinButton As Boolean = True
+        Public ReadOnly Property AppearanceCaption As New DevExpress.Utils.AppearanceObject
+        Public ReadOnly Property AppearanceText As New DevExpress.Utils.AppearanceObject
+        Public ReadOnly Property AppearanceHotTrackedText As New DevExpress.Utils.AppearanceObject
+        Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
 
-        Friend Overridable Function CarattereTitolo(predefinito As Font) As Font
+        Friend Function CarattereTitolo(predefinito As Font) As Font
+            If AppearanceCaption.Options.UseFont AndAlso AppearanceCaption.Font IsNot Nothing Then Return AppearanceCaption.Font
             Return New Font(predefinito, FontStyle.Bold)
         End Function
 
-        Friend Overridable Function CarattereTesto(predefinito As Font) As Font
+        Friend Function CarattereTesto(predefinito As Font) As Font
+            If AppearanceText.Options.UseFont AndAlso AppearanceText.Font IsNot Nothing Then Return AppearanceText.Font
             Return predefinito
         End Function
 

@@ -52,6 +52,14 @@ Namespace DevExpress.XtraBars.Navigation
         Public Property Tag As Object
         Public Property GlyphAlignment As NavButtonAlignment
         Public Property Padding As Padding
+        Public Property SuperTip As DevExpress.Utils.SuperToolTip
+        Public ReadOnly Property Appearance As New DevExpress.Utils.AppearanceObject
+        Public ReadOnly Property AppearanceHovered As New DevExpress.Utils.AppearanceObject
+        Public ReadOnly Property AppearanceSelected As New DevExpress.Utils.AppearanceObject
+
+        Public Sub New()
+            AddHandler Appearance.Changed, Sub() Aggiorna()
+        End Sub
 
         Public Property Caption As String
             Get
@@ -249,7 +257,11 @@ Namespace DevExpress.XtraBars.Navigation
             ViewInfo = New TileNavPaneViewInfo(Me)
             MyBase.BackColor = Color.FromArgb(70, 73, 88)
             MyBase.ForeColor = Color.White
+            AddHandler Appearance.Changed, Sub() Ridisegna()
         End Sub
+
+        Public ReadOnly Property Appearance As New DevExpress.Utils.AppearanceObject
+        Private ReadOnly Suggerimento As New ToolTip
 
         Public ReadOnly Property Buttons As NavButtonCollection
         Public ReadOnly Property ViewInfo As TileNavPaneViewInfo
@@ -271,16 +283,20 @@ Namespace DevExpress.XtraBars.Navigation
             If Aggiornamenti = 0 Then Invalidate()
         End Sub
 
-        Protected Overridable Function ColoreSfondo() As Color
-            Return BackColor
+        Private Function ColoreSfondo() As Color
+            Return Aspetto.Sfondo(BackColor, Appearance)
         End Function
 
-        Protected Overridable Function ColoreTesto(b As NavElement) As Color
-            Return ForeColor
+        Private Function ColoreTesto(b As NavElement) As Color
+            Dim c As Color = Aspetto.Testo(Aspetto.Contrasto(ColoreSfondo()), Appearance, b.Appearance)
+            If b Is Sopra AndAlso b.Enabled Then c = Aspetto.Testo(c, b.AppearanceHovered)
+            Return c
         End Function
 
-        Protected Overridable Function CarattereTesto(b As NavElement) As Font
-            Return Font
+        Private Function CarattereTesto(b As NavElement) As Font
+            Dim f As Font = Aspetto.Carattere(Font, Appearance, b.Appearance)
+            If b Is Sopra AndAlso b.Enabled Then f = Aspetto.Carattere(f, b.AppearanceHovered)
+            Return f
         End Function
 
         Private Function DimensioneGlifo(g As Image) As Size
@@ -334,8 +350,10 @@ Namespace DevExpress.XtraBars.Navigation
             For Each info As NavButtonInfo In Disposizione()
                 Dim b As NavElement = info.Button
                 Dim r As Rectangle = info.Bounds
-                If b Is Sopra AndAlso b.Enabled Then
-                    Using pennello As New SolidBrush(ControlPaint.Light(sfondo, 0.3F))
+                Dim proprio As Color = Aspetto.Sfondo(Color.Empty, b.Appearance)
+                If b Is Sopra AndAlso b.Enabled Then proprio = ControlPaint.Light(If(proprio.IsEmpty, sfondo, proprio), 0.3F)
+                If Not proprio.IsEmpty Then
+                    Using pennello As New SolidBrush(proprio)
                         e.Graphics.FillRectangle(pennello, r)
                     End Using
                 End If
@@ -366,6 +384,9 @@ Namespace DevExpress.XtraBars.Navigation
             If b IsNot Sopra Then
                 Sopra = b
                 Cursor = If(b IsNot Nothing AndAlso b.Enabled, Cursors.Hand, Cursors.Default)
+                Dim tip As String = ""
+                If b IsNot Nothing AndAlso b.SuperTip IsNot Nothing Then tip = String.Join(vbCrLf, b.SuperTip.Items.Select(Function(i) i.Text))
+                Suggerimento.SetToolTip(Me, tip)
                 Invalidate()
             End If
         End Sub
@@ -493,6 +514,7 @@ Namespace DevExpress.XtraBars.Navigation
         Public Property Tag As Object
         Public Property Name As String
         Public Property Id As Guid
+        Public Property Visibility As DevExpress.Utils.ContextItemVisibility
     End Class
 
     Public Class AccordionContextButtonCollection
@@ -521,6 +543,14 @@ Namespace DevExpress.XtraBars.Navigation
 
         Public Sub New()
             Elements = New AccordionControlElementCollection(Nothing, Me)
+            For Each a In {Appearance.Normal, Appearance.Hovered, Appearance.Pressed, Appearance.Disabled}
+                AddHandler a.Changed, Sub() Ridisegna()
+            Next
+        End Sub
+
+        Private Sub Ridisegna()
+            Dim c As AccordionControl = Proprietario
+            If c IsNot Nothing Then c.Invalidate(True)
         End Sub
 
         Public ReadOnly Property Elements As AccordionControlElementCollection
@@ -528,6 +558,7 @@ Namespace DevExpress.XtraBars.Navigation
         Public Property Name As String
         Public Property Tag As Object
         Public Property ImageLayoutMode As ImageLayoutMode
+        Public ReadOnly Property Appearance As New DevExpress.XtraBars.StateAppearances
 
         Friend ReadOnly Property Proprietario As AccordionControl
             Get
@@ -639,6 +670,51 @@ Namespace DevExpress.XtraBars.Navigation
         End Sub
     End Class
 
+    Public Class AccordionControlAppearances
+        Public ReadOnly Property AccordionControl As New DevExpress.Utils.AppearanceObject
+        Public ReadOnly Property Group As New DevExpress.XtraBars.StateAppearances
+        Public ReadOnly Property Item As New DevExpress.XtraBars.StateAppearances
+        Public ReadOnly Property ItemWithContainer As New DevExpress.XtraBars.StateAppearances
+        Public ReadOnly Property Hint As New DevExpress.Utils.AppearanceObject
+    End Class
+
+    ' Picks colours and fonts from appearances: the last one in force wins.
+    Friend Module Aspetto
+        Private Function Valido(a As DevExpress.Utils.AppearanceObject) As Boolean
+            Return a IsNot Nothing
+        End Function
+
+        Function Sfondo(predefinito As Color, ParamArray elenco As DevExpress.Utils.AppearanceObject()) As Color
+            Dim c As Color = predefinito
+            For Each a In elenco
+                If Valido(a) AndAlso a.Options.UseBackColor AndAlso Not a.BackColor.IsEmpty Then c = a.BackColor
+            Next
+            Return c
+        End Function
+
+        Function Testo(predefinito As Color, ParamArray elenco As DevExpress.Utils.AppearanceObject()) As Color
+            Dim c As Color = predefinito
+            For Each a In elenco
+                If Valido(a) AndAlso a.Options.UseForeColor AndAlso Not a.ForeColor.IsEmpty Then c = a.ForeColor
+            Next
+            Return c
+        End Function
+
+        Function Carattere(predefinito As Font, ParamArray elenco As DevExpress.Utils.AppearanceObject()) As Font
+            Dim f As Font = predefinito
+            For Each a In elenco
+                If Valido(a) AndAlso a.Options.UseFont AndAlso a.Font IsNot Nothing Then f = a.Font
+            Next
+            Return f
+        End Function
+
+        ' Black or white, whichever reads better on the given background.
+        Function Contrasto(sfondo As Color) As Color
+            Dim luce As Double = 0.299 * sfondo.R + 0.587 * sfondo.G + 0.114 * sfondo.B
+            Return If(luce < 140, Color.White, Color.Black)
+        End Function
+    End Module
+
     Public Class AccordionElementBaseViewInfo
         Public Sub New(element As AccordionControlElement)
             Me.Element = element
@@ -667,6 +743,7 @@ Namespace DevExpress.XtraBars.Navigation
         Implements ISupportInitialize
 
         Public Event ElementClick As ElementClickEventHandler
+        Public Event ContextButtonClick As DevExpress.Utils.ContextItemClickEventHandler
 
         Private Aggiornamenti As Integer
         Private _SelectedElement As AccordionControlElement
@@ -675,7 +752,11 @@ Namespace DevExpress.XtraBars.Navigation
             Elements = New AccordionControlElementCollection(Me, Nothing)
             AutoScroll = True
             BackColor = Color.White
+            AddHandler Appearance.AccordionControl.Changed, Sub() Appearance.AccordionControl.Applica(Me)
         End Sub
+
+        Public ReadOnly Property Appearance As New AccordionControlAppearances
+        Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
 
         Public ReadOnly Property Elements As AccordionControlElementCollection
         Public Property AllowItemSelection As Boolean
@@ -777,6 +858,7 @@ Namespace DevExpress.XtraBars.Navigation
         End Sub
 
         Protected Overridable Sub OnContextButtonClick(b As AccordionContextButton, schermo As Rectangle)
+            RaiseEvent ContextButtonClick(Me, New DevExpress.Utils.ContextItemClickEventArgs(b, Nothing) With {.ScreenBounds = schermo})
         End Sub
 
         Protected Overrides Sub OnResize(e As EventArgs)
@@ -825,8 +907,28 @@ Namespace DevExpress.XtraBars.Navigation
             Return h
         End Function
 
+        ' The appearances in force for this row, from the most general to the element's own.
+        Private Function Aspetti(stato As Func(Of DevExpress.XtraBars.StateAppearances, DevExpress.Utils.AppearanceObject)) As DevExpress.Utils.AppearanceObject()
+            Dim tipo As DevExpress.XtraBars.StateAppearances
+            If Elemento.ContentContainer IsNot Nothing Then
+                tipo = Controllo.Appearance.ItemWithContainer
+            ElseIf Elemento.Style = ElementStyle.Group Then
+                tipo = Controllo.Appearance.Group
+            Else
+                tipo = Controllo.Appearance.Item
+            End If
+            Return {Controllo.Appearance.AccordionControl, tipo.Normal, stato(tipo), Elemento.Appearance.Normal, stato(Elemento.Appearance)}
+        End Function
+
+        Private Function AspettiAttuali() As DevExpress.Utils.AppearanceObject()
+            If Not Elemento.Enabled Then Return Aspetti(Function(a) a.Disabled)
+            If Elemento Is Controllo.SelectedElement Then Return Aspetti(Function(a) a.Pressed)
+            If Sopra Then Return Aspetti(Function(a) a.Hovered)
+            Return Aspetti(Function(a) a.Normal)
+        End Function
+
         Protected Overridable Function CarattereTesto() As Font
-            Return Font
+            Return Aspetto.Carattere(Font, AspettiAttuali())
         End Function
 
         Private Function RettangoliBottoni() As List(Of KeyValuePair(Of AccordionContextButton, Rectangle))
@@ -841,16 +943,17 @@ Namespace DevExpress.XtraBars.Navigation
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             Dim selezionato As Boolean = Elemento Is Controllo.SelectedElement
-            Dim sfondo As Color = Controllo.BackColor
-            If selezionato Then
+            Dim normale As Color = Aspetto.Sfondo(Controllo.BackColor, Aspetti(Function(a) a.Normal))
+            Dim sfondo As Color = Aspetto.Sfondo(Color.Empty, AspettiAttuali())
+            If selezionato AndAlso (sfondo.IsEmpty OrElse sfondo = normale) Then
                 sfondo = SystemColors.Highlight
-            ElseIf Sopra AndAlso Elemento.Enabled Then
-                sfondo = ControlPaint.Light(sfondo, 0.1F)
-                If sfondo = Controllo.BackColor Then sfondo = ControlPaint.Dark(sfondo, 0.05F)
+            ElseIf Sopra AndAlso Elemento.Enabled AndAlso (sfondo.IsEmpty OrElse sfondo = normale) AndAlso Elemento.Style = ElementStyle.Item Then
+                sfondo = If(Aspetto.Contrasto(normale) = Color.White, ControlPaint.Light(normale, 0.2F), ControlPaint.Dark(normale, 0.05F))
             End If
+            If sfondo.IsEmpty Then sfondo = normale
             e.Graphics.Clear(sfondo)
-            Dim testoColore As Color = If(selezionato, SystemColors.HighlightText, Controllo.ForeColor)
-            If Not Elemento.Enabled Then testoColore = SystemColors.GrayText
+            Dim testoColore As Color = Aspetto.Testo(Aspetto.Contrasto(sfondo), AspettiAttuali())
+            If Not Elemento.Enabled Then testoColore = ControlPaint.Dark(testoColore, 0.3F)
             Dim x As Integer = 8 + Elemento.Livello * 16
             If Elemento.Image IsNot Nothing Then
                 Dim lato As Integer = Math.Min(Elemento.Image.Height, Height - 8)
@@ -867,6 +970,8 @@ Namespace DevExpress.XtraBars.Navigation
                                       TextFormatFlags.VerticalCenter Or TextFormatFlags.HorizontalCenter)
             End If
             For Each kv In RettangoliBottoni()
+                ' A hidden context button shows while the pointer is on its row.
+                If kv.Key.Visibility = DevExpress.Utils.ContextItemVisibility.Hidden AndAlso Not Sopra Then Continue For
                 If kv.Key.Glyph IsNot Nothing Then
                     Dim g As Image = kv.Key.Glyph
                     Dim lato As Integer = Math.Min(Math.Max(g.Width, g.Height), LatoBottone - 4)

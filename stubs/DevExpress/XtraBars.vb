@@ -15,6 +15,25 @@ Namespace DevExpress.XtraBars
 
     Public Delegate Sub ItemClickEventHandler(sender As Object, e As ItemClickEventArgs)
 
+    ' The appearance of an item in each state.
+    Public Class StateAppearances
+        Public ReadOnly Property Normal As New DevExpress.Utils.AppearanceObject
+        Public ReadOnly Property Hovered As New DevExpress.Utils.AppearanceObject
+        Public ReadOnly Property Pressed As New DevExpress.Utils.AppearanceObject
+        Public ReadOnly Property Disabled As New DevExpress.Utils.AppearanceObject
+
+        Public Sub SetFont(font As Font)
+            Normal.Font = font
+            Hovered.Font = font
+            Pressed.Font = font
+            Disabled.Font = font
+        End Sub
+    End Class
+
+    Public Class BarItemAppearances
+        Inherits StateAppearances
+    End Class
+
     Public Class BarItem
         Inherits Component
 
@@ -25,6 +44,8 @@ Namespace DevExpress.XtraBars
         Public Property Tag As Object
         Public Property Enabled As Boolean = True
         Public Property Manager As BarManager
+        Public ReadOnly Property ItemAppearance As New BarItemAppearances
+        Public ReadOnly Property ItemInMenuAppearance As New BarItemAppearances
 
         Public Sub PerformClick()
             If Enabled Then RaiseEvent ItemClick(Me, New ItemClickEventArgs(Me))
@@ -35,6 +56,11 @@ Namespace DevExpress.XtraBars
             Dim voce As New ToolStripMenuItem(Caption, Glyph)
             voce.Enabled = Enabled
             voce.ImageScaling = ToolStripItemImageScaling.None
+            For Each a As DevExpress.Utils.AppearanceObject In {ItemAppearance.Normal, ItemInMenuAppearance.Normal}
+                If a.Options.UseFont AndAlso a.Font IsNot Nothing Then voce.Font = a.Font
+                If a.Options.UseForeColor AndAlso Not a.ForeColor.IsEmpty Then voce.ForeColor = a.ForeColor
+            Next
+            If ItemInMenuAppearance.Normal.Options.UseBackColor AndAlso Not ItemInMenuAppearance.Normal.BackColor.IsEmpty Then voce.BackColor = ItemInMenuAppearance.Normal.BackColor
             AddHandler voce.Click, Sub() PerformClick()
             Return voce
         End Function
@@ -49,7 +75,7 @@ Namespace DevExpress.XtraBars
 
         Friend Overrides Function CreaVoceMenu() As ToolStripItem
             Dim voce As ToolStripItem = MyBase.CreaVoceMenu()
-            voce.Font = New Font(voce.Font, FontStyle.Bold)
+            If Not ItemAppearance.Normal.Options.UseFont Then voce.Font = New Font(voce.Font, FontStyle.Bold)
             Return voce
         End Function
     End Class
@@ -154,6 +180,7 @@ Namespace DevExpress.XtraBars
         End Sub
 
         Public ReadOnly Property PropertiesBar As New BarManagerProperties
+        Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub

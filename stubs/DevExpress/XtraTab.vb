@@ -94,6 +94,11 @@ Namespace DevExpress.XtraTab
 
     Public Delegate Sub TabPageChangedEventHandler(sender As Object, e As TabPageChangedEventArgs)
 
+    Public Class PageAppearance
+        Public ReadOnly Property Header As New DevExpress.Utils.AppearanceObject
+        Public ReadOnly Property PageClient As New DevExpress.Utils.AppearanceObject
+    End Class
+
     Public Class XtraTabControl
         Inherits TabControl
         Implements ISupportInitialize
@@ -103,9 +108,47 @@ Namespace DevExpress.XtraTab
 
         Public Event SelectedPageChanged As TabPageChangedEventHandler
 
+        Private _ShowTabHeader As DevExpress.Utils.DefaultBoolean = DevExpress.Utils.DefaultBoolean.Default
+
         Public Sub New()
             MyBase.New()
             _TabPages = New XtraTabPageCollection(Me)
+            AddHandler Appearance.Changed, Sub() Appearance.Applica(Me)
+            AddHandler AppearancePage.Header.Changed, Sub() If AppearancePage.Header.Options.UseFont AndAlso AppearancePage.Header.Font IsNot Nothing Then Font = AppearancePage.Header.Font
+            AddHandler AppearancePage.PageClient.Changed, Sub() ColoraPagine()
+        End Sub
+
+        Public Shadows ReadOnly Property Appearance As New DevExpress.Utils.AppearanceObject
+        Public ReadOnly Property AppearancePage As New PageAppearance
+        Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
+        Public Property BorderStyle As DevExpress.XtraEditors.Controls.BorderStyles
+        Public Property BorderStylePage As DevExpress.XtraEditors.Controls.BorderStyles
+
+        ' False hides the page headers: the pages are then switched only through SelectedTabPage.
+        Public Property ShowTabHeader As DevExpress.Utils.DefaultBoolean
+            Get
+                Return _ShowTabHeader
+            End Get
+            Set(value As DevExpress.Utils.DefaultBoolean)
+                _ShowTabHeader = value
+                If value = DevExpress.Utils.DefaultBoolean.False Then
+                    MyBase.Appearance = TabAppearance.FlatButtons
+                    SizeMode = TabSizeMode.Fixed
+                    ItemSize = New Size(0, 1)
+                Else
+                    MyBase.Appearance = TabAppearance.Normal
+                    SizeMode = TabSizeMode.Normal
+                    ItemSize = Size.Empty
+                End If
+            End Set
+        End Property
+
+        Private Sub ColoraPagine()
+            Dim a As DevExpress.Utils.AppearanceObject = AppearancePage.PageClient
+            If Not a.Options.UseBackColor OrElse a.BackColor.IsEmpty Then Return
+            For Each p As TabPage In MyBase.TabPages
+                p.BackColor = a.BackColor
+            Next
         End Sub
 
         Friend ReadOnly Property PagineBase As TabControl.TabPageCollection
@@ -140,6 +183,7 @@ Namespace DevExpress.XtraTab
 
         Protected Overrides Sub OnControlAdded(e As ControlEventArgs)
             MyBase.OnControlAdded(e)
+            ColoraPagine()
             ' The first page added becomes the selected one, as TabControl shows it.
             If PaginaPrecedente Is Nothing AndAlso SelectedTabPage IsNot Nothing Then OnSelectedIndexChanged(EventArgs.Empty)
         End Sub

@@ -94,10 +94,13 @@ Namespace DevExpress.XtraBars.Alerter
         Private WithEvents Orologio As New Timer
         Private Motivo As AlertFormCloseReason = AlertFormCloseReason.UserClosing
         Private Const Lato As Integer = 18
+        ' The buttons visible when the alert was shown.
+        Private ReadOnly Bottoni As New List(Of AlertButton)
 
         Friend Sub New(controllo As AlertControl, info As AlertInfo)
             Me.Controllo = controllo
             Me.Info = info
+            Bottoni.AddRange(controllo.Buttons.Where(Function(b) b.Visible))
             SetStyle(ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw, True)
             FormBorderStyle = FormBorderStyle.None
             ShowInTaskbar = False
@@ -162,8 +165,8 @@ Namespace DevExpress.XtraBars.Alerter
             TextRenderer.DrawText(g, If(Info.Text, ""), fTesto, New Rectangle(x, 18 + hTitolo, larghezza, ClientSize.Height - 24 - hTitolo), Color.DimGray, flags)
             TextRenderer.DrawText(g, "×", fTitolo, RettangoloChiudi, Color.Gray, TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
             Dim bx As Integer = RettangoloChiudi.X
-            For Each b As AlertButton In Controllo.Buttons
-                If b.Visible AndAlso b.Image IsNot Nothing Then
+            For Each b As AlertButton In Bottoni
+                If b.Image IsNot Nothing Then
                     bx -= Lato + 4
                     g.DrawImage(b.Image, New Rectangle(bx, 6, Lato, Lato))
                 End If
@@ -175,7 +178,7 @@ Namespace DevExpress.XtraBars.Alerter
             If e.Button <> MouseButtons.Left Then Return
             If RettangoloChiudi.Contains(e.Location) Then
                 Close()
-            ElseIf e.X > RettangoloChiudi.X - (Lato + 4) * Controllo.Buttons.Count AndAlso e.Y < 6 + Lato Then
+            ElseIf e.X > RettangoloChiudi.X - (Lato + 4) * Bottoni.Count AndAlso e.Y < 6 + Lato Then
                 ' The alert buttons: nothing to do.
             Else
                 Controllo.Cliccato(Me)

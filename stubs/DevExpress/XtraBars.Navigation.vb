@@ -310,19 +310,17 @@ Namespace DevExpress.XtraBars.Navigation
         Friend Function Disposizione() As List(Of NavButtonInfo)
             Dim risultato As New List(Of NavButtonInfo)
             Dim larghezze As New Dictionary(Of NavElement, Integer)
-            Using g As Graphics = CreateGraphics()
-                For Each b As NavElement In Buttons.Lista()
-                    If Not b.Visible Then Continue For
-                    Dim w As Integer = ButtonPadding.Horizontal
-                    Dim gs As Size = DimensioneGlifo(b.Glyph)
-                    w += gs.Width
-                    If b.Caption <> "" Then
-                        If gs.Width > 0 Then w += 6
-                        w += TextRenderer.MeasureText(g, b.Caption, CarattereTesto(b)).Width
-                    End If
-                    larghezze(b) = w
-                Next
-            End Using
+            For Each b As NavElement In Buttons.Lista()
+                If Not b.Visible Then Continue For
+                Dim w As Integer = ButtonPadding.Horizontal
+                Dim gs As Size = DimensioneGlifo(b.Glyph)
+                w += gs.Width
+                If b.Caption <> "" Then
+                    If gs.Width > 0 Then w += 6
+                    w += TextRenderer.MeasureText(b.Caption, CarattereTesto(b)).Width
+                End If
+                larghezze(b) = w
+            Next
             Dim x As Integer = 0
             For Each b As NavElement In Buttons.Lista()
                 If larghezze.ContainsKey(b) AndAlso b.Alignment <> NavButtonAlignment.Right Then

@@ -865,9 +865,11 @@ Namespace DevExpress.XtraBars.Navigation
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+            BeginUpdate()
         End Sub
 
         Public Sub EndInit() Implements ISupportInitialize.EndInit
+            EndUpdate()
         End Sub
     End Class
 

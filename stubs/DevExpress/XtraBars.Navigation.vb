@@ -803,7 +803,18 @@ Namespace DevExpress.XtraBars.Navigation
 
         ' Lays the rows out again from the elements.
         Friend Sub Ricostruisci()
-            If Aggiornamenti > 0 OrElse IsDisposed Then Return
+            If Aggiornamenti > 0 OrElse IsDisposed OrElse InCostruzione Then Return
+            InCostruzione = True
+            Try
+                Disponi()
+            Finally
+                InCostruzione = False
+            End Try
+        End Sub
+
+        Private InCostruzione As Boolean
+
+        Private Sub Disponi()
             SuspendLayout()
             Dim vecchi As New List(Of Control)
             For Each c As Control In Controls
@@ -843,7 +854,7 @@ Namespace DevExpress.XtraBars.Navigation
         Friend Sub RigaPremuta(el As AccordionControlElement)
             If Not el.Enabled Then Return
             RaiseEvent ElementClick(Me, New ElementClickEventArgs(el))
-            If el.Style = ElementStyle.Group OrElse el.Elements.Count > 0 Then
+            If el.Style = ElementStyle.Group OrElse el.Elements.Count > 0 OrElse el.ContentContainer IsNot Nothing Then
                 el.Expanded = Not el.Expanded
             ElseIf AllowItemSelection Then
                 SelectedElement = el

@@ -277,6 +277,8 @@ Namespace DevExpress.XtraBars.Navigation
         Public Sub EndUpdate()
             Aggiornamenti = Math.Max(0, Aggiornamenti - 1)
             Ridisegna()
+            ' Drawn at once, so progress texts show while the caller keeps the thread busy.
+            If Aggiornamenti = 0 AndAlso IsHandleCreated AndAlso Not InvokeRequired Then Update()
         End Sub
 
         Friend Sub Ridisegna()

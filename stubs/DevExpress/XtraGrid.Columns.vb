@@ -10,6 +10,7 @@ Namespace DevExpress.XtraGrid.Columns
 
         Friend Vista As GridView
         Private mCampo As String = ""
+        Private mSuggerimento As String = ""
         Private mTitolo As String = ""
         Private mIndice As Integer = -1
         Private mLarghezza As Integer = 75
@@ -17,6 +18,16 @@ Namespace DevExpress.XtraGrid.Columns
 
         Public Property Name As String = ""
         Public Property Tag As Object
+        ''' <summary>The hint the column header shows.</summary>
+        Public Property ToolTip As String
+            Get
+                Return mSuggerimento
+            End Get
+            Set(value As String)
+                mSuggerimento = If(value, "")
+                Cambia()
+            End Set
+        End Property
         Public ReadOnly Property OptionsColumn As New OptionsColumn
         Public ReadOnly Property OptionsFilter As New OptionsColumnFilter
         Public ReadOnly Property AppearanceCell As New AppearanceObject

@@ -265,6 +265,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
                     gc.Name = If(c.Name <> "", c.Name, c.FieldName)
                     gc.HeaderText = If(c.OptionsColumn.ShowCaption, c.TestoTitolo, "")
                     gc.Tag = c
+                    gc.ToolTipText = c.ToolTip
                     gc.ReadOnly = Not OptionsBehavior.Editable OrElse Not c.OptionsColumn.AllowEdit OrElse c.OptionsColumn.ReadOnly
                     gc.SortMode = If(OptionsCustomization.AllowSort AndAlso c.OptionsColumn.AllowSort, DataGridViewColumnSortMode.Automatic, DataGridViewColumnSortMode.NotSortable)
                     gc.Resizable = If(OptionsCustomization.AllowColumnResizing AndAlso Not c.OptionsColumn.FixedWidth, DataGridViewTriState.True, DataGridViewTriState.False)

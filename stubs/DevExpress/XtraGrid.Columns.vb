@@ -32,7 +32,6 @@ Namespace DevExpress.XtraGrid.Columns
         Public ReadOnly Property OptionsFilter As New OptionsColumnFilter
         Public ReadOnly Property AppearanceCell As New AppearanceObject
         Public ReadOnly Property AppearanceHeader As New AppearanceObject
-        Public ReadOnly Property DisplayFormat As New FormatInfo
 
         Public Sub New()
             AddHandler AppearanceCell.Changed, Sub(s, e) Cambia()
@@ -121,13 +120,6 @@ Namespace DevExpress.XtraGrid.Columns
                 Cambia()
             End Set
         End Property
-
-        ''' <summary>The view the column belongs to.</summary>
-        Public ReadOnly Property View As GridView
-            Get
-                Return Vista
-            End Get
-        End Property
     End Class
 
     ''' <summary>The columns of a grid view.</summary>
@@ -147,16 +139,6 @@ Namespace DevExpress.XtraGrid.Columns
             Next
             Vista.EndUpdate()
         End Sub
-
-        Public Function ColumnByFieldName(fieldName As String) As GridColumn
-            Return Me.FirstOrDefault(Function(c) String.Equals(c.FieldName, fieldName, StringComparison.OrdinalIgnoreCase))
-        End Function
-
-        Default Public Overloads ReadOnly Property Item(fieldName As String) As GridColumn
-            Get
-                Return ColumnByFieldName(fieldName)
-            End Get
-        End Property
 
         Protected Overrides Sub InsertItem(index As Integer, item As GridColumn)
             item.Vista = Vista
@@ -245,11 +227,6 @@ Namespace DevExpress.XtraGrid.Columns
     Public Class OptionsColumnFilter
         Public Property AllowFilter As Boolean = True
         Public Property AllowAutoFilter As Boolean = True
-    End Class
-
-    ''' <summary>The format string a column shows its values with.</summary>
-    Public Class FormatInfo
-        Public Property FormatString As String = ""
     End Class
 
     ''' <summary>A column and the order the rows are sorted by it.</summary>

@@ -49,23 +49,13 @@ Namespace DevExpress.XtraGrid.Views.Base
     Public Class CellValueChangedEventArgs
         Inherits EventArgs
         Public ReadOnly Property RowHandle As Integer
-        Public ReadOnly Property Column As GridColumn
-        Public ReadOnly Property Value As Object
-        Public Sub New(rowHandle As Integer, column As GridColumn, value As Object)
+        Public Sub New(rowHandle As Integer)
             Me.RowHandle = rowHandle
-            Me.Column = column
-            Me.Value = value
         End Sub
     End Class
 
     Public Class FocusedRowChangedEventArgs
         Inherits EventArgs
-        Public ReadOnly Property PrevFocusedRowHandle As Integer
-        Public ReadOnly Property FocusedRowHandle As Integer
-        Public Sub New(prevFocusedRowHandle As Integer, focusedRowHandle As Integer)
-            Me.PrevFocusedRowHandle = prevFocusedRowHandle
-            Me.FocusedRowHandle = focusedRowHandle
-        End Sub
     End Class
 
 End Namespace
@@ -77,13 +67,10 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Inherits DevExpress.XtraGrid.Views.Base.ColumnView
 
         Public Event RowCellStyle(sender As Object, e As RowCellStyleEventArgs)
-        Public Event RowStyle(sender As Object, e As RowStyleEventArgs)
         Public Event MouseDown(sender As Object, e As MouseEventArgs)
         Public Event MouseMove(sender As Object, e As MouseEventArgs)
         Public Event MouseLeave(sender As Object, e As EventArgs)
         Public Event DoubleClick(sender As Object, e As EventArgs)
-        Public Event Click(sender As Object, e As EventArgs)
-        Public Event RowClick(sender As Object, e As RowClickEventArgs)
         Public Event CellValueChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs)
         Public Event FocusedRowChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.FocusedRowChangedEventArgs)
 
@@ -91,7 +78,6 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Private mFiltroBase As String = ""
         Private mFiltroAuto As String = ""
         Private mFiltroTrova As String = ""
-        Private mFiltroAttivo As String = ""
         Private mAggiornamento As Integer
         Private mDaRicostruire As Boolean
         Private mRigaFocus As Integer = GridControl.InvalidRowHandle
@@ -122,6 +108,9 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 o.Vista = Me
             Next
             AddHandler SortInfo.Cambiato, Sub() Ricostruisci()
+            For Each a In {Appearance.Row, Appearance.HeaderPanel, Appearance.SelectedRow}
+                AddHandler a.Changed, Sub(s, e) ApplicaOpzioni()
+            Next
         End Sub
 
         Public Property RowHeight As Integer
@@ -169,7 +158,6 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 Dim sorgente = c
                 AddHandler c.MouseDown, Sub(s, e) RaiseEvent MouseDown(Me, Sposta(sorgente, e))
                 AddHandler c.MouseMove, Sub(s, e) RaiseEvent MouseMove(Me, Sposta(sorgente, e))
-                AddHandler c.Click, Sub(s, e) RaiseEvent Click(Me, e)
                 AddHandler c.MouseDoubleClick, Sub(s, e) RaiseEvent DoubleClick(Me, Sposta(sorgente, e))
             Next
             AddHandler g.MouseLeave, Sub(s, e)
@@ -178,12 +166,6 @@ Namespace DevExpress.XtraGrid.Views.Grid
             AddHandler f.MouseLeave, Sub(s, e)
                                          If Not g.Bounds.Contains(GridControl.PointToClient(Control.MousePosition)) Then RaiseEvent MouseLeave(Me, e)
                                      End Sub
-            AddHandler g.CellMouseClick, Sub(s, e)
-                                             If e.RowIndex >= 0 Then
-                                                 Dim p = g.GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, False).Location
-                                                 RaiseEvent RowClick(Me, New RowClickEventArgs(Sposta(g, New MouseEventArgs(e.Button, e.Clicks, p.X + e.X, p.Y + e.Y, e.Delta)), e.RowIndex))
-                                             End If
-                                         End Sub
             ApplicaOpzioni()
             CaricaDati()
         End Sub
@@ -219,7 +201,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
         End Sub
 
         ''' <summary>One column for each column of the data.</summary>
-        Public Sub PopulateColumns()
+        Friend Sub PopulateColumns()
             If mVistaDati Is Nothing Then Return
             BeginUpdate()
             For Each dc As DataColumn In mVistaDati.Table.Columns
@@ -350,6 +332,9 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 g.ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing
                 g.ColumnHeadersHeight = ColumnPanelRowHeight
             End If
+            g.DefaultCellStyle.BackColor = If(Appearance.Row.Options.UseBackColor, Appearance.Row.BackColor, SystemColors.Window)
+            g.BackgroundColor = g.DefaultCellStyle.BackColor
+            g.DefaultCellStyle.ForeColor = If(Appearance.Row.Options.UseForeColor, Appearance.Row.ForeColor, SystemColors.WindowText)
             If Appearance.Row.Options.UseFont AndAlso Appearance.Row.Font IsNot Nothing Then
                 g.DefaultCellStyle.Font = Appearance.Row.Font
                 f.DefaultCellStyle.Font = Appearance.Row.Font
@@ -367,7 +352,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
 
         Private Sub ApplicaFiltro()
             If mVistaDati Is Nothing Then Return
-            Dim parti = {mFiltroBase, mFiltroAttivo, mFiltroAuto, mFiltroTrova}.Where(Function(p) p <> "").Select(Function(p) "(" & p & ")")
+            Dim parti = {mFiltroBase, mFiltroAuto, mFiltroTrova}.Where(Function(p) p <> "").Select(Function(p) "(" & p & ")")
             Try
                 mVistaDati.RowFilter = String.Join(" AND ", parti)
             Catch ex As Exception
@@ -412,17 +397,6 @@ Namespace DevExpress.XtraGrid.Views.Grid
             ApplicaFiltro()
         End Sub
 
-        ''' <summary>A filter in DataView RowFilter syntax.</summary>
-        Public Property ActiveFilterString As String
-            Get
-                Return mFiltroAttivo
-            End Get
-            Set(value As String)
-                mFiltroAttivo = If(value, "")
-                ApplicaFiltro()
-            End Set
-        End Property
-
         Private Function Colonna(indice As Integer) As GridColumn
             If indice < 0 OrElse Griglia Is Nothing OrElse indice >= Griglia.Columns.Count Then Return Nothing
             Return TryCast(Griglia.Columns(indice).Tag, GridColumn)
@@ -436,23 +410,22 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 e.Value = c.ColumnEdit.GetDisplayText(e.Value)
                 e.FormattingApplied = True
             End If
-            Stile(e.RowIndex, c, e.CellStyle, GetRowCellValue(e.RowIndex, c))
+            Stile(e.RowIndex, c, e.CellStyle)
         End Sub
 
         Private Sub FormattaFiltro(sender As Object, e As DataGridViewCellFormattingEventArgs)
             If e.RowIndex < 0 Then Return
             Dim c = Colonna(e.ColumnIndex)
-            If c IsNot Nothing Then Stile(GridControl.AutoFilterRowHandle, c, e.CellStyle, GridControl.Filtro.Rows(0).Cells(e.ColumnIndex).Value)
+            If c IsNot Nothing Then Stile(GridControl.AutoFilterRowHandle, c, e.CellStyle)
         End Sub
 
         ''' <summary>Lets RowStyle and RowCellStyle colour one cell.</summary>
-        Private Sub Stile(riga As Integer, c As GridColumn, stile As DataGridViewCellStyle, valore As Object)
+        Private Sub Stile(riga As Integer, c As GridColumn, stile As DataGridViewCellStyle)
             Dim a As New AppearanceObject
             If c.AppearanceCell.Options.UseBackColor Then a.BackColor = c.AppearanceCell.BackColor
             If c.AppearanceCell.Options.UseForeColor Then a.ForeColor = c.AppearanceCell.ForeColor
             If c.AppearanceCell.Options.UseFont Then a.Font = c.AppearanceCell.Font
-            RaiseEvent RowStyle(Me, New RowStyleEventArgs(riga, a))
-            RaiseEvent RowCellStyle(Me, New RowCellStyleEventArgs(riga, c, a, valore))
+            RaiseEvent RowCellStyle(Me, New RowCellStyleEventArgs(riga, c, a))
             If a.BackColor <> Color.Empty Then stile.BackColor = a.BackColor
             If a.ForeColor <> Color.Empty Then stile.ForeColor = a.ForeColor
             If a.Font IsNot Nothing Then stile.Font = a.Font
@@ -493,7 +466,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             If mCostruendo OrElse e.RowIndex < 0 Then Return
             Dim c = Colonna(e.ColumnIndex)
             If c Is Nothing Then Return
-            RaiseEvent CellValueChanged(Me, New DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs(e.RowIndex, c, GetRowCellValue(e.RowIndex, c)))
+            RaiseEvent CellValueChanged(Me, New DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs(e.RowIndex))
         End Sub
 
         Private Sub ControllaFocus()
@@ -501,7 +474,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             If nuova = mRigaFocus Then Return
             Dim vecchia = mRigaFocus
             mRigaFocus = nuova
-            RaiseEvent FocusedRowChanged(Me, New DevExpress.XtraGrid.Views.Base.FocusedRowChangedEventArgs(vecchia, nuova))
+            RaiseEvent FocusedRowChanged(Me, New DevExpress.XtraGrid.Views.Base.FocusedRowChangedEventArgs)
         End Sub
 
         ''' <summary>The number of rows shown (after filters).</summary>
@@ -574,11 +547,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             Return mVistaDati(rowHandle).Row
         End Function
 
-        Public Function GetFocusedDataRow() As DataRow
-            Return GetDataRow(FocusedRowHandle)
-        End Function
-
-        Public Function GetRowCellValue(rowHandle As Integer, column As GridColumn) As Object
+        Friend Function GetRowCellValue(rowHandle As Integer, column As GridColumn) As Object
             If rowHandle = GridControl.AutoFilterRowHandle AndAlso GridControl IsNot Nothing Then
                 Dim f = GridControl.Filtro
                 For Each fc As DataGridViewColumn In f.Columns
@@ -591,29 +560,20 @@ Namespace DevExpress.XtraGrid.Views.Grid
             Return r(column.FieldName)
         End Function
 
-        Public Function GetRowCellValue(rowHandle As Integer, fieldName As String) As Object
-            Return GetRowCellValue(rowHandle, Columns.ColumnByFieldName(fieldName))
-        End Function
-
         ''' <summary>The text a cell shows.</summary>
-        Public Function GetRowCellDisplayText(rowHandle As Integer, column As GridColumn) As String
+        Friend Function GetRowCellDisplayText(rowHandle As Integer, column As GridColumn) As String
             Dim v = GetRowCellValue(rowHandle, column)
             If column.ColumnEdit IsNot Nothing Then Return column.ColumnEdit.GetDisplayText(v)
             If v Is Nothing OrElse IsDBNull(v) Then Return ""
-            If column.DisplayFormat.FormatString <> "" AndAlso TypeOf v Is IFormattable Then Return DirectCast(v, IFormattable).ToString(column.DisplayFormat.FormatString, Nothing)
             Return v.ToString
         End Function
 
-        Public Sub SetRowCellValue(rowHandle As Integer, column As GridColumn, value As Object)
+        Friend Sub SetRowCellValue(rowHandle As Integer, column As GridColumn, value As Object)
             Dim r = GetDataRow(rowHandle)
             If r Is Nothing OrElse column Is Nothing OrElse Not r.Table.Columns.Contains(column.FieldName) Then Return
             r(column.FieldName) = If(value, DBNull.Value)
             Griglia.InvalidateRow(rowHandle)
-            RaiseEvent CellValueChanged(Me, New DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs(rowHandle, column, value))
-        End Sub
-
-        Public Sub SetRowCellValue(rowHandle As Integer, fieldName As String, value As Object)
-            SetRowCellValue(rowHandle, Columns.ColumnByFieldName(fieldName), value)
+            RaiseEvent CellValueChanged(Me, New DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs(rowHandle))
         End Sub
 
         ''' <summary>Repaints one row (or the auto-filter row).</summary>
@@ -651,11 +611,11 @@ Namespace DevExpress.XtraGrid.Views.Grid
             EndUpdate()
         End Sub
 
-        Public Sub BeginUpdate()
+        Friend Sub BeginUpdate()
             mAggiornamento += 1
         End Sub
 
-        Public Sub EndUpdate()
+        Friend Sub EndUpdate()
             If mAggiornamento > 0 Then mAggiornamento -= 1
             If mAggiornamento = 0 Then
                 If mDaRicostruire Then Ricostruisci()
@@ -695,11 +655,8 @@ Namespace DevExpress.XtraGrid.Views.Grid
             Dim hg As DataGridView = If(f.Visible AndAlso f.Bounds.Contains(pt), f, If(g.Bounds.Contains(pt), g, Nothing))
             If hg Is Nothing Then Return info
             Dim ht = hg.HitTest(pt.X - hg.Left, pt.Y - hg.Top)
-            info.Column = Colonna(ht.ColumnIndex)
             If ht.RowIndex >= 0 Then info.RowHandle = If(hg Is f, GridControl.AutoFilterRowHandle, ht.RowIndex)
             info.InRowCell = ht.Type = DataGridViewHitTestType.Cell
-            info.InRow = ht.RowIndex >= 0
-            info.InColumn = ht.Type = DataGridViewHitTestType.ColumnHeader
             Return info
         End Function
 
@@ -727,31 +684,10 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Public ReadOnly Property RowHandle As Integer
         Public ReadOnly Property Column As GridColumn
         Public ReadOnly Property Appearance As AppearanceObject
-        Public ReadOnly Property CellValue As Object
-        Public Sub New(rowHandle As Integer, column As GridColumn, appearance As AppearanceObject, cellValue As Object)
+        Public Sub New(rowHandle As Integer, column As GridColumn, appearance As AppearanceObject)
             Me.RowHandle = rowHandle
             Me.Column = column
             Me.Appearance = appearance
-            Me.CellValue = cellValue
-        End Sub
-    End Class
-
-    Public Class RowStyleEventArgs
-        Inherits EventArgs
-        Public ReadOnly Property RowHandle As Integer
-        Public ReadOnly Property Appearance As AppearanceObject
-        Public Sub New(rowHandle As Integer, appearance As AppearanceObject)
-            Me.RowHandle = rowHandle
-            Me.Appearance = appearance
-        End Sub
-    End Class
-
-    Public Class RowClickEventArgs
-        Inherits DXMouseEventArgs
-        Public ReadOnly Property RowHandle As Integer
-        Public Sub New(e As MouseEventArgs, rowHandle As Integer)
-            MyBase.New(e.Button, e.Clicks, e.X, e.Y, e.Delta)
-            Me.RowHandle = rowHandle
         End Sub
     End Class
 
@@ -914,10 +850,7 @@ Namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
     ''' <summary>What is under a point of a grid: CalcHitInfo's answer.</summary>
     Public Class GridHitInfo
         Public Property RowHandle As Integer = GridControl.InvalidRowHandle
-        Public Property Column As DevExpress.XtraGrid.Columns.GridColumn
         Public Property InRowCell As Boolean
-        Public Property InRow As Boolean
-        Public Property InColumn As Boolean
     End Class
 
 End Namespace

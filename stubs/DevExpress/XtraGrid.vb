@@ -12,9 +12,9 @@ Namespace DevExpress.XtraGrid
         Implements ISupportInitialize
 
         ''' <summary>The handle of the auto-filter row.</summary>
-        Public Const AutoFilterRowHandle As Integer = -999997
+        Friend Const AutoFilterRowHandle As Integer = -999997
         ''' <summary>The handle of no row.</summary>
-        Public Const InvalidRowHandle As Integer = Integer.MinValue
+        Friend Const InvalidRowHandle As Integer = Integer.MinValue
 
         Friend ReadOnly Filtro As New DataGridView
         Friend ReadOnly Tabella As New DataGridView

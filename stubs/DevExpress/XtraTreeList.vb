@@ -12,7 +12,6 @@ Namespace DevExpress.XtraTreeList
         Implements ISupportInitialize
 
         Public Event NodeCellStyle(sender As Object, e As GetCustomNodeCellStyleEventArgs)
-        Public Event FocusedNodeChanged(sender As Object, e As FocusedNodeChangedEventArgs)
 
         Private ReadOnly Griglia As New DataGridView
         Private ReadOnly Titolo As New Label
@@ -135,7 +134,6 @@ Namespace DevExpress.XtraTreeList
             If Not Griglia.Bounds.Contains(pt) Then Return info
             Dim ht = Griglia.HitTest(pt.X - Griglia.Left, pt.Y - Griglia.Top)
             If ht.RowIndex >= 0 Then info.Node = TryCast(Griglia.Rows(ht.RowIndex).Tag, TreeListNode)
-            If ht.ColumnIndex >= 0 Then info.Column = TryCast(Griglia.Columns(ht.ColumnIndex).Tag, TreeListColumn)
             Return info
         End Function
 
@@ -291,10 +289,7 @@ Namespace DevExpress.XtraTreeList
         Private Sub CambioFocus(sender As Object, e As EventArgs)
             If mCostruendo OrElse Griglia.CurrentCell Is Nothing Then Return
             Dim n = TryCast(Griglia.Rows(Griglia.CurrentCell.RowIndex).Tag, TreeListNode)
-            If n Is mFocus Then Return
-            Dim vecchio = mFocus
             mFocus = n
-            RaiseEvent FocusedNodeChanged(Me, New FocusedNodeChangedEventArgs(vecchio, n))
         End Sub
     End Class
 
@@ -310,20 +305,9 @@ Namespace DevExpress.XtraTreeList
         End Sub
     End Class
 
-    Public Class FocusedNodeChangedEventArgs
-        Inherits EventArgs
-        Public ReadOnly Property OldNode As TreeListNode
-        Public ReadOnly Property Node As TreeListNode
-        Public Sub New(oldNode As TreeListNode, node As TreeListNode)
-            Me.OldNode = oldNode
-            Me.Node = node
-        End Sub
-    End Class
-
     ''' <summary>What is under a point of a tree list.</summary>
     Public Class TreeListHitInfo
         Public Property Node As TreeListNode
-        Public Property Column As TreeListColumn
     End Class
 
     Public Enum DrawFocusRectStyle
@@ -441,13 +425,13 @@ Namespace DevExpress.XtraTreeList.Nodes
             End Get
         End Property
 
-        Public ReadOnly Property TreeList As TreeList
+        Friend ReadOnly Property TreeList As TreeList
             Get
                 Return If(Padre IsNot Nothing, Padre.TreeList, Albero)
             End Get
         End Property
 
-        Public ReadOnly Property Level As Integer
+        Friend ReadOnly Property Level As Integer
             Get
                 Return If(Padre Is Nothing, 0, Padre.Level + 1)
             End Get
@@ -465,14 +449,12 @@ Namespace DevExpress.XtraTreeList.Nodes
         End Property
 
         ''' <summary>The value of a column (by its index).</summary>
-        Public Function GetValue(colonna As Object) As Object
-            Dim i = Indice(colonna)
+        Public Function GetValue(i As Integer) As Object
             If i < 0 OrElse i >= mValori.Count Then Return Nothing
             Return mValori(i)
         End Function
 
-        Public Sub SetValue(colonna As Object, valore As Object)
-            Dim i = Indice(colonna)
+        Public Sub SetValue(i As Integer, valore As Object)
             If i < 0 Then Return
             Do While mValori.Count <= i
                 mValori.Add(Nothing)
@@ -481,16 +463,6 @@ Namespace DevExpress.XtraTreeList.Nodes
             If TreeList IsNot Nothing Then TreeList.AggiornaNodo(Me)
         End Sub
 
-        Private Function Indice(colonna As Object) As Integer
-            If TypeOf colonna Is TreeListColumn Then
-                Return If(TreeList Is Nothing, -1, TreeList.Columns.IndexOf(DirectCast(colonna, TreeListColumn)))
-            ElseIf TypeOf colonna Is String Then
-                If TreeList Is Nothing Then Return -1
-                Dim c = TreeList.Columns.FirstOrDefault(Function(x) x.FieldName = CStr(colonna))
-                Return If(c Is Nothing, -1, TreeList.Columns.IndexOf(c))
-            End If
-            Return CInt(colonna)
-        End Function
     End Class
 
     ''' <summary>The top nodes of a tree list or the children of a node.</summary>
@@ -577,12 +549,6 @@ Namespace DevExpress.XtraTreeList.Columns
             End Set
         End Property
 
-        ''' <summary>The index of the column in the tree list's columns.</summary>
-        Public ReadOnly Property AbsoluteIndex As Integer
-            Get
-                Return If(Albero Is Nothing, -1, Albero.Columns.IndexOf(Me))
-            End Get
-        End Property
     End Class
 
     Public Class TreeListColumnCollection

@@ -11,9 +11,6 @@ Namespace DevExpress.XtraVerticalGrid
         Inherits UserControl
         Implements ISupportInitialize
 
-        Public Event CellValueChanged(sender As Object, e As DevExpress.XtraVerticalGrid.Events.CellValueChangedEventArgs)
-        Public Event FocusedRowChanged(sender As Object, e As DevExpress.XtraVerticalGrid.Events.FocusedRowChangedEventArgs)
-
         Friend ReadOnly Griglia As New DataGridView
         Private ReadOnly Editor As DevExpress.XtraGrid.EditorInCella
         Private ReadOnly Righe As New List(Of BaseRow)
@@ -104,7 +101,7 @@ Namespace DevExpress.XtraVerticalGrid
                                    If Not r.Visible Then Continue For
                                    r.Livello = livello
                                    Righe.Add(r)
-                                   If Not TypeOf r Is CategoryRow OrElse DirectCast(r, CategoryRow).Expanded Then aggiungi(r.ChildRows, livello + 1)
+                                   aggiungi(r.ChildRows, livello + 1)
                                Next
                            End Sub
                 aggiungi(Rows, 0)
@@ -203,7 +200,6 @@ Namespace DevExpress.XtraVerticalGrid
             Dim r = RigaDi(riga)
             If r Is Nothing OrElse Object.Equals(r.Properties.Value, valore) Then Return
             r.Properties.Value = valore
-            RaiseEvent CellValueChanged(Me, New DevExpress.XtraVerticalGrid.Events.CellValueChangedEventArgs(r, valore))
         End Sub
 
         Private Sub CambioCella(sender As Object, e As DataGridViewCellEventArgs)
@@ -217,16 +213,12 @@ Namespace DevExpress.XtraVerticalGrid
             Finally
                 mCostruendo = False
             End Try
-            RaiseEvent CellValueChanged(Me, New DevExpress.XtraVerticalGrid.Events.CellValueChangedEventArgs(r, v))
         End Sub
 
         Private Sub CambioFocus(sender As Object, e As EventArgs)
             If mCostruendo OrElse Griglia.CurrentCell Is Nothing Then Return
             Dim r = RigaDi(Griglia.CurrentCell.RowIndex)
-            If r Is mFocus Then Return
-            Dim vecchia = mFocus
             mFocus = r
-            RaiseEvent FocusedRowChanged(Me, New DevExpress.XtraVerticalGrid.Events.FocusedRowChangedEventArgs(r, vecchia))
         End Sub
 
         ''' <summary>The row of the focused cell.</summary>
@@ -282,30 +274,6 @@ Namespace DevExpress.XtraVerticalGrid
         Public ReadOnly Property RecordValue As New AppearanceObject
         Public ReadOnly Property RowHeaderPanel As New AppearanceObject
         Public ReadOnly Property VertLine As New AppearanceObject
-    End Class
-
-End Namespace
-
-Namespace DevExpress.XtraVerticalGrid.Events
-
-    Public Class CellValueChangedEventArgs
-        Inherits EventArgs
-        Public ReadOnly Property Row As BaseRow
-        Public ReadOnly Property Value As Object
-        Public Sub New(row As BaseRow, value As Object)
-            Me.Row = row
-            Me.Value = value
-        End Sub
-    End Class
-
-    Public Class FocusedRowChangedEventArgs
-        Inherits EventArgs
-        Public ReadOnly Property Row As BaseRow
-        Public ReadOnly Property OldRow As BaseRow
-        Public Sub New(row As BaseRow, oldRow As BaseRow)
-            Me.Row = row
-            Me.OldRow = oldRow
-        End Sub
     End Class
 
 End Namespace
@@ -377,15 +345,9 @@ Namespace DevExpress.XtraVerticalGrid.Rows
         End Sub
 
         ''' <summary>The grid the row is in, through its parents.</summary>
-        Public ReadOnly Property Grid As VGridControl
+        Friend ReadOnly Property Grid As VGridControl
             Get
                 Return If(Padre IsNot Nothing, Padre.Grid, Controllo)
-            End Get
-        End Property
-
-        Public ReadOnly Property ParentRow As BaseRow
-            Get
-                Return Padre
             End Get
         End Property
 
@@ -431,16 +393,6 @@ Namespace DevExpress.XtraVerticalGrid.Rows
 
     Public Class CategoryRow
         Inherits BaseRow
-        Private mAperta As Boolean = True
-        Public Property Expanded As Boolean
-            Get
-                Return mAperta
-            End Get
-            Set(value As Boolean)
-                mAperta = value
-                Cambia()
-            End Set
-        End Property
     End Class
 
     ''' <summary>The caption, value and editor of a row.</summary>
@@ -454,8 +406,6 @@ Namespace DevExpress.XtraVerticalGrid.Rows
         Friend Sub New(riga As BaseRow)
             Me.Riga = riga
         End Sub
-
-        Public Property FieldName As String = ""
 
         Public Property Caption As String
             Get

@@ -49,8 +49,10 @@ Namespace DevExpress.XtraGrid.Views.Base
     Public Class CellValueChangedEventArgs
         Inherits EventArgs
         Public ReadOnly Property RowHandle As Integer
-        Public Sub New(rowHandle As Integer)
+        Public ReadOnly Property Column As GridColumn
+        Public Sub New(rowHandle As Integer, column As GridColumn)
             Me.RowHandle = rowHandle
+            Me.Column = column
         End Sub
     End Class
 
@@ -466,7 +468,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             If mCostruendo OrElse e.RowIndex < 0 Then Return
             Dim c = Colonna(e.ColumnIndex)
             If c Is Nothing Then Return
-            RaiseEvent CellValueChanged(Me, New DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs(e.RowIndex))
+            RaiseEvent CellValueChanged(Me, New DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs(e.RowIndex, c))
         End Sub
 
         Private Sub ControllaFocus()
@@ -573,7 +575,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             If r Is Nothing OrElse column Is Nothing OrElse Not r.Table.Columns.Contains(column.FieldName) Then Return
             r(column.FieldName) = If(value, DBNull.Value)
             Griglia.InvalidateRow(rowHandle)
-            RaiseEvent CellValueChanged(Me, New DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs(rowHandle))
+            RaiseEvent CellValueChanged(Me, New DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs(rowHandle, column))
         End Sub
 
         ''' <summary>Repaints one row (or the auto-filter row).</summary>

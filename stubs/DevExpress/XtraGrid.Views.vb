@@ -280,6 +280,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
                     Dim ordine = SortInfo.Where(Function(s) s.SortOrder <> DevExpress.Data.ColumnSortOrder.None AndAlso tabella.Columns.Contains(s.Column.FieldName)).
                         Select(Function(s) "[" & s.Column.FieldName & "]" & If(s.SortOrder = DevExpress.Data.ColumnSortOrder.Descending, " DESC", ""))
                     If ordine.Any Then mVistaDati.Sort = String.Join(", ", ordine)
+                    ApplicaOpzioni()
                     g.DataSource = mVistaDati
                 End If
                 ApplicaOpzioni()
@@ -323,11 +324,14 @@ Namespace DevExpress.XtraGrid.Views.Grid
             f.Visible = OptionsView.ShowAutoFilterRow AndAlso f.Columns.Count > 0
             If mRowHeight > 0 Then
                 g.RowTemplate.Height = mRowHeight
-                For Each r As DataGridViewRow In g.Rows
-                    r.Height = mRowHeight
-                Next
+                If g.Rows.Count > 0 AndAlso g.Rows(0).Height <> mRowHeight Then
+                    For Each r As DataGridViewRow In g.Rows
+                        r.Height = mRowHeight
+                    Next
+                End If
             End If
-            g.AutoSizeRowsMode = If(OptionsView.RowAutoHeight, DataGridViewAutoSizeRowsMode.AllCells, DataGridViewAutoSizeRowsMode.None)
+            g.DefaultCellStyle.WrapMode = If(OptionsView.RowAutoHeight, DataGridViewTriState.True, DataGridViewTriState.False)
+            g.AutoSizeRowsMode = If(OptionsView.RowAutoHeight, DataGridViewAutoSizeRowsMode.DisplayedCells, DataGridViewAutoSizeRowsMode.None)
             If f.Rows.Count > 0 Then f.Rows(0).Height = Math.Max(22, g.RowTemplate.Height)
             f.Height = If(f.Rows.Count > 0, f.Rows(0).Height + 2, 0)
             If ColumnPanelRowHeight > 0 Then

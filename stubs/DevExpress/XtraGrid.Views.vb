@@ -145,7 +145,9 @@ Namespace DevExpress.XtraGrid.Views.Grid
             AddHandler g.CurrentCellDirtyStateChanged, Sub(s, e)
                                                            If TypeOf g.CurrentCell Is DataGridViewCheckBoxCell AndAlso g.IsCurrentCellDirty Then g.CommitEdit(DataGridViewDataErrorContexts.Commit)
                                                        End Sub
-            AddHandler g.CurrentCellChanged, Sub(s, e) ControllaFocus()
+            AddHandler g.CurrentCellChanged, Sub(s, e)
+                                                If Not mCostruendo Then ControllaFocus()
+                                            End Sub
             AddHandler g.DataError, Sub(s, e) e.ThrowException = False
             AddHandler g.ColumnWidthChanged, Sub(s, e)
                                                  If e.Column.Index < f.Columns.Count Then f.Columns(e.Column.Index).Width = e.Column.Width

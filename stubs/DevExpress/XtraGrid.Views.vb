@@ -460,6 +460,8 @@ Namespace DevExpress.XtraGrid.Views.Grid
             Dim c = Colonna(e.ColumnIndex)
             If c IsNot Nothing AndAlso c.ColumnEdit IsNot Nothing AndAlso Not TypeOf c.ColumnEdit Is RepositoryItemCheckEdit AndAlso PuoModificare(e.RowIndex, e.ColumnIndex) Then
                 mEditor.Apri(c.ColumnEdit, e.RowIndex, e.ColumnIndex, GetRowCellValue(e.RowIndex, c))
+            ElseIf c IsNot Nothing AndAlso c.ColumnEdit Is Nothing AndAlso PuoModificare(e.RowIndex, e.ColumnIndex) AndAlso TypeOf Griglia.Columns(e.ColumnIndex) Is DataGridViewTextBoxColumn Then
+                Griglia.BeginEdit(True)
             End If
         End Sub
 

@@ -189,10 +189,15 @@ Namespace DevExpress.XtraVerticalGrid
 
         Private Sub ClickCella(sender As Object, e As DataGridViewCellEventArgs)
             Dim r = RigaDi(e.RowIndex)
+            If r Is Nothing OrElse TypeOf r Is CategoryRow Then Return
+            Dim cella = Griglia.Rows(e.RowIndex).Cells(1)
+            If cella.ReadOnly Then Return
+            If Griglia.CurrentCell IsNot cella Then Griglia.CurrentCell = cella
             Dim it = EditorDi(r)
-            If it IsNot Nothing AndAlso Not Griglia.Rows(e.RowIndex).Cells(1).ReadOnly Then
-                If Griglia.CurrentCell Is Nothing OrElse Griglia.CurrentCell.RowIndex <> e.RowIndex OrElse Griglia.CurrentCell.ColumnIndex <> 1 Then Griglia.CurrentCell = Griglia.Rows(e.RowIndex).Cells(1)
+            If it IsNot Nothing Then
                 Editor.Apri(it, e.RowIndex, 1, r.Properties.Value)
+            ElseIf TypeOf cella Is DataGridViewTextBoxCell Then
+                Griglia.BeginEdit(True)
             End If
         End Sub
 

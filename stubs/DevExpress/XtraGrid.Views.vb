@@ -158,6 +158,18 @@ Namespace DevExpress.XtraGrid.Views.Grid
                                      If e.ScrollOrientation = ScrollOrientation.HorizontalScroll Then f.HorizontalScrollingOffset = g.HorizontalScrollingOffset
                                  End Sub
             AddHandler f.CellValueChanged, Sub(s, e) AggiornaFiltroAuto()
+            AddHandler f.ColumnWidthChanged, Sub(s, e)
+                                                 If e.Column.Index < g.Columns.Count AndAlso g.Columns(e.Column.Index).Width <> e.Column.Width Then g.Columns(e.Column.Index).Width = e.Column.Width
+                                             End Sub
+            AddHandler f.ColumnHeaderMouseClick, Sub(s, e)
+                                                     Dim gc = g.Columns(e.ColumnIndex)
+                                                     If gc.SortMode = DataGridViewColumnSortMode.NotSortable OrElse g.DataSource Is Nothing Then Return
+                                                     Dim verso = If(g.SortedColumn Is gc AndAlso g.SortOrder = SortOrder.Ascending, ListSortDirection.Descending, ListSortDirection.Ascending)
+                                                     g.Sort(gc, verso)
+                                                     For Each fc As DataGridViewColumn In f.Columns
+                                                         fc.HeaderCell.SortGlyphDirection = If(fc.Index = e.ColumnIndex, If(verso = ListSortDirection.Ascending, SortOrder.Ascending, SortOrder.Descending), SortOrder.None)
+                                                     Next
+                                                 End Sub
             For Each c As Control In {g, f}
                 Dim sorgente = c
                 AddHandler c.MouseDown, Sub(s, e) RaiseEvent MouseDown(Me, Sposta(sorgente, e))
@@ -273,7 +285,9 @@ Namespace DevExpress.XtraGrid.Views.Grid
                     End If
                     g.Columns.Add(gc)
                     Dim fc As New DataGridViewTextBoxColumn With {.Name = gc.Name, .Tag = c, .Width = gc.Width, .AutoSizeMode = DataGridViewAutoSizeColumnMode.None,
+                        .HeaderText = gc.HeaderText, .ToolTipText = gc.ToolTipText, .SortMode = DataGridViewColumnSortMode.Programmatic, .Resizable = gc.Resizable,
                         .ReadOnly = Not (OptionsCustomization.AllowFilter AndAlso c.OptionsFilter.AllowFilter AndAlso c.OptionsFilter.AllowAutoFilter)}
+                    fc.HeaderCell.Style = gc.HeaderCell.Style.Clone()
                     f.Columns.Add(fc)
                 Next
                 If f.Columns.Count > 0 Then f.Rows.Add()
@@ -320,10 +334,12 @@ Namespace DevExpress.XtraGrid.Views.Grid
             g.MultiSelect = OptionsSelection.MultiSelect
             g.AllowUserToResizeColumns = OptionsCustomization.AllowColumnResizing
             g.AllowUserToOrderColumns = OptionsCustomization.AllowColumnMoving
-            g.ColumnHeadersVisible = OptionsView.ShowColumnHeaders
             g.RowHeadersVisible = OptionsView.ShowIndicator
             f.RowHeadersVisible = OptionsView.ShowIndicator
             f.Visible = OptionsView.ShowAutoFilterRow AndAlso f.Columns.Count > 0
+            g.ColumnHeadersVisible = OptionsView.ShowColumnHeaders AndAlso Not f.Visible
+            f.ColumnHeadersVisible = OptionsView.ShowColumnHeaders
+            f.AllowUserToResizeColumns = OptionsCustomization.AllowColumnResizing
             If mRowHeight > 0 Then
                 g.RowTemplate.Height = mRowHeight
                 If g.Rows.Count > 0 AndAlso g.Rows(0).Height <> mRowHeight Then
@@ -335,11 +351,13 @@ Namespace DevExpress.XtraGrid.Views.Grid
             g.DefaultCellStyle.WrapMode = If(OptionsView.RowAutoHeight, DataGridViewTriState.True, DataGridViewTriState.False)
             g.AutoSizeRowsMode = If(OptionsView.RowAutoHeight, DataGridViewAutoSizeRowsMode.DisplayedCells, DataGridViewAutoSizeRowsMode.None)
             If f.Rows.Count > 0 Then f.Rows(0).Height = Math.Max(22, g.RowTemplate.Height)
-            f.Height = If(f.Rows.Count > 0, f.Rows(0).Height + 2, 0)
             If ColumnPanelRowHeight > 0 Then
-                g.ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing
-                g.ColumnHeadersHeight = ColumnPanelRowHeight
+                For Each d In {g, f}
+                    d.ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing
+                    d.ColumnHeadersHeight = ColumnPanelRowHeight
+                Next
             End If
+            f.Height = If(f.Rows.Count > 0, f.Rows(0).Height + 2, 0) + If(f.ColumnHeadersVisible, f.ColumnHeadersHeight, 0)
             g.DefaultCellStyle.BackColor = If(Appearance.Row.Options.UseBackColor, Appearance.Row.BackColor, SystemColors.Window)
             g.BackgroundColor = g.DefaultCellStyle.BackColor
             g.DefaultCellStyle.ForeColor = If(Appearance.Row.Options.UseForeColor, Appearance.Row.ForeColor, SystemColors.WindowText)
@@ -347,7 +365,10 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 g.DefaultCellStyle.Font = Appearance.Row.Font
                 f.DefaultCellStyle.Font = Appearance.Row.Font
             End If
-            If Appearance.HeaderPanel.Options.UseFont AndAlso Appearance.HeaderPanel.Font IsNot Nothing Then g.ColumnHeadersDefaultCellStyle.Font = Appearance.HeaderPanel.Font
+            If Appearance.HeaderPanel.Options.UseFont AndAlso Appearance.HeaderPanel.Font IsNot Nothing Then
+                g.ColumnHeadersDefaultCellStyle.Font = Appearance.HeaderPanel.Font
+                f.ColumnHeadersDefaultCellStyle.Font = Appearance.HeaderPanel.Font
+            End If
             g.DefaultCellStyle.SelectionBackColor = If(Appearance.SelectedRow.Options.UseBackColor, Appearance.SelectedRow.BackColor, SystemColors.Highlight)
             g.DefaultCellStyle.SelectionForeColor = If(Appearance.SelectedRow.Options.UseForeColor, Appearance.SelectedRow.ForeColor, SystemColors.HighlightText)
         End Sub
@@ -424,7 +445,10 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Private Sub FormattaFiltro(sender As Object, e As DataGridViewCellFormattingEventArgs)
             If e.RowIndex < 0 Then Return
             Dim c = Colonna(e.ColumnIndex)
-            If c IsNot Nothing Then Stile(GridControl.AutoFilterRowHandle, c, e.CellStyle)
+            If c Is Nothing Then Return
+            Stile(GridControl.AutoFilterRowHandle, c, e.CellStyle)
+            e.CellStyle.SelectionBackColor = If(e.CellStyle.BackColor.IsEmpty, SystemColors.Window, e.CellStyle.BackColor)
+            e.CellStyle.SelectionForeColor = If(e.CellStyle.ForeColor.IsEmpty, SystemColors.WindowText, e.CellStyle.ForeColor)
         End Sub
 
         ''' <summary>Lets RowStyle and RowCellStyle colour one cell.</summary>

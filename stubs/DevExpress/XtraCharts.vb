@@ -11,6 +11,7 @@ Namespace DevExpress.XtraCharts
         Public Property PaletteName As String = ""
         Public Property SeriesSerializable As Series() = New Series() {}
         Public ReadOnly Property BorderOptions As New BorderOptions
+        Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub

@@ -24,7 +24,7 @@ Namespace DevExpress.XtraMap
             End Get
         End Property
 
-        Public Property BorderStyle As Object
+        Public Property BorderStyle As DevExpress.XtraEditors.Controls.BorderStyles
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub

@@ -50,7 +50,7 @@ Namespace DevExpress.Spreadsheet
                     For Each c As ICell In riga.Cells
                         Dim testo = fmt.FormatCellValue(c)
                         If testo IsNot Nothing AndAlso testo.IndexOf(text, StringComparison.CurrentCultureIgnoreCase) >= 0 Then
-                            trovate.Add(New Cell(foglio, c.RowIndex, c.ColumnIndex))
+                            trovate.Add(New Cell(c.RowIndex))
                         End If
                     Next
                 Next
@@ -72,12 +72,6 @@ Namespace DevExpress.Spreadsheet
             Me.Foglio = foglio
         End Sub
 
-        Public ReadOnly Property Name As String
-            Get
-                Return Foglio.SheetName
-            End Get
-        End Property
-
         Public Function GetCellValue(columnIndex As Integer, rowIndex As Integer) As CellValue Implements ExternalWorksheet.GetCellValue
             Dim riga = Foglio.GetRow(rowIndex)
             Return CellValue.Da(If(riga Is Nothing, Nothing, riga.GetCell(columnIndex)))
@@ -85,19 +79,11 @@ Namespace DevExpress.Spreadsheet
     End Class
 
     Public Class Cell
-        Friend Sub New(foglio As Worksheet, riga As Integer, colonna As Integer)
-            Worksheet = foglio
+        Friend Sub New(riga As Integer)
             RowIndex = riga
-            ColumnIndex = colonna
         End Sub
-        Public ReadOnly Property Worksheet As Worksheet
+        ''' <summary>The cell's row, from 0.</summary>
         Public ReadOnly Property RowIndex As Integer
-        Public ReadOnly Property ColumnIndex As Integer
-        Public ReadOnly Property Value As CellValue
-            Get
-                Return Worksheet.GetCellValue(ColumnIndex, RowIndex)
-            End Get
-        End Property
     End Class
 
     ''' <summary>A cell's value: empty, text, number, boolean or date (a formula gives its last computed value).</summary>

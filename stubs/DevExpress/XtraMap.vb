@@ -86,7 +86,7 @@ Namespace DevExpress.XtraMap
             MyBase.OnMouseDoubleClick(e)
             For i = _Posizioni.Count - 1 To 0 Step -1
                 If _Posizioni(i).Key.Contains(e.Location) Then
-                    RaiseEvent MapItemDoubleClick(Me, New MapItemClickEventArgs(_Posizioni(i).Value, e))
+                    RaiseEvent MapItemDoubleClick(Me, New MapItemClickEventArgs(_Posizioni(i).Value))
                     Exit For
                 End If
             Next
@@ -97,12 +97,10 @@ Namespace DevExpress.XtraMap
 
     Public Class MapItemClickEventArgs
         Inherits EventArgs
-        Public Sub New(item As MapItem, mouse As MouseEventArgs)
+        Public Sub New(item As MapItem)
             Me.Item = item
-            Me.MouseArgs = mouse
         End Sub
         Public ReadOnly Property Item As MapItem
-        Public ReadOnly Property MouseArgs As MouseEventArgs
     End Class
 
     Public Class LayerCollection
@@ -113,13 +111,11 @@ Namespace DevExpress.XtraMap
         End Sub
         Protected Overrides Sub InsertItem(index As Integer, item As LayerBase)
             MyBase.InsertItem(index, item)
-            item.Mappa = _Mappa
             _Mappa.Invalidate()
         End Sub
     End Class
 
     Public MustInherit Class LayerBase
-        Friend Property Mappa As MapControl
     End Class
 
     Public Class ImageTilesLayer

@@ -11,7 +11,7 @@ Namespace DevExpress.XtraReports.UI
 
         Public ReadOnly Property Bands As New List(Of Band)
         Public Property DataSource As Object
-        Public Property Name As String = ""
+        Friend Name As String = ""
         Friend Documento As DevExpress.XtraPrinting.AnteprimaDocumento
 
         ''' <summary>Loads a layout saved as XML: every element whose ControlType names a band is a band,
@@ -69,14 +69,14 @@ Namespace DevExpress.XtraReports.UI
     End Class
 
     Public Class Band
-        Public Property Name As String = ""
+        Friend Name As String = ""
         Friend Tipo As String = ""
         Public ReadOnly Property Controls As New List(Of XRControl)
     End Class
 
     Public Class XRControl
         Public Property Name As String = ""
-        Public Property Text As String = ""
+        Friend Text As String = ""
     End Class
 
     Public Class ReportPrintTool

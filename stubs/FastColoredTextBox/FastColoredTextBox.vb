@@ -73,9 +73,9 @@ Namespace FastColoredTextBoxNS
             Me.BackgroundBrush = backgroundBrush
             Me.FontStyle = fontStyle
         End Sub
-        Public Property ForeBrush As Brush
-        Public Property BackgroundBrush As Brush
-        Public Property FontStyle As FontStyle
+        Friend ReadOnly ForeBrush As Brush
+        Friend ReadOnly BackgroundBrush As Brush
+        Friend ReadOnly FontStyle As FontStyle
     End Class
 
 End Namespace

@@ -238,7 +238,7 @@ Namespace TXTextControl
             Dim ultimaInterruzione = False
             While i < t.Length
                 If t(i) = InterruzionePagina Then
-                    pagine.Add(New Page(pagine.Count + 1, inizioPagina, i + 1 - inizioPagina, righe))
+                    pagine.Add(New Page(inizioPagina, i + 1 - inizioPagina, righe))
                     righe = New List(Of String)
                     inizioPagina = i + 1
                     i += 1
@@ -256,7 +256,7 @@ Namespace TXTextControl
                 End If
                 For Each pezzo In AndataACapo(t, i, j - i, caratteriRiga)
                     If righe.Count = righePagina Then
-                        pagine.Add(New Page(pagine.Count + 1, inizioPagina, pezzo.Key - inizioPagina, righe))
+                        pagine.Add(New Page(inizioPagina, pezzo.Key - inizioPagina, righe))
                         righe = New List(Of String)
                         inizioPagina = pezzo.Key
                     End If
@@ -265,7 +265,7 @@ Namespace TXTextControl
                 i = j + a_capo
             End While
             If pagine.Count = 0 OrElse ultimaInterruzione OrElse inizioPagina < t.Length Then
-                pagine.Add(New Page(pagine.Count + 1, inizioPagina, t.Length - inizioPagina, righe))
+                pagine.Add(New Page(inizioPagina, t.Length - inizioPagina, righe))
             End If
             Return pagine
         End Function
@@ -305,8 +305,8 @@ Namespace TXTextControl
             _Controllo = controllo
         End Sub
 
-        Public ReadOnly Property Start As Integer
-        Public ReadOnly Property Length As Integer
+        Private _Start As Integer
+        Private _Length As Integer
 
         Friend Sub Imposta(inizio As Integer, lunghezza As Integer)
             Dim n = _Controllo.Text.Length
@@ -334,13 +334,6 @@ Namespace TXTextControl
         Private _TestoLibero As String = ""
 
         Public Property Name As String = ""
-
-        ''' <summary>Position of the field's first character, from 1.</summary>
-        Public ReadOnly Property Start As Integer
-            Get
-                Return Inizio + 1
-            End Get
-        End Property
 
         Public Property Text As String
             Get
@@ -398,13 +391,11 @@ Namespace TXTextControl
 
     Public Class Page
         Friend ReadOnly Righe As List(Of String)
-        Friend Sub New(numero As Integer, inizio As Integer, lunghezza As Integer, righe As List(Of String))
-            Number = numero
+        Friend Sub New(inizio As Integer, lunghezza As Integer, righe As List(Of String))
             Start = inizio + 1
             Length = lunghezza
             Me.Righe = righe
         End Sub
-        Public ReadOnly Property Number As Integer
         ''' <summary>Position of the page's first character, from 1.</summary>
         Public ReadOnly Property Start As Integer
         ''' <summary>Characters on the page, its closing page break included.</summary>
@@ -446,7 +437,7 @@ Namespace TXTextControl
                 Get
                     Dim pagine = _Controllo.Impagina()
                     If _Indice >= 0 AndAlso _Indice < pagine.Count Then Return pagine(_Indice)
-                    Return New Page(_Indice + 1, _Controllo.Text.Length, 0, New List(Of String))
+                    Return New Page(_Controllo.Text.Length, 0, New List(Of String))
                 End Get
             End Property
             Private ReadOnly Property Current1 As Object Implements IEnumerator.Current

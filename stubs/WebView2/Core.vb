@@ -162,10 +162,10 @@ Namespace Microsoft.Web.WebView2.Core
     End Class
 
     Public Class CoreWebView2WebResourceRequest
-        Public Property Uri As String
-        Public Property Method As String
-        Public Property Content As IO.Stream
-        Public Property Headers As String
+        Friend Uri As String
+        Friend Method As String
+        Friend Content As IO.Stream
+        Friend Headers As String
     End Class
 
     Public Enum CoreWebView2HostResourceAccessKind

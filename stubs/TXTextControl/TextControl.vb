@@ -83,6 +83,7 @@ Namespace TXTextControl
 
         Private Sub Mostra()
             MyBase.Text = If(_Testo, "").Replace(InterruzionePagina, vbCrLf & "----------" & vbCrLf)
+            MyBase.Select(0, 0)
         End Sub
 
         ''' <summary>Replaces the text from start (0-based) for length characters; fields after it move,

@@ -9,7 +9,7 @@ Namespace Microsoft.Web.WebView2.WinForms
         Inherits Control
         Implements ISupportInitialize
 
-        Private ReadOnly _Vista As New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill,
+        Private ReadOnly _Vista As New RichTextBox With {.ReadOnly = True, .DetectUrls = False,
                                                       .BorderStyle = BorderStyle.None, .BackColor = Color.White}
         Private ReadOnly _Collegamenti As New ListBox With {.Dock = DockStyle.Bottom, .Height = 80, .Visible = False}
         Private _Core As CoreWebView2
@@ -18,6 +18,7 @@ Namespace Microsoft.Web.WebView2.WinForms
         Public Sub New()
             Controls.Add(_Vista)
             Controls.Add(_Collegamenti)
+            _Vista.Dock = DockStyle.Fill
             AddHandler _Vista.MouseUp, AddressOf Vista_MouseUp
             AddHandler _Collegamenti.DoubleClick, AddressOf Collegamenti_DoubleClick
         End Sub

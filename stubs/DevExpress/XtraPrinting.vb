@@ -79,7 +79,7 @@ Namespace DevExpress.XtraPrinting
                 corpo = New DataGridView With {.DataSource = Tabella, .ReadOnly = True, .AllowUserToAddRows = False, .AllowUserToDeleteRows = False,
                                                .BackgroundColor = Color.White, .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.DisplayedCells}
             Else
-                corpo = New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .WordWrap = False, .Text = If(Testo, ""),
+                corpo = New TextBox With {.Multiline = True, .ReadOnly = True, .BackColor = Color.White, .ScrollBars = ScrollBars.Both, .WordWrap = False, .Text = If(Testo, ""),
                                           .Font = New Font(FontFamily.GenericMonospace, 9)}
             End If
             corpo.Dock = DockStyle.Fill

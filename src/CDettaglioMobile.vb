@@ -86,7 +86,9 @@ Partial Friend Class CDettaglioMobile
 
     ''' <summary>Lays the field controls of every section out again for the current width.</summary>
     Public Sub RiallineaCampi()
-        Throw New NotImplementedException()
+        For Each Sezione As CSezioneMobile In Sezioni
+            Sezione.AllineaCampi()
+        Next
     End Sub
 
     ''' <summary>Saves the record (and its additional tables) to SistemaSalva.</summary>

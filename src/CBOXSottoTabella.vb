@@ -24,4 +24,21 @@ Partial Friend Class CBOXSottoTabella
         InitializeComponent()
     End Sub
 
+    ''' <summary>
+    ''' Writes the chosen row to the card or grid row: the linked record's gguid into
+    ''' "gguid_field", and each pairing of Abbinamenti (FROM column to TO field) not yet in
+    ''' CampiFatti.
+    ''' </summary>
+    Public Sub SelezionataRiga(Riga As DataRow, Abbinamenti As Object, Tabella As DataTable, AggiornaCampi As Boolean, Conferma As Boolean)
+        Throw New NotImplementedException()
+    End Sub
+
+    ''' <summary>
+    ''' Forgets the rows read with the old conditions, so the next opening reads them again.
+    ''' </summary>
+    Public Sub ResetAbbinamenti()
+        Griglia.DataSource = Nothing
+        CampiFatti.Clear()
+    End Sub
+
 End Class

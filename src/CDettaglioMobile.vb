@@ -92,7 +92,7 @@ Partial Friend Class CDettaglioMobile
     End Sub
 
     ''' <summary>Saves the record (and its additional tables) to SistemaSalva.</summary>
-    Public Function Salva(ByRef errore As CPocketSell.CErrore) As Boolean
+    Public Function Salva(ByRef errore As CPocketSell.CErrore) As Boolean Implements IDettaglio.Salva
         Return MMain.DB.SalvaDettaglio(SistemaSalva, Me, errore, True)
     End Function
 
@@ -110,7 +110,7 @@ Partial Friend Class CDettaglioMobile
 
     Private _Etichetta As String = ""
     ''' <summary>The card's caption: shown as title, on its menu entry and on its window or tab.</summary>
-    Public Property Etichetta As String
+    Public Property Etichetta As String Implements IDettaglio.Etichetta
         Get
             Return _Etichetta
         End Get
@@ -124,60 +124,60 @@ Partial Friend Class CDettaglioMobile
     End Property
 
     ''' <summary>The entry of the card in the main window's open-cards menu.</summary>
-    Public Property VoceMenu As AccordionControlElement = Nothing
+    Public Property VoceMenu As AccordionControlElement = Nothing Implements IDettaglio.VoceMenu
     ''' <summary>The white icon of the card's module, shown on its menu entry.</summary>
-    Public Property IconaBianca As Image = Nothing
+    Public Property IconaBianca As Image = Nothing Implements IDettaglio.IconaBianca
     ''' <summary>The window that hosts the card, if it has its own.</summary>
-    Public Property FORMD As Form = Nothing
+    Public Property FORMD As Form = Nothing Implements IDettaglio.FORMD
     ''' <summary>The main window's tab page that hosts the card, if it is in a tab.</summary>
-    Public Property PaginaTAB As XtraTabPage = Nothing
+    Public Property PaginaTAB As XtraTabPage = Nothing Implements IDettaglio.PaginaTAB
     ''' <summary>The tab that was selected when the card opened; selected again when it closes.</summary>
-    Public Property TABPrecedente As XtraTabPage = Nothing
+    Public Property TABPrecedente As XtraTabPage = Nothing Implements IDettaglio.TABPrecedente
 
     ''' <summary>The fields of the card, by field name.</summary>
     Public Property ElencoCampi As New Dictionary(Of String, CDati.CCampoControllo) Implements IDettaglio.ElencoCampi
     ''' <summary>The grids of the card's additional tables, by table name.</summary>
-    Public Property TabelleAggiuntive As New Dictionary(Of String, CTabella)
+    Public Property TabelleAggiuntive As New Dictionary(Of String, CTabella) Implements IDettaglio.TabelleAggiuntive
     ''' <summary>The sub-table (lookup) boxes of the card's fields, by field name.</summary>
-    Public Property SottoTabelleLocali As New Dictionary(Of String, CBOXSottoTabella)
+    Public Property SottoTabelleLocali As New Dictionary(Of String, CBOXSottoTabella) Implements IDettaglio.SottoTabelleLocali
     ''' <summary>The instalment panels of the card.</summary>
-    Public Property Ripartitori As New List(Of CLRipartitore)
+    Public Property Ripartitori As New List(Of CLRipartitore) Implements IDettaglio.Ripartitori
     ''' <summary>Expression keys ("[field]", "{field}", "[table.field]") that make the card recalculate.</summary>
-    Public Property ChiaviEspressioni As New Dictionary(Of String, Object)
+    Public Property ChiaviEspressioni As New Dictionary(Of String, Object) Implements IDettaglio.ChiaviEspressioni
     ''' <summary>The read triggers of the card ({key, cond}).</summary>
-    Public Property TriggerLettura As New List(Of JObject)
+    Public Property TriggerLettura As New List(Of JObject) Implements IDettaglio.TriggerLettura
     ''' <summary>The tracker of the documents still open for this record, if the table has one.</summary>
-    Public Property DocumentiInSospeso As Object = Nothing
+    Public Property DocumentiInSospeso As Object = Nothing Implements IDettaglio.DocumentiInSospeso
     ''' <summary>Names of the card's e-mail fields.</summary>
-    Public Property ElencoMail As New List(Of String)
+    Public Property ElencoMail As New List(Of String) Implements IDettaglio.ElencoMail
     ''' <summary>The mail templates of the table: {label, ...}.</summary>
-    Public Property ElencoTemplateMail As New List(Of Object())
+    Public Property ElencoTemplateMail As New List(Of Object()) Implements IDettaglio.ElencoTemplateMail
     ''' <summary>The tables the record can be copied into: {label, table}.</summary>
-    Public Property TabelleDuplicazioni As New List(Of Object())
+    Public Property TabelleDuplicazioni As New List(Of Object()) Implements IDettaglio.TabelleDuplicazioni
     ''' <summary>Files and images attached since the last save, stored with the record when it is saved.</summary>
-    Public Property ElencoTEMPFile As New List(Of CDati.CTEMPFile)
+    Public Property ElencoTEMPFile As New List(Of CDati.CTEMPFile) Implements IDettaglio.ElencoTEMPFile
     ''' <summary>The outside panels shown on the card.</summary>
-    Public Property ListaPannelli As New List(Of IPanelE)
+    Public Property ListaPannelli As New List(Of IPanelE) Implements IDettaglio.ListaPannelli
     ''' <summary>The field control of "uta" (the user who holds the record), if the card shows it.</summary>
-    Public Property ControlloUTA As IControlloCampo = Nothing
+    Public Property ControlloUTA As Object = Nothing Implements IDettaglio.ControlloUTA
     ''' <summary>Reminder templates of the table ({DES, CDATA, CTITLE, CDESC}).</summary>
     Public Property TemplatePromemoria As New JArray
 
     ''' <summary>True when a field was changed since the record was loaded or saved.</summary>
-    Public Property MODATT As Boolean = False
+    Public Property MODATT As Boolean = False Implements IDettaglio.MODATT
     ''' <summary>True while values are written by code, so change handlers do nothing.</summary>
-    Public Property BLOCCAMODATT As Boolean = False
+    Public Property BLOCCAMODATT As Boolean = False Implements IDettaglio.BLOCCAMODATT
     ''' <summary>False shows the record read-only.</summary>
-    Public Property Editabile As Boolean = True
+    Public Property Editabile As Boolean = True Implements IDettaglio.Editabile
     ''' <summary>False offers no save.</summary>
-    Public Property AbilitaSalva As Boolean = True
+    Public Property AbilitaSalva As Boolean = True Implements IDettaglio.AbilitaSalva
     ''' <summary>True when the table has expressions the user can recalculate by hand.</summary>
-    Public Property EspressioniDiverse As Boolean = False
+    Public Property EspressioniDiverse As Boolean = False Implements IDettaglio.EspressioniDiverse
     ''' <summary>True offers no reminders for the record.</summary>
-    Public Property BloccaPromemoria As Boolean = False
+    Public Property BloccaPromemoria As Boolean = False Implements IDettaglio.BloccaPromemoria
 
     ''' <summary>True when a row of an additional table was added, changed or deleted.</summary>
-    Public Function MODATTTabelleAggiuntive() As Boolean
+    Public Function MODATTTabelleAggiuntive() As Boolean Implements IDettaglio.MODATTTabelleAggiuntive
         For Each Tabella As CTabella In TabelleAggiuntive.Values
             If Tabella.MODATT Or Tabella.RigheEliminate.Count > 0 Then Return True
             If Not IsNothing(Tabella.TabellaDati) AndAlso Tabella.TabellaDati.Columns.Contains("NN") Then
@@ -193,7 +193,7 @@ Partial Friend Class CDettaglioMobile
     ''' True when the current user may change the record: nobody else holds it (the "uta" field is
     ''' empty or names the current user).
     ''' </summary>
-    Public Function MODATTUTA() As Boolean
+    Public Function MODATTUTA() As Boolean Implements IDettaglio.MODATTUTA
         If IsNothing(ControlloUTA) Then Return True
         Dim Utente As Object = ControlloUTA.ValoreCampo(False)
         If IsNothing(Utente) OrElse IsDBNull(Utente) OrElse CStr(Utente) = "" Then Return True
@@ -201,18 +201,23 @@ Partial Friend Class CDettaglioMobile
     End Function
 
     ''' <summary>Shows an error of the card.</summary>
-    Public Sub VisualizzaErrore(Messaggio As String)
+    Public Sub VisualizzaErrore(Messaggio As String) Implements IDettaglio.VisualizzaErrore
         MMain.FM.VisualizzaErrore(Messaggio)
     End Sub
 
+    ''' <summary>Shows a confirmation of the card.</summary>
+    Public Sub VisualizzaConferma(Messaggio As String) Implements IDettaglio.VisualizzaConferma
+        MMain.FM.VisualizzaConferma(Messaggio)
+    End Sub
+
     ''' <summary>A field's value was changed: runs the field-change work of the card (scripts, conditions, triggers, expressions).</summary>
-    Public Sub CambioValoreCampo(Campo As CDati.CCampoControllo)
+    Public Sub CambioValoreCampo(Campo As CDati.CCampoControllo) Implements IDettaglio.CambioValoreCampo
         MMain.NT.CambioValoreCampoDettaglio(Me, Campo)
     End Sub
 
     Private Promemoria As CPromemoria = Nothing
     ''' <summary>Shows the reminders of the record on a page of the card.</summary>
-    Public Sub VisualizzaPromemoria()
+    Public Sub VisualizzaPromemoria() Implements IDettaglio.VisualizzaPromemoria
         If IsNothing(Promemoria) OrElse Promemoria.IsDisposed Then
             Dim Pagina As XtraTabPage = ContenitoreTAB.TabPages.Add
             Pagina.Text = MMain.NT.TR("REMINDER")
@@ -224,7 +229,7 @@ Partial Friend Class CDettaglioMobile
     End Sub
 
     ''' <summary>Closes the card: closing scripts, menu entry, tab or window.</summary>
-    Public Function ChiudiDettaglio(ByRef errore As CPocketSell.CErrore) As Boolean
+    Public Function ChiudiDettaglio(ByRef errore As CPocketSell.CErrore) As Boolean Implements IDettaglio.ChiudiDettaglio
         Return MMain.NT.ChiusuraDettaglio(Me, errore)
     End Function
 

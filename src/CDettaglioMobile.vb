@@ -74,14 +74,222 @@ Partial Friend Class CDettaglioMobile
         End Set
     End Property
 
-    ''' <summary>Builds the sections and the field controls of the table's fields.</summary>
+    ''' <summary>
+    ''' Builds the card from the table's fields: one CCampoControllo per field in ElencoCampi, a
+    ''' field control for each field the user may see, placed in the section of its panel (the
+    ''' main page for panel "", "0", "-2" and "-4", a page of its own for a named panel), and one
+    ''' page with a grid for each additional table and for a document's rows table.
+    ''' </summary>
     Private Sub CreaCampi()
-        Throw New NotImplementedException()
+        ContenitoreTAB.SuspendLayout()
+        For Each Sezione As CSezioneMobile In Sezioni
+            Sezione.Dispose()
+        Next
+        Sezioni.Clear()
+        For Each Pagina As XtraTabPage In New List(Of XtraTabPage)(ContenitoreTAB.TabPages.Cast(Of XtraTabPage))
+            If Not Pagina.Equals(TABPrincipale) Then ContenitoreTAB.TabPages.Remove(Pagina)
+        Next
+        ElencoCampi.Clear()
+        ElencoMail.Clear()
+        TabelleAggiuntive.Clear()
+        ControlloUTA = Nothing
+
+        Editabile = MMain.NT.NPER(_TabellaDB.Editabile, SistemaCarica)
+
+        Dim Campi As New List(Of CDati.CCampo)
+        For Each NomeCampo As String In _TabellaDB.ListaCampi
+            Campi.Add(_TabellaDB.Campi(NomeCampo))
+        Next
+        Campi.Sort(Function(x, y) x.Indice.CompareTo(y.Indice))
+
+        For Each C As CDati.CCampo In Campi
+            Dim Campo As CDati.CCampoControllo = CopiaCampo(C)
+            ElencoCampi(Campo.NomeCampo) = Campo
+            If Campo.TipoCampo = CDati.TipoCampo.Email Then ElencoMail.Add(Campo.NomeCampo)
+            If Campo.Indice = -10 OrElse Not MMain.NT.NPER(Campo.Visualizzabile, SistemaCarica) Then Continue For
+
+            Dim Sezione As CSezioneMobile = TrovaSezione(Campo)
+            Dim Controllo As IControlloCampo = CreaControllo(Campo.TipoCampo, Sezione.GrigliaVerticale)
+            Controllo.Dettaglio = Me
+            Controllo.PaginaTab = Sezione.PaginaTAB
+            Controllo.ContenitoreScroll = Sezione.Contenitore
+            Controllo.ElencoCampi = ElencoCampi
+            Controllo.Chiave = Campo.NomeCampo
+            Controllo.Obbligatorio = Campo.Obbligatorio
+            Controllo.Campo = Campo
+            Controllo.Etichetta = MMain.NT.TRD(Campo.EtichettaCampo)
+            Controllo.Editabile = Editabile And MMain.NT.NPER(Campo.Editabile, SistemaCarica)
+            Campo.Controllo = Controllo
+            If Campo.NomeCampo = "uta" Then ControlloUTA = Controllo
+            AddHandler Controllo.CambioValore, AddressOf ControlloCambioValore
+            AddHandler Controllo.CampoLasciato, AddressOf ControlloCampoLasciato
+            Sezione.Campi.Add(Campo)
+            Sezione.PannelloContenitore.Controls.Add(CType(Controllo, Control))
+        Next
+
+        ' A document's rows table comes first, then the additional tables of so_tables.param.
+        Dim Tabelle As New List(Of String)
+        If _TabellaDB.TipoTabella = CDati.TipoModulo.Documento AndAlso MMain.DB.EsisteTabella(_NomeTabella & MMain.NT.SuffissoRighe, SistemaCarica) Then
+            Tabelle.Add(_NomeTabella & MMain.NT.SuffissoRighe)
+        End If
+        If _TabellaDB.Parametri.ContainsKey("additionals_tables") Then
+            For Each T As Newtonsoft.Json.Linq.JToken In CType(_TabellaDB.Parametri("additionals_tables"), Newtonsoft.Json.Linq.JArray)
+                If Not Tabelle.Contains(T.ToString) Then Tabelle.Add(T.ToString)
+            Next
+        End If
+        For Each NomeTabellaAggiuntiva As String In Tabelle
+            CreaTabellaAggiuntiva(NomeTabellaAggiuntiva)
+        Next
+
+        ContenitoreTAB.SelectedTabPage = TABPrincipale
+        ContenitoreTAB.ResumeLayout()
+        RiallineaCampi()
     End Sub
 
-    ''' <summary>Reads the record GGUID of the table into the fields (defaults for a new record).</summary>
+    ''' <summary>The section of a field's panel, made (with its page) the first time it is needed.</summary>
+    Private Function TrovaSezione(Campo As CDati.CCampoControllo) As CSezioneMobile
+        Dim Pannello As String = Campo.Pannello
+        If Pannello = "0" Or Pannello = "-2" Or Pannello = "-4" Then Pannello = ""
+        For Each S As CSezioneMobile In Sezioni
+            If S.Pannello = Pannello Then Return S
+        Next
+        Dim Sezione As New CSezioneMobile With {.Dettaglio = Me, .Pannello = Pannello, .Dock = DockStyle.Fill}
+        If Pannello = "" Then
+            Sezione.PaginaTAB = TABPrincipale
+        Else
+            Sezione.PaginaTAB = ContenitoreTAB.TabPages.Add
+            Sezione.PaginaTAB.Text = MMain.NT.TRD(Pannello)
+        End If
+        Sezione.PaginaTAB.Controls.Add(Sezione)
+        Sezioni.Add(Sezione)
+        Return Sezione
+    End Function
+
+    ''' <summary>The field control of a field type (a vertical-grid line in a vertical-grid section).</summary>
+    Private Function CreaControllo(Tipo As CDati.TipoCampo, GrigliaVerticale As Boolean) As IControlloCampo
+        If GrigliaVerticale Then Return New CRigaVerticale
+        Select Case Tipo
+            Case CDati.TipoCampo.Data
+                Return New CDataV
+            Case CDati.TipoCampo.Elenco
+                Return New CElenco
+            Case CDati.TipoCampo.ElencoCheck
+                Return New CElencoCheck
+            Case CDati.TipoCampo.RipartitoreValore
+                Return New CRipartitore
+            Case CDati.TipoCampo.TabellaAggiuntiva
+                Return New CTabellaAggiuntiva
+            Case CDati.TipoCampo.PosizioneGeografica
+                Return New CPosizioneGeografica
+            Case CDati.TipoCampo.Check
+                Return New CCheck
+            Case CDati.TipoCampo.Immagine
+                Return New CImmagine
+            Case CDati.TipoCampo.File
+                Return New CFile
+            Case CDati.TipoCampo.Firma
+                Return New CFirma
+            Case Else
+                Return New CTesto
+        End Select
+    End Function
+
+    ''' <summary>A card field with the definition of a table field.</summary>
+    Private Function CopiaCampo(C As CDati.CCampo) As CDati.CCampoControllo
+        Return New CDati.CCampoControllo With {
+            .GGUID = C.GGUID, .NomeCampo = C.NomeCampo, .NomeTabella = C.NomeTabella,
+            .EtichettaCampo = C.EtichettaCampo, .EtichettaCampo2 = C.EtichettaCampo2, .TipoCampo = C.TipoCampo,
+            .Obbligatorio = C.Obbligatorio, .Altezza = C.Altezza, .ToolTip = C.ToolTip,
+            .Visualizzabile = C.Visualizzabile, .Editabile = C.Editabile, .Eliminabile = C.Eliminabile,
+            .Indice = C.Indice, .Pannello = C.Pannello, .IndicePannello = C.IndicePannello, .Larghezza = C.Larghezza,
+            .Parametri = C.Parametri, .Stile = C.Stile, .LarghezzaColonna = C.LarghezzaColonna,
+            .ColoreTesto = C.ColoreTesto, .ColoreSfondo = C.ColoreSfondo}
+    End Function
+
+    ''' <summary>A page with the grid of an additional table, its columns the fields the user may see.</summary>
+    Private Sub CreaTabellaAggiuntiva(NomeTabellaAggiuntiva As String)
+        Dim TDB As CDati.CTabellaDB = MMain.DB.CreaCTabellaDB(SistemaCarica, NomeTabellaAggiuntiva)
+        If IsNothing(TDB) Then Exit Sub
+        Dim Tabella As New CTabella With {.Dettaglio = Me, .Dock = DockStyle.Fill}
+        Tabella.TabellaDB = TDB
+        Tabella.Editabile = Editabile And MMain.NT.NPER(TDB.Editabile, SistemaCarica)
+        Dim Campi As New List(Of CDati.CCampo)
+        For Each NomeCampo As String In TDB.ListaCampi
+            Campi.Add(TDB.Campi(NomeCampo))
+        Next
+        Campi.Sort(Function(x, y) x.Indice.CompareTo(y.Indice))
+        For Each C As CDati.CCampo In Campi
+            Dim Campo As CDati.CCampoControllo = CopiaCampo(C)
+            If Campo.Indice <> -10 AndAlso MMain.NT.NPER(Campo.Visualizzabile, SistemaCarica) Then
+                If IsNothing(MMain.DB.AggiungiColonnaGriglia(SistemaCarica, Tabella.VistaGriglia, Tabella, Campo, Tabella.Editabile And MMain.NT.NPER(Campo.Editabile, SistemaCarica), MMain.Errore)) Then
+                    MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                End If
+            End If
+            Tabella.ElencoCampi(Campo.NomeCampo) = Campo
+        Next
+        AddHandler Tabella.CambioValoriTabella, AddressOf TabellaCambioValori
+        Dim Pagina As XtraTabPage = ContenitoreTAB.TabPages.Add
+        Pagina.Text = MMain.NT.TRD(If(TDB.Etichetta <> "", TDB.Etichetta, NomeTabellaAggiuntiva))
+        Tabella.PaginaTab = Pagina
+        Pagina.Controls.Add(Tabella)
+        TabelleAggiuntive(LCase(NomeTabellaAggiuntiva)) = Tabella
+    End Sub
+
+    ''' <summary>
+    ''' Reads the record GGUID into the fields and the rows of the additional tables (child rows
+    ''' point at the record through gguidp); a new record gets empty values and the new-record
+    ''' caption.
+    ''' </summary>
     Private Sub CaricaRecord()
-        Throw New NotImplementedException()
+        If IsNothing(_TabellaDB) Then Exit Sub
+        BLOCCAMODATT = True
+        Try
+            Dim Dati As DataTable = Nothing
+            Dim Riga As DataRow = Nothing
+            If _GGUID <> "" Then
+                Dati = SistemaCarica.Tabella("SELECT * FROM " & _NomeTabella & " WHERE gguid=?", _GGUID)
+                If Not IsNothing(Dati) AndAlso Dati.Rows.Count > 0 Then Riga = Dati.Rows(0)
+            End If
+            For Each Campo As CDati.CCampoControllo In ElencoCampi.Values
+                Dim Valore As Object = DBNull.Value
+                If Not IsNothing(Riga) AndAlso Dati.Columns.Contains(Campo.NomeCampo) Then Valore = Riga(Campo.NomeCampo)
+                If IsNothing(Riga) And Campo.NomeCampo = "gguid" Then Valore = ""
+                Campo(False) = Valore
+                Campo.ValoreCampoOLD = Valore
+                If Not IsNothing(Campo.Controllo) Then Campo.Controllo(True) = Valore
+            Next
+            For Each Tabella As CTabella In TabelleAggiuntive.Values
+                If IsNothing(Riga) Then
+                    Tabella.TabellaDati = SistemaCarica.Tabella("SELECT * FROM " & Tabella.NomeTabella & " WHERE 1=0")
+                Else
+                    Tabella.TabellaDati = SistemaCarica.Tabella("SELECT * FROM " & Tabella.NomeTabella & " WHERE gguidp=? AND eli=0 ORDER BY ind", _GGUID)
+                End If
+            Next
+            If IsNothing(Riga) Then
+                Etichetta = _TabellaDB.EtichettaNuovo
+            Else
+                Etichetta = MMain.DB.CreaTitolo(SistemaCarica, Me)
+            End If
+            MODATT = False
+        Finally
+            BLOCCAMODATT = False
+        End Try
+    End Sub
+
+    Private Sub ControlloCambioValore(Campo As CDati.CCampoControllo)
+        If BLOCCAMODATT Then Exit Sub
+        CambioValoreCampo(Campo)
+    End Sub
+
+    Private Sub ControlloCampoLasciato(Campo As CDati.CCampoControllo)
+        If BLOCCAMODATT Then Exit Sub
+        MMain.NT.CampoLasciato(Me, Campo)
+        MMain.NT.CampoConfermato(Me, Campo)
+        Campo.ValoreCampoOLD = Campo(False)
+    End Sub
+
+    Private Sub TabellaCambioValori(Tabella As CTabella, Campo As CDati.CCampoControllo, Riga As DataRow, CalcolaEspressioni As Boolean)
+        MMain.NT.CambioValoriTabellaDettaglio(Me, Tabella, Campo, Riga, CalcolaEspressioni)
     End Sub
 
     ''' <summary>Lays the field controls of every section out again for the current width.</summary>

@@ -427,7 +427,7 @@ Partial Friend Class CEDettaglioMobile
         End Set
     End Property
 
-    Private Sub SimpleButton2_Click(sender As Object, e As EventArgs)
+    Private Sub SimpleButton2_Click(sender As Object, e As EventArgs) Handles SimpleButton2.Click
 
         ' Annulla stops the close. Si saves first and stops if saving fails. No closes without
         ' saving.

@@ -227,7 +227,7 @@ Partial Friend Class CEDettaglioMobile
 
     End Function
 
-    Private Sub SimpleButton4_Click(sender As Object, e As EventArgs)
+    Private Sub SimpleButton4_Click(sender As Object, e As EventArgs) Handles SimpleButton4.Click
         'Salvo
         If Salva(MMain.Errore) = False Then
             FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)

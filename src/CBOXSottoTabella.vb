@@ -25,12 +25,45 @@ Partial Friend Class CBOXSottoTabella
     End Sub
 
     ''' <summary>
-    ''' Writes the chosen row to the card or grid row: the linked record's gguid into
-    ''' "gguid_field", and each pairing of Abbinamenti (FROM column to TO field) not yet in
-    ''' CampiFatti.
+    ''' Writes the chosen row to the card or the grid row: the linked record's gguid into
+    ''' "gguid_field", the first pairing of Abbinamenti (ABBI: JArray of {FROM template, TO field})
+    ''' into the field itself, and every other pairing into its TO field, skipping the fields
+    ''' already in CampiFatti. AggiornaCampi also shows the values in the card's field controls;
+    ''' Conferma then runs the field-confirmed scripts of the card.
     ''' </summary>
     Public Sub SelezionataRiga(Riga As DataRow, Abbinamenti As Object, Tabella As DataTable, AggiornaCampi As Boolean, Conferma As Boolean)
-        Throw New NotImplementedException()
+        If IsNothing(Riga) Or IsNothing(Campo) Then Exit Sub
+        ScriviValore("gguid_" & Campo.NomeCampo, Riga("gguid"), AggiornaCampi)
+        Dim Elenco As Newtonsoft.Json.Linq.JArray = TryCast(Abbinamenti, Newtonsoft.Json.Linq.JArray)
+        If Not IsNothing(Elenco) Then
+            Dim Primo As Boolean = True
+            For Each Abbinamento As Newtonsoft.Json.Linq.JToken In Elenco
+                Dim Verso As String = Campo.NomeCampo
+                If Not Primo AndAlso Not IsNothing(Abbinamento("TO")) Then Verso = MMain.NT.NPAR(Abbinamento("TO").ToString)
+                Primo = False
+                If CampiFatti.Contains(Verso) Then Continue For
+                ScriviValore(Verso, MMain.DB.CreaAbbinamenti(MMain.NT.Sistema, Riga, Abbinamento("FROM").ToString, True), AggiornaCampi)
+                CampiFatti.Add(Verso)
+            Next
+        End If
+        If Conferma AndAlso Not IsNothing(ControlloPadre) AndAlso Not IsNothing(ControlloPadre.Dettaglio) Then
+            MMain.NT.CampoConfermato(ControlloPadre.Dettaglio, ControlloPadre.ElencoCampi(Campo.NomeCampo))
+        End If
+    End Sub
+
+    Private Sub ScriviValore(NomeCampo As String, Valore As Object, AggiornaCampi As Boolean)
+        If Not IsNothing(ControlloPadre) AndAlso ControlloPadre.ElencoCampi.ContainsKey(NomeCampo) Then
+            ControlloPadre.ElencoCampi(NomeCampo)(False) = Valore
+            If AggiornaCampi AndAlso Not IsNothing(ControlloPadre.ElencoCampi(NomeCampo).Controllo) Then
+                ControlloPadre.ElencoCampi(NomeCampo).Controllo(False) = Valore
+            End If
+        End If
+        If Not IsNothing(TabellaPadre) AndAlso Not IsNothing(RigaAttuale) AndAlso RigaAttuale.Table.Columns.Contains(NomeCampo) Then
+            TabellaPadre.VistaGriglia.BeginDataUpdate()
+            RigaAttuale(NomeCampo) = Valore
+            If RigaAttuale.Table.Columns.Contains("NN") Then RigaAttuale("NN") = True
+            TabellaPadre.VistaGriglia.EndDataUpdate()
+        End If
     End Sub
 
     ''' <summary>

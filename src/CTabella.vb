@@ -353,14 +353,25 @@ Partial Friend Class CTabella
         RaiseEvent CambioValoriTabella(Me, Nothing, Nothing, True)
     End Sub
 
-    ''' <summary>Recalculates the expression columns of every row.</summary>
+    ''' <summary>
+    ''' Recalculates the expression columns of every row. A grid whose fields have no expressions
+    ''' (no ChiaviEspressioni) has nothing to do.
+    ''' </summary>
     Public Function ForzaRicalcoloEspressioni(ByRef errore As CPocketSell.CErrore) As Boolean
+        errore.Reset()
+        If ChiaviEspressioni.Count = 0 Then Return True
         Throw New NotImplementedException()
     End Function
 
-    ''' <summary>Recalculates the read triggers of every row.</summary>
+    ''' <summary>Runs the read triggers of the table ({key, cond}) on the card.</summary>
     Public Function ForzaRicalcoloTrigger(ByRef errore As CPocketSell.CErrore) As Boolean
-        Throw New NotImplementedException()
+        errore.Reset()
+        If IsNothing(Dettaglio) Then Return True
+        Dim Campi As New List(Of String)
+        For Each Trigger As JObject In TriggerLettura
+            If Not MMain.CE.CalcolaTriggerDettaglio(Trigger, Dettaglio, Campi, errore) Then Return False
+        Next
+        Return True
     End Function
 
     Private Sub VistaGriglia_CellValueChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs) Handles VistaGriglia.CellValueChanged

@@ -33,8 +33,22 @@ Partial Friend Class CTabella
     Public Property NomeTabella As String = ""
     ''' <summary>The colour list (so_lists gguid) that colours the rows, if any.</summary>
     Public Property GGUIDListaColori As String = ""
-    ''' <summary>The card the grid belongs to, if any.</summary>
-    Public Property Dettaglio As IDettaglio = Nothing Implements IControlloCampo.Dettaglio
+    Private _Dettaglio As IDettaglio = Nothing
+    ''' <summary>
+    ''' The card the grid belongs to, if any. A grid on a card shows the tools, scripts, comments
+    ''' and modifiers buttons and opens the card's row menu on a right click.
+    ''' </summary>
+    Public Property Dettaglio As IDettaglio Implements IControlloCampo.Dettaglio
+        Get
+            Return _Dettaglio
+        End Get
+        Set(value As IDettaglio)
+            _Dettaglio = value
+            For Each b As SimpleButton In BottoniDettaglio
+                b.Visible = Not IsNothing(value)
+            Next
+        End Set
+    End Property
     ''' <summary>The fields shown as columns, by field name.</summary>
     Public Property ElencoCampi As New Dictionary(Of String, CDati.CCampoControllo) Implements IControlloCampo.ElencoCampi
     ''' <summary>Rows deleted since the data was loaded (copies, so their values can still be read).</summary>
@@ -69,7 +83,7 @@ Partial Friend Class CTabella
     Private ReadOnly Modificabili As New Dictionary(Of TipoBottone, Boolean) From {
         {TipoBottone.Aggiungi, False}, {TipoBottone.Elimina, False}, {TipoBottone.Su, False}, {TipoBottone.Giu, False}, {TipoBottone.Promemoria, False}}
     Private ReadOnly Bottoni As New Dictionary(Of TipoBottone, SimpleButton)
-    Private ReadOnly BottoniSettaggi As New List(Of SimpleButton)
+    Private ReadOnly BottoniDettaglio As New List(Of SimpleButton)
     Private BottoneTabella As SimpleButton
     Private BottoneGuida As SimpleButton
     Private BottoneVideo As SimpleButton
@@ -83,7 +97,14 @@ Partial Friend Class CTabella
         BottoneTabella = CreaBottone(MMain.NT.TR("TABLE"), "TABELLA", My.Resources.Resources.table32)
         BottoneGuida = CreaBottone(MMain.NT.TR("GUIDE"), "GUIDA", Nothing)
         BottoneVideo = CreaBottone(MMain.NT.TR("VIDEO"), "VIDEO", Nothing)
-        BottoniSettaggi.AddRange({BottoneTabella, BottoneGuida, BottoneVideo})
+        ' The buttons of a grid on a card: tools, scripts, comments and value modifiers of the table.
+        BottoniDettaglio.Add(CreaBottone(MMain.NT.TR("TOOLS"), "TOOLS", My.Resources.Resources.technical_wrench24))
+        BottoniDettaglio.Add(CreaBottone(MMain.NT.TR("SCRIPTS"), "SCRIPT", My.Resources.Resources.script32))
+        BottoniDettaglio.Add(CreaBottone(MMain.NT.TR("COMMENTS"), "COMMENTI", My.Resources.Resources.chat32))
+        BottoniDettaglio.Add(CreaBottone(MMain.NT.TR("MODIFIERS"), "MODIFICATORI", My.Resources.Resources.the_sum_of32))
+        For Each b As SimpleButton In BottoniDettaglio
+            b.Visible = False
+        Next
         BottoneGuida.Visible = False
         BottoneVideo.Visible = False
         VisualizzaBottoniSettaggi = False
@@ -129,6 +150,14 @@ Partial Friend Class CTabella
                 VistaGriglia.ColumnsCustomization()
             Case "GUIDA"
                 RaiseEvent PremutoGuida(Me)
+            Case "TOOLS"
+                MMain.NT.PulsanteToolsTabella(Me)
+            Case "SCRIPT"
+                MMain.NT.PulsanteScriptTabella(Me)
+            Case "COMMENTI"
+                MMain.NT.PulsanteCommentiTabella(Me)
+            Case "MODIFICATORI"
+                MMain.NT.PulsanteModificatoriTabella(Me)
             Case Else
                 RaiseEvent EventoBottonePremuto(Me, New DevExpress.XtraBars.Docking2010.ButtonEventArgs(sender), Verbo)
         End Select
@@ -386,6 +415,14 @@ Partial Friend Class CTabella
 
     Private Sub VistaGriglia_FocusedRowChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.FocusedRowChangedEventArgs) Handles VistaGriglia.FocusedRowChanged
         RaiseEvent CambioFocusRiga(Me, VistaGriglia.GetDataRow(VistaGriglia.FocusedRowHandle))
+    End Sub
+
+    Private Sub VistaGriglia_MouseDown(sender As Object, e As MouseEventArgs) Handles VistaGriglia.MouseDown
+        If e.Button <> MouseButtons.Right Or IsNothing(_Dettaglio) Then Exit Sub
+        Dim Info = VistaGriglia.CalcHitInfo(e.Location)
+        If Not Info.InRowCell OrElse VistaGriglia.IsFilterRow(Info.RowHandle) Then Exit Sub
+        Dim Riga As DataRow = VistaGriglia.GetDataRow(Info.RowHandle)
+        If Not IsNothing(Riga) Then MMain.NT.ClickDestroRigaDettaglioTabella(Me, Riga, False, e)
     End Sub
 
     Private Sub VistaGriglia_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles VistaGriglia.RowCellStyle

@@ -78,4 +78,8 @@ Partial Friend Class CSezioneMobile
         PannelloContenitore.ResumeLayout()
     End Sub
 
+    Private Sub Contenitore_Resize(sender As Object, e As EventArgs) Handles Contenitore.Resize
+        If Campi.Count > 0 Then AllineaCampi()
+    End Sub
+
 End Class

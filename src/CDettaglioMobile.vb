@@ -127,6 +127,17 @@ Partial Friend Class CDettaglioMobile
             Sezione.PannelloContenitore.Controls.Add(CType(Controllo, Control))
         Next
 
+        ' Every other column of the table (gguid_, file_, dat_, thumb_ ... companions and the base
+        ' columns) is a field too, without a control, so it is read and saved with the record.
+        Dim Colonne As DataTable = SistemaCarica.Tabella("SELECT * FROM " & _NomeTabella & " WHERE 1=0")
+        If Not IsNothing(Colonne) Then
+            For Each Colonna As DataColumn In Colonne.Columns
+                If Not ElencoCampi.ContainsKey(Colonna.ColumnName) Then
+                    ElencoCampi.Add(Colonna.ColumnName, New CDati.CCampoControllo With {.NomeCampo = Colonna.ColumnName, .NomeTabella = _NomeTabella, .Indice = -10})
+                End If
+            Next
+        End If
+
         ' A document's rows table comes first, then the additional tables of so_tables.param.
         Dim Tabelle As New List(Of String)
         If _TabellaDB.TipoTabella = CDati.TipoModulo.Documento AndAlso MMain.DB.EsisteTabella(_NomeTabella & MMain.NT.SuffissoRighe, SistemaCarica) Then
@@ -258,6 +269,17 @@ Partial Friend Class CDettaglioMobile
                 Campo.ValoreCampoOLD = Valore
                 If Not IsNothing(Campo.Controllo) Then Campo.Controllo(True) = Valore
             Next
+            ' Images and signatures are shown from the file store.
+            For Each Campo As CDati.CCampoControllo In ElencoCampi.Values
+                If Campo.TipoCampo <> CDati.TipoCampo.Immagine And Campo.TipoCampo <> CDati.TipoCampo.Firma Then Continue For
+                If IsNothing(Campo.Controllo) Then Continue For
+                Dim Immagine As Bitmap = Nothing
+                If Not IsNothing(Riga) Then Immagine = MMain.DB.RecuperaEScaricaImmagine(SistemaCarica, _NomeTabella, Campo.NomeCampo, _GGUID, Campo(False), "")
+                If TypeOf Campo.Controllo Is CImmagine Then CType(Campo.Controllo, CImmagine).TextEdit1.Image = Immagine
+                If TypeOf Campo.Controllo Is CFirma Then CType(Campo.Controllo, CFirma).TextEdit1.Image = Immagine
+                If TypeOf Campo.Controllo Is CRigaVerticale Then CType(Campo.Controllo, CRigaVerticale).Immagine = Immagine
+            Next
+            ElencoTEMPFile.Clear()
             For Each Tabella As CTabella In TabelleAggiuntive.Values
                 If IsNothing(Riga) Then
                     Tabella.TabellaDati = SistemaCarica.Tabella("SELECT * FROM " & Tabella.NomeTabella & " WHERE 1=0")

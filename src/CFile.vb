@@ -204,7 +204,7 @@ Partial Friend Class CFile
 #End Region
 
     Private _ValoreCampo As Object = Nothing
-    ''' <summary>The name of the attached file.</summary>
+    ''' <summary>The attached file: JSON {gguidfile, filename}; its name is also kept in the field file_&lt;field&gt;.</summary>
     Public Property ValoreCampo(BloccoMODATT As Boolean) As Object Implements IControlloCampo.ValoreCampo
         Get
             Return _ValoreCampo
@@ -212,7 +212,7 @@ Partial Friend Class CFile
         Set(value As Object)
             _Bloccato = BloccoMODATT
             _ValoreCampo = value
-            TextEdit1.Text = If(IsNothing(value) OrElse IsDBNull(value), "", CStr(value))
+            TextEdit1.Text = NomeAllegato()
             RaiseEvent CambioValore(Campo)
             _Bloccato = False
         End Set
@@ -226,11 +226,44 @@ Partial Friend Class CFile
         Dim Dialogo As New OpenFileDialog
         If Dialogo.ShowDialog() <> DialogResult.OK Then Exit Sub
         PercorsoFile = Dialogo.FileName
-        _ValoreCampo = IO.Path.GetFileName(Dialogo.FileName)
-        TextEdit1.Text = _ValoreCampo
+        Dim Nome As String = IO.Path.GetFileName(Dialogo.FileName)
+        _ValoreCampo = Allega(Me, IO.File.ReadAllBytes(Dialogo.FileName), Nome, CDati.CTEMPFile.TipoFile.File)
+        If ElencoCampi.ContainsKey("file_" & Campo.NomeCampo) Then ElencoCampi("file_" & Campo.NomeCampo)(False) = Nome
+        TextEdit1.Text = Nome
         Me.Campo.ValoreCampo(False) = _ValoreCampo
         RaiseEvent CambioValore(Campo)
     End Sub
+
+    ''' <summary>The name of the attached file: the field file_&lt;field&gt;, or the name in the value.</summary>
+    Private Function NomeAllegato() As String
+        If ElencoCampi.ContainsKey("file_" & Campo.NomeCampo) Then
+            Dim Nome As Object = ElencoCampi("file_" & Campo.NomeCampo)(False)
+            If Not IsNothing(Nome) AndAlso Not IsDBNull(Nome) Then Return CStr(Nome)
+        End If
+        Dim Valore As Dictionary(Of String, Object) = Nothing
+        If Not IsNothing(_ValoreCampo) AndAlso Not IsDBNull(_ValoreCampo) Then Valore = MMain.NT.ConvertiInDizionario(_ValoreCampo)
+        If Not IsNothing(Valore) AndAlso Valore.ContainsKey("filename") Then Return CStr(Valore("filename"))
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' Keeps a file picked or drawn in a field until the card is saved: a new file key, the file in
+    ''' the card's ElencoTEMPFile (replacing an unsaved one of the same key), and the field value
+    ''' JSON {gguidfile, filename} returned.
+    ''' </summary>
+    Friend Shared Function Allega(Controllo As IControlloCampo, Dati As Byte(), NomeFile As String, Tipo As CDati.CTEMPFile.TipoFile) As String
+        Dim Chiave As String = ""
+        Dim Valore As Dictionary(Of String, Object) = Nothing
+        Dim Attuale As Object = Controllo.ValoreCampo(False)
+        If Not IsNothing(Attuale) AndAlso Not IsDBNull(Attuale) AndAlso CStr(Attuale) <> "" Then Valore = MMain.NT.ConvertiInDizionario(Attuale)
+        If Not IsNothing(Valore) AndAlso Valore.ContainsKey("gguidfile") Then Chiave = CStr(Valore("gguidfile"))
+        If Chiave = "" Then Chiave = MMain.DB.GGUIDCORTO()
+        If Not IsNothing(Controllo.Dettaglio) Then
+            Controllo.Dettaglio.ElencoTEMPFile.RemoveAll(Function(f) f.GGUIDRif = Chiave)
+            Controllo.Dettaglio.ElencoTEMPFile.Add(New CDati.CTEMPFile With {.NomeTabella = Controllo.Campo.NomeTabella, .GGUIDRif = Chiave, .NomeFile = NomeFile, .Tipo = Tipo, .Dati = Dati})
+        End If
+        Return Newtonsoft.Json.JsonConvert.SerializeObject(New Dictionary(Of String, Object) From {{"gguidfile", Chiave}, {"filename", NomeFile}})
+    End Function
 
     Private Sub Controllo_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         MMain.NT.RidimensionaCampo(TextEdit1, LabelControl1, Me)

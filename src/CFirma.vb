@@ -206,7 +206,7 @@ Partial Friend Class CFirma
 #End Region
 
     Private _ValoreCampo As Object = Nothing
-    ''' <summary>The name of the signature image.</summary>
+    ''' <summary>The signature: JSON {gguidfile, filename} of the stored image.</summary>
     Public Property ValoreCampo(BloccoMODATT As Boolean) As Object Implements IControlloCampo.ValoreCampo
         Get
             Return _ValoreCampo
@@ -250,7 +250,12 @@ Partial Friend Class CFirma
     Private Sub TextEdit1_MouseUp(sender As Object, e As MouseEventArgs) Handles TextEdit1.MouseUp
         If Not PuntoPrecedente.HasValue Then Exit Sub
         PuntoPrecedente = Nothing
-        If IsNothing(_ValoreCampo) OrElse IsDBNull(_ValoreCampo) OrElse CStr(_ValoreCampo) = "" Then _ValoreCampo = Campo.NomeCampo & ".png"
+        Dim Dati As Byte()
+        Using Flusso As New IO.MemoryStream
+            TextEdit1.Image.Save(Flusso, Imaging.ImageFormat.Png)
+            Dati = Flusso.ToArray
+        End Using
+        _ValoreCampo = CFile.Allega(Me, Dati, Campo.NomeCampo & ".png", CDati.CTEMPFile.TipoFile.Immagine)
         Me.Campo.ValoreCampo(False) = _ValoreCampo
         RaiseEvent CambioValore(Campo)
     End Sub

@@ -206,7 +206,7 @@ Partial Friend Class CImmagine
 #End Region
 
     Private _ValoreCampo As Object = Nothing
-    ''' <summary>The name of the image file.</summary>
+    ''' <summary>The image: JSON {gguidfile, filename} of the stored file.</summary>
     Public Property ValoreCampo(BloccoMODATT As Boolean) As Object Implements IControlloCampo.ValoreCampo
         Get
             Return _ValoreCampo
@@ -224,10 +224,11 @@ Partial Friend Class CImmagine
         If Not Editabile Then Exit Sub
         Dim Dialogo As New OpenFileDialog With {.Filter = "Images|*.jpg;*.jpeg;*.png;*.bmp;*.gif"}
         If Dialogo.ShowDialog() <> DialogResult.OK Then Exit Sub
-        Using Flusso As New IO.FileStream(Dialogo.FileName, IO.FileMode.Open, IO.FileAccess.Read)
+        Dim Dati As Byte() = IO.File.ReadAllBytes(Dialogo.FileName)
+        Using Flusso As New IO.MemoryStream(Dati)
             TextEdit1.Image = New Bitmap(Image.FromStream(Flusso))
         End Using
-        _ValoreCampo = IO.Path.GetFileName(Dialogo.FileName)
+        _ValoreCampo = CFile.Allega(Me, Dati, IO.Path.GetFileName(Dialogo.FileName), CDati.CTEMPFile.TipoFile.Immagine)
         Me.Campo.ValoreCampo(False) = _ValoreCampo
         RaiseEvent CambioValore(Campo)
     End Sub

@@ -74,23 +74,255 @@ Partial Friend Class CDettaglioMobile
         End Set
     End Property
 
-    ''' <summary>Builds the sections and the field controls of the table's fields.</summary>
+    ''' <summary>
+    ''' Builds the card from the table's fields: one CCampoControllo per field in ElencoCampi, a
+    ''' field control for each field the user may see, placed in the section of its panel (the
+    ''' main page for panel "", "0", "-2" and "-4", a page of its own for a named panel), and one
+    ''' page with a grid for each additional table and for a document's rows table.
+    ''' </summary>
     Private Sub CreaCampi()
-        Throw New NotImplementedException()
+        ContenitoreTAB.SuspendLayout()
+        For Each Sezione As CSezioneMobile In Sezioni
+            Sezione.Dispose()
+        Next
+        Sezioni.Clear()
+        For Each Pagina As XtraTabPage In New List(Of XtraTabPage)(ContenitoreTAB.TabPages.Cast(Of XtraTabPage))
+            If Not Pagina.Equals(TABPrincipale) Then ContenitoreTAB.TabPages.Remove(Pagina)
+        Next
+        ElencoCampi.Clear()
+        ElencoMail.Clear()
+        TabelleAggiuntive.Clear()
+        ControlloUTA = Nothing
+
+        Editabile = MMain.NT.NPER(_TabellaDB.Editabile, SistemaCarica)
+
+        Dim Campi As New List(Of CDati.CCampo)
+        For Each NomeCampo As String In _TabellaDB.ListaCampi
+            Campi.Add(_TabellaDB.Campi(NomeCampo))
+        Next
+        Campi.Sort(Function(x, y) x.Indice.CompareTo(y.Indice))
+
+        For Each C As CDati.CCampo In Campi
+            Dim Campo As CDati.CCampoControllo = CopiaCampo(C)
+            ElencoCampi(Campo.NomeCampo) = Campo
+            If Campo.TipoCampo = CDati.TipoCampo.Email Then ElencoMail.Add(Campo.NomeCampo)
+            If Campo.Indice = -10 OrElse Not MMain.NT.NPER(Campo.Visualizzabile, SistemaCarica) Then Continue For
+
+            Dim Sezione As CSezioneMobile = TrovaSezione(Campo)
+            Dim Controllo As IControlloCampo = CreaControllo(Campo.TipoCampo, Sezione.GrigliaVerticale)
+            Controllo.Dettaglio = Me
+            Controllo.PaginaTab = Sezione.PaginaTAB
+            Controllo.ContenitoreScroll = Sezione.Contenitore
+            Controllo.ElencoCampi = ElencoCampi
+            Controllo.Chiave = Campo.NomeCampo
+            Controllo.Obbligatorio = Campo.Obbligatorio
+            Controllo.Campo = Campo
+            Controllo.Etichetta = MMain.NT.TRD(Campo.EtichettaCampo)
+            Controllo.Editabile = Editabile And MMain.NT.NPER(Campo.Editabile, SistemaCarica)
+            Campo.Controllo = Controllo
+            If Campo.NomeCampo = "uta" Then ControlloUTA = Controllo
+            AddHandler Controllo.CambioValore, AddressOf ControlloCambioValore
+            AddHandler Controllo.CampoLasciato, AddressOf ControlloCampoLasciato
+            Sezione.Campi.Add(Campo)
+            Sezione.PannelloContenitore.Controls.Add(CType(Controllo, Control))
+        Next
+
+        ' Every other column of the table (gguid_, file_, dat_, thumb_ ... companions and the base
+        ' columns) is a field too, without a control, so it is read and saved with the record.
+        Dim Colonne As DataTable = SistemaCarica.Tabella("SELECT * FROM " & _NomeTabella & " WHERE 1=0")
+        If Not IsNothing(Colonne) Then
+            For Each Colonna As DataColumn In Colonne.Columns
+                If Not ElencoCampi.ContainsKey(Colonna.ColumnName) Then
+                    ElencoCampi.Add(Colonna.ColumnName, New CDati.CCampoControllo With {.NomeCampo = Colonna.ColumnName, .NomeTabella = _NomeTabella, .Indice = -10})
+                End If
+            Next
+        End If
+
+        ' A document's rows table comes first, then the additional tables of so_tables.param.
+        Dim Tabelle As New List(Of String)
+        If _TabellaDB.TipoTabella = CDati.TipoModulo.Documento AndAlso MMain.DB.EsisteTabella(_NomeTabella & MMain.NT.SuffissoRighe, SistemaCarica) Then
+            Tabelle.Add(_NomeTabella & MMain.NT.SuffissoRighe)
+        End If
+        If _TabellaDB.Parametri.ContainsKey("additionals_tables") Then
+            For Each T As Newtonsoft.Json.Linq.JToken In CType(_TabellaDB.Parametri("additionals_tables"), Newtonsoft.Json.Linq.JArray)
+                If Not Tabelle.Contains(T.ToString) Then Tabelle.Add(T.ToString)
+            Next
+        End If
+        For Each NomeTabellaAggiuntiva As String In Tabelle
+            CreaTabellaAggiuntiva(NomeTabellaAggiuntiva)
+        Next
+
+        ContenitoreTAB.SelectedTabPage = TABPrincipale
+        ContenitoreTAB.ResumeLayout()
+        RiallineaCampi()
     End Sub
 
-    ''' <summary>Reads the record GGUID of the table into the fields (defaults for a new record).</summary>
+    ''' <summary>The section of a field's panel, made (with its page) the first time it is needed.</summary>
+    Private Function TrovaSezione(Campo As CDati.CCampoControllo) As CSezioneMobile
+        Dim Pannello As String = Campo.Pannello
+        If Pannello = "0" Or Pannello = "-2" Or Pannello = "-4" Then Pannello = ""
+        For Each S As CSezioneMobile In Sezioni
+            If S.Pannello = Pannello Then Return S
+        Next
+        Dim Sezione As New CSezioneMobile With {.Dettaglio = Me, .Pannello = Pannello, .Dock = DockStyle.Fill}
+        If Pannello = "" Then
+            Sezione.PaginaTAB = TABPrincipale
+        Else
+            Sezione.PaginaTAB = ContenitoreTAB.TabPages.Add
+            Sezione.PaginaTAB.Text = MMain.NT.TRD(Pannello)
+        End If
+        Sezione.PaginaTAB.Controls.Add(Sezione)
+        Sezioni.Add(Sezione)
+        Return Sezione
+    End Function
+
+    ''' <summary>The field control of a field type (a vertical-grid line in a vertical-grid section).</summary>
+    Private Function CreaControllo(Tipo As CDati.TipoCampo, GrigliaVerticale As Boolean) As IControlloCampo
+        If GrigliaVerticale Then Return New CRigaVerticale
+        Select Case Tipo
+            Case CDati.TipoCampo.Data
+                Return New CDataV
+            Case CDati.TipoCampo.Elenco
+                Return New CElenco
+            Case CDati.TipoCampo.ElencoCheck
+                Return New CElencoCheck
+            Case CDati.TipoCampo.RipartitoreValore
+                Return New CRipartitore
+            Case CDati.TipoCampo.TabellaAggiuntiva
+                Return New CTabellaAggiuntiva
+            Case CDati.TipoCampo.PosizioneGeografica
+                Return New CPosizioneGeografica
+            Case CDati.TipoCampo.Check
+                Return New CCheck
+            Case CDati.TipoCampo.Immagine
+                Return New CImmagine
+            Case CDati.TipoCampo.File
+                Return New CFile
+            Case CDati.TipoCampo.Firma
+                Return New CFirma
+            Case Else
+                Return New CTesto
+        End Select
+    End Function
+
+    ''' <summary>A card field with the definition of a table field.</summary>
+    Private Function CopiaCampo(C As CDati.CCampo) As CDati.CCampoControllo
+        Return New CDati.CCampoControllo With {
+            .GGUID = C.GGUID, .NomeCampo = C.NomeCampo, .NomeTabella = C.NomeTabella,
+            .EtichettaCampo = C.EtichettaCampo, .EtichettaCampo2 = C.EtichettaCampo2, .TipoCampo = C.TipoCampo,
+            .Obbligatorio = C.Obbligatorio, .Altezza = C.Altezza, .ToolTip = C.ToolTip,
+            .Visualizzabile = C.Visualizzabile, .Editabile = C.Editabile, .Eliminabile = C.Eliminabile,
+            .Indice = C.Indice, .Pannello = C.Pannello, .IndicePannello = C.IndicePannello, .Larghezza = C.Larghezza,
+            .Parametri = C.Parametri, .Stile = C.Stile, .LarghezzaColonna = C.LarghezzaColonna,
+            .ColoreTesto = C.ColoreTesto, .ColoreSfondo = C.ColoreSfondo}
+    End Function
+
+    ''' <summary>A page with the grid of an additional table, its columns the fields the user may see.</summary>
+    Private Sub CreaTabellaAggiuntiva(NomeTabellaAggiuntiva As String)
+        Dim TDB As CDati.CTabellaDB = MMain.DB.CreaCTabellaDB(SistemaCarica, NomeTabellaAggiuntiva)
+        If IsNothing(TDB) Then Exit Sub
+        Dim Tabella As New CTabella With {.Dettaglio = Me, .Dock = DockStyle.Fill}
+        Tabella.TabellaDB = TDB
+        Tabella.Editabile = Editabile And MMain.NT.NPER(TDB.Editabile, SistemaCarica)
+        Dim Campi As New List(Of CDati.CCampo)
+        For Each NomeCampo As String In TDB.ListaCampi
+            Campi.Add(TDB.Campi(NomeCampo))
+        Next
+        Campi.Sort(Function(x, y) x.Indice.CompareTo(y.Indice))
+        For Each C As CDati.CCampo In Campi
+            Dim Campo As CDati.CCampoControllo = CopiaCampo(C)
+            If Campo.Indice <> -10 AndAlso MMain.NT.NPER(Campo.Visualizzabile, SistemaCarica) Then
+                If IsNothing(MMain.DB.AggiungiColonnaGriglia(SistemaCarica, Tabella.VistaGriglia, Tabella, Campo, Tabella.Editabile And MMain.NT.NPER(Campo.Editabile, SistemaCarica), MMain.Errore)) Then
+                    MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                End If
+            End If
+            Tabella.ElencoCampi(Campo.NomeCampo) = Campo
+        Next
+        AddHandler Tabella.CambioValoriTabella, AddressOf TabellaCambioValori
+        Dim Pagina As XtraTabPage = ContenitoreTAB.TabPages.Add
+        Pagina.Text = MMain.NT.TRD(If(TDB.Etichetta <> "", TDB.Etichetta, NomeTabellaAggiuntiva))
+        Tabella.PaginaTab = Pagina
+        Pagina.Controls.Add(Tabella)
+        TabelleAggiuntive(LCase(NomeTabellaAggiuntiva)) = Tabella
+    End Sub
+
+    ''' <summary>
+    ''' Reads the record GGUID into the fields and the rows of the additional tables (child rows
+    ''' point at the record through gguidp); a new record gets empty values and the new-record
+    ''' caption.
+    ''' </summary>
     Private Sub CaricaRecord()
-        Throw New NotImplementedException()
+        If IsNothing(_TabellaDB) Then Exit Sub
+        BLOCCAMODATT = True
+        Try
+            Dim Dati As DataTable = Nothing
+            Dim Riga As DataRow = Nothing
+            If _GGUID <> "" Then
+                Dati = SistemaCarica.Tabella("SELECT * FROM " & _NomeTabella & " WHERE gguid=?", _GGUID)
+                If Not IsNothing(Dati) AndAlso Dati.Rows.Count > 0 Then Riga = Dati.Rows(0)
+            End If
+            For Each Campo As CDati.CCampoControllo In ElencoCampi.Values
+                Dim Valore As Object = DBNull.Value
+                If Not IsNothing(Riga) AndAlso Dati.Columns.Contains(Campo.NomeCampo) Then Valore = Riga(Campo.NomeCampo)
+                If IsNothing(Riga) And Campo.NomeCampo = "gguid" Then Valore = ""
+                Campo(False) = Valore
+                Campo.ValoreCampoOLD = Valore
+                If Not IsNothing(Campo.Controllo) Then Campo.Controllo(True) = Valore
+            Next
+            ' Images and signatures are shown from the file store.
+            For Each Campo As CDati.CCampoControllo In ElencoCampi.Values
+                If Campo.TipoCampo <> CDati.TipoCampo.Immagine And Campo.TipoCampo <> CDati.TipoCampo.Firma Then Continue For
+                If IsNothing(Campo.Controllo) Then Continue For
+                Dim Immagine As Bitmap = Nothing
+                If Not IsNothing(Riga) Then Immagine = MMain.DB.RecuperaEScaricaImmagine(SistemaCarica, _NomeTabella, Campo.NomeCampo, _GGUID, Campo(False), "")
+                If TypeOf Campo.Controllo Is CImmagine Then CType(Campo.Controllo, CImmagine).TextEdit1.Image = Immagine
+                If TypeOf Campo.Controllo Is CFirma Then CType(Campo.Controllo, CFirma).TextEdit1.Image = Immagine
+                If TypeOf Campo.Controllo Is CRigaVerticale Then CType(Campo.Controllo, CRigaVerticale).Immagine = Immagine
+            Next
+            ElencoTEMPFile.Clear()
+            For Each Tabella As CTabella In TabelleAggiuntive.Values
+                If IsNothing(Riga) Then
+                    Tabella.TabellaDati = SistemaCarica.Tabella("SELECT * FROM " & Tabella.NomeTabella & " WHERE 1=0")
+                Else
+                    Tabella.TabellaDati = SistemaCarica.Tabella("SELECT * FROM " & Tabella.NomeTabella & " WHERE gguidp=? AND eli=0 ORDER BY ind", _GGUID)
+                End If
+            Next
+            If IsNothing(Riga) Then
+                Etichetta = _TabellaDB.EtichettaNuovo
+            Else
+                Etichetta = MMain.DB.CreaTitolo(SistemaCarica, Me)
+            End If
+            MODATT = False
+        Finally
+            BLOCCAMODATT = False
+        End Try
+    End Sub
+
+    Private Sub ControlloCambioValore(Campo As CDati.CCampoControllo)
+        If BLOCCAMODATT Then Exit Sub
+        CambioValoreCampo(Campo)
+    End Sub
+
+    Private Sub ControlloCampoLasciato(Campo As CDati.CCampoControllo)
+        If BLOCCAMODATT Then Exit Sub
+        MMain.NT.CampoLasciato(Me, Campo)
+        MMain.NT.CampoConfermato(Me, Campo)
+        Campo.ValoreCampoOLD = Campo(False)
+    End Sub
+
+    Private Sub TabellaCambioValori(Tabella As CTabella, Campo As CDati.CCampoControllo, Riga As DataRow, CalcolaEspressioni As Boolean)
+        MMain.NT.CambioValoriTabellaDettaglio(Me, Tabella, Campo, Riga, CalcolaEspressioni)
     End Sub
 
     ''' <summary>Lays the field controls of every section out again for the current width.</summary>
     Public Sub RiallineaCampi()
-        Throw New NotImplementedException()
+        For Each Sezione As CSezioneMobile In Sezioni
+            Sezione.AllineaCampi()
+        Next
     End Sub
 
     ''' <summary>Saves the record (and its additional tables) to SistemaSalva.</summary>
-    Public Function Salva(ByRef errore As CPocketSell.CErrore) As Boolean
+    Public Function Salva(ByRef errore As CPocketSell.CErrore) As Boolean Implements IDettaglio.Salva
         Return MMain.DB.SalvaDettaglio(SistemaSalva, Me, errore, True)
     End Function
 
@@ -108,7 +340,7 @@ Partial Friend Class CDettaglioMobile
 
     Private _Etichetta As String = ""
     ''' <summary>The card's caption: shown as title, on its menu entry and on its window or tab.</summary>
-    Public Property Etichetta As String
+    Public Property Etichetta As String Implements IDettaglio.Etichetta
         Get
             Return _Etichetta
         End Get
@@ -122,60 +354,60 @@ Partial Friend Class CDettaglioMobile
     End Property
 
     ''' <summary>The entry of the card in the main window's open-cards menu.</summary>
-    Public Property VoceMenu As AccordionControlElement = Nothing
+    Public Property VoceMenu As AccordionControlElement = Nothing Implements IDettaglio.VoceMenu
     ''' <summary>The white icon of the card's module, shown on its menu entry.</summary>
-    Public Property IconaBianca As Image = Nothing
+    Public Property IconaBianca As Image = Nothing Implements IDettaglio.IconaBianca
     ''' <summary>The window that hosts the card, if it has its own.</summary>
-    Public Property FORMD As Form = Nothing
+    Public Property FORMD As Form = Nothing Implements IDettaglio.FORMD
     ''' <summary>The main window's tab page that hosts the card, if it is in a tab.</summary>
-    Public Property PaginaTAB As XtraTabPage = Nothing
+    Public Property PaginaTAB As XtraTabPage = Nothing Implements IDettaglio.PaginaTAB
     ''' <summary>The tab that was selected when the card opened; selected again when it closes.</summary>
-    Public Property TABPrecedente As XtraTabPage = Nothing
+    Public Property TABPrecedente As XtraTabPage = Nothing Implements IDettaglio.TABPrecedente
 
     ''' <summary>The fields of the card, by field name.</summary>
     Public Property ElencoCampi As New Dictionary(Of String, CDati.CCampoControllo) Implements IDettaglio.ElencoCampi
     ''' <summary>The grids of the card's additional tables, by table name.</summary>
-    Public Property TabelleAggiuntive As New Dictionary(Of String, CTabella)
+    Public Property TabelleAggiuntive As New Dictionary(Of String, CTabella) Implements IDettaglio.TabelleAggiuntive
     ''' <summary>The sub-table (lookup) boxes of the card's fields, by field name.</summary>
-    Public Property SottoTabelleLocali As New Dictionary(Of String, CBOXSottoTabella)
+    Public Property SottoTabelleLocali As New Dictionary(Of String, CBOXSottoTabella) Implements IDettaglio.SottoTabelleLocali
     ''' <summary>The instalment panels of the card.</summary>
-    Public Property Ripartitori As New List(Of CLRipartitore)
+    Public Property Ripartitori As New List(Of CLRipartitore) Implements IDettaglio.Ripartitori
     ''' <summary>Expression keys ("[field]", "{field}", "[table.field]") that make the card recalculate.</summary>
-    Public Property ChiaviEspressioni As New Dictionary(Of String, Object)
+    Public Property ChiaviEspressioni As New Dictionary(Of String, Object) Implements IDettaglio.ChiaviEspressioni
     ''' <summary>The read triggers of the card ({key, cond}).</summary>
-    Public Property TriggerLettura As New List(Of JObject)
+    Public Property TriggerLettura As New List(Of JObject) Implements IDettaglio.TriggerLettura
     ''' <summary>The tracker of the documents still open for this record, if the table has one.</summary>
-    Public Property DocumentiInSospeso As Object = Nothing
+    Public Property DocumentiInSospeso As Object = Nothing Implements IDettaglio.DocumentiInSospeso
     ''' <summary>Names of the card's e-mail fields.</summary>
-    Public Property ElencoMail As New List(Of String)
+    Public Property ElencoMail As New List(Of String) Implements IDettaglio.ElencoMail
     ''' <summary>The mail templates of the table: {label, ...}.</summary>
-    Public Property ElencoTemplateMail As New List(Of Object())
+    Public Property ElencoTemplateMail As New List(Of Object()) Implements IDettaglio.ElencoTemplateMail
     ''' <summary>The tables the record can be copied into: {label, table}.</summary>
-    Public Property TabelleDuplicazioni As New List(Of Object())
+    Public Property TabelleDuplicazioni As New List(Of Object()) Implements IDettaglio.TabelleDuplicazioni
     ''' <summary>Files and images attached since the last save, stored with the record when it is saved.</summary>
-    Public Property ElencoTEMPFile As New List(Of CDati.CTEMPFile)
+    Public Property ElencoTEMPFile As New List(Of CDati.CTEMPFile) Implements IDettaglio.ElencoTEMPFile
     ''' <summary>The outside panels shown on the card.</summary>
-    Public Property ListaPannelli As New List(Of IPanelE)
+    Public Property ListaPannelli As New List(Of IPanelE) Implements IDettaglio.ListaPannelli
     ''' <summary>The field control of "uta" (the user who holds the record), if the card shows it.</summary>
-    Public Property ControlloUTA As IControlloCampo = Nothing
+    Public Property ControlloUTA As Object = Nothing Implements IDettaglio.ControlloUTA
     ''' <summary>Reminder templates of the table ({DES, CDATA, CTITLE, CDESC}).</summary>
     Public Property TemplatePromemoria As New JArray
 
     ''' <summary>True when a field was changed since the record was loaded or saved.</summary>
-    Public Property MODATT As Boolean = False
+    Public Property MODATT As Boolean = False Implements IDettaglio.MODATT
     ''' <summary>True while values are written by code, so change handlers do nothing.</summary>
-    Public Property BLOCCAMODATT As Boolean = False
+    Public Property BLOCCAMODATT As Boolean = False Implements IDettaglio.BLOCCAMODATT
     ''' <summary>False shows the record read-only.</summary>
-    Public Property Editabile As Boolean = True
+    Public Property Editabile As Boolean = True Implements IDettaglio.Editabile
     ''' <summary>False offers no save.</summary>
-    Public Property AbilitaSalva As Boolean = True
+    Public Property AbilitaSalva As Boolean = True Implements IDettaglio.AbilitaSalva
     ''' <summary>True when the table has expressions the user can recalculate by hand.</summary>
-    Public Property EspressioniDiverse As Boolean = False
+    Public Property EspressioniDiverse As Boolean = False Implements IDettaglio.EspressioniDiverse
     ''' <summary>True offers no reminders for the record.</summary>
-    Public Property BloccaPromemoria As Boolean = False
+    Public Property BloccaPromemoria As Boolean = False Implements IDettaglio.BloccaPromemoria
 
     ''' <summary>True when a row of an additional table was added, changed or deleted.</summary>
-    Public Function MODATTTabelleAggiuntive() As Boolean
+    Public Function MODATTTabelleAggiuntive() As Boolean Implements IDettaglio.MODATTTabelleAggiuntive
         For Each Tabella As CTabella In TabelleAggiuntive.Values
             If Tabella.MODATT Or Tabella.RigheEliminate.Count > 0 Then Return True
             If Not IsNothing(Tabella.TabellaDati) AndAlso Tabella.TabellaDati.Columns.Contains("NN") Then
@@ -191,7 +423,7 @@ Partial Friend Class CDettaglioMobile
     ''' True when the current user may change the record: nobody else holds it (the "uta" field is
     ''' empty or names the current user).
     ''' </summary>
-    Public Function MODATTUTA() As Boolean
+    Public Function MODATTUTA() As Boolean Implements IDettaglio.MODATTUTA
         If IsNothing(ControlloUTA) Then Return True
         Dim Utente As Object = ControlloUTA.ValoreCampo(False)
         If IsNothing(Utente) OrElse IsDBNull(Utente) OrElse CStr(Utente) = "" Then Return True
@@ -199,18 +431,23 @@ Partial Friend Class CDettaglioMobile
     End Function
 
     ''' <summary>Shows an error of the card.</summary>
-    Public Sub VisualizzaErrore(Messaggio As String)
+    Public Sub VisualizzaErrore(Messaggio As String) Implements IDettaglio.VisualizzaErrore
         MMain.FM.VisualizzaErrore(Messaggio)
     End Sub
 
+    ''' <summary>Shows a confirmation of the card.</summary>
+    Public Sub VisualizzaConferma(Messaggio As String) Implements IDettaglio.VisualizzaConferma
+        MMain.FM.VisualizzaConferma(Messaggio)
+    End Sub
+
     ''' <summary>A field's value was changed: runs the field-change work of the card (scripts, conditions, triggers, expressions).</summary>
-    Public Sub CambioValoreCampo(Campo As CDati.CCampoControllo)
+    Public Sub CambioValoreCampo(Campo As CDati.CCampoControllo) Implements IDettaglio.CambioValoreCampo
         MMain.NT.CambioValoreCampoDettaglio(Me, Campo)
     End Sub
 
     Private Promemoria As CPromemoria = Nothing
     ''' <summary>Shows the reminders of the record on a page of the card.</summary>
-    Public Sub VisualizzaPromemoria()
+    Public Sub VisualizzaPromemoria() Implements IDettaglio.VisualizzaPromemoria
         If IsNothing(Promemoria) OrElse Promemoria.IsDisposed Then
             Dim Pagina As XtraTabPage = ContenitoreTAB.TabPages.Add
             Pagina.Text = MMain.NT.TR("REMINDER")
@@ -222,7 +459,7 @@ Partial Friend Class CDettaglioMobile
     End Sub
 
     ''' <summary>Closes the card: closing scripts, menu entry, tab or window.</summary>
-    Public Function ChiudiDettaglio(ByRef errore As CPocketSell.CErrore) As Boolean
+    Public Function ChiudiDettaglio(ByRef errore As CPocketSell.CErrore) As Boolean Implements IDettaglio.ChiudiDettaglio
         Return MMain.NT.ChiusuraDettaglio(Me, errore)
     End Function
 

@@ -18,9 +18,49 @@ Partial Class FEditorScriptLUA
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
+        Me.TileNavPane1 = New DevExpress.XtraBars.Navigation.TileNavPane()
+        Me.NavButton3 = New DevExpress.XtraBars.Navigation.NavButton()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.RC = New FastColoredTextBoxNS.FastColoredTextBox()
+        Me.LabelErrore = New System.Windows.Forms.Label()
+        Me.PannelloBottoni = New System.Windows.Forms.FlowLayoutPanel()
+        Me.SimpleButton1 = New DevExpress.XtraEditors.SimpleButton()
+        Me.SimpleButton2 = New DevExpress.XtraEditors.SimpleButton()
         Me.SuspendLayout()
+        Me.TileNavPane1.Dock = System.Windows.Forms.DockStyle.Top
+        Me.TileNavPane1.Buttons.Add(Me.NavButton3)
+        Me.Label1.Dock = System.Windows.Forms.DockStyle.Top
+        Me.Label1.Height = 26
+        Me.Label1.Font = New System.Drawing.Font("Calibri", 12.0!)
+        Me.RC.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.LabelErrore.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.LabelErrore.Height = 24
+        Me.LabelErrore.ForeColor = System.Drawing.Color.Red
+        Me.LabelErrore.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.PannelloBottoni.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.PannelloBottoni.Height = 44
+        Me.PannelloBottoni.FlowDirection = System.Windows.Forms.FlowDirection.RightToLeft
+        Me.PannelloBottoni.Controls.Add(Me.SimpleButton2)
+        Me.PannelloBottoni.Controls.Add(Me.SimpleButton1)
+        Me.SimpleButton1.Size = New System.Drawing.Size(100, 32)
+        Me.SimpleButton2.Size = New System.Drawing.Size(100, 32)
+        Me.Controls.Add(Me.RC)
+        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.TileNavPane1)
+        Me.Controls.Add(Me.LabelErrore)
+        Me.Controls.Add(Me.PannelloBottoni)
+        Me.ClientSize = New System.Drawing.Size(900, 650)
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Name = "FEditorScriptLUA"
         Me.ResumeLayout(False)
     End Sub
 
+    Friend WithEvents TileNavPane1 As DevExpress.XtraBars.Navigation.TileNavPane
+    Friend WithEvents NavButton3 As DevExpress.XtraBars.Navigation.NavButton
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents RC As FastColoredTextBoxNS.FastColoredTextBox
+    Friend WithEvents LabelErrore As System.Windows.Forms.Label
+    Friend WithEvents PannelloBottoni As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents SimpleButton1 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SimpleButton2 As DevExpress.XtraEditors.SimpleButton
 End Class

@@ -10,7 +10,7 @@ Partial Friend Class FSceltaCommenti
         CancelButton = SimpleButtonOK
     End Sub
 
-    ''' <summary>The comment shown in full: DESC is its title, TEXT its body.</summary>
+    ''' <summary>The comment shown in full: DESC is its title, every other entry a line of its text.</summary>
     Public Property Commento As Newtonsoft.Json.Linq.JObject
         Get
             Return _Commento
@@ -19,7 +19,11 @@ Partial Friend Class FSceltaCommenti
             _Commento = value
             If IsNothing(value) Then Exit Property
             If value.ContainsKey("DESC") Then Text = MMain.NT.TRD(value("DESC").ToString)
-            If value.ContainsKey("TEXT") Then TextBox1.Text = MMain.NT.TRD(value("TEXT").ToString)
+            Dim Righe As New List(Of String)
+            For Each p As Newtonsoft.Json.Linq.JProperty In value.Properties
+                If p.Name <> "DESC" Then Righe.Add(MMain.NT.TRD(p.Value.ToString))
+            Next
+            TextBox1.Text = String.Join(vbCrLf, Righe)
         End Set
     End Property
 

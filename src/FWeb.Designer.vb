@@ -18,9 +18,32 @@ Partial Class FWeb
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
+        Me.TextBox1 = New System.Windows.Forms.TextBox()
+        Me.PannelloBottoni = New System.Windows.Forms.FlowLayoutPanel()
+        Me.SimpleButtonOK = New System.Windows.Forms.Button()
+        Me.SimpleButtonAnnulla = New System.Windows.Forms.Button()
         Me.SuspendLayout()
+        Me.TextBox1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TextBox1.Multiline = True
+        Me.TextBox1.ScrollBars = System.Windows.Forms.ScrollBars.Both
+        Me.TextBox1.Font = New System.Drawing.Font("Consolas", 10.0!)
+        Me.PannelloBottoni.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.PannelloBottoni.Height = 44
+        Me.PannelloBottoni.FlowDirection = System.Windows.Forms.FlowDirection.RightToLeft
+        Me.PannelloBottoni.Controls.Add(Me.SimpleButtonOK)
+        Me.PannelloBottoni.Controls.Add(Me.SimpleButtonAnnulla)
+        Me.SimpleButtonOK.Size = New System.Drawing.Size(100, 32)
+        Me.SimpleButtonAnnulla.Size = New System.Drawing.Size(100, 32)
+        Me.Controls.Add(Me.TextBox1)
+        Me.Controls.Add(Me.PannelloBottoni)
+        Me.ClientSize = New System.Drawing.Size(800, 600)
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Name = "FWeb"
         Me.ResumeLayout(False)
     End Sub
 
+    Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
+    Friend WithEvents PannelloBottoni As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents SimpleButtonOK As System.Windows.Forms.Button
+    Friend WithEvents SimpleButtonAnnulla As System.Windows.Forms.Button
 End Class

@@ -25,7 +25,13 @@ Partial Friend Class COpzioni
                                   CEditorSettaggi1, CEditorCostanti1, CEditorScriptLUA1, CEditorDataBase1})
     End Sub
 
-    ''' <summary>Loads every panel and the info pages. Stops at the first panel that fails.</summary>
+    ''' <summary>The tabs whose panel has been loaded.</summary>
+    Private ReadOnly PagineCaricate As New HashSet(Of DevExpress.XtraTab.XtraTabPage)
+
+    ''' <summary>
+    ''' Loads the users, categories, settings and constants panels, and again every other panel
+    ''' already shown. The other panels load when their tab is first shown.
+    ''' </summary>
     Friend Function CaricaOpzioni(ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
@@ -33,22 +39,36 @@ Partial Friend Class COpzioni
             If Not CEditorCategorieUtenti1.CaricaCategorieUtenti(errore) Then Return False
             If Not CEditorSettaggi1.CaricaSettaggi(errore) Then Return False
             If Not CEditorCostanti1.CaricaCostanti(errore) Then Return False
-            If Not CEditorTabelle1.CaricaTabelle(errore) Then Return False
-            If Not CEditorCampi1.CaricaCampi(errore) Then Return False
-            If Not CEditorModuli1.CaricaModuli(errore) Then Return False
-            CEditorElenchi1.PrimoCaricamento = True
-            If Not CEditorElenchi1.CaricaElenchi(errore) Then Return False
-            CEditorScriptLUA1.PrimoCaricamento = True
-            If Not CEditorScriptLUA1.CaricaScript(errore) Then Return False
-            If Not CEditorDataBase1.CaricaDataBase(errore) Then Return False
-            If Not CElencoStampe1.CaricaStampe(errore) Then Return False
-            GeneraInfo()
+            For Each Pagina As DevExpress.XtraTab.XtraTabPage In New List(Of DevExpress.XtraTab.XtraTabPage)(PagineCaricate)
+                If Not CaricaPagina(Pagina, errore) Then Return False
+            Next
         Catch ex As Exception
             errore.CodiceErrore = "E270"
             errore.MessaggioErrore = ex.Message
             Return False
         End Try
         Return True
+    End Function
+
+    ''' <summary>Loads the panel of one tab and notes it as loaded.</summary>
+    Private Function CaricaPagina(Pagina As DevExpress.XtraTab.XtraTabPage, ByRef errore As CPocketSell.CErrore) As Boolean
+        Dim Esito As Boolean = True
+        If Pagina Is XtraTabPage1 Then Esito = CEditorTabelle1.CaricaTabelle(errore)
+        If Pagina Is XtraTabPage2 Then Esito = CEditorCampi1.CaricaCampi(errore)
+        If Pagina Is XtraTabPage3 Then Esito = CEditorModuli1.CaricaModuli(errore)
+        If Pagina Is XtraTabPage4 Then
+            CEditorElenchi1.PrimoCaricamento = True
+            Esito = CEditorElenchi1.CaricaElenchi(errore)
+        End If
+        If Pagina Is XtraTabPage9 Then
+            CEditorScriptLUA1.PrimoCaricamento = True
+            Esito = CEditorScriptLUA1.CaricaScript(errore)
+        End If
+        If Pagina Is XtraTabPage10 Then Esito = CElencoStampe1.CaricaStampe(errore)
+        If Pagina Is XtraTabPage11 Then Esito = CEditorDataBase1.CaricaDataBase(errore)
+        If Pagina Is XtraTabPage15 Then Esito = Info.CaricaInfo(errore)
+        If Esito Then PagineCaricate.Add(Pagina)
+        Return Esito
     End Function
 
     ''' <summary>
@@ -68,7 +88,16 @@ Partial Friend Class COpzioni
         If Not Info.CaricaInfo(MMain.Errore) Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
     End Sub
 
+    ''' <summary>A panel loads when its tab is first shown; the users panel rebuilds its tree when asked.</summary>
     Private Sub ContenitoreTAB_SelectedPageChanged(sender As Object, e As DevExpress.XtraTab.TabPageChangedEventArgs) Handles ContenitoreTAB.SelectedPageChanged
+        If IsNothing(e.Page) Then Exit Sub
+        If Not PagineCaricate.Contains(e.Page) Then
+            Try
+                If Not CaricaPagina(e.Page, MMain.Errore) Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+            Catch ex As Exception
+                MMain.FM.VisualizzaErrore(ex.Message)
+            End Try
+        End If
         If VotoRicaricaNodiPermessi AndAlso e.Page Is XtraTabPage5 Then
             VotoRicaricaNodiPermessi = False
             CEditorUtenti1.CaricaNodiPermessi()

@@ -43,7 +43,7 @@ Partial Class COpzioni
         Me.CEditorScriptLUA1 = New Zenrerex.CEditorScriptLUA()
         Me.CElencoStampe1 = New Zenrerex.CElencoStampe()
         Me.CEditorDataBase1 = New Zenrerex.CEditorDataBase()
-        Me.Info = New Zenrerex.CEditorInfo()
+        Me.Info = New Zenrerex.CDettaglioMobile()
         Me.CImportatoreDati1 = New Zenrerex.CImportatoreDati()
         Me.SuspendLayout()
         Me.ContenitoreTAB.Dock = System.Windows.Forms.DockStyle.Fill
@@ -129,6 +129,6 @@ Partial Class COpzioni
     Friend WithEvents CEditorScriptLUA1 As Zenrerex.CEditorScriptLUA
     Friend WithEvents CElencoStampe1 As Zenrerex.CElencoStampe
     Friend WithEvents CEditorDataBase1 As Zenrerex.CEditorDataBase
-    Friend WithEvents Info As Zenrerex.CEditorInfo
+    Friend WithEvents Info As Zenrerex.CDettaglioMobile
     Friend WithEvents CImportatoreDati1 As Zenrerex.CImportatoreDati
 End Class

@@ -29,7 +29,7 @@ Partial Friend Class COpzioni
     Private ReadOnly PagineCaricate As New HashSet(Of DevExpress.XtraTab.XtraTabPage)
 
     ''' <summary>
-    ''' Loads the users, categories, settings and constants panels, and again every other panel
+    ''' Loads the users, categories, settings and constants panels and the info card, and again every other panel
     ''' already shown. The other panels load when their tab is first shown.
     ''' </summary>
     Friend Function CaricaOpzioni(ByRef errore As CPocketSell.CErrore) As Boolean
@@ -39,6 +39,7 @@ Partial Friend Class COpzioni
             If Not CEditorCategorieUtenti1.CaricaCategorieUtenti(errore) Then Return False
             If Not CEditorSettaggi1.CaricaSettaggi(errore) Then Return False
             If Not CEditorCostanti1.CaricaCostanti(errore) Then Return False
+            GeneraInfo()
             For Each Pagina As DevExpress.XtraTab.XtraTabPage In New List(Of DevExpress.XtraTab.XtraTabPage)(PagineCaricate)
                 If Not CaricaPagina(Pagina, errore) Then Return False
             Next
@@ -66,7 +67,6 @@ Partial Friend Class COpzioni
         End If
         If Pagina Is XtraTabPage10 Then Esito = CElencoStampe1.CaricaStampe(errore)
         If Pagina Is XtraTabPage11 Then Esito = CEditorDataBase1.CaricaDataBase(errore)
-        If Pagina Is XtraTabPage15 Then Esito = Info.CaricaInfo(errore)
         If Esito Then PagineCaricate.Add(Pagina)
         Return Esito
     End Function
@@ -83,9 +83,33 @@ Partial Friend Class COpzioni
         Next
     End Sub
 
-    ''' <summary>Rebuilds the info pages from the database's info table.</summary>
+    ''' <summary>
+    ''' Rebuilds the info card: the database's own "info" record (its latest row) shown as a card,
+    ''' as the start window shows it. A database without an info table loses the tab.
+    ''' </summary>
     Friend Sub GeneraInfo()
-        If Not Info.CaricaInfo(MMain.Errore) Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+        Try
+            Dim TDB As DataTable = MMain.NT.Sistema.Tabella("SELECT * FROM so_fields WHERE tablename='info'")
+            If TDB.Rows.Count = 0 Then
+                ContenitoreTAB.TabPages.Remove(XtraTabPage15)
+                Exit Sub
+            End If
+            XtraTabPage15.Controls.Remove(Info)
+            Info.Dispose()
+            Info = New CDettaglioMobile
+            Info.SistemaSalva = MMain.NT.Sistema
+            Info.SistemaCarica = MMain.NT.Sistema
+            Info.LA.RowStyles(0).Height = 0
+            Info.NomeTabella = "info"
+            Info.LA.RowStyles(3).Height = 0
+            Info.Dock = DockStyle.Fill
+            XtraTabPage15.Controls.Add(Info)
+            Dim tbInfo As DataTable = MMain.NT.Sistema.Tabella("SELECT * FROM info ORDER BY tid DESC")
+            If tbInfo.Rows.Count > 0 Then Info.GGUID = CStr(tbInfo.Rows(0).Item("gguid"))
+            Info.RiallineaCampi()
+        Catch ex As Exception
+            MMain.FM.VisualizzaErrore(ex.Message)
+        End Try
     End Sub
 
     ''' <summary>A panel loads when its tab is first shown; the users panel rebuilds its tree when asked.</summary>

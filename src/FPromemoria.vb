@@ -28,20 +28,57 @@ Partial Friend Class FPromemoria
         SimpleButtonAnnulla.Text = MMain.NT.TR("CANCEL")
         CancelButton = SimpleButtonAnnulla
         For Each Nome As String In [Enum].GetNames(GetType(CDati.CNotifica.TipiPromemoria))
-            TipoAvviso.Items.Add(Nome)
+            TipoAvviso.Items.Add(MMain.NT.TR(Nome))
         Next
         TipoAvviso.SelectedIndex = 0
     End Sub
 
-    ''' <summary>Fills the fields from the reminder edited, or from the templates of a new one.</summary>
+    ''' <summary>
+    ''' Fills the fields from the reminder edited, or for a new one from the templates: the date
+    ''' from CapoData worked out on the card (now when it gives no date), title and description.
+    ''' </summary>
     Protected Overrides Sub OnLoad(e As EventArgs)
         MyBase.OnLoad(e)
-        Throw New NotImplementedException()
+        If Not IsNothing(Notifica) Then
+            DataPromemoria.Value = Notifica.DataNotifica
+            TestoTitolo.Text = Notifica.TemplateTitolo
+            TestoDescrizione.Text = Notifica.TemplateDescrizione
+        Else
+            Dim Data As Date = Now
+            If CapoData <> "" AndAlso Not IsNothing(Dettaglio) Then
+                Dim Valore As String = MMain.DB.CreaAbbinamenti(MMain.NT.Sistema, Dettaglio, CapoData)
+                If IsDate(Valore) Then Data = CDate(Valore)
+            End If
+            DataPromemoria.Value = Data
+            TestoTitolo.Text = Titolo
+            TestoDescrizione.Text = Descrizione
+        End If
     End Sub
 
-    ''' <summary>Writes the fields into Notifica (made new when Nothing) and closes.</summary>
+    ''' <summary>
+    ''' Writes the fields into Notifica (made new when Nothing, for the record given by
+    ''' TabellaPadre/GGUIDPadre, the focused row of Tabella, or the card) and closes. The reminder
+    ''' falls due the chosen time before the date. Title and description are kept as templates.
+    ''' </summary>
     Private Sub SimpleButtonOK_Click(sender As Object, e As EventArgs) Handles SimpleButtonOK.Click
-        Throw New NotImplementedException()
+        If IsNothing(Notifica) Then
+            Notifica = New CDati.CNotifica
+            Notifica.NomeTabella = TabellaPadre
+            Notifica.GGUIDPadre = GGUIDPadre
+            If Notifica.GGUIDPadre = "" AndAlso Not IsNothing(Tabella) Then
+                Dim Riga As DataRow = Tabella.VistaGriglia.GetDataRow(Tabella.VistaGriglia.FocusedRowHandle)
+                If Not IsNothing(Riga) Then Notifica.GGUIDPadre = CStr(Riga("gguid"))
+            End If
+            If Notifica.NomeTabella = "" AndAlso Not IsNothing(Dettaglio) Then Notifica.NomeTabella = Dettaglio.NomeTabella
+            If Notifica.GGUIDPadre = "" AndAlso Not IsNothing(Dettaglio) Then Notifica.GGUIDPadre = Dettaglio.GGUID
+        End If
+        Notifica.DataNotifica = MMain.NT.CalcolaTempoPromemoria(DataPromemoria.Value, CType(TipoAvviso.SelectedIndex, CDati.CNotifica.TipiPromemoria))
+        Notifica.TemplateTitolo = TestoTitolo.Text
+        Notifica.TemplateDescrizione = TestoDescrizione.Text
+        Notifica.Titolo = TestoTitolo.Text
+        Notifica.Descrizione = TestoDescrizione.Text
+        PromemoriaCorretto = True
+        Close()
     End Sub
 
     Private Sub SimpleButtonAnnulla_Click(sender As Object, e As EventArgs) Handles SimpleButtonAnnulla.Click

@@ -18,12 +18,15 @@ Partial Class FEditorElenco
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
-        Me.CTabella1 = New Zenrerex.CTabella()
+        Me.Griglia = New System.Windows.Forms.DataGridView()
         Me.PannelloBottoni = New System.Windows.Forms.FlowLayoutPanel()
         Me.SimpleButtonOK = New System.Windows.Forms.Button()
         Me.SimpleButtonAnnulla = New System.Windows.Forms.Button()
         Me.SuspendLayout()
-        Me.CTabella1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.Griglia.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.Griglia.AllowUserToAddRows = True
+        Me.Griglia.AllowUserToDeleteRows = True
+        Me.Griglia.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
         Me.PannelloBottoni.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.PannelloBottoni.Height = 44
         Me.PannelloBottoni.FlowDirection = System.Windows.Forms.FlowDirection.RightToLeft
@@ -31,7 +34,7 @@ Partial Class FEditorElenco
         Me.PannelloBottoni.Controls.Add(Me.SimpleButtonAnnulla)
         Me.SimpleButtonOK.Size = New System.Drawing.Size(100, 32)
         Me.SimpleButtonAnnulla.Size = New System.Drawing.Size(100, 32)
-        Me.Controls.Add(Me.CTabella1)
+        Me.Controls.Add(Me.Griglia)
         Me.Controls.Add(Me.PannelloBottoni)
         Me.ClientSize = New System.Drawing.Size(480, 420)
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
@@ -39,7 +42,7 @@ Partial Class FEditorElenco
         Me.ResumeLayout(False)
     End Sub
 
-    Friend WithEvents CTabella1 As Zenrerex.CTabella
+    Friend WithEvents Griglia As System.Windows.Forms.DataGridView
     Friend WithEvents PannelloBottoni As System.Windows.Forms.FlowLayoutPanel
     Friend WithEvents SimpleButtonOK As System.Windows.Forms.Button
     Friend WithEvents SimpleButtonAnnulla As System.Windows.Forms.Button

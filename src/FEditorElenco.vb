@@ -55,10 +55,14 @@ Partial Friend Class FEditorElenco
         Griglia.EndEdit()
         Try
             Dim Sistema As CSistema = MMain.NT.Sistema
-            Dim T As DataTable = Sistema.Tabella("SELECT param FROM so_lists WHERE gguid='" & Replace(GGUIDElenco, "'", "''") & "'")
+            Dim Testo As Object
+            Using Cmd As New OleDb.OleDbCommand("SELECT param FROM so_lists WHERE gguid=?", Sistema.CN)
+                Cmd.Parameters.AddWithValue("@g", GGUIDElenco)
+                Testo = Cmd.ExecuteScalar()
+            End Using
             Dim Parametri As New Newtonsoft.Json.Linq.JObject
-            If T.Rows.Count > 0 AndAlso Not IsDBNull(T.Rows(0)("param")) AndAlso CStr(T.Rows(0)("param")) <> "" Then
-                Parametri = Newtonsoft.Json.Linq.JObject.Parse(CStr(T.Rows(0)("param")))
+            If Not IsNothing(Testo) AndAlso Not IsDBNull(Testo) AndAlso CStr(Testo) <> "" Then
+                Parametri = Newtonsoft.Json.Linq.JObject.Parse(CStr(Testo))
             End If
             Dim Elenco As New Newtonsoft.Json.Linq.JArray
             For Each r As DataRow In Valori.Rows

@@ -21,7 +21,9 @@ Partial Class FEditorScriptLUA
         Me.TileNavPane1 = New DevExpress.XtraBars.Navigation.TileNavPane()
         Me.NavButton3 = New DevExpress.XtraBars.Navigation.NavButton()
         Me.Label1 = New System.Windows.Forms.Label()
+        Me.SplitContainer1 = New System.Windows.Forms.SplitContainer()
         Me.RC = New FastColoredTextBoxNS.FastColoredTextBox()
+        Me.Console = New System.Windows.Forms.TextBox()
         Me.LabelErrore = New System.Windows.Forms.Label()
         Me.PannelloBottoni = New System.Windows.Forms.FlowLayoutPanel()
         Me.SimpleButton1 = New DevExpress.XtraEditors.SimpleButton()
@@ -32,7 +34,17 @@ Partial Class FEditorScriptLUA
         Me.Label1.Dock = System.Windows.Forms.DockStyle.Top
         Me.Label1.Height = 26
         Me.Label1.Font = New System.Drawing.Font("Calibri", 12.0!)
+        Me.SplitContainer1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.SplitContainer1.Orientation = System.Windows.Forms.Orientation.Horizontal
+        Me.SplitContainer1.SplitterDistance = 420
+        Me.SplitContainer1.Panel1.Controls.Add(Me.RC)
+        Me.SplitContainer1.Panel2.Controls.Add(Me.Console)
         Me.RC.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.Console.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.Console.Multiline = True
+        Me.Console.ReadOnly = True
+        Me.Console.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
+        Me.Console.Font = New System.Drawing.Font("Consolas", 9.0!)
         Me.LabelErrore.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.LabelErrore.Height = 24
         Me.LabelErrore.ForeColor = System.Drawing.Color.Red
@@ -44,7 +56,7 @@ Partial Class FEditorScriptLUA
         Me.PannelloBottoni.Controls.Add(Me.SimpleButton1)
         Me.SimpleButton1.Size = New System.Drawing.Size(100, 32)
         Me.SimpleButton2.Size = New System.Drawing.Size(100, 32)
-        Me.Controls.Add(Me.RC)
+        Me.Controls.Add(Me.SplitContainer1)
         Me.Controls.Add(Me.Label1)
         Me.Controls.Add(Me.TileNavPane1)
         Me.Controls.Add(Me.LabelErrore)
@@ -58,7 +70,9 @@ Partial Class FEditorScriptLUA
     Friend WithEvents TileNavPane1 As DevExpress.XtraBars.Navigation.TileNavPane
     Friend WithEvents NavButton3 As DevExpress.XtraBars.Navigation.NavButton
     Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
     Friend WithEvents RC As FastColoredTextBoxNS.FastColoredTextBox
+    Friend WithEvents Console As System.Windows.Forms.TextBox
     Friend WithEvents LabelErrore As System.Windows.Forms.Label
     Friend WithEvents PannelloBottoni As System.Windows.Forms.FlowLayoutPanel
     Friend WithEvents SimpleButton1 As DevExpress.XtraEditors.SimpleButton

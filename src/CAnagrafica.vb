@@ -14,7 +14,8 @@ Partial Friend Class CAnagrafica
 
     ''' <summary>
     ''' The menu entry shown. Several entries (list, archives, trash) share one page per module:
-    ''' setting another entry takes its archive and trash numbers and reloads the rows with its SQL.
+    ''' the first entry builds the grid's columns from the table's fields; setting another entry takes
+    ''' its archive and trash numbers and reloads the rows with its SQL.
     ''' </summary>
     Friend Property VoceMenu As FMain.CVoceMenu Implements IPagina.VoceMenu
         Get
@@ -26,7 +27,14 @@ Partial Friend Class CAnagrafica
             _VoceMenu = value
             Cestino = value.Cestino
             NumeroArchivio = value.NumeroArchivio
-            If Primo Then CTabella1.TabellaDB = value.Modulo.TabellaDB
+            If Primo Then
+                ' The columns come from the table's fields; only Tabella modules edit in the grid.
+                CTabella1.TabellaDB = value.Modulo.TabellaDB
+                If Not MMain.DB.GeneraGrigliaDati(MMain.NT.Sistema, value.Modulo.NomeTabella, CTabella1.VistaGriglia, value.Modulo.TipoModulo = CDati.TipoModulo.Tabella, MMain.Errore) Then
+                    MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                    Exit Property
+                End If
+            End If
             If Not CaricaDati(value.StringaSQL, MMain.Errore) Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
         End Set
     End Property
@@ -112,5 +120,28 @@ Partial Friend Class CAnagrafica
 
     Friend Sub AggiornaAgenda()
         Throw New NotImplementedException()
+    End Sub
+
+    ''' <summary>The page handles the grid's Add button: a new record opens as a new card.</summary>
+    Private Sub CAnagrafica_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        CTabella1.Modificabile(CTabella.TipoBottone.Aggiungi) = True
+        AddHandler CTabella1.VistaGriglia.DoubleClick, AddressOf VistaGriglia_DoubleClick
+    End Sub
+
+    Private Sub CTabella1_EventoBottonePremuto(sender As Object, e As DevExpress.XtraBars.Docking2010.ButtonEventArgs, Verbo As String) Handles CTabella1.EventoBottonePremuto
+        Select Case Verbo
+            Case "AGGIUNGI"
+                If Not Editabile Then Exit Sub
+                MMain.FM.AggiungiDettaglio(Me, "", _VoceMenu.Modulo, PaginaTAB, Nothing, MMain.Errore)
+                If MMain.Errore.CodiceErrore <> "" Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+        End Select
+    End Sub
+
+    ''' <summary>A double click on a row opens that record's card.</summary>
+    Private Sub VistaGriglia_DoubleClick(sender As Object, e As EventArgs)
+        Dim Riga As DataRow = CTabella1.VistaGriglia.GetDataRow(CTabella1.VistaGriglia.FocusedRowHandle)
+        If IsNothing(Riga) OrElse Not Riga.Table.Columns.Contains("gguid") Then Exit Sub
+        MMain.FM.AggiungiDettaglio(Me, CStr(Riga("gguid")), _VoceMenu.Modulo, PaginaTAB, Nothing, MMain.Errore)
+        If MMain.Errore.CodiceErrore <> "" Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
     End Sub
 End Class

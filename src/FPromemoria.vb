@@ -28,7 +28,7 @@ Partial Friend Class FPromemoria
         SimpleButtonAnnulla.Text = MMain.NT.TR("CANCEL")
         CancelButton = SimpleButtonAnnulla
         For Each Nome As String In [Enum].GetNames(GetType(CDati.CNotifica.TipiPromemoria))
-            TipoAvviso.Items.Add(MMain.NT.TR(Nome))
+            TipoAvviso.Items.Add(MMain.NT.TR(UCase(Nome)))
         Next
         TipoAvviso.SelectedIndex = 0
     End Sub

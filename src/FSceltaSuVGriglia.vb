@@ -59,7 +59,7 @@ Partial Friend Class FSceltaSuVGriglia
                 c = t
         End Select
         c.Dock = DockStyle.Fill
-        Dim Nome As New Label With {.Text = Etichetta, .Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleLeft}
+        Dim Nome As New Label With {.Text = Etichetta, .Anchor = AnchorStyles.Top Or AnchorStyles.Left, .Size = New Size(145, 24), .TextAlign = ContentAlignment.MiddleLeft}
         Righe.RowCount += 1
         Righe.RowStyles.Add(New RowStyle(SizeType.Absolute, Math.Max(26, c.Height + 6)))
         Righe.Controls.Add(Nome, 0, Righe.RowCount - 1)

@@ -51,7 +51,7 @@ Partial Class FPromemoria
         Me.LabelData.Dock = System.Windows.Forms.DockStyle.Fill
         Me.DataPromemoria.Dock = System.Windows.Forms.DockStyle.Fill
         Me.DataPromemoria.Format = System.Windows.Forms.DateTimePickerFormat.Custom
-        Me.DataPromemoria.CustomFormat = "g"
+
         Me.LabelAvviso.Dock = System.Windows.Forms.DockStyle.Fill
         Me.TipoAvviso.Dock = System.Windows.Forms.DockStyle.Fill
         Me.TipoAvviso.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList

@@ -27,6 +27,9 @@ Partial Friend Class FPromemoria
         SimpleButtonOK.Text = MMain.NT.TR("OK")
         SimpleButtonAnnulla.Text = MMain.NT.TR("CANCEL")
         CancelButton = SimpleButtonAnnulla
+        With Globalization.CultureInfo.CurrentCulture.DateTimeFormat
+            DataPromemoria.CustomFormat = .ShortDatePattern & " " & .ShortTimePattern
+        End With
         For Each Nome As String In [Enum].GetNames(GetType(CDati.CNotifica.TipiPromemoria))
             TipoAvviso.Items.Add(MMain.NT.TR(UCase(Nome)))
         Next

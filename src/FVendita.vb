@@ -35,10 +35,11 @@ Partial Friend Class FVendita
             TextBoxPrezzi.Text = Newtonsoft.Json.JsonConvert.SerializeObject(ValoriPrezzi, Newtonsoft.Json.Formatting.Indented)
         End If
         TextBoxPrezzi.Visible = TextBoxPrezzi.Text <> ""
+        If PannelloBottoni.Controls.Count > 0 Then ActiveControl = PannelloBottoni.Controls(0)
     End Sub
 
     Private Sub AggiungiBottone(Testo As String, Azione As Action)
-        Dim b As New Button With {.Text = Testo, .Size = New Size(140, 36)}
+        Dim b As New Button With {.Text = Testo, .Size = New Size(118, 36)}
         AddHandler b.Click, Sub()
                                 Azione()
                                 Close()

@@ -27,6 +27,8 @@ Partial Friend Class COpzioni
 
     ''' <summary>The tabs whose panel has been loaded.</summary>
     Private ReadOnly PagineCaricate As New HashSet(Of DevExpress.XtraTab.XtraTabPage)
+    ''' <summary>Set by the first CaricaOpzioni: until then a tab change loads nothing.</summary>
+    Private Pronta As Boolean = False
 
     ''' <summary>
     ''' Loads the users, categories, settings and constants panels and the info card, and again every other panel
@@ -43,6 +45,7 @@ Partial Friend Class COpzioni
             For Each Pagina As DevExpress.XtraTab.XtraTabPage In New List(Of DevExpress.XtraTab.XtraTabPage)(PagineCaricate)
                 If Not CaricaPagina(Pagina, errore) Then Return False
             Next
+            Pronta = True
         Catch ex As Exception
             errore.CodiceErrore = "E270"
             errore.MessaggioErrore = ex.Message
@@ -114,7 +117,7 @@ Partial Friend Class COpzioni
 
     ''' <summary>A panel loads when its tab is first shown; the users panel rebuilds its tree when asked.</summary>
     Private Sub ContenitoreTAB_SelectedPageChanged(sender As Object, e As DevExpress.XtraTab.TabPageChangedEventArgs) Handles ContenitoreTAB.SelectedPageChanged
-        If IsNothing(e.Page) Then Exit Sub
+        If Not Pronta OrElse IsNothing(e.Page) Then Exit Sub
         If Not PagineCaricate.Contains(e.Page) Then
             Try
                 If Not CaricaPagina(e.Page, MMain.Errore) Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)

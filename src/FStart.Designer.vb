@@ -746,7 +746,7 @@ Partial Class FStart
         Me.FlowLayoutPanel1.Controls.Add(Me.LinkLabel5)
         Me.FlowLayoutPanel1.Location = New System.Drawing.Point(30, 206)
         Me.FlowLayoutPanel1.Name = "FlowLayoutPanel1"
-        Me.FlowLayoutPanel1.Size = New System.Drawing.Size(380, 26)
+        Me.FlowLayoutPanel1.Size = New System.Drawing.Size(640, 26)
         Me.FlowLayoutPanel1.TabIndex = 2
         '
         'LinkLabel4

@@ -94,10 +94,13 @@ Namespace DevExpress.XtraBars.Alerter
         Private WithEvents Orologio As New Timer
         Private Motivo As AlertFormCloseReason = AlertFormCloseReason.UserClosing
         Private Const Lato As Integer = 18
+        ' The buttons visible when the alert was shown.
+        Private ReadOnly Bottoni As New List(Of AlertButton)
 
         Friend Sub New(controllo As AlertControl, info As AlertInfo)
             Me.Controllo = controllo
             Me.Info = info
+            Bottoni.AddRange(controllo.Buttons.Where(Function(b) b.Visible))
             SetStyle(ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw, True)
             FormBorderStyle = FormBorderStyle.None
             ShowInTaskbar = False
@@ -127,7 +130,11 @@ Namespace DevExpress.XtraBars.Alerter
 
         Friend Sub Mostra(owner As Form)
             Dim area As Rectangle = If(owner IsNot Nothing, Screen.FromControl(owner), Screen.PrimaryScreen).WorkingArea
-            Location = New Point(area.Right - Width - 8, area.Bottom - Height - 8)
+            Dim y As Integer = area.Bottom - Height - 8
+            For Each altro As AlertForm In Controllo.AlertAperti
+                If altro IsNot Me AndAlso altro.Visible Then y = Math.Min(y, altro.Top - Height - 8)
+            Next
+            Location = New Point(area.Right - Width - 8, y)
             If Controllo.AutoFormDelay > 0 Then
                 Orologio.Interval = Controllo.AutoFormDelay
                 Orologio.Start()
@@ -158,8 +165,8 @@ Namespace DevExpress.XtraBars.Alerter
             TextRenderer.DrawText(g, If(Info.Text, ""), fTesto, New Rectangle(x, 18 + hTitolo, larghezza, ClientSize.Height - 24 - hTitolo), Color.DimGray, flags)
             TextRenderer.DrawText(g, "×", fTitolo, RettangoloChiudi, Color.Gray, TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
             Dim bx As Integer = RettangoloChiudi.X
-            For Each b As AlertButton In Controllo.Buttons
-                If b.Visible AndAlso b.Image IsNot Nothing Then
+            For Each b As AlertButton In Bottoni
+                If b.Image IsNot Nothing Then
                     bx -= Lato + 4
                     g.DrawImage(b.Image, New Rectangle(bx, 6, Lato, Lato))
                 End If
@@ -171,7 +178,7 @@ Namespace DevExpress.XtraBars.Alerter
             If e.Button <> MouseButtons.Left Then Return
             If RettangoloChiudi.Contains(e.Location) Then
                 Close()
-            ElseIf e.X > RettangoloChiudi.X - (Lato + 4) * Controllo.Buttons.Count AndAlso e.Y < 6 + Lato Then
+            ElseIf e.X > RettangoloChiudi.X - (Lato + 4) * Bottoni.Count AndAlso e.Y < 6 + Lato Then
                 ' The alert buttons: nothing to do.
             Else
                 Controllo.Cliccato(Me)
@@ -207,6 +214,12 @@ Namespace DevExpress.XtraBars.Alerter
 
         Private ReadOnly Aperti As New List(Of AlertForm)
 
+        Friend ReadOnly Property AlertAperti As List(Of AlertForm)
+            Get
+                Return Aperti
+            End Get
+        End Property
+
         Public Sub New()
         End Sub
 
@@ -221,12 +234,18 @@ Namespace DevExpress.XtraBars.Alerter
         Public Property FormShowingEffect As AlertFormShowingEffect
         Public Property AllowHotTrack As Boolean = True
         Public Property ShowPinButton As Boolean = True
+        Public ReadOnly Property AppearanceCaption As New DevExpress.Utils.AppearanceObject
+        Public ReadOnly Property AppearanceText As New DevExpress.Utils.AppearanceObject
+        Public ReadOnly Property AppearanceHotTrackedText As New DevExpress.Utils.AppearanceObject
+        Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
 
-        Friend Overridable Function CarattereTitolo(predefinito As Font) As Font
+        Friend Function CarattereTitolo(predefinito As Font) As Font
+            If AppearanceCaption.Options.UseFont AndAlso AppearanceCaption.Font IsNot Nothing Then Return AppearanceCaption.Font
             Return New Font(predefinito, FontStyle.Bold)
         End Function
 
-        Friend Overridable Function CarattereTesto(predefinito As Font) As Font
+        Friend Function CarattereTesto(predefinito As Font) As Font
+            If AppearanceText.Options.UseFont AndAlso AppearanceText.Font IsNot Nothing Then Return AppearanceText.Font
             Return predefinito
         End Function
 

@@ -112,7 +112,7 @@ Friend Module MMain
         If Mostra And Not IsNothing(FM) Then FM.VisualizzaErrore(Testo)
     End Sub
 
-    ''' <summary>Creates the core objects and shows the start window (settings and accounts come with the start-up issue).</summary>
+    ''' <summary>Creates the core objects, sets the program's folders and language, and shows the start window (the accounts come with the start-up issue).</summary>
     Public Sub Main()
         Application.EnableVisualStyles()
         Application.SetCompatibleTextRenderingDefault(False)
@@ -121,6 +121,15 @@ Friend Module MMain
         DB = New CDati
         LUA = New CLUA
         CE = New CEspressioni
+        ' The folders end with a separator: the code appends file names to them.
+        Dim Cartella As String = AppDomain.CurrentDomain.BaseDirectory
+        If Not Cartella.EndsWith(IO.Path.DirectorySeparatorChar) Then Cartella &= IO.Path.DirectorySeparatorChar
+        NT.PercorsoProgramma = Cartella
+        NT.VolumeProgramma = IO.Path.GetPathRoot(Cartella).TrimEnd("\"c, "/"c)
+        NT.Lingua = Globalization.CultureInfo.CurrentUICulture.TwoLetterISOLanguageName
+        NT.PercorsoTemp = Cartella & "Temp\"
+        NT.PercorsoTempUpdate = Cartella & "Update\"
+        NT.PercorsoDataBase = Cartella & "Data\"
         Application.Run(New FStart)
     End Sub
 

@@ -1548,13 +1548,13 @@ Friend Class CDati
 
     ''' <summary>
     ''' The condition the lists add after their WHERE for the records the user may see: none for
-    ''' administrators; otherwise records open to all (uta empty or "0") or naming the user.
+    ''' administrators; otherwise records assigned to nobody (uta empty or "0") or to the user (uta
+    ''' holds the user's id, as the data import writes it).
     ''' </summary>
     Public Function CreaStringaRicercaUta(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As String
         errore.Reset()
         If Sistema.Amministratore Or Sistema.OpzioniAdmin Or MMain.NT.SuperU Then Return ""
-        Dim U As String = MMain.NT.CONVAP(Sistema.NomeUtente)
-        Return " AND (uta IS NULL OR uta='' OR uta='0' OR uta LIKE '%" & Replace(Replace(U, "[", "[[]"), "%", "[%]") & "%')"
+        Return " AND (uta IS NULL OR uta='' OR uta='0' OR uta='" & Sistema.IDUtente.ToString & "')"
     End Function
 
     ''' <summary>

@@ -1608,8 +1608,16 @@ Friend Class CDati
         End Try
     End Function
 
+    ''' <summary>
+    ''' The movements of a document-state field for its value: the "mov" array of the entry of
+    ''' param "state" whose value ("v") is the field's value; empty when none matches.
+    ''' </summary>
     Public Function EstraiMovimentazione(Parametri As Dictionary(Of String, Object), Valore As Object) As JArray
-        Throw New NotImplementedException()
+        If IsNothing(Parametri) OrElse Not Parametri.ContainsKey("state") OrElse IsNothing(Valore) OrElse IsDBNull(Valore) Then Return New JArray
+        For Each Stato As JObject In CType(Parametri("state"), IEnumerable)
+            If Stato.ContainsKey("v") AndAlso Stato("v").ToString = CStr(Valore) AndAlso Stato.ContainsKey("mov") AndAlso Stato("mov").Type = JTokenType.Array Then Return Stato("mov")
+        Next
+        Return New JArray
     End Function
 
     Public Function AggiungiMovimenti(Sistema As CSistema, Movimento As JObject, Movimentazioni As List(Of DatMovimentazioni), MovimentiDistinta As List(Of DatMovDistinta), Tabella As DataTable, Inverso As Boolean, Filtro As Object, RigaPadre As DataRow, ByRef errore As CPocketSell.CErrore) As Boolean

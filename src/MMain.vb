@@ -112,16 +112,49 @@ Friend Module MMain
         If Mostra And Not IsNothing(FM) Then FM.VisualizzaErrore(Testo)
     End Sub
 
-    ''' <summary>Creates the core objects and shows the start window (settings and accounts come with the start-up issue).</summary>
+    ''' <summary>
+    ''' Creates the core objects, reads the language, the paths and the stored accounts, then opens the default
+    ''' account's default database, or runs the start wizard when there is none to open, and runs the main window.
+    ''' </summary>
+    <STAThread()>
     Public Sub Main()
         Application.EnableVisualStyles()
         Application.SetCompatibleTextRenderingDefault(False)
         NT = New CPocketSell
         Errore = New CPocketSell.CErrore
+        NT.PercorsoProgramma = Application.StartupPath & "\"
+        NT.Lingua = Globalization.CultureInfo.CurrentUICulture.TwoLetterISOLanguageName
+        NT.PercorsoTemp = NT.PercorsoProgramma & "Temp\"
+        NT.PercorsoTempUpdate = NT.PercorsoProgramma & "Update\"
+        NT.PercorsoDataBase = NT.PercorsoProgramma & "Data\"
+        NT.PercorsoRewind = NT.PercorsoProgramma & "Rewind\"
         DB = New CDati
         LUA = New CLUA
         CE = New CEspressioni
-        Application.Run(New FStart)
+        NT.PercorsoMCP = NT.PercorsoDataBase & "MCP.mdb"
+        If Not IsNothing(NT.CNMCP) AndAlso NT.CNMCP.State = ConnectionState.Open Then
+            Dim Account As Dictionary(Of String, CPocketSell.CSettaggi) = NT.CaricaSettaggiMCP(NT.CNMCP, Errore)
+            If Not IsNothing(Account) Then NT.AccountMCP = Account
+        End If
+
+        Dim Sistema As CSistema = Nothing
+        If NT.AccountMCP.ContainsKey(NT.AccountDefault) Then
+            For Each S As CSistema In NT.AccountMCP(NT.AccountDefault).Sistemi
+                If S.NomeSistema = NT.DBDefault Then Sistema = S
+            Next
+        End If
+        If IsNothing(Sistema) OrElse Not Sistema.ApriSistema("", "", Errore, True, False) Then
+            Dim F As New FStart
+            F.Storia = FStart.TipoStoria.NuovaInstallazione
+            F.ShowDialog()
+            If IsNothing(NT.Sistema) Then Exit Sub
+        Else
+            NT.AccountAttuale = NT.AccountDefault
+            NT.Sistema = Sistema
+            NT.ControllaChiavi(NT.Sistema)
+        End If
+        FM = New FMain
+        Application.Run(FM)
     End Sub
 
 End Module

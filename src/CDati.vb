@@ -290,6 +290,7 @@ Friend Class CDati
     Public Costanti As New Dictionary(Of String, Object)
     ''' <summary>Menu icons by key: (1) white icon, (2) black icon.</summary>
     Public TipiIconeMenu As New Dictionary(Of String, Object())
+    ''' <summary>Documents ("table|gguid") whose state movements must be applied again.</summary>
     Public DocumentiInSospesoDaControllare As New List(Of String)
     ''' <summary>Set when local changes wait for a cloud sync.</summary>
     Public DASINCRONIZZARE As Boolean = False
@@ -1096,8 +1097,20 @@ Friend Class CDati
         Return True
     End Function
 
+    ''' <summary>
+    ''' Recalculates the documents waiting for a check (DocumentiInSospesoDaControllare, entries
+    ''' "table|gguid"): their state movements are applied again, then the list is emptied.
+    ''' </summary>
     Public Function ControllaDocumentiInSospeso(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
-        Throw New NotImplementedException()
+        errore.Reset()
+        Dim Sincro As New CSincro
+        For Each D As String In New List(Of String)(DocumentiInSospesoDaControllare)
+            Dim P() As String = Split(D, "|")
+            If P.Length < 2 Then Continue For
+            If Not Sincro.CalcolaDocumento(Sistema, P(1), P(0), errore) Then Return False
+        Next
+        DocumentiInSospesoDaControllare.Clear()
+        Return True
     End Function
 
     ''' <summary>The archives of a table: "name|number" → number (so_archives.arcindex).</summary>

@@ -252,8 +252,8 @@ Namespace DevExpress.XtraGrid.Views.Grid
                     If chk IsNot Nothing OrElse (c.ColumnEdit Is Nothing AndAlso dc IsNot Nothing AndAlso dc.DataType Is GetType(Boolean)) Then
                         Dim cc As New DataGridViewCheckBoxColumn
                         If chk IsNot Nothing Then
-                            cc.TrueValue = chk.ValueChecked
-                            cc.FalseValue = chk.ValueUnchecked
+                            cc.TrueValue = ValoreCasella(chk.ValueChecked, dc)
+                            cc.FalseValue = ValoreCasella(chk.ValueUnchecked, dc)
                         End If
                         gc = cc
                     Else
@@ -314,6 +314,16 @@ Namespace DevExpress.XtraGrid.Views.Grid
             End Try
             ControllaFocus()
         End Sub
+
+        ''' <summary>A check value in the type of the data column (True is 1 in a number column).</summary>
+        Private Shared Function ValoreCasella(v As Object, dc As DataColumn) As Object
+            If dc Is Nothing OrElse v Is Nothing OrElse v.GetType() Is dc.DataType Then Return v
+            Try
+                Return Convert.ChangeType(v, dc.DataType, Globalization.CultureInfo.InvariantCulture)
+            Catch ex As Exception
+                Return v
+            End Try
+        End Function
 
         Private Shared Function Allinea(h As HorzAlignment) As DataGridViewContentAlignment
             Select Case h

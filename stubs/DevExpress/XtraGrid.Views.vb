@@ -510,7 +510,29 @@ Namespace DevExpress.XtraGrid.Views.Grid
             If mCostruendo OrElse e.RowIndex < 0 Then Return
             Dim c = Colonna(e.ColumnIndex)
             If c Is Nothing Then Return
-            RaiseEvent CellValueChanged(Me, New DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs(e.RowIndex, c))
+            Dim dr = GetDataRow(e.RowIndex)
+            If Griglia.IsHandleCreated Then
+                Griglia.BeginInvoke(New MethodInvoker(Sub() DopoCambio(dr, c)))
+            Else
+                DopoCambio(dr, c)
+            End If
+        End Sub
+
+        ''' <summary>Once the inner grid has finished committing the cell: posts the row and raises CellValueChanged.</summary>
+        Private Sub DopoCambio(dr As DataRow, c As GridColumn)
+            If Griglia Is Nothing OrElse mVistaDati Is Nothing Then Return
+            Try
+                If Not Griglia.IsCurrentCellInEditMode AndAlso Griglia.DataSource IsNot Nothing Then DirectCast(Griglia.BindingContext(Griglia.DataSource), CurrencyManager).EndCurrentEdit()
+            Catch ex As Exception
+            End Try
+            Dim riga As Integer = GridControl.InvalidRowHandle
+            For i As Integer = 0 To mVistaDati.Count - 1
+                If mVistaDati(i).Row Is dr Then
+                    riga = i
+                    Exit For
+                End If
+            Next
+            RaiseEvent CellValueChanged(Me, New DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs(riga, c))
         End Sub
 
         Private Sub ControllaFocus()

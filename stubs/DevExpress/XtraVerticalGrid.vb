@@ -121,7 +121,7 @@ Namespace DevExpress.XtraVerticalGrid
                     If r.Height > 0 Then dr.Height = r.Height
                     Griglia.Rows.Add(dr)
                     dr.Cells(0).Value = r.Properties.Caption
-                    dr.Cells(0).Style.Padding = New Padding(4 + 12 * r.Livello, 0, 0, 0)
+                    dr.Cells(0).Style.Padding = New Padding(12 * r.Livello, 0, 0, 0)
                     If TypeOf r Is CategoryRow Then
                         dr.DefaultCellStyle.BackColor = If(Appearance.Category.Options.UseBackColor, Appearance.Category.BackColor, SystemColors.ControlLight)
                         Dim fc As Font = If(Appearance.Category.Options.UseFont AndAlso Appearance.Category.Font IsNot Nothing, Appearance.Category.Font, Griglia.Font)
@@ -134,7 +134,11 @@ Namespace DevExpress.XtraVerticalGrid
                     End If
                 Next
                 Dim indice = Righe.IndexOf(mFocus)
-                If indice >= 0 Then Griglia.CurrentCell = Griglia.Rows(indice).Cells(1)
+                If indice >= 0 Then
+                    Griglia.CurrentCell = Griglia.Rows(indice).Cells(1)
+                Else
+                    Griglia.CurrentCell = Nothing
+                End If
             Finally
                 mCostruendo = False
             End Try

@@ -252,8 +252,8 @@ Namespace DevExpress.XtraGrid.Views.Grid
                     If chk IsNot Nothing OrElse (c.ColumnEdit Is Nothing AndAlso dc IsNot Nothing AndAlso dc.DataType Is GetType(Boolean)) Then
                         Dim cc As New DataGridViewCheckBoxColumn
                         If chk IsNot Nothing Then
-                            cc.TrueValue = chk.ValueChecked
-                            cc.FalseValue = chk.ValueUnchecked
+                            cc.TrueValue = ValoreCasella(chk.ValueChecked, dc)
+                            cc.FalseValue = ValoreCasella(chk.ValueUnchecked, dc)
                         End If
                         gc = cc
                     Else
@@ -314,6 +314,16 @@ Namespace DevExpress.XtraGrid.Views.Grid
             End Try
             ControllaFocus()
         End Sub
+
+        ''' <summary>A check value in the type of the data column (True is 1 in a number column).</summary>
+        Private Shared Function ValoreCasella(v As Object, dc As DataColumn) As Object
+            If dc Is Nothing OrElse v Is Nothing OrElse v.GetType() Is dc.DataType Then Return v
+            Try
+                Return Convert.ChangeType(v, dc.DataType, Globalization.CultureInfo.InvariantCulture)
+            Catch ex As Exception
+                Return v
+            End Try
+        End Function
 
         Private Shared Function Allinea(h As HorzAlignment) As DataGridViewContentAlignment
             Select Case h
@@ -500,7 +510,29 @@ Namespace DevExpress.XtraGrid.Views.Grid
             If mCostruendo OrElse e.RowIndex < 0 Then Return
             Dim c = Colonna(e.ColumnIndex)
             If c Is Nothing Then Return
-            RaiseEvent CellValueChanged(Me, New DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs(e.RowIndex, c))
+            Dim dr = GetDataRow(e.RowIndex)
+            If Griglia.IsHandleCreated Then
+                Griglia.BeginInvoke(New MethodInvoker(Sub() DopoCambio(dr, c)))
+            Else
+                DopoCambio(dr, c)
+            End If
+        End Sub
+
+        ''' <summary>Once the inner grid has finished committing the cell: posts the row and raises CellValueChanged.</summary>
+        Private Sub DopoCambio(dr As DataRow, c As GridColumn)
+            If Griglia Is Nothing OrElse mVistaDati Is Nothing Then Return
+            Try
+                If Not Griglia.IsCurrentCellInEditMode AndAlso Griglia.DataSource IsNot Nothing Then DirectCast(Griglia.BindingContext(Griglia.DataSource), CurrencyManager).EndCurrentEdit()
+            Catch ex As Exception
+            End Try
+            Dim riga As Integer = GridControl.InvalidRowHandle
+            For i As Integer = 0 To mVistaDati.Count - 1
+                If mVistaDati(i).Row Is dr Then
+                    riga = i
+                    Exit For
+                End If
+            Next
+            RaiseEvent CellValueChanged(Me, New DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs(riga, c))
         End Sub
 
         Private Sub ControllaFocus()

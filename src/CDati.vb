@@ -1275,7 +1275,7 @@ Friend Class CDati
         {"lo_cleanbox", {({"gguidrif", "T"}), ({"tablename", "T"}), ({"tid", "D"})}}}
 
     ''' <summary>The record columns every so_ table and every data table has.</summary>
-    Private Shared ReadOnly ColonneRecord As String()() = {({"gguid", "T"}), ({"ind", "I"}), ({"tid", "D"}), ({"eli", "I"}), ({"arc", "I"}), ({"ut", "T"}), ({"uta", "M"}), ({"utc", "T"}), ({"tidc", "D"}), ({"exp", "M"}), ({"gguidp", "T"}), ({"tap", "T"}), ({"dsp", "T"}), ({"dsc", "M"}), ({"dsq1", "D"}), ({"dsq2", "D"}), ({"param", "M"})}
+    Friend Shared ReadOnly ColonneRecord As String()() = {({"gguid", "T"}), ({"ind", "I"}), ({"tid", "D"}), ({"eli", "I"}), ({"arc", "I"}), ({"ut", "T"}), ({"uta", "M"}), ({"utc", "T"}), ({"tidc", "D"}), ({"exp", "M"}), ({"gguidp", "T"}), ({"tap", "T"}), ({"dsp", "T"}), ({"dsc", "M"}), ({"dsq1", "D"}), ({"dsq2", "D"}), ({"param", "M"})}
 
     Private Function TipoSQL(Tipo As String, TipoDB As TipoDataBase) As String
         Dim Access As Boolean = (TipoDB = TipoDataBase.Access)
@@ -1291,7 +1291,7 @@ Friend Class CDati
     End Function
 
     ''' <summary>Creates a table, or adds the columns it lacks.</summary>
-    Private Function CreaTabellaBase(Sistema As CSistema, NomeTabella As String, Colonne As IEnumerable(Of String()), ByRef errore As CPocketSell.CErrore) As Boolean
+    Friend Function CreaTabellaBase(Sistema As CSistema, NomeTabella As String, Colonne As IEnumerable(Of String()), ByRef errore As CPocketSell.CErrore) As Boolean
         If Not EsisteTabella(NomeTabella, Sistema) Then
             Dim Elenco As New List(Of String)
             Dim Fatte As New List(Of String)
@@ -1515,7 +1515,7 @@ Friend Class CDati
     End Function
 
     ''' <summary>The columns (name, SQL type) a field type needs in its table.</summary>
-    Private Function ColonneCampo(Campo As CCampo, TipoDB As TipoDataBase) As List(Of String())
+    Friend Function ColonneCampo(Campo As CCampo, TipoDB As TipoDataBase) As List(Of String())
         Dim Access As Boolean = (TipoDB = TipoDataBase.Access)
         Dim Testo As String = IIf(Access, "TEXT(255)", "NVARCHAR(255)")
         Dim Memo As String = IIf(Access, "MEMO", "NVARCHAR(MAX)")
@@ -1548,13 +1548,13 @@ Friend Class CDati
 
     ''' <summary>
     ''' The condition the lists add after their WHERE for the records the user may see: none for
-    ''' administrators; otherwise records open to all (uta empty or "0") or naming the user.
+    ''' administrators; otherwise records assigned to nobody (uta empty or "0") or to the user (uta
+    ''' holds the user's id, as the data import writes it).
     ''' </summary>
     Public Function CreaStringaRicercaUta(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As String
         errore.Reset()
         If Sistema.Amministratore Or Sistema.OpzioniAdmin Or MMain.NT.SuperU Then Return ""
-        Dim U As String = MMain.NT.CONVAP(Sistema.NomeUtente)
-        Return " AND (uta IS NULL OR uta='' OR uta='0' OR uta LIKE '%" & Replace(Replace(U, "[", "[[]"), "%", "[%]") & "%')"
+        Return " AND (uta IS NULL OR uta='' OR uta='0' OR uta='" & Sistema.IDUtente.ToString & "')"
     End Function
 
     ''' <summary>
@@ -1608,8 +1608,16 @@ Friend Class CDati
         End Try
     End Function
 
+    ''' <summary>
+    ''' The movements of a document-state field for its value: the "mov" array of the entry of
+    ''' param "state" whose value ("v") is the field's value; empty when none matches.
+    ''' </summary>
     Public Function EstraiMovimentazione(Parametri As Dictionary(Of String, Object), Valore As Object) As JArray
-        Throw New NotImplementedException()
+        If IsNothing(Parametri) OrElse Not Parametri.ContainsKey("state") OrElse IsNothing(Valore) OrElse IsDBNull(Valore) Then Return New JArray
+        For Each Stato As JObject In CType(Parametri("state"), IEnumerable)
+            If Stato.ContainsKey("v") AndAlso Stato("v").ToString = CStr(Valore) AndAlso Stato.ContainsKey("mov") AndAlso Stato("mov").Type = JTokenType.Array Then Return Stato("mov")
+        Next
+        Return New JArray
     End Function
 
     Public Function AggiungiMovimenti(Sistema As CSistema, Movimento As JObject, Movimentazioni As List(Of DatMovimentazioni), MovimentiDistinta As List(Of DatMovDistinta), Tabella As DataTable, Inverso As Boolean, Filtro As Object, RigaPadre As DataRow, ByRef errore As CPocketSell.CErrore) As Boolean

@@ -581,6 +581,7 @@ Friend Class CDati
         If IsNothing(Tabella) Then Exit Sub
         Dim Base As Object()() = {
             New Object() {"gguid", GetType(String)}, New Object() {"ind", GetType(Integer)}, New Object() {"tid", GetType(Double)}, New Object() {"eli", GetType(Integer)},
+            New Object() {"NN", GetType(Boolean)}, New Object() {"CC", GetType(Integer)},
             New Object() {"arc", GetType(Integer)}, New Object() {"ut", GetType(String)}, New Object() {"uta", GetType(String)}, New Object() {"utc", GetType(String)}, New Object() {"tidc", GetType(Double)}}
         For Each C As Object() In Base
             If Not Tabella.Columns.Contains(C(0)) Then
@@ -888,6 +889,7 @@ Friend Class CDati
         Try
             Dim Nomi As New List(Of String)
             For Each C As DataColumn In Riga.Table.Columns
+                If C.ColumnName = "NN" Or C.ColumnName = "CC" Then Continue For
                 If IsNothing(Colonne) OrElse Colonne.Contains(C.ColumnName) Then Nomi.Add(C.ColumnName)
             Next
             Dim GGUID As String = CStr(Riga("gguid"))

@@ -13,6 +13,11 @@ Partial Friend Class CDettaglioMobile
 
     ''' <summary>The sections of the card (one per field panel).</summary>
     Public Sezioni As New List(Of CSezioneMobile)
+    ''' <summary>
+    ''' A document's main page: its upper section ("-2"), its rows grid and its three lower
+    ''' vertical-grid sections ("-4"), in rows 0, 1 and 2; Nothing for other tables.
+    ''' </summary>
+    Private LayoutDocumento As TableLayoutPanel = Nothing
     ''' <summary>The database the record is read from (the open one unless set).</summary>
     Public Property SistemaCarica As CSistema = MMain.NT.Sistema
     ''' <summary>The database the record is saved to (the open one unless set).</summary>
@@ -89,12 +94,20 @@ Partial Friend Class CDettaglioMobile
         For Each Pagina As XtraTabPage In New List(Of XtraTabPage)(ContenitoreTAB.TabPages.Cast(Of XtraTabPage))
             If Not Pagina.Equals(TABPrincipale) Then ContenitoreTAB.TabPages.Remove(Pagina)
         Next
+        If Not IsNothing(LayoutDocumento) Then
+            LayoutDocumento.Dispose()
+            LayoutDocumento = Nothing
+        End If
         ElencoCampi.Clear()
         ElencoMail.Clear()
         TabelleAggiuntive.Clear()
         ControlloUTA = Nothing
 
         Editabile = MMain.NT.NPER(_TabellaDB.Editabile, SistemaCarica)
+        Dim TabellaRighe As String = _NomeTabella & MMain.NT.SuffissoRighe
+        If _TabellaDB.TipoTabella = CDati.TipoModulo.Documento AndAlso MMain.DB.EsisteTabella(TabellaRighe, SistemaCarica) Then
+            CreaLayoutDocumento()
+        End If
 
         Dim Campi As New List(Of CDati.CCampo)
         For Each NomeCampo As String In _TabellaDB.ListaCampi
@@ -140,9 +153,7 @@ Partial Friend Class CDettaglioMobile
 
         ' A document's rows table comes first, then the additional tables of so_tables.param.
         Dim Tabelle As New List(Of String)
-        If _TabellaDB.TipoTabella = CDati.TipoModulo.Documento AndAlso MMain.DB.EsisteTabella(_NomeTabella & MMain.NT.SuffissoRighe, SistemaCarica) Then
-            Tabelle.Add(_NomeTabella & MMain.NT.SuffissoRighe)
-        End If
+        If Not IsNothing(LayoutDocumento) Then Tabelle.Add(TabellaRighe)
         If _TabellaDB.Parametri.ContainsKey("additionals_tables") Then
             For Each T As Newtonsoft.Json.Linq.JToken In CType(_TabellaDB.Parametri("additionals_tables"), Newtonsoft.Json.Linq.JArray)
                 If Not Tabelle.Contains(T.ToString) Then Tabelle.Add(T.ToString)
@@ -157,24 +168,57 @@ Partial Friend Class CDettaglioMobile
         RiallineaCampi()
     End Sub
 
-    ''' <summary>The section of a field's panel, made (with its page) the first time it is needed.</summary>
+    ''' <summary>
+    ''' The section of a field's panel, made (with its page) the first time it is needed. On a
+    ''' document's main page: "-2" is the upper section, "-4" the lower ones by panel index, and
+    ''' the unnamed panel gets a DETAIL page; elsewhere "", "0", "-2" and "-4" are the main page.
+    ''' </summary>
     Private Function TrovaSezione(Campo As CDati.CCampoControllo) As CSezioneMobile
         Dim Pannello As String = Campo.Pannello
-        If Pannello = "0" Or Pannello = "-2" Or Pannello = "-4" Then Pannello = ""
-        For Each S As CSezioneMobile In Sezioni
-            If S.Pannello = Pannello Then Return S
-        Next
-        Dim Sezione As New CSezioneMobile With {.Dettaglio = Me, .Pannello = Pannello, .Dock = DockStyle.Fill}
-        If Pannello = "" Then
-            Sezione.PaginaTAB = TABPrincipale
-        Else
-            Sezione.PaginaTAB = ContenitoreTAB.TabPages.Add
-            Sezione.PaginaTAB.Text = MMain.NT.TRD(Pannello)
+        Dim Indice As Integer = 0
+        If Pannello = "0" Then Pannello = ""
+        If IsNothing(LayoutDocumento) Then
+            If Pannello = "-2" Or Pannello = "-4" Then Pannello = ""
+        ElseIf Pannello = "-4" Then
+            Indice = Math.Max(0, Math.Min(2, Campo.IndicePannello))
         End If
-        Sezione.PaginaTAB.Controls.Add(Sezione)
+        For Each S As CSezioneMobile In Sezioni
+            If S.Pannello = Pannello And S.IndicePannello = Indice Then Return S
+        Next
+        Dim Sezione As New CSezioneMobile With {.Dettaglio = Me, .Pannello = Pannello, .IndicePannello = Indice, .Dock = DockStyle.Fill, .Margin = New Padding(0)}
+        If Not IsNothing(LayoutDocumento) And (Pannello = "-2" Or Pannello = "-4") Then
+            Sezione.PaginaTAB = TABPrincipale
+            If Pannello = "-2" Then
+                LayoutDocumento.Controls.Add(Sezione, 0, 0)
+                LayoutDocumento.SetColumnSpan(Sezione, 3)
+            Else
+                Sezione.GrigliaVerticale = True
+                LayoutDocumento.Controls.Add(Sezione, Indice, 2)
+            End If
+        Else
+            If Pannello = "" And IsNothing(LayoutDocumento) Then
+                Sezione.PaginaTAB = TABPrincipale
+            Else
+                Sezione.PaginaTAB = ContenitoreTAB.TabPages.Add
+                Sezione.PaginaTAB.Text = If(Pannello = "", MMain.NT.TR("DETAIL"), MMain.NT.TRD(Pannello))
+            End If
+            Sezione.PaginaTAB.Controls.Add(Sezione)
+        End If
         Sezioni.Add(Sezione)
         Return Sezione
     End Function
+
+    ''' <summary>The main page of a document: upper section, rows grid, three lower sections.</summary>
+    Private Sub CreaLayoutDocumento()
+        LayoutDocumento = New TableLayoutPanel With {.Dock = DockStyle.Fill, .Margin = New Padding(0), .ColumnCount = 3, .RowCount = 3}
+        For i = 1 To 3
+            LayoutDocumento.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 33.33!))
+        Next
+        LayoutDocumento.RowStyles.Add(New RowStyle(SizeType.Absolute, 0))
+        LayoutDocumento.RowStyles.Add(New RowStyle(SizeType.Percent, 100))
+        LayoutDocumento.RowStyles.Add(New RowStyle(SizeType.Absolute, 0))
+        TABPrincipale.Controls.Add(LayoutDocumento)
+    End Sub
 
     ''' <summary>The field control of a field type (a vertical-grid line in a vertical-grid section).</summary>
     Private Function CreaControllo(Tipo As CDati.TipoCampo, GrigliaVerticale As Boolean) As IControlloCampo
@@ -239,10 +283,18 @@ Partial Friend Class CDettaglioMobile
             Tabella.ElencoCampi(Campo.NomeCampo) = Campo
         Next
         AddHandler Tabella.CambioValoriTabella, AddressOf TabellaCambioValori
-        Dim Pagina As XtraTabPage = ContenitoreTAB.TabPages.Add
-        Pagina.Text = MMain.NT.TRD(If(TDB.Etichetta <> "", TDB.Etichetta, NomeTabellaAggiuntiva))
-        Tabella.PaginaTab = Pagina
-        Pagina.Controls.Add(Tabella)
+        If Not IsNothing(LayoutDocumento) AndAlso LCase(NomeTabellaAggiuntiva) = LCase(_NomeTabella & MMain.NT.SuffissoRighe) Then
+            ' A document's rows sit on its main page, between the upper and lower sections.
+            Tabella.PaginaTab = TABPrincipale
+            Tabella.Margin = New Padding(0)
+            LayoutDocumento.Controls.Add(Tabella, 0, 1)
+            LayoutDocumento.SetColumnSpan(Tabella, 3)
+        Else
+            Dim Pagina As XtraTabPage = ContenitoreTAB.TabPages.Add
+            Pagina.Text = MMain.NT.TRD(If(TDB.Etichetta <> "", TDB.Etichetta, NomeTabellaAggiuntiva))
+            Tabella.PaginaTab = Pagina
+            Pagina.Controls.Add(Tabella)
+        End If
         TabelleAggiuntive(LCase(NomeTabellaAggiuntiva)) = Tabella
     End Sub
 
@@ -316,9 +368,18 @@ Partial Friend Class CDettaglioMobile
 
     ''' <summary>Lays the field controls of every section out again for the current width.</summary>
     Public Sub RiallineaCampi()
+        Dim Superiore As Integer = 0
+        Dim Inferiore As Integer = 0
         For Each Sezione As CSezioneMobile In Sezioni
             Sezione.AllineaCampi()
+            If Sezione.Pannello = "-2" Then Superiore = Sezione.AltezzaMassima
+            If Sezione.Pannello = "-4" AndAlso Sezione.AltezzaMassima > Inferiore Then Inferiore = Sezione.AltezzaMassima
         Next
+        ' A document's upper and lower rows take the height of their sections.
+        If Not IsNothing(LayoutDocumento) Then
+            LayoutDocumento.RowStyles(0).Height = Superiore
+            LayoutDocumento.RowStyles(2).Height = Inferiore
+        End If
     End Sub
 
     ''' <summary>Saves the record (and its additional tables) to SistemaSalva.</summary>

@@ -23,6 +23,7 @@ Partial Friend Class CSezioneMobile
     Public AltezzaMassima As Integer = 0
 
     Private Const AltezzaCampo As Integer = 55
+    Private Const AltezzaImmagine As Integer = 150
     Private Const AltezzaRigaGriglia As Integer = 28
     Private Const Spazio As Integer = 4
 
@@ -43,7 +44,9 @@ Partial Friend Class CSezioneMobile
         PannelloContenitore.SuspendLayout()
         For Each Campo As CDati.CCampoControllo In Campi
             Dim c As Control = TryCast(Campo.Controllo, Control)
-            If IsNothing(c) OrElse Not c.Visible Then Continue For
+            ' A control hidden on purpose takes no room; while the section itself is hidden (a page
+            ' not shown) every control reads as hidden, so none is skipped then.
+            If IsNothing(c) OrElse (Me.Visible AndAlso Not c.Visible) Then Continue For
             Dim W As Integer
             Dim H As Integer
             If GrigliaVerticale Then
@@ -60,7 +63,13 @@ Partial Friend Class CSezioneMobile
                     Case Else
                         W = Larghezza
                 End Select
-                H = If(Campo.Altezza > 0, Campo.Altezza, AltezzaCampo)
+                If Campo.Altezza > 0 Then
+                    H = Campo.Altezza
+                ElseIf Campo.TipoCampo = CDati.TipoCampo.Immagine Or Campo.TipoCampo = CDati.TipoCampo.Firma Then
+                    H = AltezzaImmagine
+                Else
+                    H = AltezzaCampo
+                End If
             End If
             ' A field that does not fit in what is left of the line starts a new line.
             If X > Spazio AndAlso X + W > Spazio + Larghezza + 1 Then
@@ -78,7 +87,7 @@ Partial Friend Class CSezioneMobile
         PannelloContenitore.ResumeLayout()
     End Sub
 
-    Private Sub Contenitore_Resize(sender As Object, e As EventArgs) Handles Contenitore.Resize
+    Private Sub Contenitore_Resize(sender As Object, e As EventArgs) Handles Contenitore.Resize, Me.VisibleChanged
         If Campi.Count > 0 Then AllineaCampi()
     End Sub
 

@@ -449,7 +449,7 @@ Partial Friend Class CDettaglioMobile
     Public Property ElencoTEMPFile As New List(Of CDati.CTEMPFile) Implements IDettaglio.ElencoTEMPFile
     ''' <summary>The outside panels shown on the card.</summary>
     Public Property ListaPannelli As New List(Of IPanelE) Implements IDettaglio.ListaPannelli
-    ''' <summary>The field control of "uta" (the user who holds the record), if the card shows it.</summary>
+    ''' <summary>The field control of "uta" (the user the record is assigned to), if the card shows it.</summary>
     Public Property ControlloUTA As Object = Nothing Implements IDettaglio.ControlloUTA
     ''' <summary>Reminder templates of the table ({DES, CDATA, CTITLE, CDESC}).</summary>
     Public Property TemplatePromemoria As New JArray
@@ -481,14 +481,14 @@ Partial Friend Class CDettaglioMobile
     End Function
 
     ''' <summary>
-    ''' True when the current user may change the record: nobody else holds it (the "uta" field is
-    ''' empty or names the current user).
+    ''' True when the current user may change the record: its "uta" field (the user the record is
+    ''' assigned to) is empty, "0", or the current user.
     ''' </summary>
     Public Function MODATTUTA() As Boolean Implements IDettaglio.MODATTUTA
         If IsNothing(ControlloUTA) Then Return True
         Dim Utente As Object = ControlloUTA.ValoreCampo(False)
-        If IsNothing(Utente) OrElse IsDBNull(Utente) OrElse CStr(Utente) = "" Then Return True
-        Return CStr(Utente) = MMain.NT.Sistema.NomeUtente
+        If IsNothing(Utente) OrElse IsDBNull(Utente) OrElse CStr(Utente) = "" OrElse CStr(Utente) = "0" Then Return True
+        Return CStr(Utente) = MMain.NT.Sistema.IDUtente.ToString Or CStr(Utente) = MMain.NT.Sistema.NomeUtente
     End Function
 
     ''' <summary>Shows an error of the card.</summary>

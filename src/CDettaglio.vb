@@ -89,7 +89,10 @@ Partial Friend Class CDettaglio
 
     ''' <summary>Saves the record (and its additional tables).</summary>
     Public Function Salva(ByRef errore As CPocketSell.CErrore) As Boolean Implements IDettaglio.Salva
-        Return MMain.DB.SalvaDettaglio(MMain.NT.Sistema, Me, errore, True)
+        If Not MMain.DB.SalvaDettaglio(MMain.NT.Sistema, Me, errore, True) Then Return False
+        ' A new record has its gguid once saved.
+        If ElencoCampi.ContainsKey("gguid") Then _GGUID = CStr(ElencoCampi("gguid")(False))
+        Return True
     End Function
 
     Private Sub SimpleButton1_Click(sender As Object, e As EventArgs) Handles SimpleButton1.Click

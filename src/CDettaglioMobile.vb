@@ -384,7 +384,10 @@ Partial Friend Class CDettaglioMobile
 
     ''' <summary>Saves the record (and its additional tables) to SistemaSalva.</summary>
     Public Function Salva(ByRef errore As CPocketSell.CErrore) As Boolean Implements IDettaglio.Salva
-        Return MMain.DB.SalvaDettaglio(SistemaSalva, Me, errore, True)
+        If Not MMain.DB.SalvaDettaglio(SistemaSalva, Me, errore, True) Then Return False
+        ' A new record has its gguid once saved.
+        If ElencoCampi.ContainsKey("gguid") Then _GGUID = CStr(ElencoCampi("gguid")(False))
+        Return True
     End Function
 
     Private Sub SimpleButton1_Click(sender As Object, e As EventArgs) Handles SimpleButton1.Click

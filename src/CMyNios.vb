@@ -4,6 +4,7 @@ Partial Friend Class CMyNios
     Public Sub New()
         InitializeComponent()
         Me.BackColor = MMain.NT.ColoreSfondo
+        CTabella1.VisualizzaBottoni = False
         CTabella1.TabellaDati = New DataTable
     End Sub
 

@@ -143,6 +143,14 @@ Namespace DevExpress.XtraTab
             End Set
         End Property
 
+        ' With the headers hidden a page takes the whole control, frame included.
+        Public Overrides ReadOnly Property DisplayRectangle As Rectangle
+            Get
+                If _ShowTabHeader = DevExpress.Utils.DefaultBoolean.False Then Return ClientRectangle
+                Return MyBase.DisplayRectangle
+            End Get
+        End Property
+
         Private Sub ColoraPagine()
             Dim a As DevExpress.Utils.AppearanceObject = AppearancePage.PageClient
             If Not a.Options.UseBackColor OrElse a.BackColor.IsEmpty Then Return

@@ -124,22 +124,18 @@ Namespace DevExpress.XtraTab
         Public Property BorderStyle As DevExpress.XtraEditors.Controls.BorderStyles
         Public Property BorderStylePage As DevExpress.XtraEditors.Controls.BorderStyles
 
-        ' False hides the page headers: the pages are then switched only through SelectedTabPage.
+        ' False hides the page headers: each page then covers the whole control, headers included, and the pages
+        ' are switched only through SelectedTabPage.
         Public Property ShowTabHeader As DevExpress.Utils.DefaultBoolean
             Get
                 Return _ShowTabHeader
             End Get
             Set(value As DevExpress.Utils.DefaultBoolean)
                 _ShowTabHeader = value
-                If value = DevExpress.Utils.DefaultBoolean.False Then
-                    MyBase.Appearance = TabAppearance.FlatButtons
-                    SizeMode = TabSizeMode.Fixed
-                    ItemSize = New Size(0, 1)
-                Else
-                    MyBase.Appearance = TabAppearance.Normal
-                    SizeMode = TabSizeMode.Normal
-                    ItemSize = Size.Empty
-                End If
+                For Each p As TabPage In MyBase.TabPages
+                    p.Bounds = DisplayRectangle
+                Next
+                Invalidate()
             End Set
         End Property
 

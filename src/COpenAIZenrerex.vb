@@ -5,7 +5,7 @@ Class COpenAIZenrerex
     Implements IAIZenrerex
 
 #Region "Variabili Private"
-    Private _URL As String = "https://app.ai-service.example"
+    Private _URL As String = My.Settings.IndirizzoServer & "ai"
     Private _KEYAPI As String = ""
 #End Region
 

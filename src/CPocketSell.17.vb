@@ -43,9 +43,9 @@ Friend Partial Class CPocketSell
                 If NT.Sistema.Cloud Then Dos = "&db=" & NT.Sistema.NomeSistema
                 ' An IdAccount of 0 sends no user_mail field.
                 If NT.AccountMCP.Item(NT.AccountAttuale).IdAccount = 0 Then
-                    ste = "https://stats.example/_master/?action=stat&system=" & LCase(SiglaProgramma) & "&ida=" & NT.IDAnonimo & "&event=open&lang=" & Lingua & "&seed=" & NT.Sistema.Seme & "&locale=" & NT.Lingua & "_" & UCase(NT.Localita) & "&dos=Windows" & Dos
+                    ste = My.Settings.IndirizzoServer & "_master/?action=stat&system=" & LCase(SiglaProgramma) & "&ida=" & NT.IDAnonimo & "&event=open&lang=" & Lingua & "&seed=" & NT.Sistema.Seme & "&locale=" & NT.Lingua & "_" & UCase(NT.Localita) & "&dos=Windows" & Dos
                 Else
-                    ste = "https://stats.example/_master/?action=stat&system=" & LCase(SiglaProgramma) & "&ida=" & NT.IDAnonimo & "&user_mail=" & NT.Sistema.NomeUtente & "&event=open&lang=" & Lingua & "&seed=" & NT.Sistema.Seme & "&locale=" & NT.Lingua & "_" & UCase(NT.Localita) & "&dos=Windows" & Dos
+                    ste = My.Settings.IndirizzoServer & "_master/?action=stat&system=" & LCase(SiglaProgramma) & "&ida=" & NT.IDAnonimo & "&user_mail=" & NT.Sistema.NomeUtente & "&event=open&lang=" & Lingua & "&seed=" & NT.Sistema.Seme & "&locale=" & NT.Lingua & "_" & UCase(NT.Localita) & "&dos=Windows" & Dos
                 End If
                 ' The request is not awaited. The catch only covers errors raised while building
                 ' it, such as a missing AccountMCP key, and nothing here can stop startup.

@@ -378,7 +378,7 @@ Partial Friend Class CSincro
         Try
 
             Dim WebClient As New Net.WebClient
-            Dim sql As String = "https://app.cloudsync.example/_sync/?action=file_download&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&dos=Windows&dmodel=desktop&gguid=" & GGUIDRif & "&tablename=" & NomeTabella & "&system=" & LCase(MMain.SiglaProgramma)
+            Dim sql As String = My.Settings.IndirizzoServer & "_sync/?action=file_download&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&dos=Windows&dmodel=desktop&gguid=" & GGUIDRif & "&tablename=" & NomeTabella & "&system=" & LCase(MMain.SiglaProgramma)
             If ScaricaThumb Then
                 sql &= "&thumb=1"
             End If
@@ -449,14 +449,14 @@ Partial Friend Class CSincro
             Net.ServicePointManager.Expect100Continue = False
             Dim richiesta As Net.HttpWebRequest
             If Not MMain.DebugMode Then
-                richiesta = MMain.NT.CreaConnessioneHTTP("https://app.cloudsync.example/_sync/?action=quota" &
+                richiesta = MMain.NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_sync/?action=quota" &
                                              "&token=" & Settaggi.TokenAccount &
                                              "&db=" & Sistema.NomeSistema &
                                              "&dos=Windows" &
                                              "&dmodel=desktop" &
                                              "&system=" & LCase(MMain.SiglaProgramma))
             Else
-                richiesta = MMain.NT.CreaConnessioneHTTP("https://app.cloudsync.example/_sync/?action=quota" &
+                richiesta = MMain.NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_sync/?action=quota" &
                                              "&XDEBUG_SESSION_START=session_name" &
                                              "&token=" & Settaggi.TokenAccount &
                                              "&db=" & Sistema.NomeSistema &

@@ -56,7 +56,7 @@ Partial Friend Class CSincro
 
 
                 If Not MMain.DebugMode Then
-                    urlstring = "https://app.cloud-sync.example/_sync/?action=sync_all" &
+                    urlstring = My.Settings.IndirizzoServer & "_sync/?action=sync_all" &
                                 "&token=" & tkn &
                                 "&db=" & Sistema.NomeSistema &
                                 "&tid_sync=" & TID &
@@ -67,7 +67,7 @@ Partial Friend Class CSincro
                                 "&users=" & Utenti &
                                 "&lang=" & Strings.LCase(MMain.NT.Lingua)
                 Else
-                    urlstring = "https://app.cloud-sync.example/_sync/?action=sync_all" & "&XDEBUG_SESSION_START=session_name" &
+                    urlstring = My.Settings.IndirizzoServer & "_sync/?action=sync_all" & "&XDEBUG_SESSION_START=session_name" &
                                 "&token=" & tkn &
                                 "&db=" & Sistema.NomeSistema &
                                 "&tid_sync=" & TID &
@@ -271,7 +271,7 @@ Partial Friend Class CSincro
 
                 Dim urlstring As String = ""
 
-                urlstring = "https://app.cloud-sync.example/_sync/?action=sync_all" &
+                urlstring = My.Settings.IndirizzoServer & "_sync/?action=sync_all" &
                             "&token=" & tkn &
                             "&db=" & Sistema.NomeSistema &
                             "&tid_sync=" & TID &
@@ -425,7 +425,7 @@ Partial Friend Class CSincro
             'Costruiamo la stringa di connessione al server
             Dim UrlPocketSell As String = ""
 
-            UrlPocketSell = "https://app.cloud-sync.example/_sync/?action=quota_exceeded" &
+            UrlPocketSell = My.Settings.IndirizzoServer & "_sync/?action=quota_exceeded" &
                 "&token=" & Settaggi.TokenAccount &
                 "&db=" & Sistema.NomeSistema &
                 "&dos=Windows" &

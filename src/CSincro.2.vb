@@ -198,7 +198,7 @@ Partial Friend Class CSincro
             ' in the program.
             ServicePointManager.Expect100Continue = False
 
-            Dim url As String = "https://app.sync-service.example/_sync/?action=geo_track_query&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&dos=Windows&dmodel=desktop&system=" & LCase(SiglaProgramma)
+            Dim url As String = My.Settings.IndirizzoServer & "_sync/?action=geo_track_query&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&dos=Windows&dmodel=desktop&system=" & LCase(SiglaProgramma)
             ' IsNothing is False for any DateTime value, so both range bounds are always appended,
             ' Date.MinValue included.
             If IsNothing(DataInizio) = False And IsNothing(Datafine) = False Then
@@ -253,7 +253,7 @@ Partial Friend Class CSincro
                 param2 = "1"
             End If
             ' idu is the anonymous ID directly followed by the system name, with no separator.
-            Dim request As HttpWebRequest = NT.CreaConnessioneHTTP("https://app.sync-service.example/_master/?action=geocoding&f=" & param1 & "&d=" & param2 & "&idu=" & NT.IDAnonimo & Sistema.NomeSistema & "&system=" & LCase(SiglaProgramma))
+            Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_master/?action=geocoding&f=" & param1 & "&d=" & param2 & "&idu=" & NT.IDAnonimo & Sistema.NomeSistema & "&system=" & LCase(SiglaProgramma))
             request.ContentType = "application/json"
             request.Method = "POST"
             Dim obj As New Dictionary(Of String, String)
@@ -317,9 +317,9 @@ Partial Friend Class CSincro
             ' Identical request except for the extra XDEBUG_SESSION_START query parameter in debug
             ' mode.
             If DebugMode = False Then
-                request = NT.CreaConnessioneHTTP("https://app.sync-service.example/_master/?action=geocoding&f=" & param1 & "&d=" & param2 & "&idu=" & NT.IDAnonimo & Sistema.NomeSistema & "&system=" & LCase(SiglaProgramma))
+                request = NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_master/?action=geocoding&f=" & param1 & "&d=" & param2 & "&idu=" & NT.IDAnonimo & Sistema.NomeSistema & "&system=" & LCase(SiglaProgramma))
             Else
-                request = NT.CreaConnessioneHTTP("https://app.sync-service.example/_master/?action=geocoding&XDEBUG_SESSION_START=session_name&f=" & param1 & "&d=" & param2 & "&idu=" & NT.IDAnonimo & Sistema.NomeSistema & "&system=" & LCase(SiglaProgramma))
+                request = NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_master/?action=geocoding&XDEBUG_SESSION_START=session_name&f=" & param1 & "&d=" & param2 & "&idu=" & NT.IDAnonimo & Sistema.NomeSistema & "&system=" & LCase(SiglaProgramma))
             End If
             request.ContentType = "application/json"
             request.Method = "POST"
@@ -366,7 +366,7 @@ Partial Friend Class CSincro
         Try
             ' Only the email is URI-escaped. The database name, token and language go into the
             ' query string as they are.
-            Dim wresp As HttpWebResponse = NT.CreaConnessioneHTTP("https://app.sync-service.example/_master/?action=user_resend_invitation&db=" & Sistema.NomeSistema & "&email=" & Uri.EscapeDataString(NomeUtente) & "&token=" & Settaggi.TokenAccount & "&lang=" & NT.Lingua).GetResponse()
+            Dim wresp As HttpWebResponse = NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_master/?action=user_resend_invitation&db=" & Sistema.NomeSistema & "&email=" & Uri.EscapeDataString(NomeUtente) & "&token=" & Settaggi.TokenAccount & "&lang=" & NT.Lingua).GetResponse()
             Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.[Default])
             Dim result As String = sr.ReadToEnd()
             Dim objects As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(result)
@@ -396,7 +396,7 @@ Partial Friend Class CSincro
         errore.Reset()
         Try
             ServicePointManager.Expect100Continue = False
-            Dim request As HttpWebRequest = NT.CreaConnessioneHTTP("https://app.sync-service.example/_sync/?action=counters_set&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&dos=Windows&dmodel=desktop&system=" & LCase(SiglaProgramma))
+            Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_sync/?action=counters_set&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&dos=Windows&dmodel=desktop&system=" & LCase(SiglaProgramma))
             request.ContentType = "application/json"
             request.Method = "POST"
             Dim postDataBytes As Byte() = Encoding.UTF8.GetBytes(JsonConvert.SerializeObject(Contatori))
@@ -463,7 +463,7 @@ Partial Friend Class CSincro
             If NT.SuperU = True Then
                 token &= "&all=1"
             End If
-            Dim wresp As HttpWebResponse = NT.CreaConnessioneHTTP("https://app.sync-service.example/_master/?action=products_template&system=" & LCase(SiglaProgramma) & "&lang=" & Lingua & "&country=" & NT.Localita & token).GetResponse()
+            Dim wresp As HttpWebResponse = NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_master/?action=products_template&system=" & LCase(SiglaProgramma) & "&lang=" & Lingua & "&country=" & NT.Localita & token).GetResponse()
             Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.[Default])
             Dim result As String = sr.ReadToEnd()
             Dim objects As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(result)
@@ -489,7 +489,7 @@ Partial Friend Class CSincro
         errore.Reset()
         Try
             Dim wc As New WebClient
-            Dim bytes As Byte() = wc.DownloadData("https://app.sync-service.example/_sync/?action=counter_increment&token=" & Settaggi.TokenAccount & "&gguid=" & GGUIDContatore & "&db=" & Sistema.NomeSistema & "&dos=Windows&system=" & LCase(SiglaProgramma))
+            Dim bytes As Byte() = wc.DownloadData(My.Settings.IndirizzoServer & "_sync/?action=counter_increment&token=" & Settaggi.TokenAccount & "&gguid=" & GGUIDContatore & "&db=" & Sistema.NomeSistema & "&dos=Windows&system=" & LCase(SiglaProgramma))
             Dim result As String = Text.Encoding.UTF8.GetString(bytes)
             Dim objects As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(result)
             If CBool(objects("error")) = True Then
@@ -521,7 +521,7 @@ Partial Friend Class CSincro
         errore.Reset()
         Try
             ServicePointManager.Expect100Continue = False
-            Dim wresp As HttpWebResponse = NT.CreaConnessioneHTTP("https://app.sync-service.example/_sync/?action=counters_get&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&dos=Windows&dmodel=desktop&system=" & LCase(SiglaProgramma)).GetResponse()
+            Dim wresp As HttpWebResponse = NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_sync/?action=counters_get&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&dos=Windows&dmodel=desktop&system=" & LCase(SiglaProgramma)).GetResponse()
 
             Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.Default)
             Dim result As String = sr.ReadToEnd()

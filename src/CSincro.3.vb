@@ -13,7 +13,7 @@ Partial Friend Class CSincro
                                           ByRef errore As CErrore) As CSettaggi
         errore.Reset()
         Try
-            Dim NomeFunzione As String = "https://app.servizio.example/_master/?action=user_signup&lang=" & NT.Lingua & "&system=" & LCase(SiglaProgramma)
+            Dim NomeFunzione As String = My.Settings.IndirizzoServer & "_master/?action=user_signup&lang=" & NT.Lingua & "&system=" & LCase(SiglaProgramma)
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(NomeFunzione)
             request.ContentType = "xxx"
             request.Method = "POST"
@@ -88,7 +88,7 @@ Partial Friend Class CSincro
         errore.Reset()
         Try
             System.Net.ServicePointManager.Expect100Continue = False
-            Dim NomeFunzione = "https://app.servizio.example/_sync/?action=user_remove&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&dos=Windows&dmodel=desktop&system=" & LCase(SiglaProgramma)
+            Dim NomeFunzione = My.Settings.IndirizzoServer & "_sync/?action=user_remove&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&dos=Windows&dmodel=desktop&system=" & LCase(SiglaProgramma)
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(NomeFunzione)
             request.ContentType = "application/json"
             request.Method = "POST"
@@ -133,7 +133,7 @@ Partial Friend Class CSincro
         errore.Reset()
         Try
             System.Net.ServicePointManager.Expect100Continue = False
-            Dim NomeFunzione = "https://app.servizio.example/_sync/?action=user_add&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&dos=Windows&dmodel=desktop&system=" & LCase(SiglaProgramma) & "&lang=" & NT.Lingua
+            Dim NomeFunzione = My.Settings.IndirizzoServer & "_sync/?action=user_add&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&dos=Windows&dmodel=desktop&system=" & LCase(SiglaProgramma) & "&lang=" & NT.Lingua
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(NomeFunzione)
             request.ContentType = "application/json"
             request.Method = "POST"
@@ -205,7 +205,7 @@ Partial Friend Class CSincro
         errore.Reset()
         Dim Settaggi As New CSettaggi
         Try
-            Dim NomeFunzione As String = "https://app.servizio.example/_master/?action=user_login&token=" & Token & "&system=" & LCase(SiglaProgramma)
+            Dim NomeFunzione As String = My.Settings.IndirizzoServer & "_master/?action=user_login&token=" & Token & "&system=" & LCase(SiglaProgramma)
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(NomeFunzione)
             Dim response = request.GetResponse()
             Dim streamReader = New StreamReader(response.GetResponseStream)
@@ -296,7 +296,7 @@ Partial Friend Class CSincro
     Public Function UserLoginState(ByVal Username As String, ByRef errore As CErrore) As Dictionary(Of String, Object)
         errore.Reset()
         Try
-            Dim NomeFunzione As String = "https://app.servizio.example/_master/?action=user_login_state&email=" & System.Uri.EscapeDataString(Username) & "&system=" & LCase(SiglaProgramma) & "&lang=" & NT.Lingua
+            Dim NomeFunzione As String = My.Settings.IndirizzoServer & "_master/?action=user_login_state&email=" & System.Uri.EscapeDataString(Username) & "&system=" & LCase(SiglaProgramma) & "&lang=" & NT.Lingua
             Dim request = DirectCast(WebRequest.Create(NomeFunzione), HttpWebRequest)
             Dim response = request.GetResponse()
             Dim streamReader = New StreamReader(response.GetResponseStream)
@@ -324,7 +324,7 @@ Partial Friend Class CSincro
     Public Function InviaCodiceOTP(ByVal Username As String, ByRef errore As CErrore) As Boolean
         errore.Reset()
         Try
-            Dim NomeFunzione As String = "https://app.servizio.example/_master/?action=user_otp&email=" & System.Uri.EscapeDataString(Username) & "&system=" & LCase(SiglaProgramma) & "&lang=" & NT.Lingua
+            Dim NomeFunzione As String = My.Settings.IndirizzoServer & "_master/?action=user_otp&email=" & System.Uri.EscapeDataString(Username) & "&system=" & LCase(SiglaProgramma) & "&lang=" & NT.Lingua
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(NomeFunzione)
             Dim response = request.GetResponse()
             Dim streamReader = New StreamReader(response.GetResponseStream)
@@ -352,7 +352,7 @@ Partial Friend Class CSincro
     Public Function ControllaCodiceOTP(ByVal Username As String, ByVal Codice As String, ByRef errore As CErrore) As CSettaggi
         errore.Reset()
         Try
-            Dim NomeFunzione As String = "https://app.servizio.example/_master/?action=user_otp_verify&system=" & LCase(SiglaProgramma) & "&lang=" & NT.Lingua & "&email=" & System.Uri.EscapeDataString(Username)
+            Dim NomeFunzione As String = My.Settings.IndirizzoServer & "_master/?action=user_otp_verify&system=" & LCase(SiglaProgramma) & "&lang=" & NT.Lingua & "&email=" & System.Uri.EscapeDataString(Username)
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(NomeFunzione)
             request.ContentType = "application/json"
             request.Method = "POST"
@@ -469,7 +469,7 @@ Partial Friend Class CSincro
         errore.Reset()
         Dim Settaggi As New CSettaggi
         Try
-            Dim NomeFunzione As String = "https://app.servizio.example/_master/?action=user_login&email=" & System.Uri.EscapeDataString(UserName) & "&password=" & System.Uri.EscapeDataString(PassWord) & "&system=" & LCase(SiglaProgramma)
+            Dim NomeFunzione As String = My.Settings.IndirizzoServer & "_master/?action=user_login&email=" & System.Uri.EscapeDataString(UserName) & "&password=" & System.Uri.EscapeDataString(PassWord) & "&system=" & LCase(SiglaProgramma)
             Dim request = DirectCast(WebRequest.Create(NomeFunzione), HttpWebRequest)
             Dim response = request.GetResponse()
             Dim streamReader = New StreamReader(response.GetResponseStream)

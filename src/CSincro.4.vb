@@ -16,7 +16,7 @@ Partial Friend Class CSincro
 
         Try
             Dim Url As String
-            Url = "https://app.sync-portal.example/_master/?action=user_password_set&token=" + Settaggi.TokenAccount + "&system=" + LCase(SiglaProgramma)
+            Url = My.Settings.IndirizzoServer & "_master/?action=user_password_set&token=" + Settaggi.TokenAccount + "&system=" + LCase(SiglaProgramma)
             Dim reqy As HttpWebRequest = NT.CreaConnessioneHTTP(Url)
             reqy.ContentType = "application/json"
             reqy.Method = "POST"
@@ -69,7 +69,7 @@ Partial Friend Class CSincro
         errore.Reset()
 
         Try
-            Dim Url As String = "https://app.sync-portal.example/_master/?action=mynios_package_use&token=" + Settaggi.TokenAccount + "&gguid=" + GGUIDPacchetto + "&system=" + LCase(SiglaProgramma)
+            Dim Url As String = My.Settings.IndirizzoServer & "_master/?action=mynios_package_use&token=" + Settaggi.TokenAccount + "&gguid=" + GGUIDPacchetto + "&system=" + LCase(SiglaProgramma)
             Dim Result As Dictionary(Of String, Object) = Nothing
             Dim req As HttpWebRequest = NT.CreaConnessioneHTTP(Url)
 
@@ -108,7 +108,7 @@ Partial Friend Class CSincro
         errore.Reset()
 
         Try
-            Dim Url As String = "https://app.sync-portal.example/_master/?action=mynios_package_list&token=" + Settaggi.TokenAccount + "&system=" + LCase(SiglaProgramma) + "&user_mail=" + Settaggi.NomeAccount
+            Dim Url As String = My.Settings.IndirizzoServer & "_master/?action=mynios_package_list&token=" + Settaggi.TokenAccount + "&system=" + LCase(SiglaProgramma) + "&user_mail=" + Settaggi.NomeAccount
             Dim req As HttpWebRequest = NT.CreaConnessioneHTTP(Url)
 
             Dim response As HttpWebResponse = CType(req.GetResponse, HttpWebResponse)
@@ -190,9 +190,9 @@ Partial Friend Class CSincro
             Dim Url As String = ""
 
             If DebugMode = False Then
-                Url = "https://app.sync-portal.example/_master/?action=mynios_package_upload&token=" + Settaggi.TokenAccount + "&system=" + LCase(SiglaProgramma) + "&user_mail=" + Settaggi.NomeAccount + "&gguid=" + GGUID + "&name=" + Nomepk + "&seed=" + Sistema.Seme + "&released=1&type=" + TipoPacchetto.ToString
+                Url = My.Settings.IndirizzoServer & "_master/?action=mynios_package_upload&token=" + Settaggi.TokenAccount + "&system=" + LCase(SiglaProgramma) + "&user_mail=" + Settaggi.NomeAccount + "&gguid=" + GGUID + "&name=" + Nomepk + "&seed=" + Sistema.Seme + "&released=1&type=" + TipoPacchetto.ToString
             Else
-                Url = "https://app.sync-portal.example/_master/?action=mynios_package_upload&token=" + Settaggi.TokenAccount + "&system=" + LCase(SiglaProgramma) + "&user_mail=" + Settaggi.NomeAccount + "&gguid=" + GGUID + "&name=" + Nomepk + "&seed=" + Sistema.Seme + "&released=1&type=" + TipoPacchetto.ToString
+                Url = My.Settings.IndirizzoServer & "_master/?action=mynios_package_upload&token=" + Settaggi.TokenAccount + "&system=" + LCase(SiglaProgramma) + "&user_mail=" + Settaggi.NomeAccount + "&gguid=" + GGUID + "&name=" + Nomepk + "&seed=" + Sistema.Seme + "&released=1&type=" + TipoPacchetto.ToString
             End If
 
             Dim reqz As HttpWebRequest = NT.CreaConnessioneHTTP(Url)

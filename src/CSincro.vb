@@ -118,7 +118,7 @@ Partial Class CSincro
 
         errore.Reset()
         Try
-            Dim query As String = System.Uri.EscapeUriString("https://app.syncservice.example/_master/?action=db_rename&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&label=" & Etichetta & "&system=" & LCase(SiglaProgramma))
+            Dim query As String = System.Uri.EscapeUriString(My.Settings.IndirizzoServer & "_master/?action=db_rename&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&label=" & Etichetta & "&system=" & LCase(SiglaProgramma))
             Dim response As Net.HttpWebResponse = CType(NT.CreaConnessioneHTTP(query).GetResponse, Net.HttpWebResponse)
             Dim sr As System.IO.StreamReader = New System.IO.StreamReader(response.GetResponseStream(), System.Text.Encoding.Default)
             Dim Risultato As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(sr.ReadToEnd())
@@ -249,7 +249,7 @@ Partial Class CSincro
             Sistema.Cloud = False
             If Not File.Exists(Sistema.PercorsoDataBase) Then Return True
             If Not Sistema.EliminatoCloud Then
-                Dim queryMailboxCloud As String = "https://app.syncservice.example/_master/?action=db_delete_flag&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&system=" & LCase(SiglaProgramma)
+                Dim queryMailboxCloud As String = My.Settings.IndirizzoServer & "_master/?action=db_delete_flag&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&system=" & LCase(SiglaProgramma)
                 Dim responseMailboxCloud As Net.HttpWebResponse = CType(NT.CreaConnessioneHTTP(queryMailboxCloud).GetResponse, Net.HttpWebResponse)
                 Dim srMailboxCloud As System.IO.StreamReader = New System.IO.StreamReader(responseMailboxCloud.GetResponseStream(), System.Text.Encoding.Default)
                 Dim Risultato As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(srMailboxCloud.ReadToEnd())

@@ -13,7 +13,7 @@ Partial Friend Class CSincro
     Public Function CreaNuovoCloudZero(ByVal Settaggi As CPocketSell.CSettaggi, seme As String, etichetta As String, ByRef errore As CPocketSell.CErrore) As CSistema
         errore.Reset()
         Try
-            Dim url As String = "https://app.cloudmaster.example/_master/?action=db_create_cloud_zero&token=" & Settaggi.TokenAccount & "&lang=" & NT.Lingua & "&system=" & LCase(SiglaProgramma) & "&dos=windows"
+            Dim url As String = My.Settings.IndirizzoServer & "_master/?action=db_create_cloud_zero&token=" & Settaggi.TokenAccount & "&lang=" & NT.Lingua & "&system=" & LCase(SiglaProgramma) & "&dos=windows"
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(url)
             request.ContentType = "xxx"
             request.Method = "POST"
@@ -96,7 +96,7 @@ Partial Friend Class CSincro
     Public Function ControllaNomeDatabaseCloud(ByVal Settaggi As CPocketSell.CSettaggi, Seme As String, Etichetta As String, ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
-            Dim url As String = "https://app.cloudmaster.example/_master/?action=db_check_label&label=" & Uri.EscapeDataString(Etichetta) & "&seed=" & Seme & "&token=" & Settaggi.TokenAccount & "&system=" & LCase(SiglaProgramma)
+            Dim url As String = My.Settings.IndirizzoServer & "_master/?action=db_check_label&label=" & Uri.EscapeDataString(Etichetta) & "&seed=" & Seme & "&token=" & Settaggi.TokenAccount & "&system=" & LCase(SiglaProgramma)
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(url)
             Dim response As HttpWebResponse = request.GetResponse()
             Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
@@ -142,7 +142,7 @@ Partial Friend Class CSincro
             ' Sistema is ByRef, so the caller sees the new label even if the request below fails.
             Sistema.Etichetta = NuovaEtichetta
 
-            Dim url As String = "https://app.cloudmaster.example/_master/?action=db_create_cloud_zero&token=" & Settaggi.TokenAccount & "&lang=" & NT.Lingua & "&system=" & LCase(SiglaProgramma) & "&dos=windows"
+            Dim url As String = My.Settings.IndirizzoServer & "_master/?action=db_create_cloud_zero&token=" & Settaggi.TokenAccount & "&lang=" & NT.Lingua & "&system=" & LCase(SiglaProgramma) & "&dos=windows"
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(url)
             request.ContentType = "xxx"
             request.Method = "POST"
@@ -222,7 +222,7 @@ Partial Friend Class CSincro
             Return Nothing
         End If
         Try
-            Dim url As String = "https://app.cloudmaster.example/_master/?action=db_create&token=" & Token & "&lang=" & NT.Lingua & "&system=" & LCase(SiglaProgramma)
+            Dim url As String = My.Settings.IndirizzoServer & "_master/?action=db_create&token=" & Token & "&lang=" & NT.Lingua & "&system=" & LCase(SiglaProgramma)
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(url)
             request.ContentType = "xxx"
             request.Method = "POST"
@@ -301,7 +301,7 @@ Partial Friend Class CSincro
             End If
             ' locale joins the language and the upper-cased location, e.g. "en" and "us" give
             ' "en_US".
-            Dim statURL As String = "https://app.cloudmaster.example/_master/?action=stat&system=" & LCase(SiglaProgramma) & "&ida=" & NT.IDAnonimo & "&user_mail=" & account & "&event=db_created&lang=" & NT.Lingua & "&seed=" & Sistema.Seme & "&locale=" & NT.Lingua & "_" & UCase(NT.Localita) & "&dos=Windows" & db
+            Dim statURL As String = My.Settings.IndirizzoServer & "_master/?action=stat&system=" & LCase(SiglaProgramma) & "&ida=" & NT.IDAnonimo & "&user_mail=" & account & "&event=db_created&lang=" & NT.Lingua & "&seed=" & Sistema.Seme & "&locale=" & NT.Lingua & "_" & UCase(NT.Localita) & "&dos=Windows" & db
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(statURL)
             ' Fire-and-forget: the task is never awaited and every exception is swallowed, so a
             ' failing stat call never affects database creation.
@@ -318,7 +318,7 @@ Partial Friend Class CSincro
         Try
             ' Credentials go escaped in the query string and the label in the JSON body. Unlike
             ' the token overload, there is no empty-label check and Seme is left unset.
-            Dim url As String = "https://app.cloudmaster.example/_master/?action=db_create&email=" & Uri.EscapeDataString(Username) & "&password=" & Uri.EscapeDataString(Password) & "&lang=" & NT.Lingua & "&system=" & LCase(SiglaProgramma)
+            Dim url As String = My.Settings.IndirizzoServer & "_master/?action=db_create&email=" & Uri.EscapeDataString(Username) & "&password=" & Uri.EscapeDataString(Password) & "&lang=" & NT.Lingua & "&system=" & LCase(SiglaProgramma)
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(url)
             request.ContentType = "xxx"
             request.Method = "POST"
@@ -375,7 +375,7 @@ Partial Friend Class CSincro
     Public Function ControllaEsistenzaAccount(ByVal Username As String, ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
-            Dim url As String = "https://app.cloudmaster.example/_master/?action=user_signup_precheck&system=" & LCase(SiglaProgramma)
+            Dim url As String = My.Settings.IndirizzoServer & "_master/?action=user_signup_precheck&system=" & LCase(SiglaProgramma)
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(url)
             request.ContentType = "xxx"
             request.Method = "POST"
@@ -427,7 +427,7 @@ Partial Friend Class CSincro
     Public Function ControlloCodiceMail(ByVal Username As String, ByVal Password As String, ByVal Codice As String, ByRef errore As CPocketSell.CErrore) As CPocketSell.CSettaggi
         errore.Reset()
         Try
-            Dim url As String = "https://app.cloudmaster.example/_master/?action=user_signup_confirm&lang=" & NT.Lingua & "&system=" & LCase(SiglaProgramma)
+            Dim url As String = My.Settings.IndirizzoServer & "_master/?action=user_signup_confirm&lang=" & NT.Lingua & "&system=" & LCase(SiglaProgramma)
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(url)
             request.ContentType = "xxx"
             request.Method = "POST"
@@ -503,7 +503,7 @@ Partial Friend Class CSincro
     Public Function RinviaCodiceMail(ByVal Username As String, ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
-            Dim url As String = "https://app.cloudmaster.example/_master/?action=user_signup_resend_confirmation&lang=" & NT.Lingua & "&system=" & LCase(SiglaProgramma)
+            Dim url As String = My.Settings.IndirizzoServer & "_master/?action=user_signup_resend_confirmation&lang=" & NT.Lingua & "&system=" & LCase(SiglaProgramma)
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(url)
             request.ContentType = "xxx"
             request.Method = "POST"

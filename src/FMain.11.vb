@@ -62,7 +62,7 @@ Partial Friend Class FMain
     Private Function RecuperaPrezzi() As Dictionary(Of String, Object)
         Me(NT.TR("ECOMMERCE"), NT.TR("UPLOADTEMPONLINE")) = False
 
-        Dim request As HttpWebResponse = NT.CreaConnessioneHTTP("https://app.example/_master/?action=product_template_details&seed=" & NT.Sistema.Seme & "&currency=" & NT.Valuta & "&system=" & LCase(SiglaProgramma)).GetResponse
+        Dim request As HttpWebResponse = NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_master/?action=product_template_details&seed=" & NT.Sistema.Seme & "&currency=" & NT.Valuta & "&system=" & LCase(SiglaProgramma)).GetResponse
         Dim sr As New StreamReader(request.GetResponseStream())
         Dim dictionaryresult As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(sr.ReadToEnd())
         sr.Close()

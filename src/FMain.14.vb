@@ -66,7 +66,7 @@ Partial Friend Class FMain
                 ' With account id 0 the request omits user_mail, so the "user" key is only read
                 ' otherwise.
                 If NT.AccountMCP(NT.AccountAttuale).IdAccount = 0 Then
-                    req = NT.CreaConnessioneHTTP("https://app.service.example/_master/?action=stat_error" &
+                    req = NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_master/?action=stat_error" &
                                                                       "&system=" & LCase(SiglaProgramma) &
                                                                       "&ida=" & dat("ida") &
                                                                       "&lang=" & dat("lingua") &
@@ -74,7 +74,7 @@ Partial Friend Class FMain
                                                                       "&seed=" & dat("seme"))
                 Else
 
-                    req = NT.CreaConnessioneHTTP("https://app.service.example/_master/?action=stat_error" &
+                    req = NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_master/?action=stat_error" &
                                                                       "&system=" & LCase(SiglaProgramma) &
                                                                       "&ida=" & dat("ida") &
                                                                       "&user_mail=" & dat("user") &

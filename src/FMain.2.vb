@@ -110,7 +110,7 @@ Partial Friend Class FMain
                     ' affected.
                     Dim w As New WebClient()
                     AddHandler w.DownloadDataCompleted, AddressOf RicevutoMessaggio
-                    w.DownloadDataAsync(New Uri("https://service.example/_master/?action=client_message&ida=" & NT.IDAnonimo & "&seed=" & NT.Sistema.Seme & "&system=" & LCase(SiglaProgramma)))
+                    w.DownloadDataAsync(New Uri(My.Settings.IndirizzoServer & "_master/?action=client_message&ida=" & NT.IDAnonimo & "&seed=" & NT.Sistema.Seme & "&system=" & LCase(SiglaProgramma)))
                     CercoMessaggio = False
                 End If
 
@@ -131,7 +131,7 @@ Partial Friend Class FMain
                         ' Assigning the WithEvents field moves any Handles w handlers onto the new
                         ' client.
                         w = New WebClient()
-                        w.DownloadDataAsync(New Uri("https://service.example/_master/?action=user_login&token=" & NT.AccountMCP(NT.AccountAttuale).TokenAccount & "&system=" & LCase(SiglaProgramma)))
+                        w.DownloadDataAsync(New Uri(My.Settings.IndirizzoServer & "_master/?action=user_login&token=" & NT.AccountMCP(NT.AccountAttuale).TokenAccount & "&system=" & LCase(SiglaProgramma)))
                     End If
                     ' The counter resets even without a token, so a token added later waits for
                     ' the next cycle.

@@ -137,7 +137,7 @@ Partial Friend Class FMain
             If NT.AccountMCP(NT.AccountAttuale).TokenAccount <> "" Then
                 Param = "&token=" & NT.AccountMCP(NT.AccountAttuale).TokenAccount
             End If
-            Connessione = NT.CreaConnessioneHTTP("https://app.example/_master/?system=" & LCase(SiglaProgramma) & "&action=support_request&lang=" & NT.Lingua & "&register=1&dos=Windows&dmodel=desktop" & Param)
+            Connessione = NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_master/?system=" & LCase(SiglaProgramma) & "&action=support_request&lang=" & NT.Lingua & "&register=1&dos=Windows&dmodel=desktop" & Param)
             Connessione.ContentType = "application/json"
             Connessione.Method = "POST"
 

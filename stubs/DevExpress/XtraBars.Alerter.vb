@@ -249,10 +249,6 @@ Namespace DevExpress.XtraBars.Alerter
             Return predefinito
         End Function
 
-        Public Sub Show(owner As Form, caption As String, text As String)
-            Show(owner, caption, text, "", Nothing, Nothing)
-        End Sub
-
         Public Sub Show(owner As Form, caption As String, text As String, hotTrackedText As String, image As Image, tag As Object)
             If FormMaxCount > 0 AndAlso Aperti.Count >= FormMaxCount Then Aperti(0).Close()
             Dim f As New AlertForm(Me, New AlertInfo(caption, text, hotTrackedText, image, tag))

@@ -153,11 +153,6 @@ Namespace DevExpress.XtraBars.Navigation
             Owner.Ridisegna()
         End Sub
 
-        Public Sub Remove(button As NavElement)
-            If Elenco.Remove(button) Then button.Pannello = Nothing
-            Owner.Ridisegna()
-        End Sub
-
         Public Sub Clear()
             For Each b As NavElement In Elenco
                 b.Pannello = Nothing
@@ -169,12 +164,6 @@ Namespace DevExpress.XtraBars.Navigation
         Public ReadOnly Property Count As Integer
             Get
                 Return Elenco.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(index As Integer) As NavElement
-            Get
-                Return Elenco(index)
             End Get
         End Property
 
@@ -416,7 +405,6 @@ Namespace DevExpress.XtraBars.Navigation
         End Sub
 
         Public ReadOnly Property Element As AccordionControlElement
-        Public Property Handled As Boolean
     End Class
 
     Public Delegate Sub ElementClickEventHandler(sender As Object, e As ElementClickEventArgs)
@@ -483,12 +471,6 @@ Namespace DevExpress.XtraBars.Navigation
         Public ReadOnly Property Count As Integer
             Get
                 Return Elenco.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(index As Integer) As AccordionControlElement
-            Get
-                Return Elenco(index)
             End Get
         End Property
 
@@ -680,14 +662,10 @@ Namespace DevExpress.XtraBars.Navigation
 
     ' Picks colours and fonts from appearances: the last one in force wins.
     Friend Module Aspetto
-        Private Function Valido(a As DevExpress.Utils.AppearanceObject) As Boolean
-            Return a IsNot Nothing
-        End Function
-
         Function Sfondo(predefinito As Color, ParamArray elenco As DevExpress.Utils.AppearanceObject()) As Color
             Dim c As Color = predefinito
             For Each a In elenco
-                If Valido(a) AndAlso a.Options.UseBackColor AndAlso Not a.BackColor.IsEmpty Then c = a.BackColor
+                If a.Options.UseBackColor AndAlso Not a.BackColor.IsEmpty Then c = a.BackColor
             Next
             Return c
         End Function
@@ -695,7 +673,7 @@ Namespace DevExpress.XtraBars.Navigation
         Function Testo(predefinito As Color, ParamArray elenco As DevExpress.Utils.AppearanceObject()) As Color
             Dim c As Color = predefinito
             For Each a In elenco
-                If Valido(a) AndAlso a.Options.UseForeColor AndAlso Not a.ForeColor.IsEmpty Then c = a.ForeColor
+                If a.Options.UseForeColor AndAlso Not a.ForeColor.IsEmpty Then c = a.ForeColor
             Next
             Return c
         End Function
@@ -703,7 +681,7 @@ Namespace DevExpress.XtraBars.Navigation
         Function Carattere(predefinito As Font, ParamArray elenco As DevExpress.Utils.AppearanceObject()) As Font
             Dim f As Font = predefinito
             For Each a In elenco
-                If Valido(a) AndAlso a.Options.UseFont AndAlso a.Font IsNot Nothing Then f = a.Font
+                If a.Options.UseFont AndAlso a.Font IsNot Nothing Then f = a.Font
             Next
             Return f
         End Function

@@ -47,7 +47,7 @@ Namespace DevExpress.XtraBars
         Public ReadOnly Property ItemAppearance As New BarItemAppearances
         Public ReadOnly Property ItemInMenuAppearance As New BarItemAppearances
 
-        Public Sub PerformClick()
+        Friend Sub PerformClick()
             If Enabled Then RaiseEvent ItemClick(Me, New ItemClickEventArgs(Me))
         End Sub
 
@@ -130,12 +130,6 @@ Namespace DevExpress.XtraBars
         Public Function Contains(item As BarItem) As Boolean
             Return Elenco.Contains(item)
         End Function
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Elenco.Count
-            End Get
-        End Property
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return Elenco.GetEnumerator()

@@ -64,12 +64,6 @@ Namespace DevExpress.XtraTab
             End Get
         End Property
 
-        Default Public ReadOnly Property Item(index As Integer) As XtraTabPage
-            Get
-                Return CType(Pagine(index), XtraTabPage)
-            End Get
-        End Property
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             ' A copy, so a loop may remove pages while it runs.
             Dim copia As New List(Of TabPage)

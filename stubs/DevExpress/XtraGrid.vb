@@ -239,16 +239,16 @@ Namespace DevExpress.XtraGrid
         End Sub
     End Class
 
-    ''' <summary>Gives PDFsharp the TrueType files of this machine (Windows or Linux font folders).</summary>
+    ''' <summary>Gives PDFsharp the TrueType files of this machine where it has no font finder of its own (not on Windows).</summary>
     Friend Class CaratteriPdf
         Implements PdfSharp.Fonts.IFontResolver
 
-        Friend Const Famiglia As String = "Griglia"
+        Friend Const Famiglia As String = "Arial"
         Private Shared ReadOnly File As New Dictionary(Of String, String)
 
         Friend Shared Sub Prepara()
             SyncLock File
-                If PdfSharp.Fonts.GlobalFontSettings.FontResolver IsNot Nothing Then Return
+                If PdfSharp.Fonts.GlobalFontSettings.FontResolver IsNot Nothing OrElse Environment.OSVersion.Platform = PlatformID.Win32NT Then Return
                 Dim cartelle As New List(Of String) From {Environment.GetFolderPath(Environment.SpecialFolder.Fonts), "/usr/share/fonts", "/usr/local/share/fonts", "/Library/Fonts"}
                 Dim tutti As New List(Of String)
                 For Each c In cartelle

@@ -41,11 +41,6 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Sub
     End Class
 
-    ''' <summary>A view made of columns.</summary>
-    Public Class ColumnView
-        Inherits BaseView
-    End Class
-
     Public Class CellValueChangedEventArgs
         Inherits EventArgs
         Public ReadOnly Property RowHandle As Integer
@@ -66,7 +61,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
 
     ''' <summary>Rows and columns of the grid control's DataTable; row handles are the indexes of the visible rows.</summary>
     Public Class GridView
-        Inherits DevExpress.XtraGrid.Views.Base.ColumnView
+        Inherits DevExpress.XtraGrid.Views.Base.BaseView
 
         Public Event RowCellStyle(sender As Object, e As RowCellStyleEventArgs)
         Public Event MouseDown(sender As Object, e As MouseEventArgs)
@@ -906,7 +901,6 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Public ReadOnly Property Row As New AppearanceObject
         Public ReadOnly Property GroupFooter As New AppearanceObject
         Public ReadOnly Property SelectedRow As New AppearanceObject
-        Public ReadOnly Property FocusedRow As New AppearanceObject
     End Class
 
 End Namespace

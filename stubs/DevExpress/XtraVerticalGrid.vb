@@ -64,11 +64,11 @@ Namespace DevExpress.XtraVerticalGrid
             EndUpdate()
         End Sub
 
-        Public Sub BeginUpdate()
+        Friend Sub BeginUpdate()
             mAggiornamento += 1
         End Sub
 
-        Public Sub EndUpdate()
+        Friend Sub EndUpdate()
             If mAggiornamento > 0 Then mAggiornamento -= 1
             If mAggiornamento = 0 Then Ricostruisci()
         End Sub

@@ -22,8 +22,19 @@ Module Luoghi
             {"location", New JObject From {{"lat", Double.Parse(P(3), CultureInfo.InvariantCulture)}, {"lng", Double.Parse(P(4), CultureInfo.InvariantCulture)}}}}
     End Function
 
+    ''' <summary>The free tier (f=1) has this many look-ups a day for each installation and database (idu); the super user (d=1) has no limit.</summary>
+    Public Const LimiteGratis As Integer = 20
+
     ''' <summary>{"address": text}: every place whose name the text holds. {"latlng": "lat,lng"}: the nearest place.</summary>
-    Public Function Geocodifica(B As JObject) As JObject
+    Public Function Geocodifica(B As JObject, Q As Specialized.NameValueCollection) As JObject
+        If Q("f") = "1" AndAlso Q("d") <> "1" Then
+            Dim Conti As JObject = Programma.Archivio.Leggi("geocodifiche")
+            Dim Chiave As String = Date.UtcNow.ToString("yyyyMMdd") & "|" & Q("idu")
+            Dim Fatte As Integer = If(IsNothing(Conti(Chiave)), 0, CInt(Conti(Chiave)))
+            If Fatte >= LimiteGratis Then Return Errore("limit", "The free plan allows " & LimiteGratis & " look-ups a day")
+            Conti(Chiave) = Fatte + 1
+            Programma.Archivio.Salva("geocodifiche")
+        End If
         Dim Risultati As New JArray
         If Not IsNothing(B("latlng")) Then
             Dim C As String() = B("latlng").ToString.Split(","c)

@@ -125,7 +125,7 @@ Module Master
                 Dim P As String = Path.Combine(A.CartellaTemplate(Q("lang")), Path.GetFileName(Q("seed") & ".zenrerex"))
                 If Not File.Exists(P) Then Return Nothing
                 Return File.ReadAllBytes(P)
-            Case "geocoding" : Return Luoghi.Geocodifica(B)
+            Case "geocoding" : Return Luoghi.Geocodifica(B, Q)
             Case "mynios_package_list"
                 Dim U As JObject = A.UtenteDaToken(Q("token"))
                 If IsNothing(U) Then Return Errore("not_logged", "Log in again")

@@ -1,7 +1,7 @@
 ' Stands in for the vendor's cloud services: one HttpListener on 127.0.0.1 serving /_master/, /_sync/ and the AI /prompt.
 Imports System.Net
 
-Module Programma
+Public Module Programma
 
     Public Archivio As CArchivio
     Public Base As String

@@ -10,15 +10,19 @@ Imports Newtonsoft.Json.Linq
 Partial Class CSincro
 
     ''' <summary>
-    ''' One sync pass from TID: downloads and applies the server's rows, uploads the local ones,
-    ''' fills ListaNuoviDati/ListaAggiornamentiDati/ListaEliminatiDati, and sets RipristinoDatabase
-    ''' when the server asks for a full reload.
+    ''' One sync pass from TID (-1: the stored Sistema.TID): downloads and applies the server's rows
+    ''' (sync_all pages of RigheSYNC), then uploads the local ones changed since Sistema.TIDRecord
+    ''' (files since Sistema.TIDXFile, none while it is 0) in blocks. It fills ListaNuoviDati/
+    ''' ListaAggiornamentiDati/ListaEliminatiDati and AntiPacchetto, sets RipristinoDatabase when the
+    ''' server asks for a full reload, and leaves the stamps of this pass in Sistema.TID/TIDRecord/TIDXFile.
     ''' </summary>
     Public Function Sincronizza(Settaggi As CPocketSell.CSettaggi, Sistema As CSistema, ByRef errore As CPocketSell.CErrore, ByRef RipristinoDatabase As Boolean, TID As Double, NavEtichetta As NavButton, BarraEtichetta As TileNavPane, Invisibile As Boolean) As Boolean
         errore.Reset()
         ListaNuoviDati.Clear()
         ListaAggiornamentiDati.Clear()
         ListaEliminatiDati.Clear()
+        ' The rows as they were before the server's values replaced them, for the rewind package.
+        AntiPacchetto = New Dictionary(Of String, Object) From {{"tables", New List(Of Object)}, {"fields", New List(Of Object)}, {"sync_box", New List(Of Object)}}
         AntiPacchettoCreato = False
         ' -1 means "from the stamp of the last sync".
         If TID < 0 Then TID = Sistema.TID
@@ -71,6 +75,7 @@ Partial Class CSincro
                 If Not CalcolaDocumento(Sistema, D(1), D(0), errore) Then Return False
             Next
             If Struttura Then MMain.DB.Inizializza()
+            AntiPacchettoCreato = (AntiPacchetto("tables").Count + AntiPacchetto("fields").Count + AntiPacchetto("sync_box").Count) > 0
 
             ' INVIO
             Dim Admin As Boolean = Sistema.OpzioniAdmin OrElse Sistema.Amministratore
@@ -167,7 +172,7 @@ Partial Class CSincro
         If Blocco.ContainsKey("tables") Then
             For Each T As JObject In ElencoRighe(Blocco("tables"))
                 Dim Nome As String = T("tablename").ToString
-                If Not SalvaRiga(Sistema, "so_tables", T, "tablename=?", Nome, {"so_tables", Nome}, errore) Then Return False
+                If Not SalvaRiga(Sistema, "so_tables", T, "tablename=?", Nome, {"so_tables", Nome}, "tables", errore) Then Return False
                 If Not MMain.DB.CreaTabellaBase(Sistema, Nome, CDati.ColonneRecord, errore) Then Return False
                 Ricevuti.Add("so_tables|" & Nome)
                 Struttura = True
@@ -177,10 +182,11 @@ Partial Class CSincro
             For Each F As JObject In ElencoRighe(Blocco("fields"))
                 Dim Tab As String = F("tablename").ToString
                 Dim Nome As String = F("fieldname").ToString
-                Dim Prima As DataTable = Sistema.Tabella("SELECT gguid FROM so_fields WHERE tablename=? AND fieldname=?", Tab, Nome)
+                Dim Prima As DataTable = Sistema.Tabella("SELECT * FROM so_fields WHERE tablename=? AND fieldname=?", Tab, Nome)
                 If IsNothing(Prima) Then Throw New Exception("so_fields")
                 Dim Chiave As New List(Of String) From {"so_fields", Tab & "|" & Nome}
                 If Prima.Rows.Count > 0 Then
+                    AntiPacchetto("fields").Add(RigaInDizionario(Prima.Rows(0)))
                     ListaAggiornamentiDati.Add(Chiave)
                     If Not ScriviRiga(Sistema, "so_fields", F, "tablename=? AND fieldname=?", {Tab, Nome}, errore) Then Return False
                 Else
@@ -231,7 +237,7 @@ Partial Class CSincro
         If Blocco.ContainsKey("users") Then
             For Each U As JObject In ElencoRighe(Blocco("users"))
                 Dim G As String = U("gguid").ToString
-                If Not SalvaRiga(Sistema, "so_users", U, "gguid=?", G, {"so_users", U("id").ToString}, errore) Then Return False
+                If Not SalvaRiga(Sistema, "so_users", U, "gguid=?", G, {"so_users", U("id").ToString}, Nothing, errore) Then Return False
                 If Not ControllaEsistenzaUtenteLocale(Sistema, U, U("tid").ToString, errore) Then Return False
                 Ricevuti.Add("so_users|" & G)
             Next
@@ -252,6 +258,7 @@ Partial Class CSincro
         Dim Prima As DataTable = Sistema.Tabella("SELECT * FROM " & Tab & " WHERE gguid=?", GGUID)
         If IsNothing(Prima) Then Throw New Exception(Tab)
         Dim Esiste As Boolean = Prima.Rows.Count > 0
+        If Esiste Then AntiPacchetto("sync_box").Add(New Dictionary(Of String, Object) From {{"tablename", Tab}, {"gguid", GGUID}, {"command", "update"}, {"cvalues", JsonConvert.SerializeObject(RigaInDizionario(Prima.Rows(0)))}})
         Dim Comando As String = If(R.ContainsKey("command"), R("command").ToString, "insert")
         Dim Valori As JObject = Nothing
         If Comando <> "delete" Then
@@ -358,11 +365,12 @@ Partial Class CSincro
         Return Elenco
     End Function
 
-    ''' <summary>A server row written by its key: UPDATE when the key is there, else INSERT; listed as new or updated.</summary>
-    Private Function SalvaRiga(Sistema As CSistema, NomeTabella As String, Valori As JObject, Condizione As String, Chiave As String, Voce As String(), ByRef errore As CPocketSell.CErrore) As Boolean
+    ''' <summary>A server row written by its key: UPDATE when the key is there (its old values kept in AntiPacchetto(Anti) unless Nothing), else INSERT; listed as new or updated.</summary>
+    Private Function SalvaRiga(Sistema As CSistema, NomeTabella As String, Valori As JObject, Condizione As String, Chiave As String, Voce As String(), Anti As String, ByRef errore As CPocketSell.CErrore) As Boolean
         Dim Prima As DataTable = Sistema.Tabella("SELECT * FROM " & NomeTabella & " WHERE " & Condizione, Chiave)
         If IsNothing(Prima) Then Throw New Exception(NomeTabella)
         If Prima.Rows.Count > 0 Then
+            If Not IsNothing(Anti) Then AntiPacchetto(Anti).Add(RigaInDizionario(Prima.Rows(0)))
             ListaAggiornamentiDati.Add(Voce.ToList)
             Return ScriviRiga(Sistema, NomeTabella, Valori, Condizione, {Chiave}, errore)
         End If

@@ -1287,7 +1287,7 @@ Friend Class CDati
         {"so_dbversion", {({"version", "I"})}},
         {"lo_file", {({"gguid", "T"}), ({"gguidrif", "T"}), ({"tablename", "T"}), ({"filename", "T"}), ({"type", "I"}), ({"file", "BIN"}), ({"tid", "D"}), ({"ut", "T"}), ({"uta", "M"}), ({"arc", "I"})}},
         {"lo_syncbox", {({"tablename", "T"}), ({"gguid", "T"}), ({"typeoperation", "I"}), ({"hav", "I"})}},
-        {"lo_cleanbox", {({"gguidrif", "T"}), ({"tablename", "T"}), ({"tid", "D"})}}}
+        {"lo_cleanbox", {({"gguidrif", "T"}), ({"tablename", "T"}), ({"tid", "D"}), ({"arc", "I"}), ({"ut", "T"}), ({"uta", "M"})}}}
 
     ''' <summary>The record columns every so_ table and every data table has.</summary>
     Friend Shared ReadOnly ColonneRecord As String()() = {({"gguid", "T"}), ({"ind", "I"}), ({"tid", "D"}), ({"eli", "I"}), ({"arc", "I"}), ({"ut", "T"}), ({"uta", "M"}), ({"utc", "T"}), ({"tidc", "D"}), ({"exp", "M"}), ({"gguidp", "T"}), ({"tap", "T"}), ({"dsp", "T"}), ({"dsc", "M"}), ({"dsq1", "D"}), ({"dsq2", "D"}), ({"param", "M"})}

@@ -17,4 +17,23 @@ Public Class FStartTests
         F.Close()
     End Sub
 
+    <Fact>
+    Public Sub Avanti_ScorreLeSchermateDiBenvenutoFinoAllaMail()
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        Dim F As New FStart
+        F.Storia = FStart.TipoStoria.NuovaInstallazione
+        F.Show()
+        Application.DoEvents()
+        Utente.Clicca(F.TileNavPane1, F.NavAvanti)
+        Assert.Equal(MMain.NT.TRI("WELCOME2"), F.Label1.Text)
+        Assert.Equal(MMain.SchermataInizialebk2, F.Label1.BackColor)
+        Utente.Clicca(F.TileNavPane1, F.NavAvanti)
+        Assert.Equal(MMain.NT.TRI("WELCOME3"), F.Label1.Text)
+        Utente.Clicca(F.TileNavPane1, F.NavAvanti)
+        Assert.Same(F.XtraTabPage5, F.XtraTabControl1.SelectedTabPage)
+        F.Close()
+    End Sub
+
 End Class

@@ -78,4 +78,31 @@ Public Class ServerTests
         Assert.NotEqual("", Account.TokenAccount)
     End Sub
 
+    <Fact>
+    Public Sub PaginaMail_SceglieLaPaginaSecondoLAccount()
+        MMain.ControllaMail = False
+        Try
+            Call New CSincro().CreaAccountPocketSell("known@mail.example", "Strong-Pass-789", "", Privacy(), Errore)
+        Finally
+            MMain.ControllaMail = True
+        End Try
+        MMain.Errore = New CPocketSell.CErrore
+        Dim F As New FStart
+        F.Storia = FStart.TipoStoria.NuovaInstallazione
+        F.Show()
+        Application.DoEvents()
+        F.XtraTabControl1.SelectedTabPage = F.XtraTabPage5
+        F.CTestone12.TestoInserito = "unknown@mail.example"
+        Utente.Clicca(F.TileNavPane1, F.NavAvanti)
+        Assert.Same(F.XtraTabPage9, F.XtraTabControl1.SelectedTabPage)
+        Assert.Equal("unknown@mail.example", F.CTestone5.TestoInserito)
+
+        F.XtraTabControl1.SelectedTabPage = F.XtraTabPage5
+        F.CTestone12.TestoInserito = "known@mail.example"
+        Utente.Clicca(F.TileNavPane1, F.NavAvanti)
+        Assert.Same(F.XtraTabPage7, F.XtraTabControl1.SelectedTabPage)
+        Assert.Equal("known@mail.example", F.CTestone2.TestoInserito)
+        F.Close()
+    End Sub
+
 End Class

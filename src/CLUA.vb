@@ -84,9 +84,38 @@ Friend Class CLUA
         Public Property calcolato As Boolean = False
         Public Property Stampe As New List(Of Document)
 
-        ''' <summary>Fills the page-number fields of the text.</summary>
+        ''' <summary>
+        ''' Fills the page-number fields of the text (names starting with "<", other than "<P>",
+        ''' which the caller fills with the total) with the number of the page each stands on,
+        ''' counted over the whole text, and removes them keeping that text, so a later call only
+        ''' meets the fields of what was appended since.
+        ''' </summary>
         Public Sub SistemaPagine(Testo As TXTextControl.TextControl)
-            Throw New NotImplementedException()
+            ' One character of the private use area marks the field's place in the text.
+            Dim Segno As String = ChrW(&HE000)
+            Dim Trovato As Boolean = True
+            Do While Trovato
+                Trovato = False
+                For Each Campo As TXTextControl.TextField In Testo.TextFields
+                    If Mid(Campo.Name, 1, 1) <> "<" Or Campo.Name = "<P>" Then Continue For
+                    Campo.Text = Segno
+                    Dim Posizione As Integer = InStr(Testo.Text, Segno)
+                    Dim Pagina As Integer = 0
+                    Dim Pagine As TXTextControl.PageCollection.PageEnumerator = Testo.GetPages.GetEnumerator
+                    Dim Numero As Integer = 0
+                    Do While Pagine.MoveNext()
+                        Numero += 1
+                        If Posizione >= Pagine.Current.Start And Posizione < Pagine.Current.Start + Pagine.Current.Length Then
+                            Pagina = Numero
+                            Exit Do
+                        End If
+                    Loop
+                    Campo.Text = Pagina.ToString
+                    Testo.TextFields.Remove(Campo, True)
+                    Trovato = True
+                    Exit For
+                Next
+            Loop
         End Sub
     End Class
 

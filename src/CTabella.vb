@@ -384,13 +384,45 @@ Partial Friend Class CTabella
     End Sub
 
     ''' <summary>
-    ''' Recalculates the expression columns of every row. A grid whose fields have no expressions
-    ''' (no ChiaviEspressioni) has nothing to do.
+    ''' Recalculates the expression columns (fields with an "exp" parameter) of every row; a value
+    ''' that changes marks its row (NN) and the grid modified. A grid whose fields have no
+    ''' expressions has nothing to do.
     ''' </summary>
     Public Function ForzaRicalcoloEspressioni(ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
-        If ChiaviEspressioni.Count = 0 Then Return True
-        Throw New NotImplementedException()
+        If IsNothing(_TabellaDati) Then Return True
+        Dim Campi As New List(Of CDati.CCampoControllo)
+        For Each Campo As CDati.CCampoControllo In ElencoCampi.Values
+            If MMain.CE.TestoEspressione(Campo) <> "" AndAlso _TabellaDati.Columns.Contains(Campo.NomeCampo) Then Campi.Add(Campo)
+        Next
+        If Campi.Count = 0 Then Return True
+        Try
+            VistaGriglia.BeginDataUpdate()
+            Try
+                For Each Riga As DataRow In _TabellaDati.Rows
+                    If Riga.RowState = DataRowState.Deleted Then Continue For
+                    For Each Campo As CDati.CCampoControllo In Campi
+                        Dim Risultato As Object = Nothing
+                        If Not MMain.CE.CalcolaEspressione(Dettaglio, Me, Riga, Campo, Risultato, errore) Then Return False
+                        Dim Colonna As DataColumn = _TabellaDati.Columns(Campo.NomeCampo)
+                        If Not IsDBNull(Risultato) Then Risultato = Convert.ChangeType(Risultato, Colonna.DataType, Globalization.CultureInfo.InvariantCulture)
+                        If Not Riga(Colonna).Equals(Risultato) Then
+                            Riga(Colonna) = Risultato
+                            If _TabellaDati.Columns.Contains("NN") Then Riga("NN") = True
+                            MODATT = True
+                        End If
+                    Next
+                Next
+            Finally
+                VistaGriglia.EndDataUpdate()
+            End Try
+            VistaGriglia.UpdateSummary()
+        Catch ex As Exception
+            errore.CodiceErrore = "EEX05"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
     End Function
 
     ''' <summary>Runs the read triggers of the table ({key, cond}) on the card.</summary>

@@ -21,12 +21,17 @@ Friend Class CEspressioni
     End Function
 
     ''' <summary>
-    ''' Recalculates every expression field of a card, in field order, and puts each result in the
-    ''' field and its control (without raising the control's change event).
+    ''' Recalculates every expression field of a card: first the expression columns of the rows of
+    ''' its additional tables (a changed cell reaches the engine only through here), then the
+    ''' card's own fields, in field order, each result put in the field and its control (without
+    ''' raising the control's change event).
     ''' </summary>
     Public Function CalcolaEspressioniDettaglio(Dettaglio As IDettaglio, ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
+            For Each Tabella As CTabella In New List(Of CTabella)(Dettaglio.TabelleAggiuntive.Values)
+                If Not Tabella.ForzaRicalcoloEspressioni(errore) Then Return False
+            Next
             For Each Campo As CDati.CCampoControllo In New List(Of CDati.CCampoControllo)(Dettaglio.ElencoCampi.Values)
                 If TestoEspressione(Campo) = "" Then Continue For
                 Dim Risultato As Object = Nothing

@@ -1,7 +1,7 @@
 ''' <summary>
-''' The database panel of the options page: the databases (systems) of the current account, as
-''' the database menu lists them (deleted ones left out): label, name, cloud or local, and the
-''' file of a local one. It is reloaded when a template adds a database. The list is read only:
+''' The database panel of the options page: the databases (systems) of the current account,
+''' deleted ones left out as in the database menu: label, name, cloud or local, and the file of a
+''' local one. It is reloaded when a template adds a database. The list is read only:
 ''' databases are made, opened and removed from the start window and the database menu.
 ''' </summary>
 Partial Friend Class CEditorDataBase

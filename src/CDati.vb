@@ -1276,7 +1276,7 @@ Friend Class CDati
         {"so_notifications", {({"noticedate", "DT"}), ({"notificationtitle", "M"}), ({"notificationdescription", "M"})}},
         {"so_archives", {({"tablename", "T"}), ({"archivename", "T"}), ({"arcindex", "I"})}},
         {"so_schemes", {({"tablename", "T"}), ({"schemename", "T"}), ({"schemetype", "I"}), ({"displayable", "D"}), ({"schemetable", "M"})}},
-        {"so_schemesmo", {({"tablename", "T"}), ({"schemename", "T"}), ({"displayable", "D"}), ({"schemetable", "M"})}},
+        {"so_schemesmo", {({"tablename", "T"}), ({"schemename", "T"}), ({"schemetype", "I"}), ({"displayable", "D"}), ({"schemetable", "M"})}},
         {"so_scripts", {({"tablename", "T"}), ({"scriptname", "T"}), ({"scripttype", "I"}), ({"scriptbody", "M"}), ({"scriptenable", "D"})}},
         {"so_scriptslua", {({"tablename", "T"}), ({"scriptname", "T"}), ({"scripttype", "I"}), ({"scriptbody", "M"}), ({"scriptenable", "D"}), ({"scriptclient", "I"})}},
         {"so_dashboard", {({"username", "T"})}},

@@ -21,6 +21,7 @@ Partial Class CElencoReport
         Me.SplitContainer1 = New System.Windows.Forms.SplitContainer()
         Me.ListaReport = New System.Windows.Forms.ListBox()
         Me.SimpleButton1 = New DevExpress.XtraEditors.SimpleButton()
+        Me.SimpleButton2 = New DevExpress.XtraEditors.SimpleButton()
         Me.SuspendLayout()
         Me.SplitContainer1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.SplitContainer1.FixedPanel = System.Windows.Forms.FixedPanel.Panel1
@@ -32,6 +33,9 @@ Partial Class CElencoReport
         Me.SimpleButton1.Dock = System.Windows.Forms.DockStyle.Top
         Me.SimpleButton1.Height = 30
         Me.SplitContainer1.Panel2.Controls.Add(Me.SimpleButton1)
+        Me.SimpleButton2.Dock = System.Windows.Forms.DockStyle.Top
+        Me.SimpleButton2.Height = 30
+        Me.SplitContainer1.Panel2.Controls.Add(Me.SimpleButton2)
         Me.Name = "CElencoReport"
         Me.ResumeLayout(False)
     End Sub
@@ -39,4 +43,5 @@ Partial Class CElencoReport
     Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
     Friend WithEvents ListaReport As System.Windows.Forms.ListBox
     Friend WithEvents SimpleButton1 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SimpleButton2 As DevExpress.XtraEditors.SimpleButton
 End Class

@@ -69,7 +69,7 @@ Partial Friend Class CDashBoard
             If _LayoutSalvato <> "" Then Layout = Newtonsoft.Json.Linq.JObject.Parse(_LayoutSalvato)
             Exit Sub
         End If
-        If _VoceMenu.Modulo.Parametri.ContainsKey("USERS") Then
+        If Not IsNothing(_VoceMenu.Modulo.Parametri) AndAlso _VoceMenu.Modulo.Parametri.ContainsKey("USERS") Then
             Dim Utenti As Newtonsoft.Json.Linq.JObject = TryCast(_VoceMenu.Modulo.Parametri("USERS"), Newtonsoft.Json.Linq.JObject)
             If IsNothing(Utenti) Then Exit Sub
             Dim L As Newtonsoft.Json.Linq.JToken = Utenti(NomeUtente)

@@ -18,9 +18,14 @@ Partial Class CPaginaStore
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
+        Me.WebView21 = New Microsoft.Web.WebView2.WinForms.WebView2()
         Me.SuspendLayout()
+        Me.WebView21.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.WebView21.Name = "WebView21"
+        Me.Controls.Add(Me.WebView21)
         Me.Name = "CPaginaStore"
         Me.ResumeLayout(False)
     End Sub
 
+    Friend WithEvents WebView21 As Microsoft.Web.WebView2.WinForms.WebView2
 End Class

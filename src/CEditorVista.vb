@@ -46,7 +46,7 @@ Partial Friend Class CEditorVista
         ElencoTabelle.Clear()
         _TabellaPrincipale = ""
         CTabella3.VistaGriglia.Columns.Clear()
-        If Tabelle.Count = 0 Then Exit Sub
+        If IsNothing(Tabelle) OrElse Tabelle.Count = 0 Then Exit Sub
         For Each T As Newtonsoft.Json.Linq.JToken In Tabelle
             Dim Nome As String = LCase(T.ToString)
             If Nome <> "" AndAlso Not ElencoTabelle.Contains(Nome) Then ElencoTabelle.Add(Nome)
@@ -66,7 +66,7 @@ Partial Friend Class CEditorVista
         If IsNothing(TDB) OrElse Not MMain.NT.NPER(TDB.Visualizzabile, MMain.NT.Sistema) Then Exit Sub
         CTabella3.NomeTabella = Principale
         _TabellaPrincipale = Principale
-        If Campi.Count = 0 Then
+        If IsNothing(Campi) OrElse Campi.Count = 0 Then
             If Not MMain.DB.GeneraGrigliaDati(MMain.NT.Sistema, Principale, CTabella3.VistaGriglia, False, MMain.Errore) Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
             Exit Sub
         End If
@@ -82,7 +82,7 @@ Partial Friend Class CEditorVista
 
     ''' <summary>Runs the view's query into the grid: the rows of its table that are neither deleted nor archived.</summary>
     Friend Sub CaricaDati()
-        If Tabelle.Count = 0 OrElse _TabellaPrincipale = "" Then
+        If _TabellaPrincipale = "" Then
             CTabella3.TabellaDati = New DataTable
             Exit Sub
         End If

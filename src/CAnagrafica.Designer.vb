@@ -27,6 +27,12 @@ Partial Class CAnagrafica
         Me.CTabella1 = New Zenrerex.CTabella()
         Me.LabelVuoto = New System.Windows.Forms.Label()
         Me.LabelTotali = New System.Windows.Forms.Label()
+        Me.MapControl1 = New DevExpress.XtraMap.MapControl()
+        Me.FlowLayoutGalleria = New System.Windows.Forms.FlowLayoutPanel()
+        Me.MonthCalendarAgenda = New System.Windows.Forms.MonthCalendar()
+        Me.ListViewAgenda = New System.Windows.Forms.ListView()
+        Dim ImageTilesLayer1 As DevExpress.XtraMap.ImageTilesLayer = New DevExpress.XtraMap.ImageTilesLayer()
+        Dim BingMapDataProvider1 As DevExpress.XtraMap.BingMapDataProvider = New DevExpress.XtraMap.BingMapDataProvider()
         Me.SuspendLayout()
         Me.XtraTabControl1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.XtraTabControl1.TabPages.Add(Me.XtraTabPage1)
@@ -45,6 +51,28 @@ Partial Class CAnagrafica
         Me.LabelVuoto.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Me.LabelVuoto.Font = New System.Drawing.Font("Calibri", 14.0!)
         Me.XtraTabPage5.Controls.Add(Me.LabelVuoto)
+        Me.MapControl1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.MapControl1.Name = "MapControl1"
+        BingMapDataProvider1.BingKey = "YOUR_BING_MAPS_KEY"
+        BingMapDataProvider1.Kind = DevExpress.XtraMap.BingMapKind.Road
+        ImageTilesLayer1.DataProvider = BingMapDataProvider1
+        Me.MapControl1.Layers.Add(ImageTilesLayer1)
+        Me.XtraTabPage3.Controls.Add(Me.MapControl1)
+        Me.FlowLayoutGalleria.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.FlowLayoutGalleria.AutoScroll = True
+        Me.FlowLayoutGalleria.BackColor = System.Drawing.Color.White
+        Me.FlowLayoutGalleria.Name = "FlowLayoutGalleria"
+        Me.XtraTabPage4.Controls.Add(Me.FlowLayoutGalleria)
+        Me.MonthCalendarAgenda.Dock = System.Windows.Forms.DockStyle.Left
+        Me.MonthCalendarAgenda.MaxSelectionCount = 31
+        Me.MonthCalendarAgenda.Name = "MonthCalendarAgenda"
+        Me.ListViewAgenda.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.ListViewAgenda.View = System.Windows.Forms.View.Details
+        Me.ListViewAgenda.FullRowSelect = True
+        Me.ListViewAgenda.HideSelection = False
+        Me.ListViewAgenda.Name = "ListViewAgenda"
+        Me.XtraTabPage2.Controls.Add(Me.ListViewAgenda)
+        Me.XtraTabPage2.Controls.Add(Me.MonthCalendarAgenda)
         Me.LabelTotali.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.LabelTotali.Height = 22
         Me.LabelTotali.Visible = False
@@ -64,4 +92,8 @@ Partial Class CAnagrafica
     Friend WithEvents CTabella1 As Zenrerex.CTabella
     Friend WithEvents LabelVuoto As System.Windows.Forms.Label
     Friend WithEvents LabelTotali As System.Windows.Forms.Label
+    Friend WithEvents MapControl1 As DevExpress.XtraMap.MapControl
+    Friend WithEvents FlowLayoutGalleria As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents MonthCalendarAgenda As System.Windows.Forms.MonthCalendar
+    Friend WithEvents ListViewAgenda As System.Windows.Forms.ListView
 End Class

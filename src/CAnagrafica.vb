@@ -2,9 +2,12 @@ Partial Friend Class CAnagrafica
     Implements IPagina
 
     Private _VoceMenu As FMain.CVoceMenu = Nothing
+    ''' <summary>The callouts of the map view, on a vector layer above the tile layer.</summary>
+    Private ElementiMappa As New DevExpress.XtraMap.MapItemStorage
 
     Public Sub New()
         InitializeComponent()
+        MapControl1.Layers.Add(New DevExpress.XtraMap.VectorItemsLayer With {.Data = ElementiMappa})
         XtraTabPage1.Text = MMain.NT.TR("LIST")
         XtraTabPage2.Text = MMain.NT.TR("AGENDA")
         XtraTabPage3.Text = MMain.NT.TR("MAP")
@@ -34,6 +37,15 @@ Partial Friend Class CAnagrafica
                     MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
                     Exit Property
                 End If
+                ' An agenda, map or gallery module opens on its own view.
+                Select Case value.Modulo.TipoModulo
+                    Case CDati.TipoModulo.Agenda
+                        XtraTabControl1.SelectedTabPage = XtraTabPage2
+                    Case CDati.TipoModulo.Mappa
+                        XtraTabControl1.SelectedTabPage = XtraTabPage3
+                    Case CDati.TipoModulo.Galleria
+                        XtraTabControl1.SelectedTabPage = XtraTabPage4
+                End Select
             End If
             If Not CaricaDati(value.StringaSQL, MMain.Errore) Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
         End Set
@@ -106,20 +118,190 @@ Partial Friend Class CAnagrafica
         LabelTotali.Visible = Totali.Count > 0
     End Sub
 
+    ''' <summary>The table of the module shown, with its fields.</summary>
+    Private Function TabellaModulo() As CDati.CTabellaDB
+        If Not IsNothing(CTabella1.TabellaDB) Then Return CTabella1.TabellaDB
+        If Not IsNothing(_VoceMenu) Then Return _VoceMenu.Modulo.TabellaDB
+        Return Nothing
+    End Function
+
+    ''' <summary>The rows the list holds (deleted ones left out).</summary>
+    Private Function RigheDati() As List(Of DataRow)
+        Dim Righe As New List(Of DataRow)
+        If IsNothing(CTabella1.TabellaDati) Then Return Righe
+        For Each Riga As DataRow In CTabella1.TabellaDati.Rows
+            If Riga.RowState <> DataRowState.Deleted And Riga.RowState <> DataRowState.Detached Then Righe.Add(Riga)
+        Next
+        Return Righe
+    End Function
+
+    ''' <summary>The first field of one of the types (in the table's field order) whose column, with the prefix, the list holds.</summary>
+    Private Function PrimoCampo(TDB As CDati.CTabellaDB, Tipi As CDati.TipoCampo(), Prefisso As String) As String
+        If IsNothing(TDB) OrElse IsNothing(CTabella1.TabellaDati) Then Return ""
+        For Each NomeCampo As String In TDB.ListaCampi
+            If Array.IndexOf(Tipi, TDB.Campi(NomeCampo).TipoCampo) >= 0 AndAlso CTabella1.TabellaDati.Columns.Contains(Prefisso & NomeCampo) Then Return NomeCampo
+        Next
+        Return ""
+    End Function
+
+    ''' <summary>Opens the card of a record of the list (from the map, the gallery or the agenda).</summary>
+    Private Sub ApriRecord(GGUID As String)
+        If GGUID = "" Or IsNothing(_VoceMenu) Then Exit Sub
+        MMain.FM.AggiungiDettaglio(Me, GGUID, _VoceMenu.Modulo, PaginaTAB, Nothing, MMain.Errore)
+        If MMain.Errore.CodiceErrore <> "" Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+    End Sub
+
+    ''' <summary>
+    ''' The map view: one callout, with the record's title, for each row at the coordinates
+    ''' (lat_/lng_ columns) of each geographic-position field of the table; rows without
+    ''' coordinates (0) are left out. The callout keeps the row's gguid; a double click opens it.
+    ''' </summary>
     Friend Sub AggiornaMappa()
-        Throw New NotImplementedException()
+        Try
+            ElementiMappa.Items.Clear()
+            Dim TDB As CDati.CTabellaDB = TabellaModulo()
+            If IsNothing(TDB) OrElse IsNothing(CTabella1.TabellaDati) Then Exit Sub
+            Dim Dati As DataTable = CTabella1.TabellaDati
+            For Each NomeCampo As String In TDB.ListaCampi
+                If TDB.Campi(NomeCampo).TipoCampo <> CDati.TipoCampo.PosizioneGeografica Then Continue For
+                If Not Dati.Columns.Contains("lat_" & NomeCampo) Or Not Dati.Columns.Contains("lng_" & NomeCampo) Then Continue For
+                For Each Riga As DataRow In RigheDati()
+                    If IsDBNull(Riga("lat_" & NomeCampo)) Or IsDBNull(Riga("lng_" & NomeCampo)) Then Continue For
+                    Dim Lat As Double = CDbl(Riga("lat_" & NomeCampo))
+                    Dim Lng As Double = CDbl(Riga("lng_" & NomeCampo))
+                    If Lat = 0 Or Lng = 0 Then Continue For
+                    Dim Callout As New DevExpress.XtraMap.MapCallout
+                    Callout.Location = New DevExpress.XtraMap.GeoPoint(Lat, Lng)
+                    Callout.Text = MMain.DB.CreaTitolo(MMain.NT.Sistema, TDB.NomeTabella, Riga)
+                    Dim Attributo As New DevExpress.XtraMap.MapItemAttribute
+                    Attributo.Name = "gguid"
+                    Attributo.Value = CStr(Riga("gguid"))
+                    Callout.Attributes.Add(Attributo)
+                    ElementiMappa.Items.Add(Callout)
+                Next
+            Next
+            If ElementiMappa.Items.Count > 0 Then MapControl1.ZoomToFit(ElementiMappa.Items)
+        Catch ex As Exception
+            MMain.FM.VisualizzaErrore(ex.Message)
+        End Try
     End Sub
 
+    Private Sub MapControl1_MapItemDoubleClick(sender As Object, e As DevExpress.XtraMap.MapItemClickEventArgs) Handles MapControl1.MapItemDoubleClick
+        ApriRecord(CStr(e.Item.Attributes.Item("gguid").Value))
+    End Sub
+
+    ''' <summary>
+    ''' The gallery view: one tile for each row, with the thumbnail (thumb_ column) of the table's
+    ''' first image or signature field and the record's title; a double click opens the record.
+    ''' </summary>
     Friend Sub ImpostaGalleria()
-        Throw New NotImplementedException()
+        FlowLayoutGalleria.SuspendLayout()
+        Try
+            For Each Tessera As Control In New List(Of Control)(FlowLayoutGalleria.Controls.Cast(Of Control))
+                Tessera.Dispose()
+            Next
+            FlowLayoutGalleria.Controls.Clear()
+            Dim TDB As CDati.CTabellaDB = TabellaModulo()
+            If IsNothing(TDB) Then Exit Sub
+            Dim CampoImmagine As String = PrimoCampo(TDB, {CDati.TipoCampo.Immagine, CDati.TipoCampo.Firma}, "thumb_")
+            For Each Riga As DataRow In RigheDati()
+                Dim GGUIDRiga As String = CStr(Riga("gguid"))
+                Dim Tessera As New Panel With {.Size = New Size(160, 190), .Margin = New Padding(8), .BackColor = Color.WhiteSmoke, .Tag = GGUIDRiga}
+                Dim Immagine As New PictureBox With {.Dock = DockStyle.Top, .Height = 150, .SizeMode = PictureBoxSizeMode.Zoom, .Tag = GGUIDRiga}
+                If CampoImmagine <> "" AndAlso TypeOf Riga("thumb_" & CampoImmagine) Is Byte() Then
+                    Try
+                        Using Flusso As New IO.MemoryStream(CType(Riga("thumb_" & CampoImmagine), Byte()))
+                            Immagine.Image = New Bitmap(Image.FromStream(Flusso))
+                        End Using
+                    Catch ex As Exception
+                        ' A thumbnail that is not an image leaves the tile without a picture.
+                    End Try
+                End If
+                Dim Titolo As New Label With {.Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleCenter, .AutoEllipsis = True, .Tag = GGUIDRiga}
+                Titolo.Text = MMain.DB.CreaTitolo(MMain.NT.Sistema, TDB.NomeTabella, Riga)
+                Tessera.Controls.Add(Titolo)
+                Tessera.Controls.Add(Immagine)
+                AddHandler Tessera.DoubleClick, AddressOf TesseraGalleria_DoubleClick
+                AddHandler Immagine.DoubleClick, AddressOf TesseraGalleria_DoubleClick
+                AddHandler Titolo.DoubleClick, AddressOf TesseraGalleria_DoubleClick
+                FlowLayoutGalleria.Controls.Add(Tessera)
+            Next
+        Catch ex As Exception
+            MMain.FM.VisualizzaErrore(ex.Message)
+        Finally
+            FlowLayoutGalleria.ResumeLayout()
+        End Try
     End Sub
 
+    Private Sub TesseraGalleria_DoubleClick(sender As Object, e As EventArgs)
+        ApriRecord(CStr(CType(sender, Control).Tag))
+    End Sub
+
+    ''' <summary>
+    ''' Sets up the agenda view: its columns (date, title) and one group for each user of the
+    ''' system (Sistema.ListaUtenti, by user name), plus one for the records assigned to nobody.
+    ''' Run again when users are added.
+    ''' </summary>
     Friend Sub ImpostaAgenda()
-        Throw New NotImplementedException()
+        ListViewAgenda.BeginUpdate()
+        ListViewAgenda.Items.Clear()
+        ListViewAgenda.Groups.Clear()
+        ListViewAgenda.Columns.Clear()
+        ListViewAgenda.Columns.Add(MMain.NT.TR("DATE"), 140)
+        ListViewAgenda.Columns.Add(MMain.NT.TR("TITLE"), 400)
+        If Not IsNothing(MMain.NT.Sistema) Then
+            For Each Utente As KeyValuePair(Of String, String) In MMain.NT.Sistema.ListaUtenti
+                ListViewAgenda.Groups.Add(Utente.Key, Utente.Value)
+            Next
+        End If
+        ListViewAgenda.Groups.Add("", "-")
+        ListViewAgenda.EndUpdate()
     End Sub
 
+    ''' <summary>
+    ''' Fills the agenda with the rows whose date (the table's first date field) falls in the days
+    ''' chosen on the calendar, in date order, each under the user it is assigned to (uta); a
+    ''' double click opens the record.
+    ''' </summary>
     Friend Sub AggiornaAgenda()
-        Throw New NotImplementedException()
+        If ListViewAgenda.Columns.Count = 0 Then ImpostaAgenda()
+        ListViewAgenda.BeginUpdate()
+        Try
+            ListViewAgenda.Items.Clear()
+            Dim TDB As CDati.CTabellaDB = TabellaModulo()
+            Dim CampoData As String = PrimoCampo(TDB, {CDati.TipoCampo.Data}, "")
+            If CampoData = "" Then Exit Sub
+            Dim Inizio As Date = MonthCalendarAgenda.SelectionStart.Date
+            Dim Fine As Date = MonthCalendarAgenda.SelectionEnd.Date.AddDays(1)
+            Dim Righe As New List(Of DataRow)
+            For Each Riga As DataRow In RigheDati()
+                If Not TypeOf Riga(CampoData) Is Date Then Continue For
+                If CDate(Riga(CampoData)) >= Inizio And CDate(Riga(CampoData)) < Fine Then Righe.Add(Riga)
+            Next
+            Righe.Sort(Function(x, y) CDate(x(CampoData)).CompareTo(CDate(y(CampoData))))
+            For Each Riga As DataRow In Righe
+                Dim Voce As New ListViewItem(CDate(Riga(CampoData)).ToString("g"))
+                Voce.SubItems.Add(MMain.DB.CreaTitolo(MMain.NT.Sistema, TDB.NomeTabella, Riga))
+                Voce.Tag = CStr(Riga("gguid"))
+                Dim Utente As String = ""
+                If Riga.Table.Columns.Contains("uta") AndAlso Not IsDBNull(Riga("uta")) Then Utente = CStr(Riga("uta"))
+                Voce.Group = If(ListViewAgenda.Groups(Utente), ListViewAgenda.Groups(""))
+                ListViewAgenda.Items.Add(Voce)
+            Next
+        Catch ex As Exception
+            MMain.FM.VisualizzaErrore(ex.Message)
+        Finally
+            ListViewAgenda.EndUpdate()
+        End Try
+    End Sub
+
+    Private Sub MonthCalendarAgenda_DateChanged(sender As Object, e As DateRangeEventArgs) Handles MonthCalendarAgenda.DateChanged
+        AggiornaAgenda()
+    End Sub
+
+    Private Sub ListViewAgenda_DoubleClick(sender As Object, e As EventArgs) Handles ListViewAgenda.DoubleClick
+        If ListViewAgenda.SelectedItems.Count = 0 Then Exit Sub
+        ApriRecord(CStr(ListViewAgenda.SelectedItems(0).Tag))
     End Sub
 
     ''' <summary>The page handles the grid's Add button: a new record opens as a new card.</summary>

@@ -77,14 +77,283 @@ Partial Friend Class CDettaglio
         End Set
     End Property
 
-    ''' <summary>Builds the pages, rows, cells and field controls of the form schema GGUIDSchema, with a new record's values.</summary>
+    ''' <summary>
+    ''' Builds the card from the form schema GGUIDSchema (so_schemes). Its schemetable is read as
+    ''' the field list the schemas share ({NC, IND, PAN, LAB, PARA, STYLE{H}}, as the mobile schema
+    ''' editor writes it): one page per panel (PAN; the unnamed panel is the main page), on each
+    ''' page the fields in IND order, one row of one cell each, with the schema's caption and
+    ''' height (STYLE H). Fields with IND -10, or that the user may not see, get no control; every
+    ''' column of the table is still a field of the card. A document's rows table and the table's
+    ''' additional tables follow, one page each.
+    ''' </summary>
     Private Sub CreaSchema()
-        Throw New NotImplementedException()
+        ContenitoreTAB.SuspendLayout()
+        Try
+            ContenitoreTAB.TabPages.Clear()
+            Tabs.Clear()
+            ElencoCampi.Clear()
+            ElencoMail.Clear()
+            TabelleAggiuntive.Clear()
+            ControlloUTA = Nothing
+            Editabile = MMain.NT.NPER(_TabellaDB.Editabile)
+
+            ' The table's fields, with the layout the schema gives them.
+            Dim Campi As New List(Of CDati.CCampoControllo)
+            For Each NomeCampo As String In _TabellaDB.ListaCampi
+                Campi.Add(CopiaCampo(_TabellaDB.Campi(NomeCampo)))
+            Next
+            Dim Schema As DataTable = MMain.NT.Sistema.Tabella("SELECT * FROM so_schemes WHERE gguid=?", _GGUIDSchema)
+            If Not IsNothing(Schema) AndAlso Schema.Rows.Count > 0 AndAlso Not IsDBNull(Schema.Rows(0)("schemetable")) AndAlso CStr(Schema.Rows(0)("schemetable")) <> "" Then
+                Dim Voci As JArray = Newtonsoft.Json.JsonConvert.DeserializeObject(Of JArray)(CStr(Schema.Rows(0)("schemetable")))
+                Dim NelloSchema As New List(Of String)
+                For Each Voce As JObject In Voci
+                    Dim Campo As CDati.CCampoControllo = Campi.Find(Function(x) x.NomeCampo = Voce("NC").ToString)
+                    If IsNothing(Campo) Then Continue For
+                    NelloSchema.Add(Campo.NomeCampo)
+                    If Voce.ContainsKey("IND") Then Campo.Indice = Voce("IND").ToObject(Of Integer)
+                    If Voce.ContainsKey("PAN") Then Campo.Pannello = Voce("PAN").ToString
+                    If Voce.ContainsKey("LAB") Then Campo.EtichettaCampo = Voce("LAB").ToString
+                    If Voce.ContainsKey("PARA") AndAlso Voce("PARA").Type = JTokenType.Object Then Campo.Parametri = Voce("PARA").ToObject(Of Dictionary(Of String, Object))
+                    If Voce.ContainsKey("STYLE") AndAlso Voce("STYLE").Type = JTokenType.Object Then
+                        Campo.Stile = Voce("STYLE").ToObject(Of Dictionary(Of String, Object))
+                        If Campo.Stile.ContainsKey("H") Then Campo.Altezza = CInt(Campo.Stile("H"))
+                    End If
+                Next
+                ' A field the schema does not place is not shown.
+                For Each Campo As CDati.CCampoControllo In Campi
+                    If Not NelloSchema.Contains(Campo.NomeCampo) Then Campo.Indice = -10
+                Next
+            End If
+            Campi.Sort(Function(x, y) x.Indice.CompareTo(y.Indice))
+
+            For Each Campo As CDati.CCampoControllo In Campi
+                ElencoCampi(Campo.NomeCampo) = Campo
+                If Campo.TipoCampo = CDati.TipoCampo.Email Then ElencoMail.Add(Campo.NomeCampo)
+                If Campo.Indice = -10 OrElse Not MMain.NT.NPER(Campo.Visualizzabile) Then Continue For
+                Dim Tab As CTab = TrovaTab(If(Campo.Pannello = "0", "", Campo.Pannello))
+                AggiungiCampo(Tab, Campo)
+            Next
+
+            ' Every other column of the table (gguid_, file_, dat_, thumb_ ... companions and the
+            ' base columns) is a field too, without a control, so it is read and saved with the record.
+            Dim Colonne As DataTable = MMain.NT.Sistema.Tabella("SELECT * FROM " & _NomeTabella & " WHERE 1=0")
+            If Not IsNothing(Colonne) Then
+                For Each Colonna As DataColumn In Colonne.Columns
+                    If Not ElencoCampi.ContainsKey(Colonna.ColumnName) Then
+                        ElencoCampi.Add(Colonna.ColumnName, New CDati.CCampoControllo With {.NomeCampo = Colonna.ColumnName, .NomeTabella = _NomeTabella, .Indice = -10})
+                    End If
+                Next
+            End If
+
+            ' A document's rows table comes first, then the additional tables of so_tables.param.
+            Dim Tabelle As New List(Of String)
+            Dim TabellaRighe As String = _NomeTabella & MMain.NT.SuffissoRighe
+            If _TabellaDB.TipoTabella = CDati.TipoModulo.Documento AndAlso MMain.DB.EsisteTabella(TabellaRighe, MMain.NT.Sistema) Then Tabelle.Add(TabellaRighe)
+            If _TabellaDB.Parametri.ContainsKey("additionals_tables") Then
+                For Each T As JToken In CType(_TabellaDB.Parametri("additionals_tables"), JArray)
+                    If Not Tabelle.Contains(T.ToString) Then Tabelle.Add(T.ToString)
+                Next
+            End If
+            For Each NomeTabellaAggiuntiva As String In Tabelle
+                CreaTabellaAggiuntiva(NomeTabellaAggiuntiva)
+            Next
+
+            For Each Tab As CTab In Tabs
+                For Each Riga As CRiga In Tab.Righe
+                    Riga.Allinea()
+                Next
+            Next
+            If ContenitoreTAB.TabPages.Count > 0 Then ContenitoreTAB.SelectedTabPage = ContenitoreTAB.TabPages(0)
+        Finally
+            ContenitoreTAB.ResumeLayout()
+        End Try
     End Sub
 
-    ''' <summary>Reads the record GGUID of the table into the fields (defaults for a new record).</summary>
+    ''' <summary>The page of a panel, made the first time it is needed: a scrolling stack of rows.</summary>
+    Private Function TrovaTab(Pannello As String) As CTab
+        For Each Esistente As CTab In Tabs
+            If CStr(Esistente.Pagina.Tag) = Pannello Then Return Esistente
+        Next
+        Dim Pagina As XtraTabPage = ContenitoreTAB.TabPages.Add
+        Pagina.Text = If(Pannello = "", MMain.NT.TR("MAIN"), MMain.NT.TRD(Pannello))
+        Pagina.Tag = Pannello
+        Dim Scorrimento As New DevExpress.XtraEditors.XtraScrollableControl With {.Dock = DockStyle.Fill, .AutoScroll = True}
+        Dim Griglia As New TableLayoutPanel With {.Dock = DockStyle.Top, .AutoSize = True, .ColumnCount = 1, .RowCount = 0, .Margin = New Padding(0)}
+        Griglia.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
+        Scorrimento.Controls.Add(Griglia)
+        Pagina.Controls.Add(Scorrimento)
+        Dim Tab As New CTab With {.Pagina = Pagina, .LA = Griglia, .Dettaglio = Me}
+        Tabs.Add(Tab)
+        Return Tab
+    End Function
+
+    ''' <summary>Adds a field to a page: a new row with one cell holding the field's control.</summary>
+    Private Sub AggiungiCampo(Tab As CTab, Campo As CDati.CCampoControllo)
+        Dim Riga As New CRiga With {.Dettaglio = Me, .TABPadre = Tab, .LAPadre = Tab.LA, .IndiceRiga = Tab.Righe.Count, .Dock = DockStyle.Fill, .Margin = New Padding(0)}
+        Dim Cella As New CCella With {.Dettaglio = Me, .Riga = Riga, .TABPadre = Tab, .LAPadre = Riga.LA, .IndiceColonna = 0, .Dock = DockStyle.Fill, .Margin = New Padding(0)}
+        Riga.LA.Controls.Add(Cella, 0, 0)
+        Riga.Celle.Add(Cella)
+
+        Dim Controllo As IControlloCampo = CreaControllo(Campo.TipoCampo)
+        Controllo.Cella = Cella
+        Controllo.Dettaglio = Me
+        Controllo.PaginaTab = Tab.Pagina
+        Controllo.ContenitoreScroll = CType(Tab.LA.Parent, DevExpress.XtraEditors.XtraScrollableControl)
+        Controllo.ElencoCampi = ElencoCampi
+        Controllo.Chiave = Campo.NomeCampo
+        Controllo.Obbligatorio = Campo.Obbligatorio
+        Controllo.Campo = Campo
+        Controllo.Etichetta = MMain.NT.TRD(Campo.EtichettaCampo)
+        Controllo.Editabile = Editabile And MMain.NT.NPER(Campo.Editabile)
+        If Campo.Altezza > 0 Then Controllo.AltezzaControllo = Campo.Altezza
+        Campo.Controllo = Controllo
+        If Campo.NomeCampo = "uta" Then ControlloUTA = Controllo
+        AddHandler Controllo.CambioValore, AddressOf ControlloCambioValore
+        AddHandler Controllo.CampoLasciato, AddressOf ControlloCampoLasciato
+        Cella.Controlli.Add(Controllo)
+
+        ' The row is as tall as its control with the gaps around it.
+        Dim Altezza As Integer = If(Controllo.AltezzaControllo <> -1, Controllo.AltezzaControllo, CType(Controllo, Control).Height)
+        Tab.LA.RowStyles.Add(New RowStyle(SizeType.Absolute, Altezza + GapControlloH * 4))
+        Tab.LA.RowCount += 1
+        Tab.LA.Controls.Add(Riga, 0, Tab.Righe.Count)
+        Tab.Righe.Add(Riga)
+    End Sub
+
+    ''' <summary>The field control of a field type.</summary>
+    Private Function CreaControllo(Tipo As CDati.TipoCampo) As IControlloCampo
+        Select Case Tipo
+            Case CDati.TipoCampo.Data
+                Return New CDataV
+            Case CDati.TipoCampo.Elenco
+                Return New CElenco
+            Case CDati.TipoCampo.ElencoCheck
+                Return New CElencoCheck
+            Case CDati.TipoCampo.RipartitoreValore
+                Return New CRipartitore
+            Case CDati.TipoCampo.TabellaAggiuntiva
+                Return New CTabellaAggiuntiva
+            Case CDati.TipoCampo.PosizioneGeografica
+                Return New CPosizioneGeografica
+            Case CDati.TipoCampo.Check
+                Return New CCheck
+            Case CDati.TipoCampo.Immagine
+                Return New CImmagine
+            Case CDati.TipoCampo.File
+                Return New CFile
+            Case CDati.TipoCampo.Firma
+                Return New CFirma
+            Case Else
+                Return New CTesto
+        End Select
+    End Function
+
+    ''' <summary>A card field with the definition of a table field.</summary>
+    Private Function CopiaCampo(C As CDati.CCampo) As CDati.CCampoControllo
+        Return New CDati.CCampoControllo With {
+            .GGUID = C.GGUID, .NomeCampo = C.NomeCampo, .NomeTabella = C.NomeTabella,
+            .EtichettaCampo = C.EtichettaCampo, .EtichettaCampo2 = C.EtichettaCampo2, .TipoCampo = C.TipoCampo,
+            .Obbligatorio = C.Obbligatorio, .Altezza = C.Altezza, .ToolTip = C.ToolTip,
+            .Visualizzabile = C.Visualizzabile, .Editabile = C.Editabile, .Eliminabile = C.Eliminabile,
+            .Indice = C.Indice, .Pannello = C.Pannello, .IndicePannello = C.IndicePannello, .Larghezza = C.Larghezza,
+            .Parametri = New Dictionary(Of String, Object)(C.Parametri), .Stile = New Dictionary(Of String, Object)(C.Stile),
+            .LarghezzaColonna = C.LarghezzaColonna, .ColoreTesto = C.ColoreTesto, .ColoreSfondo = C.ColoreSfondo}
+    End Function
+
+    ''' <summary>A page with the grid of an additional table, its columns the fields the user may see.</summary>
+    Private Sub CreaTabellaAggiuntiva(NomeTabellaAggiuntiva As String)
+        Dim TDB As CDati.CTabellaDB = MMain.DB.CreaCTabellaDB(MMain.NT.Sistema, NomeTabellaAggiuntiva)
+        If IsNothing(TDB) Then Exit Sub
+        Dim Tabella As New CTabella With {.Dettaglio = Me, .Dock = DockStyle.Fill}
+        Tabella.TabellaDB = TDB
+        Tabella.Editabile = Editabile And MMain.NT.NPER(TDB.Editabile)
+        Dim Campi As New List(Of CDati.CCampo)
+        For Each NomeCampo As String In TDB.ListaCampi
+            Campi.Add(TDB.Campi(NomeCampo))
+        Next
+        Campi.Sort(Function(x, y) x.Indice.CompareTo(y.Indice))
+        For Each C As CDati.CCampo In Campi
+            Dim Campo As CDati.CCampoControllo = CopiaCampo(C)
+            If Campo.Indice <> -10 AndAlso MMain.NT.NPER(Campo.Visualizzabile) Then
+                If IsNothing(MMain.DB.AggiungiColonnaGriglia(MMain.NT.Sistema, Tabella.VistaGriglia, Tabella, Campo, Tabella.Editabile And MMain.NT.NPER(Campo.Editabile), MMain.Errore)) Then
+                    MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                End If
+            End If
+            Tabella.ElencoCampi(Campo.NomeCampo) = Campo
+        Next
+        AddHandler Tabella.CambioValoriTabella, AddressOf TabellaCambioValori
+        Dim Pagina As XtraTabPage = ContenitoreTAB.TabPages.Add
+        Pagina.Text = MMain.NT.TRD(If(TDB.Etichetta <> "", TDB.Etichetta, NomeTabellaAggiuntiva))
+        Tabella.PaginaTab = Pagina
+        Pagina.Controls.Add(Tabella)
+        TabelleAggiuntive(LCase(NomeTabellaAggiuntiva)) = Tabella
+    End Sub
+
+    ''' <summary>
+    ''' Reads the record GGUID into the fields and the rows of the additional tables (child rows
+    ''' point at the record through gguidp); a new record gets empty values and the new-record
+    ''' caption.
+    ''' </summary>
     Private Sub CaricaRecord()
-        Throw New NotImplementedException()
+        If IsNothing(_TabellaDB) Then Exit Sub
+        BLOCCAMODATT = True
+        Try
+            Dim Dati As DataTable = Nothing
+            Dim Riga As DataRow = Nothing
+            If _GGUID <> "" Then
+                Dati = MMain.NT.Sistema.Tabella("SELECT * FROM " & _NomeTabella & " WHERE gguid=?", _GGUID)
+                If Not IsNothing(Dati) AndAlso Dati.Rows.Count > 0 Then Riga = Dati.Rows(0)
+            End If
+            For Each Campo As CDati.CCampoControllo In ElencoCampi.Values
+                Dim Valore As Object = DBNull.Value
+                If Not IsNothing(Riga) AndAlso Dati.Columns.Contains(Campo.NomeCampo) Then Valore = Riga(Campo.NomeCampo)
+                If IsNothing(Riga) And Campo.NomeCampo = "gguid" Then Valore = ""
+                Campo(False) = Valore
+                Campo.ValoreCampoOLD = Valore
+                If Not IsNothing(Campo.Controllo) Then Campo.Controllo(True) = Valore
+            Next
+            ' Images and signatures are shown from the file store.
+            For Each Campo As CDati.CCampoControllo In ElencoCampi.Values
+                If Campo.TipoCampo <> CDati.TipoCampo.Immagine And Campo.TipoCampo <> CDati.TipoCampo.Firma Then Continue For
+                If IsNothing(Campo.Controllo) Then Continue For
+                Dim Immagine As Bitmap = Nothing
+                If Not IsNothing(Riga) Then Immagine = MMain.DB.RecuperaEScaricaImmagine(MMain.NT.Sistema, _NomeTabella, Campo.NomeCampo, _GGUID, Campo(False), "")
+                If TypeOf Campo.Controllo Is CImmagine Then CType(Campo.Controllo, CImmagine).TextEdit1.Image = Immagine
+                If TypeOf Campo.Controllo Is CFirma Then CType(Campo.Controllo, CFirma).TextEdit1.Image = Immagine
+            Next
+            ElencoTEMPFile.Clear()
+            For Each Tabella As CTabella In TabelleAggiuntive.Values
+                If IsNothing(Riga) Then
+                    Tabella.TabellaDati = MMain.NT.Sistema.Tabella("SELECT * FROM " & Tabella.NomeTabella & " WHERE 1=0")
+                Else
+                    Tabella.TabellaDati = MMain.NT.Sistema.Tabella("SELECT * FROM " & Tabella.NomeTabella & " WHERE gguidp=? AND eli=0 ORDER BY ind", _GGUID)
+                End If
+            Next
+            If IsNothing(Riga) Then
+                Etichetta = _TabellaDB.EtichettaNuovo
+            Else
+                Etichetta = MMain.DB.CreaTitolo(MMain.NT.Sistema, Me)
+            End If
+            MODATT = False
+        Finally
+            BLOCCAMODATT = False
+        End Try
+    End Sub
+
+    Private Sub ControlloCambioValore(Campo As CDati.CCampoControllo)
+        If BLOCCAMODATT Then Exit Sub
+        CambioValoreCampo(Campo)
+    End Sub
+
+    Private Sub ControlloCampoLasciato(Campo As CDati.CCampoControllo)
+        If BLOCCAMODATT Then Exit Sub
+        MMain.NT.CampoLasciato(Me, Campo)
+        MMain.NT.CampoConfermato(Me, Campo)
+        Campo.ValoreCampoOLD = Campo(False)
+    End Sub
+
+    Private Sub TabellaCambioValori(Tabella As CTabella, Campo As CDati.CCampoControllo, Riga As DataRow, CalcolaEspressioni As Boolean)
+        MMain.NT.CambioValoriTabellaDettaglio(Me, Tabella, Campo, Riga, CalcolaEspressioni)
     End Sub
 
     ''' <summary>Saves the record (and its additional tables).</summary>

@@ -1,4 +1,7 @@
+Imports System.Data.OleDb
 Imports DevExpress.XtraTab
+Imports Newtonsoft.Json
+Imports Newtonsoft.Json.Linq
 
 ''' <summary>
 ''' The layout editor of a form schema (the CDettaglio card): pages of rows (CERiga) of cells
@@ -91,9 +94,77 @@ Partial Friend Class CEDettaglio
         End Try
     End Sub
 
-    ''' <summary>Writes the edited layout back to the form schema.</summary>
+    ''' <summary>The form schema edited (so_schemes gguid; "" until it is first saved) and its table.</summary>
+    Public GGUIDSchema As String = ""
+    Public NomeTabella As String = ""
+
+    ''' <summary>
+    ''' Writes the edited layout back to the form schema (so_schemes.schemetable), as the field list
+    ''' the schema card reads: for each placed field, page by page, row by row and cell by cell,
+    ''' {NC, IND (10, 20 ...), PAN (the page's panel: its Tag, or "" for the first page and its
+    ''' caption for the others), LAB (the caption), STYLE {H (the height, when set)}}. A schema not
+    ''' saved before gets a new row. Then the cloud is synced.
+    ''' </summary>
     Public Function Salva(ByRef errore As CPocketSell.CErrore) As Boolean
-        Throw New NotImplementedException()
+        errore.Reset()
+        Try
+            Dim Voci As New JArray
+            Dim Indice As Integer = 0
+            For i As Integer = 0 To Tabs.Count - 1
+                Dim Tab As CETab = Tabs(i)
+                Dim Pannello As String = ""
+                If Not IsNothing(Tab.Pagina) Then
+                    If TypeOf Tab.Pagina.Tag Is String Then
+                        Pannello = CStr(Tab.Pagina.Tag)
+                    ElseIf i > 0 Then
+                        Pannello = Tab.Pagina.Text
+                    End If
+                End If
+                For Each Riga As CERiga In Tab.Righe
+                    For Each Cella As CECella In Riga.Celle
+                        For Each Controllo As IECampo In Cella.Controlli
+                            If Not TypeOf Controllo Is CEEtichetta Then Continue For
+                            Dim Etichetta As CEEtichetta = Controllo
+                            If IsNothing(Etichetta.Campo) Then Continue For
+                            Indice += 10
+                            Dim Stile As New JObject
+                            If Etichetta.AltezzaControllo <> -1 Then Stile.Add("H", Etichetta.AltezzaControllo)
+                            Voci.Add(New JObject From {{"NC", Etichetta.Campo.NomeCampo}, {"IND", Indice}, {"PAN", Pannello}, {"LAB", Etichetta.Etichetta}, {"STYLE", Stile}})
+                        Next
+                    Next
+                Next
+            Next
+
+            Dim Sistema As CSistema = MMain.NT.Sistema
+            If GGUIDSchema = "" Then
+                Dim Nuovo As String = Guid.NewGuid.ToString
+                Using Cmd As New OleDbCommand("INSERT INTO so_schemes (gguid,ind,utc,tidc,tablename,eli,arc) VALUES (?,?,?,?,?,0,0)", Sistema.CN)
+                    Cmd.Parameters.AddWithValue("@p0", Nuovo)
+                    Cmd.Parameters.AddWithValue("@p1", MMain.DB.RecuperaIND("so_schemes", Sistema))
+                    Cmd.Parameters.AddWithValue("@p2", Sistema.NomeUtente)
+                    Cmd.Parameters.AddWithValue("@p3", MMain.NT.NTID)
+                    Cmd.Parameters.AddWithValue("@p4", NomeTabella)
+                    Cmd.ExecuteNonQuery()
+                End Using
+                GGUIDSchema = Nuovo
+            End If
+            Using Cmd As New OleDbCommand("UPDATE so_schemes SET tid=?,ut=?,schemetable=?,schemename=? WHERE gguid=?", Sistema.CN)
+                Cmd.Parameters.AddWithValue("@p0", MMain.NT.NTID)
+                Cmd.Parameters.AddWithValue("@p1", Sistema.NomeUtente)
+                Cmd.Parameters.AddWithValue("@p2", JsonConvert.SerializeObject(Voci))
+                Cmd.Parameters.AddWithValue("@p3", Label1.Text)
+                Cmd.Parameters.AddWithValue("@p4", GGUIDSchema)
+                Cmd.ExecuteNonQuery()
+            End Using
+
+            MMain.FM.SincronizzaSilenzioso()
+            MODATT = False
+        Catch ex As Exception
+            errore.CodiceErrore = "E182"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
     End Function
 
 End Class

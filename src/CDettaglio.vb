@@ -107,6 +107,7 @@ Partial Friend Class CDettaglio
                 Dim Voci As JArray = Newtonsoft.Json.JsonConvert.DeserializeObject(Of JArray)(CStr(Schema.Rows(0)("schemetable")))
                 Dim NelloSchema As New List(Of String)
                 For Each Voce As JObject In Voci
+                    If Not Voce.ContainsKey("NC") Then Continue For
                     Dim Campo As CDati.CCampoControllo = Campi.Find(Function(x) x.NomeCampo = Voce("NC").ToString)
                     If IsNothing(Campo) Then Continue For
                     NelloSchema.Add(Campo.NomeCampo)

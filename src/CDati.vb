@@ -1635,10 +1635,20 @@ Friend Class CDati
         Return New JArray
     End Function
 
+    ''' <summary>
+    ''' Adds to Movimentazioni (parent quantity changes) and MovimentiDistinta (bill-of-materials
+    ''' changes) what one movement {TA, M, MD ...} of a document state makes with the rows of TA.
+    ''' Not written: no line of the program names the movement's other keys (the row field that
+    ''' points at the moved record, the quantity field, the moved table and field).
+    ''' </summary>
     Public Function AggiungiMovimenti(Sistema As CSistema, Movimento As JObject, Movimentazioni As List(Of DatMovimentazioni), MovimentiDistinta As List(Of DatMovDistinta), Tabella As DataTable, Inverso As Boolean, Filtro As Object, RigaPadre As DataRow, ByRef errore As CPocketSell.CErrore) As Boolean
         Throw New NotImplementedException()
     End Function
 
+    ''' <summary>
+    ''' Moves the components of a bill of materials by Movimento.ValoreQta. Not written: no line
+    ''' of the program says where a bill of materials is kept.
+    ''' </summary>
     Public Function MovimentaDistintaBase(Sistema As CSistema, Movimento As DatMovDistinta, ByRef errore As CPocketSell.CErrore) As Boolean
         Throw New NotImplementedException()
     End Function

@@ -1,1 +1,0 @@
-' Stand-in for the DevExpress library: only the members the program calls.

@@ -94,6 +94,7 @@ Partial Friend Class CDettaglio
             ElencoCampi.Clear()
             ElencoMail.Clear()
             TabelleAggiuntive.Clear()
+            ChiaviEspressioni.Clear()
             ControlloUTA = Nothing
             Editabile = MMain.NT.NPER(_TabellaDB.Editabile)
 
@@ -145,6 +146,16 @@ Partial Friend Class CDettaglio
                     End If
                 Next
             End If
+
+            ' The tokens of the card's expressions ([field], {field}, [table.field]): a change of one
+            ' of them recalculates the card.
+            Dim Espressioni As New List(Of JObject)
+            For Each Campo As CDati.CCampoControllo In ElencoCampi.Values
+                If MMain.CE.TestoEspressione(Campo) <> "" Then Espressioni.Add(New JObject From {{"exp", MMain.CE.TestoEspressione(Campo)}})
+            Next
+            For Each Chiave As String In MMain.NT.EstraiCampiDaEspressioni(Espressioni)
+                ChiaviEspressioni(Chiave) = Nothing
+            Next
 
             ' A document's rows table comes first, then the additional tables of so_tables.param.
             Dim Tabelle As New List(Of String)
@@ -281,6 +292,16 @@ Partial Friend Class CDettaglio
                 End If
             End If
             Tabella.ElencoCampi(Campo.NomeCampo) = Campo
+        Next
+        ' The tokens of the row expressions make the grid recalculate; the card gets them too, a
+        ' column of the row ([field]) as [table.field], the key a change of that column is sought by.
+        Dim Espressioni As New List(Of JObject)
+        For Each Campo As CDati.CCampoControllo In Tabella.ElencoCampi.Values
+            If MMain.CE.TestoEspressione(Campo) <> "" Then Espressioni.Add(New JObject From {{"exp", MMain.CE.TestoEspressione(Campo)}})
+        Next
+        For Each Chiave As String In MMain.NT.EstraiCampiDaEspressioni(Espressioni)
+            Tabella.ChiaviEspressioni(Chiave) = Nothing
+            ChiaviEspressioni(If(Chiave.StartsWith("[") And Not Chiave.Contains("."), "[" & Tabella.NomeTabella & "." & Chiave.Substring(1), Chiave)) = Nothing
         Next
         AddHandler Tabella.CambioValoriTabella, AddressOf TabellaCambioValori
         Dim Pagina As XtraTabPage = ContenitoreTAB.TabPages.Add

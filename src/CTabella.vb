@@ -55,7 +55,7 @@ Partial Friend Class CTabella
     Public RigheEliminate As New List(Of DataRow)
     ''' <summary>True when rows were added, changed or deleted since the data was loaded.</summary>
     Public Property MODATT As Boolean = False
-    ''' <summary>Expression keys ("[table.field]", "{field}") that make the grid recalculate.</summary>
+    ''' <summary>The tokens of the row expressions ("[field]" a column of the row, "{field}" a card field); a change of a card field named here recalculates the grid.</summary>
     Public Property ChiaviEspressioni As New Dictionary(Of String, Object)
     ''' <summary>Trigger keys of the grid.</summary>
     Public Property ChiaviTrigger As New Dictionary(Of String, Object)

@@ -35,4 +35,24 @@ Public Class EspressioniTests
         Assert.Equal("EEX03", Errore.CodiceErrore)
     End Sub
 
+    <Fact>
+    Public Sub CambioValoreCampoDettaglio_RicalcolaLaScheda()
+        MMain.Errore = New CPocketSell.CErrore
+        Dim Tabella As New CDati.CTabellaDB With {.NomeTabella = "ordini"}
+        For Each C As CDati.CCampo In {New CDati.CCampo("qta", "Qty", CDati.TipoCampo.NumeroIntero), New CDati.CCampo("prezzo", "Price", CDati.TipoCampo.Valuta), New CDati.CCampo("tot", "Total", CDati.TipoCampo.Valuta)}
+            C.NomeTabella = "ordini"
+            Tabella.Campi.Add(C.NomeCampo, C)
+            Tabella.ListaCampi.Add(C.NomeCampo)
+        Next
+        Tabella.Campi("tot").Parametri("exp") = "[qta]*{prezzo}"
+        Dim Scheda As New CDettaglioMobile
+        Scheda.TabellaDB = Tabella
+        Assert.True(Scheda.ChiaviEspressioni.ContainsKey("[qta]"))
+
+        Scheda.ElencoCampi("qta")(False) = 4
+        Scheda.ElencoCampi("prezzo")(False) = 2.5
+        MMain.NT.CambioValoreCampoDettaglio(Scheda, Scheda.ElencoCampi("qta"))
+        Assert.Equal(10.0, CDbl(Scheda.ElencoCampi("tot")(False)), 6)
+    End Sub
+
 End Class

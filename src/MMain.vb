@@ -124,6 +124,7 @@ Friend Module MMain
         Errore = New CPocketSell.CErrore
         NT.PercorsoProgramma = Application.StartupPath & "\"
         NT.Lingua = Globalization.CultureInfo.CurrentUICulture.TwoLetterISOLanguageName
+        NT.Localita = LCase(Globalization.RegionInfo.CurrentRegion.TwoLetterISORegionName)
         NT.PercorsoTemp = NT.PercorsoProgramma & "Temp\"
         NT.PercorsoTempUpdate = NT.PercorsoProgramma & "Update\"
         NT.PercorsoDataBase = NT.PercorsoProgramma & "Data\"

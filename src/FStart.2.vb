@@ -232,7 +232,7 @@ Partial Friend Class FStart
         MMain.SaltaControlloGratis = True
 
 
-        XtraTabControl1.ShowTabHeader = DevExpress.Utils.DefaultBoolean.True
+        XtraTabControl1.ShowTabHeader = DevExpress.Utils.DefaultBoolean.False
         If Storia = TipoStoria.AggiuntoUtenteCloud Then
             XtraTabControl1.SelectedTabPage = XtraTabPage15
             NavIndietro.Visible = False

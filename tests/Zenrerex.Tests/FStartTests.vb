@@ -14,6 +14,8 @@ Public Class FStartTests
         Assert.Same(F.XtraTabPage1, F.XtraTabControl1.SelectedTabPage)
         Assert.Equal("Welcome to Zenrerex", F.Label1.Text)
         Assert.False(F.NavIndietro.Visible)
+        ' The wizard's pages are reached through Next and Back only, not through tab headers.
+        Assert.Equal(DevExpress.Utils.DefaultBoolean.False, F.XtraTabControl1.ShowTabHeader)
         F.Close()
     End Sub
 

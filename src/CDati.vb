@@ -274,9 +274,6 @@ Friend Class CDati
 
     ''' <summary>A movement of a bill of materials.</summary>
     Public Class DatMovDistinta
-        Public Property NomeTabella As String = ""
-        Public Property CampoQta As String = ""
-        Public Property GGUID As String = ""
         Public Property ValoreQta As Double = 0
     End Class
 

@@ -1331,6 +1331,12 @@ Friend Class CDati
     Public Function CreaDataBaseBase(Sistema As CSistema, NomeUtente As String, PassWordUtente As String, MonoUtente As Boolean, ByRef errore As CPocketSell.CErrore, Cloud As Boolean) As Boolean
         errore.Reset()
         Try
+            ' A new system (FStart.CreaSistemaLocale) comes with its connection string only.
+            If IsNothing(Sistema.CN) Then Sistema.CN = New OleDbConnection
+            If Sistema.CN.State = ConnectionState.Closed Then
+                Sistema.CN.ConnectionString = Replace(Sistema.StringaDataBase, "**VOLUME**", MMain.NT.VolumeProgramma)
+                Sistema.CN.Open()
+            End If
             For Each T As KeyValuePair(Of String, String()()) In StrutturaBase
                 Dim Colonne As IEnumerable(Of String()) = T.Value
                 If T.Key.StartsWith("so_") Then Colonne = ColonneRecord.Concat(T.Value)

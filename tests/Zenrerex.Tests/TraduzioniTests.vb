@@ -20,4 +20,13 @@ Public Class TraduzioniTests
         Assert.Equal(MMain.NT.TR("NEWCARD"), MMain.NT.ListaTipiScript(1)(1))
     End Sub
 
+    <Fact>
+    Public Sub Lingua_LeggeLaTabellaDellaLinguaScelta()
+        MMain.NT.Lingua = "it"
+        Assert.Equal("Salva", MMain.NT.TR("SAVE"))
+        Assert.Equal("Benvenuto in Zenrerex", MMain.NT.TRI("WELCOME1"))
+        MMain.NT.Lingua = "fr"
+        Assert.NotEqual(MMain.NT.TR("PRESSFORWTOGO"), New CPocketSell With {.Lingua = "en"}.TR("PRESSFORWTOGO"))
+    End Sub
+
 End Class

@@ -129,6 +129,10 @@ Friend Module MMain
         NT.PercorsoTempUpdate = NT.PercorsoProgramma & "Update\"
         NT.PercorsoDataBase = NT.PercorsoProgramma & "Data\"
         NT.PercorsoRewind = NT.PercorsoProgramma & "Rewind\"
+        ' The installation's working folders, which the program writes into without creating them.
+        For Each Cartella As String In {NT.PercorsoTemp, NT.PercorsoTempUpdate, NT.PercorsoRewind}
+            IO.Directory.CreateDirectory(Cartella)
+        Next
         DB = New CDati
         LUA = New CLUA
         CE = New CEspressioni
@@ -139,15 +143,22 @@ Friend Module MMain
         End If
 
         Dim Sistema As CSistema = Nothing
+        ' DBDefault holds the label of the account's first database (CSincro), "" when it had none then.
         If NT.AccountMCP.ContainsKey(NT.AccountDefault) Then
             For Each S As CSistema In NT.AccountMCP(NT.AccountDefault).Sistemi
-                If S.NomeSistema = NT.DBDefault Then Sistema = S
+                If S.Etichetta = NT.DBDefault OrElse IsNothing(Sistema) Then Sistema = S
             Next
         End If
         If IsNothing(Sistema) OrElse Not Sistema.ApriSistema("", "", Errore, True, False) Then
             Dim F As New FStart
             F.Storia = FStart.TipoStoria.NuovaInstallazione
             F.ShowDialog()
+            ' A database the wizard created and closed on (an empty template) is opened as the start opens one.
+            If IsNothing(NT.Sistema) AndAlso Not IsNothing(F.SSistema) AndAlso F.SSistema.ApriSistema("", "", Errore, True, False) Then
+                NT.AccountAttuale = NT.AccountDefault
+                NT.Sistema = F.SSistema
+                NT.ControllaChiavi(NT.Sistema)
+            End If
             If IsNothing(NT.Sistema) Then Exit Sub
         Else
             NT.AccountAttuale = NT.AccountDefault

@@ -123,8 +123,9 @@ Module Master
             Case "products_template" : Return Catalogo(Q)
             Case "template_download"
                 Dim P As String = Path.Combine(A.CartellaTemplate(Q("lang")), Path.GetFileName(Q("seed") & ".zenrerex"))
-                If Not File.Exists(P) Then Return Nothing
-                Return File.ReadAllBytes(P)
+                If File.Exists(P) Then Return File.ReadAllBytes(P)
+                If Q("seed") = "BASICEN" Then Return TemplateVuoto(Q("seed"))
+                Return Nothing
             Case "geocoding" : Return Luoghi.Geocodifica(B, Q)
             Case "mynios_package_list"
                 Dim U As JObject = A.UtenteDaToken(Q("token"))
@@ -256,6 +257,18 @@ Module Master
     End Function
 
     ''' <summary>Templates are the &lt;seed&gt;.zenrerex files under template\&lt;LANG&gt;\ in the data folder.</summary>
+    ''' <summary>The empty database template: a package whose estrazione.txt names only its seed.</summary>
+    Private Function TemplateVuoto(Seme As String) As Byte()
+        Using M As New MemoryStream
+            Using Z As New IO.Compression.ZipArchive(M, IO.Compression.ZipArchiveMode.Create, True)
+                Using W As New StreamWriter(Z.CreateEntry("estrazione.txt").Open())
+                    W.Write(New JObject From {{"data", New JObject From {{"TEMPLATE", 1}, {"SEED", Seme}}}}.ToString)
+                End Using
+            End Using
+            Return M.ToArray
+        End Using
+    End Function
+
     Private Function Catalogo(Q As NameValueCollection) As JObject
         Dim Lingua As String = UCase(If(Q("lang"), "EN"))
         Dim Prodotti As New JArray
@@ -265,6 +278,10 @@ Module Master
                 Dim Seme As String = Path.GetFileNameWithoutExtension(F)
                 Prodotti.Add(New JObject From {{"seed", Seme}, {"name", Seme}, {"sync_json", Base & "_master/?action=template_download&lang=" & Lingua & "&seed=" & Uri.EscapeDataString(Seme)}})
             Next
+        End If
+        ' With no template of its own, English offers the empty database (BASICEN).
+        If Prodotti.Count = 0 AndAlso Lingua = "EN" Then
+            Prodotti.Add(New JObject From {{"seed", "BASICEN"}, {"name", "BASICEN"}, {"sync_json", Base & "_master/?action=template_download&lang=EN&seed=BASICEN"}})
         End If
         Dim R As JObject = Fatto()
         R("url") = "https://templates.example/templates?system=" & Q("system") & "&lang=" & Lingua & "&country=" & Q("country")

@@ -1261,7 +1261,7 @@ Friend Class CDati
         {"so_fields", {({"tablename", "T"}), ({"fieldname", "T"}), ({"fieldlabel", "T"}), ({"fieldtype", "I"}), ({"displayable", "D"}), ({"editable", "D"}), ({"eliminable", "D"})}},
         {"so_forms", {({"tablename", "T"}), ({"formtype", "I"}), ({"formlabel", "T"}), ({"formgroup", "T"}), ({"formicon", "T"}), ({"displayable", "D"}), ({"clienttype", "I"}), ({"barbutton", "I"})}},
         {"so_settings", {}},
-        {"so_localusers", {({"id", "I"}), ({"username", "T"}), ({"usermail", "T"}), ({"password_hash", "T"}), ({"optionsadmin", "I"}), ({"optionsbase", "I"}), ({"color", "I"}), ({"categories", "D"}), ({"usercloud", "I"})}},
+        {"so_localusers", {({"id", "I"}), ({"username", "T"}), ({"usermail", "T"}), ({"password_hash", "T"}), ({"optionsadmin", "I"}), ({"optionsbase", "I"}), ({"color", "I"}), ({"categories", "D"}), ({"usercloud", "I"}), ({"admin", "I"})}},
         {"so_users", {({"id", "I"}), ({"username", "T"}), ({"password_hash", "T"}), ({"admin", "I"}), ({"categories", "D"})}},
         {"so_categories", {({"categoryname", "T"}), ({"bitwiseindex", "I"})}},
         {"so_lists", {({"listname", "T"})}},
@@ -1347,7 +1347,7 @@ Friend Class CDati
                 If Not IsNothing(U) AndAlso CInt(U.Rows(0)("nr")) = 0 Then
                     Dim GGUID As String = GGUIDCORTO()
                     Dim Param As New JObject From {{"is_user", 1}, {"is_admin", 1}, {"easy", 0}, {"initials", UCase(Left(NomeUtente, 2))}, {"display_name", NomeUtente}}
-                    Using Cmd As New OleDbCommand("INSERT INTO so_localusers (gguid,ind,tid,eli,arc,ut,uta,utc,tidc,id,username,usermail,password_hash,optionsadmin,optionsbase,color,categories,usercloud,[param]) VALUES (?,1,?,0,0,?,'',?,?,1,?,'',?,1,1,0,?,0,?)", Sistema.CN)
+                    Using Cmd As New OleDbCommand("INSERT INTO so_localusers (gguid,ind,tid,eli,arc,ut,uta,utc,tidc,id,username,usermail,password_hash,optionsadmin,optionsbase,color,categories,usercloud,[param],admin) VALUES (?,1,?,0,0,?,'',?,?,1,?,'',?,1,1,0,?,0,?,1)", Sistema.CN)
                         Dim Tid As Double = MMain.NT.NTID()
                         Cmd.Parameters.AddWithValue("@g", GGUID)
                         Cmd.Parameters.AddWithValue("@tid", Tid)

@@ -153,11 +153,19 @@ Friend Module MMain
             Dim F As New FStart
             F.Storia = FStart.TipoStoria.NuovaInstallazione
             F.ShowDialog()
-            ' A database the wizard created and closed on (an empty template) is opened as the start opens one.
-            If IsNothing(NT.Sistema) AndAlso Not IsNothing(F.SSistema) AndAlso F.SSistema.ApriSistema("", "", Errore, True, False) Then
-                NT.AccountAttuale = NT.AccountDefault
-                NT.Sistema = F.SSistema
-                NT.ControllaChiavi(NT.Sistema)
+            ' A database the wizard created and closed on (an empty template) is opened as the start opens one,
+            ' as the account's list holds it after the server refreshed it (FStart.CreaDBDaTemplate).
+            If IsNothing(NT.Sistema) AndAlso Not IsNothing(F.SSistema) AndAlso NT.AccountMCP.ContainsKey(NT.AccountDefault) Then
+                Sistema = F.SSistema
+                For Each S As CSistema In NT.AccountMCP(NT.AccountDefault).Sistemi
+                    If S.NomeSistema = F.SSistema.NomeSistema Then Sistema = S
+                Next
+                If Sistema IsNot F.SSistema AndAlso Not IsNothing(F.SSistema.CN) Then F.SSistema.CN.Close()
+                If Sistema.ApriSistema("", "", Errore, True, False) Then
+                    NT.AccountAttuale = NT.AccountDefault
+                    NT.Sistema = Sistema
+                    NT.ControllaChiavi(NT.Sistema)
+                End If
             End If
             If IsNothing(NT.Sistema) Then Exit Sub
         Else

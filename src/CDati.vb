@@ -672,6 +672,11 @@ Friend Class CDati
             For Each R As DataRow In T.Rows
                 CreaCTabellaDB(Sistema, CStr(R("tablename")))
             Next
+            ' The menu icons the modules name ({key, white, black}); the program ships no icon set, so each is the empty image.
+            Dim I As DataTable = Sistema.Tabella("SELECT DISTINCT formicon FROM so_forms")
+            For Each Chiave As String In I.Rows.Cast(Of DataRow).Select(Function(R) CStr(ControllaNull(I.Columns("formicon"), R("formicon")))).Concat({"0"})
+                If Not TipiIconeMenu.ContainsKey(Chiave) Then TipiIconeMenu.Add(Chiave, {Chiave, My.Resources.vuoto32, My.Resources.vuoto32})
+            Next
         Catch ex As Exception
             errore.CodiceErrore = "EDB01"
             errore.MessaggioErrore = ex.Message

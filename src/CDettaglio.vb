@@ -322,13 +322,12 @@ Partial Friend Class CDettaglio
         Try
             Dim Dati As DataTable = Nothing
             Dim Riga As DataRow = Nothing
-            If _GGUID <> "" Then
-                Dati = MMain.NT.Sistema.Tabella("SELECT * FROM " & _NomeTabella & " WHERE gguid=?", _GGUID)
-                If Not IsNothing(Dati) AndAlso Dati.Rows.Count > 0 Then Riga = Dati.Rows(0)
-            End If
+            Dati = MMain.NT.Sistema.Tabella("SELECT * FROM " & _NomeTabella & " WHERE gguid=?", _GGUID)
+            If Not IsNothing(Dati) AndAlso Dati.Rows.Count > 0 Then Riga = Dati.Rows(0)
             For Each Campo As CDati.CCampoControllo In ElencoCampi.Values
                 Dim Valore As Object = DBNull.Value
-                If Not IsNothing(Riga) AndAlso Dati.Columns.Contains(Campo.NomeCampo) Then Valore = Riga(Campo.NomeCampo)
+                ' A new record starts from each column's default, which the field checks compare against (CampoConfermato).
+                If Not IsNothing(Dati) AndAlso Dati.Columns.Contains(Campo.NomeCampo) Then Valore = If(IsNothing(Riga), MMain.DB.ValoreDefaultRiga(Dati.Columns(Campo.NomeCampo)), Riga(Campo.NomeCampo))
                 If IsNothing(Riga) And Campo.NomeCampo = "gguid" Then Valore = ""
                 Campo(False) = Valore
                 Campo.ValoreCampoOLD = Valore

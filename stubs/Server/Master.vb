@@ -124,7 +124,7 @@ Module Master
             Case "template_download"
                 Dim P As String = Path.Combine(A.CartellaTemplate(Q("lang")), Path.GetFileName(Q("seed") & ".zenrerex"))
                 If File.Exists(P) Then Return File.ReadAllBytes(P)
-                If Q("seed") = "BASICEN" Then Return TemplateVuoto(Q("seed"))
+                If Q("seed") = "BASICEN" Then Return TemplateBase(Q("seed"))
                 Return Nothing
             Case "geocoding" : Return Luoghi.Geocodifica(B, Q)
             Case "mynios_package_list"
@@ -256,19 +256,19 @@ Module Master
         Return R
     End Function
 
-    ''' <summary>Templates are the &lt;seed&gt;.zenrerex files under template\&lt;LANG&gt;\ in the data folder.</summary>
-    ''' <summary>The empty database template: a package whose estrazione.txt names only its seed.</summary>
-    Private Function TemplateVuoto(Seme As String) As Byte()
+    ''' <summary>The basic template the server ships (template/BASICEN.json beside it: a contacts table and its module), as a package.</summary>
+    Private Function TemplateBase(Seme As String) As Byte()
         Using M As New MemoryStream
             Using Z As New IO.Compression.ZipArchive(M, IO.Compression.ZipArchiveMode.Create, True)
                 Using W As New StreamWriter(Z.CreateEntry("estrazione.txt").Open())
-                    W.Write(New JObject From {{"data", New JObject From {{"TEMPLATE", 1}, {"SEED", Seme}}}}.ToString)
+                    W.Write(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "template", Seme & ".json")))
                 End Using
             End Using
             Return M.ToArray
         End Using
     End Function
 
+    ''' <summary>Templates are the &lt;seed&gt;.zenrerex files under template\&lt;LANG&gt;\ in the data folder.</summary>
     Private Function Catalogo(Q As NameValueCollection) As JObject
         Dim Lingua As String = UCase(If(Q("lang"), "EN"))
         Dim Prodotti As New JArray
@@ -279,7 +279,7 @@ Module Master
                 Prodotti.Add(New JObject From {{"seed", Seme}, {"name", Seme}, {"sync_json", Base & "_master/?action=template_download&lang=" & Lingua & "&seed=" & Uri.EscapeDataString(Seme)}})
             Next
         End If
-        ' With no template of its own, English offers the empty database (BASICEN).
+        ' With no template of its own, English offers the basic one the server ships (BASICEN).
         If Prodotti.Count = 0 AndAlso Lingua = "EN" Then
             Prodotti.Add(New JObject From {{"seed", "BASICEN"}, {"name", "BASICEN"}, {"sync_json", Base & "_master/?action=template_download&lang=EN&seed=BASICEN"}})
         End If

@@ -1071,7 +1071,10 @@ Friend Class CDati
                 Riga("ind") = RecuperaIND(Dettaglio.NomeTabella, Sistema)
                 If Dettaglio.ElencoCampi.ContainsKey("ind") Then Dettaglio.ElencoCampi("ind")(False) = Riga("ind")
             End If
-            If Not SalvaDatiRiga(Dettaglio.NomeTabella, Riga, Sistema, errore, Nothing, Sincronizza) Then Return False
+            ' A stored record keeps the columns its card does not carry (creation, derivation).
+            Dim Colonne As List(Of String) = Nothing
+            If Not IsNothing(Esiste) AndAlso Esiste.Rows.Count > 0 Then Colonne = Schema.Columns.Cast(Of DataColumn).Select(Function(C) C.ColumnName).Where(Function(N) Dettaglio.ElencoCampi.ContainsKey(N) OrElse N = "tid" OrElse N = "ut").ToList
+            If Not SalvaDatiRiga(Dettaglio.NomeTabella, Riga, Sistema, errore, Colonne, Sincronizza) Then Return False
 
             For Each T As CTabella In Dettaglio.TabelleAggiuntive.Values
                 If IsNothing(T.TabellaDati) Then Continue For

@@ -141,7 +141,8 @@ Partial Friend Class CDettaglio
             Dim Colonne As DataTable = MMain.NT.Sistema.Tabella("SELECT * FROM " & _NomeTabella & " WHERE 1=0")
             If Not IsNothing(Colonne) Then
                 For Each Colonna As DataColumn In Colonne.Columns
-                    If Not ElencoCampi.ContainsKey(Colonna.ColumnName) Then
+                    ' The creation and derivation columns stay off the card: the lists fill them for a new row themselves (FMain.AggiornaAnagrafiche).
+                    If Not ElencoCampi.ContainsKey(Colonna.ColumnName) AndAlso Not {"utc", "tidc", "tap", "dsp", "dsc", "dsq1", "dsq2"}.Contains(Colonna.ColumnName) Then
                         ElencoCampi.Add(Colonna.ColumnName, New CDati.CCampoControllo With {.NomeCampo = Colonna.ColumnName, .NomeTabella = _NomeTabella, .Indice = -10})
                     End If
                 Next
@@ -382,6 +383,8 @@ Partial Friend Class CDettaglio
         If Not MMain.DB.SalvaDettaglio(MMain.NT.Sistema, Me, errore, True) Then Return False
         ' A new record has its gguid once saved.
         If ElencoCampi.ContainsKey("gguid") Then _GGUID = CStr(ElencoCampi("gguid")(False))
+        ' The open lists of the table show the saved record, and the card its title (FM-10).
+        If Not IsNothing(MMain.FM) AndAlso Not MMain.FM.AggiornaAnagrafiche(Me, errore) Then Return False
         Return True
     End Function
 

@@ -85,10 +85,12 @@ Partial Class FMain
                                     If Not aggiornato Then
                                         Dim datatab As DataTable = Anagrafica.Tabella.Griglia.DataSource
                                         ' Rows are matched by gguid. Matching rows are overwritten
-                                        ' in place, and a new row may be added below when none
-                                        ' match.
+                                        ' in place while the record still belongs to this tab's
+                                        ' archive and trash side, and removed once it has left it
+                                        ' (moved to the trash, archived); a new row may be added
+                                        ' below when none match.
                                         Dim righeDati() As DataRow = datatab.Select("gguid='" & Dettaglio.GGUID & "'")
-                                        If righeDati.Count > 0 Then
+                                        If righeDati.Count > 0 And Dettaglio.ElencoCampi("arc").ValoreRecord(False) = Anagrafica.NumeroArchivio And Dettaglio.ElencoCampi("eli").ValoreRecord(False) = Anagrafica.Cestino Then
                                             ' Holds the derived file_ and thumb_ column names
                                             ' written so far. A field whose own name matches one
                                             ' of them is skipped, so its raw value cannot

@@ -1646,22 +1646,83 @@ Friend Class CDati
         Return New JArray
     End Function
 
+    ''' <summary>A bill-of-materials movement with what MovimentaDistintaBase reads: the movement and its moved record.</summary>
+    Private Class DatMovDistintaRecord
+        Inherits DatMovDistinta
+        Public Property Movimento As JObject
+        Public Property GGUID As String = ""
+    End Class
+
     ''' <summary>
     ''' Adds to Movimentazioni (parent quantity changes) and MovimentiDistinta (bill-of-materials
-    ''' changes) what one movement {TA, M, MD ...} of a document state makes with the rows of TA.
-    ''' Not written: no line of the program names the movement's other keys (the row field that
-    ''' points at the moved record, the quantity field, the moved table and field).
+    ''' changes) what one movement {TA, M, MD, CR, CQ, TP, CP, TD} of a document state makes with
+    ''' the rows of TA (Tabella): each row moves the record of TP its link field CR points at
+    ''' (gguid_CR) on the field CP by M times the row's quantity CQ, and that record's bill of
+    ''' materials by MD times it ("0": no move). Inverso undoes the movement.
     ''' </summary>
     Public Function AggiungiMovimenti(Sistema As CSistema, Movimento As JObject, Movimentazioni As List(Of DatMovimentazioni), MovimentiDistinta As List(Of DatMovDistinta), Tabella As DataTable, Inverso As Boolean, Filtro As Object, RigaPadre As DataRow, ByRef errore As CPocketSell.CErrore) As Boolean
-        Throw New NotImplementedException()
+        errore.Reset()
+        Try
+            Dim Fattore As Double = Val(Movimento("M").ToString)
+            Dim FattoreDistinta As Double = Val(Movimento("MD").ToString)
+            If Inverso Then
+                Fattore = -Fattore
+                FattoreDistinta = -FattoreDistinta
+            End If
+            Dim CampoRiferimento As String = "gguid_" & Movimento("CR").ToString
+            Dim CampoQta As String = Movimento("CQ").ToString
+            For Each Riga As DataRow In Tabella.Rows
+                Dim GGUID As String = CStr(ControllaNull(Tabella.Columns(CampoRiferimento), Riga(CampoRiferimento)))
+                If GGUID = "" Then Continue For
+                Dim Qta As Double = CDbl(ControllaNull(Tabella.Columns(CampoQta), Riga(CampoQta)))
+                If Fattore <> 0 Then
+                    Movimentazioni.Add(New DatMovimentazioni With {.NomeTabellaPadre = Movimento("TP").ToString, .CampoQtaPadre = Movimento("CP").ToString, .GGUID = GGUID, .ValoreQta = Fattore * Qta})
+                End If
+                If FattoreDistinta <> 0 Then
+                    MovimentiDistinta.Add(New DatMovDistintaRecord With {.Movimento = Movimento, .GGUID = GGUID, .ValoreQta = FattoreDistinta * Qta})
+                End If
+            Next
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB27"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
     End Function
 
     ''' <summary>
-    ''' Moves the components of a bill of materials by Movimento.ValoreQta. Not written: no line
-    ''' of the program says where a bill of materials is kept.
+    ''' Moves the components of a bill of materials by Movimento.ValoreQta: the rows of the
+    ''' movement's table TD whose gguidp is the moved record, each pointing at a component of TP
+    ''' through CR and holding its quantity for one in CQ; the component's CP moves by ValoreQta
+    ''' times that quantity.
     ''' </summary>
     Public Function MovimentaDistintaBase(Sistema As CSistema, Movimento As DatMovDistinta, ByRef errore As CPocketSell.CErrore) As Boolean
-        Throw New NotImplementedException()
+        errore.Reset()
+        Try
+            Dim Record As DatMovDistintaRecord = DirectCast(Movimento, DatMovDistintaRecord)
+            Dim Mov As JObject = Record.Movimento
+            Dim CampoRiferimento As String = "gguid_" & Mov("CR").ToString
+            Dim CampoQta As String = Mov("CQ").ToString
+            Dim CampoQtaComponente As String = Mov("CP").ToString
+            Dim Componenti As DataTable = Sistema.Tabella("SELECT * FROM " & Mov("TD").ToString & " WHERE gguidp=? AND eli=0", Record.GGUID)
+            If IsNothing(Componenti) Then Throw New Exception(Mov("TD").ToString)
+            For Each Riga As DataRow In Componenti.Rows
+                Dim GGUID As String = CStr(ControllaNull(Componenti.Columns(CampoRiferimento), Riga(CampoRiferimento)))
+                If GGUID = "" Then Continue For
+                Using Cmd As New OleDbCommand("UPDATE " & Mov("TP").ToString & " SET tid=?, ut=?, [" & CampoQtaComponente & "]=[" & CampoQtaComponente & "]+? WHERE gguid=?", Sistema.CN)
+                    Cmd.Parameters.AddWithValue("@t", MMain.NT.NTID())
+                    Cmd.Parameters.AddWithValue("@u", Sistema.NomeUtente)
+                    Cmd.Parameters.AddWithValue("@q", Movimento.ValoreQta * CDbl(ControllaNull(Componenti.Columns(CampoQta), Riga(CampoQta))))
+                    Cmd.Parameters.AddWithValue("@g", GGUID)
+                    Cmd.ExecuteNonQuery()
+                End Using
+            Next
+        Catch ex As Exception
+            errore.CodiceErrore = "EDB28"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
     End Function
 
 #End Region

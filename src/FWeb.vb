@@ -1,3 +1,7 @@
+''' <summary>
+''' The web template of the open database: the welcome web view's HTML
+''' (CSistema.welcomewebview_html, kept in so_settings param "webview_html").
+''' </summary>
 Partial Friend Class FWeb
     Public Sub New()
         InitializeComponent()
@@ -10,12 +14,17 @@ Partial Friend Class FWeb
     ''' <summary>Loads the database's web template.</summary>
     Protected Overrides Sub OnLoad(e As EventArgs)
         MyBase.OnLoad(e)
-        Throw New NotImplementedException()
+        TextBox1.Text = MMain.NT.Sistema.welcomewebview_html
     End Sub
 
-    ''' <summary>Saves the web template and closes.</summary>
+    ''' <summary>Saves the web template with the database's other settings and closes.</summary>
     Private Sub SimpleButtonOK_Click(sender As Object, e As EventArgs) Handles SimpleButtonOK.Click
-        Throw New NotImplementedException()
+        MMain.NT.Sistema.welcomewebview_html = TextBox1.Text
+        If Not MMain.NT.Sistema.SalvaSettaggiSO(MMain.Errore) Then
+            MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+            Exit Sub
+        End If
+        Close()
     End Sub
 
     Private Sub SimpleButtonAnnulla_Click(sender As Object, e As EventArgs) Handles SimpleButtonAnnulla.Click

@@ -518,7 +518,7 @@ Friend Partial Class CPocketSell
             ' found wins.
             For Each File As String In Elenco
 
-                Percorso = SmontaPercorso(File)
+                Percorso = SmontaPercorso(Path.GetFileName(File))
                 If Not ElencoFile.ContainsKey(Percorso.NomeFile) Then
                     ElencoFile.Add(Percorso.NomeFile, Percorso.NomeFileCompleto)
                 End If

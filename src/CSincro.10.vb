@@ -227,7 +227,7 @@ Partial Friend Class CSincro
             Dim tbcampi As CDati.CTabellaDB = MMain.DB.CreaCTabellaDB(Sistema, Pacchetto("tablename").ToString)
             Dim Keys As New List(Of String)
             For Each chiave In Pacchetto("keys_list")
-                Continue For
+                Keys.Add(chiave.ToString)
             Next
 
             For Each valo As JObject In Pacchetto("values_list")

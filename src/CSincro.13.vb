@@ -80,7 +80,7 @@ Partial Class CSincro
             ' INVIO
             Dim Admin As Boolean = Sistema.OpzioniAdmin OrElse Sistema.Amministratore
             Dim EstraiTutto As Boolean = (Sistema.TIDRecord = 0)
-            Dim InCoda As DataTable = Sistema.Tabella("SELECT tablename, gguid FROM lo_syncbox")
+            Dim InCoda As DataTable = Sistema.Tabella("SELECT tablename, gguid, typeoperation FROM lo_syncbox")
             If IsNothing(InCoda) Then Throw New Exception("lo_syncbox")
             Dim Valori As New Dictionary(Of String, Object)
             If Admin Then
@@ -106,6 +106,10 @@ Partial Class CSincro
             Dim Box As List(Of Object) = Estrai_SynBOX(Sistema, Sistema.TIDRecord, errore, NavEtichetta, BarraEtichetta)
             If IsNothing(Box) Then Return False
             Box.RemoveAll(Function(x) Ricevuti.Contains(x("tablename") & "|" & x("gguid")))
+            ' Rows deleted here (CDati queues them with typeoperation 1) go up as deletes.
+            For Each Riga As DataRow In InCoda.Select("typeoperation=1")
+                Box.Add(New Dictionary(Of String, Object) From {{"gguid", Riga("gguid")}, {"tid", Inizio}, {"arc", 0}, {"ut", Sistema.NomeUtente}, {"uta", ""}, {"client", MMain.NT.CONVBO(Sistema.RielaboraDatiCloud2)}, {"tablename", Riga("tablename")}, {"command", "delete"}})
+            Next
             ' TIDXFile 0: the files are the server's (a database just downloaded); otherwise those stored since TIDXFile go up.
             If Sistema.TIDXFile > 0 Then
                 Dim Files As List(Of Object) = EstraiFile(Sistema, Sistema.TIDXFile, Ricevuti, errore)

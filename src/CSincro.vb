@@ -64,9 +64,9 @@ Partial Class CSincro
                             DatoCampo.Add("CU1", System.Globalization.CultureInfo.CurrentCulture.Name)
                         End If
                         If DatoCampo.ContainsKey("CU2") Then
-                            DatoCampo.Item("CU2") = New System.Globalization.RegionInfo(System.Globalization.CultureInfo.CurrentCulture.Name).ISOCurrencySymbol
+                            DatoCampo.Item("CU2") = System.Globalization.RegionInfo.CurrentRegion.ISOCurrencySymbol
                         Else
-                            DatoCampo.Add("CU2", New System.Globalization.RegionInfo(System.Globalization.CultureInfo.CurrentCulture.Name).ISOCurrencySymbol)
+                            DatoCampo.Add("CU2", System.Globalization.RegionInfo.CurrentRegion.ISOCurrencySymbol)
                         End If
                         ConfigurazioneOriginale = JsonConvert.SerializeObject(DatoCampo)
                         StringaAggiornamento = "UPDATE so_fields SET tid=" & NT.NTID & ","

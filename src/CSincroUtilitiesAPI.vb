@@ -101,6 +101,7 @@ Partial Friend Class CSincro
             Dim response As HttpWebResponse = request.GetResponse()
             Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
             Dim ret As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(responseStream.ReadToEnd())
+            response.Close()
             ' True only when the server answers with an error flagged label_duplicate. A normal
             ' answer, any other error and any exception all give False, and errore is never
             ' filled.
@@ -306,6 +307,8 @@ Partial Friend Class CSincro
             ' Fire-and-forget: the task is never awaited and every exception is swallowed, so a
             ' failing stat call never affects database creation.
             Dim taskResponse As Task(Of WebResponse) = request.GetResponseAsync()
+            ' The answer is closed when it comes, so the host's connections (NT.CreaConnessioneHTTP allows 5) are not used up.
+            taskResponse.ContinueWith(Sub(Esito) If Esito.Status = TaskStatus.RanToCompletion Then Esito.Result.Close())
         Catch ex As Exception
         End Try
     End Sub

@@ -1,0 +1,221 @@
+Imports System.IO
+Imports Newtonsoft.Json.Linq
+
+''' <summary>A program installed in a folder of its own, and a system of it as the start wizard makes one.</summary>
+Friend Module Installazione
+
+    ''' <summary>Makes the program installed in Cartella (Data\ holding DUMMY.mdb and MCP.mdb, Temp\) the running one, with its paths as Sub Main sets them.</summary>
+    Sub Programma(Cartella As String)
+        Dim Dati As String = Path.Combine(Cartella, "Data")
+        If Not Directory.Exists(Dati) Then
+            Directory.CreateDirectory(Dati)
+            Directory.CreateDirectory(Path.Combine(Cartella, "Temp"))
+            For Each F As String In {"DUMMY.mdb", "MCP.mdb"}
+                File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", F), Path.Combine(Dati, F))
+            Next
+        End If
+        MMain.NT.PercorsoProgramma = Cartella & "\"
+        MMain.NT.PercorsoDataBase = MMain.NT.PercorsoProgramma & "Data\"
+        MMain.NT.PercorsoTemp = MMain.NT.PercorsoProgramma & "Temp\"
+        MMain.NT.PercorsoMCP = MMain.NT.PercorsoDataBase & "MCP.mdb"
+        MMain.DB = New CDati
+    End Sub
+
+    ''' <summary>A new local system (FStart.CreaSistemaLocale) with the table clienti (nome, prezzo in a currency), opened by its user.</summary>
+    Function SistemaConClienti(Account As CPocketSell.CSettaggi, Password As String, ByRef Errore As CPocketSell.CErrore) As CSistema
+        Dim F As New FStart
+        F.CTestone7.TestoInserito = "Shop"
+        F.CTestone2.TestoInserito = Account.NomeAccount
+        F.CTestone3.TestoInserito = Password
+        Dim S As CSistema = F.CreaSistemaLocale(Account, New Dictionary(Of String, Object), False, Errore)
+        Assert.True(S IsNot Nothing, Errore.MessaggioErrore)
+        Dim Campo = Function(Nome As String, Tipo As Integer) New JObject From {{"gguid", Nome}, {"ind", Tipo}, {"eli", 0}, {"tid", 1}, {"tablename", "clienti"}, {"fieldname", Nome}, {"fieldtype", Tipo}, {"param", "{}"}}
+        Dim Struttura As New Dictionary(Of String, Object) From {
+            {"tables", New JArray(New JObject From {{"gguid", "t1"}, {"ind", 1}, {"eli", 0}, {"tid", 1}, {"tablename", "clienti"}, {"param", "{}"}, {"displayable", -1}, {"syncyes", -1}})},
+            {"fields", New JArray(Campo("nome", CDati.TipoCampo.Testo), Campo("prezzo", CDati.TipoCampo.Valuta))}}
+        Assert.True(New CSincro().InstallaPacchetto(Account, S, True, Struttura, False, True, False, False, Errore), Errore.MessaggioErrore)
+        Assert.True(S.ApriSistema(Account.NomeAccount, Password, Errore, False, True), Errore.MessaggioErrore)
+        S.ProcedureInizio(False, Errore)
+        MMain.NT.Sistema = S
+        Return S
+    End Function
+
+    ''' <summary>Once a dialog of the given type opens, does to it what a user would.</summary>
+    Sub QuandoSiApre(Of T As Form)(Azione As Action(Of T))
+        Dim Attesa As New Timer With {.Interval = 50}
+        AddHandler Attesa.Tick, Sub()
+                                    Dim F As T = Application.OpenForms.OfType(Of T).FirstOrDefault
+                                    If IsNothing(F) OrElse Not F.Visible Then Exit Sub
+                                    Attesa.Stop()
+                                    Azione(F)
+                                End Sub
+        Attesa.Start()
+    End Sub
+
+    ''' <summary>A record of clienti saved through CDati (queued for the sync on a cloud system).</summary>
+    Function SalvaCliente(S As CSistema, Riga As DataRow, Nome As String, ByRef Errore As CPocketSell.CErrore) As DataRow
+        If IsNothing(Riga) Then Riga = MMain.DB.AggiungiRigaVuota(S, S.Tabella("SELECT * FROM clienti WHERE 1=0"), Errore)
+        Riga("nome") = Nome
+        Riga("tid") = MMain.NT.NTID
+        Assert.True(MMain.DB.SalvaDatiRiga("clienti", Riga, S, Errore, Nothing, False), Errore.MessaggioErrore)
+        Return Riga
+    End Function
+
+End Module
+
+''' <summary>The cloud jobs of CSincro, as FMain and FStart call them, against the replacement server.</summary>
+Public Class SincroTests
+    Implements IClassFixture(Of ServerAvviato)
+
+    Private ReadOnly Cartella As String = Path.Combine(Path.GetTempPath(), "zenrerex-sync-" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly Servizio As ServerAvviato
+    Private ReadOnly Errore As New CPocketSell.CErrore
+    Private Const Password As String = "Strong-Pass-123"
+
+    Public Sub New(S As ServerAvviato)
+        Servizio = S
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        MMain.FM = Nothing
+    End Sub
+
+    ''' <summary>A new account and, in program A, its system with clienti moved to the cloud (FMain.GeneraCloudZero).</summary>
+    Private Function SistemaCloud(Email As String) As CSistema
+        Programma(Path.Combine(Cartella, "A"))
+        MMain.ControllaMail = False
+        Dim Account As CPocketSell.CSettaggi = New CSincro().CreaAccountPocketSell(Email, Password, "", New Dictionary(Of String, Object), Errore)
+        MMain.ControllaMail = True
+        Assert.True(Account IsNot Nothing, Errore.MessaggioErrore)
+        Dim A As CSistema = SistemaConClienti(Account, Password, Errore)
+        Assert.True(New CSincro().TrasformaInCloudZero(Account, A, Errore), Errore.MessaggioErrore)
+        Return A
+    End Function
+
+    <Fact>
+    Public Sub Sincronizza_UnRecordNuovoModificatoEdEliminatoArrivaSullAltroProgramma()
+        Dim Email As String = "sync@mail.example"
+        Dim A As CSistema = SistemaCloud(Email)
+        Dim AccountA As CPocketSell.CSettaggi = MMain.NT.AccountMCP(Email)
+        Dim Riga As DataRow = SalvaCliente(A, Nothing, "Rossi", Errore)
+        Assert.True(MMain.DB.InserisciFile(A, "*welcome*", "welcome", "welcome.png", New Bitmap(4, 4), CDati.CTEMPFile.TipoFile.Immagine, MMain.NT.NTID, Errore), Errore.MessaggioErrore)
+        Assert.True(New CSincro().Sincronizza(AccountA, A, Errore), Errore.MessaggioErrore)
+
+        ' Program B: the same account in another folder opens the cloud database as its login lists it (FMain.ApriDatabase).
+        Programma(Path.Combine(Cartella, "B"))
+        Dim AccountB As CPocketSell.CSettaggi = New CSincro().LoginServer(Email, Password, Errore)
+        Dim B As CSistema = AccountB.Sistemi.Single
+        B.StringaDataBase = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & MMain.NT.PercorsoDataBase & B.NomeSistema & ".mdb"
+        File.Copy(Path.Combine(Cartella, "B", "Data", "DUMMY.mdb"), Path.Combine(Cartella, "B", "Data", B.NomeSistema & ".mdb"))
+        Assert.True(MMain.DB.CreaDataBaseBase(B, "", "", True, Errore, True), Errore.MessaggioErrore)
+        Dim Nome = Function() B.Tabella("SELECT nome FROM clienti WHERE gguid=?", Riga("gguid")).Rows.Cast(Of DataRow).Select(Function(R) R("nome")).SingleOrDefault
+        Dim Sincronizza = Sub(S As CSistema, Account As CPocketSell.CSettaggi) Assert.True(New CSincro().Sincronizza(Account, S, Errore), Errore.MessaggioErrore)
+        Sincronizza(B, AccountB)
+        Assert.Equal("Rossi", Nome())
+        ' After the first download the welcome images come down too (FMain.ApriDatabase).
+        Assert.True(New CSincro().ScaricaWelcome(AccountB, B))
+        Assert.NotNull(MMain.DB.RecuperaFile(B, "*welcome*", "welcome"))
+
+        ' An edit, then a deletion, made on A.
+        SalvaCliente(A, Riga, "Rossi Srl", Errore)
+        Sincronizza(A, AccountA)
+        Sincronizza(B, AccountB)
+        Assert.Equal("Rossi Srl", Nome())
+        Assert.True(MMain.DB.EliminaDefinitivamente(A, "clienti", Riga("gguid"), Errore), Errore.MessaggioErrore)
+        Sincronizza(A, AccountA)
+        Sincronizza(B, AccountB)
+        Assert.Null(Nome())
+        A.CN.Close()
+        B.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub SincronizzaMAIN_OltreLoSpazioGratuito_LOffertaVaPerPosta()
+        Dim A As CSistema = SistemaCloud("full@mail.example")
+        MMain.NT.AccountAttuale = "full@mail.example"
+        ' The owner, as the account refresh after the move marks it (FMain.GeneraCloudZero).
+        A.Amministratore = True
+        Assert.True(A.EseguiSQL("INSERT INTO clienti (gguid, tid, eli, nome) WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i+1 FROM n WHERE i<=5000) SELECT 'g' || i, " & MMain.NT.NTID & ", 0, 'c' || i FROM n", Errore, "T1"))
+        MMain.LUA = New CLUA
+        MMain.FM = New FMain
+        Dim Messaggio As String = ""
+        QuandoSiApre(Of FMessaggio)(Sub(F)
+                                        Messaggio = F.Label1.Text
+                                        F.Close()
+                                    End Sub)
+        MMain.FM.SincronizzaMAIN(Errore)
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        ' The replacement server sells nothing: no store link, the offer goes by mail and the user to the dealer.
+        Assert.Equal(Replace(MMain.NT.TR("CONTACTDEALER"), "*D*", MMain.NomeProgramma), Messaggio)
+        Assert.Contains(vbTab & "full@mail.example" & vbTab & "cloud space" & vbTab, File.ReadAllText(Path.Combine(Servizio.Cartella, "posta.txt")))
+        Dim Spazio As Dictionary(Of String, Object) = New CSincro().RecuperaSpazioCloud(MMain.NT.AccountMCP("full@mail.example"), A, Errore)
+        Assert.Equal(Spazio("records_limit"), Spazio("records"))
+        A.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub SincronizzaSilenzioso_DopoIlSalvataggioIlRecordVaAlServer()
+        Dim A As CSistema = SistemaCloud("silent@mail.example")
+        Dim Account As CPocketSell.CSettaggi = MMain.NT.AccountMCP("silent@mail.example")
+        MMain.NT.AccountAttuale = "silent@mail.example"
+        A.SincronizzaSuSalva = True
+        SalvaCliente(A, Nothing, "Bianchi", Errore)
+        MMain.LUA = New CLUA
+        MMain.FM = New FMain
+        MMain.FM.SincronizzaSilenzioso()
+        ' The sync runs on its own thread: the server is asked until the record is there.
+        Dim Fino As Date = Now.AddSeconds(30)
+        Do
+            Threading.Thread.Sleep(100)
+        Loop Until Now > Fino OrElse (CInt(New CSincro().RecuperaSpazioCloud(Account, A, Errore)("records")) = 1 AndAlso Not MMain.NT.SINCRONIZZO)
+        Assert.Equal(1, CInt(New CSincro().RecuperaSpazioCloud(Account, A, Errore)("records")))
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        A.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ContatoriGlobali_InviatiIncrementatiERiletti()
+        Dim A As CSistema = SistemaCloud("counters@mail.example")
+        Dim Account As CPocketSell.CSettaggi = MMain.NT.AccountMCP("counters@mail.example")
+        Dim Sincro As New CSincro
+        Dim Contatore As New Dictionary(Of String, Object) From {{"gguid", "c1"}, {"tid", 0}, {"countervalue", 41}, {"countermask", "INV-####"}, {"counterlabel", "Invoices"}}
+        Assert.True(Sincro.InviaContatori(Account, A, New List(Of Object) From {Contatore}, Errore), Errore.MessaggioErrore)
+        Assert.Equal("INV-0042", Sincro.RecuperaValoreContatore(Account, A, "c1", Errore)("valore"))
+        Assert.Equal(42, CInt(Sincro.RecuperaContatori(Account, A, Errore).Single()("countervalue")))
+        A.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub Geocodifica_DaIndirizzoEDaCoordinate()
+        Dim A As CSistema = SistemaCloud("gps@mail.example")
+        Dim Account As CPocketSell.CSettaggi = MMain.NT.AccountMCP("gps@mail.example")
+        Dim Luogo As JToken = New CSincro().RecuperaGPS(Account, A, "Corso Francia 1, Torino", Errore).Single
+        Assert.Equal(45.0703, CDbl(Luogo("location")("lat")))
+        Assert.StartsWith("Milano", New CSincro().RecuperaGPSReverse(Account, A, 45.46, 9.19, Errore).Single()("formatted").ToString)
+        A.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CatalogoENegozioPacchetti_CaricaElencaENonVendeNulla()
+        Dim A As CSistema = SistemaCloud("store@mail.example")
+        MMain.NT.AccountAttuale = "store@mail.example"
+        Dim Account As CPocketSell.CSettaggi = MMain.NT.AccountMCP("store@mail.example")
+        Dim Sincro As New CSincro
+        Assert.Equal("BASICEN", CType(Sincro.RecuperaTemplate(Errore, "EN")("products"), JArray).First()("seed").ToString)
+        QuandoSiApre(Of FInputBox)(Sub(F)
+                                       F.TextBox1.Text = "Customers"
+                                       F.Button2.PerformClick()
+                                   End Sub)
+        Assert.True(Sincro.InviaPacchettoMyNios(Account, A, "", New CSincro().EstraiTabella(A, "clienti", True, True, Errore), 1, Errore), Errore.MessaggioErrore)
+        Dim Pacchetto As JToken = CType(Sincro.RecuperMyNios(Account, Errore)("packages"), JArray).Single
+        Assert.Equal("Customers", Pacchetto("name").ToString)
+        Assert.Equal(Pacchetto("gguid").ToString, A.Tabella("SELECT gguid FROM so_my WHERE name='Customers'").Rows(0)("gguid"))
+        ' Nothing has been bought, so the package cannot be marked as used (the licence install stops there).
+        Assert.False(Sincro.MarcaPacchettoMyNiosUsato(Account, Pacchetto("gguid").ToString, Errore))
+        Assert.Equal("E272", Errore.CodiceErrore)
+        A.CN.Close()
+    End Sub
+
+End Class

@@ -1,0 +1,51 @@
+Imports System.IO
+
+''' <summary>The main window on a database made from the basic template, as a new account gets it: its module's list page and a record card.</summary>
+Public Class SchedeTests
+
+    Private ReadOnly Cartella As String = Path.Combine(Path.GetTempPath(), "zenrerex-card-" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly Errore As New CPocketSell.CErrore
+
+    <Fact>
+    Public Sub NuovaScheda_SalvataEntraNellElenco_NelCestinoNeEsce()
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        MMain.LUA = New CLUA
+        MMain.CE = New CEspressioni
+        Programma(Cartella)
+        Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "mario@mail.example", .PasswordAccount = "Strong-Pass-123"}
+        ' The template package as the replacement server serves it.
+        Dim Pacchetto As String = Path.Combine(Cartella, "BASICEN.zenrerex")
+        Using Z As New Ionic.Zip.ZipFile
+            Z.AddEntry("estrazione.txt", File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "template", "BASICEN.json")))
+            Z.Save(Pacchetto)
+        End Using
+        Dim F As New FStart With {.SAccount = Account}
+        F.CTestone7.TestoInserito = "Shop"
+        Assert.True(F.CreaDBDaTemplate(Pacchetto, False, Errore), Errore.MessaggioErrore)
+        Assert.True(F.SSistema.ApriSistema("", "", Errore, True, True), Errore.MessaggioErrore)
+        MMain.NT.AccountAttuale = Account.NomeAccount
+        MMain.NT.Sistema = F.SSistema
+        MMain.FM = New FMain
+        MMain.FM.Show()
+        Application.DoEvents()
+
+        ' The side menu's module opens its list page; the quick-add button opens a new card.
+        Dim Modulo As CDati.CModulo = MMain.FM.Moduli.Single(Function(M) M.NomeTabella = "contacts")
+        Dim Elenco = Function() CType(MMain.FM.ContenitoreTAB.TabPages.Cast(Of DevExpress.XtraTab.XtraTabPage).Select(Function(P) P.Controls(0)).OfType(Of CAnagrafica).Single.Tabella.Griglia.DataSource, DataTable)
+        Dim Scheda As IDettaglio = MMain.FM.AggiungiDettaglio(Nothing, "", Modulo, Nothing, Nothing, Errore)
+        Assert.True(Scheda IsNot Nothing, Errore.MessaggioErrore)
+        Scheda.ElencoCampi("name")(False) = "Anna Bianchi"
+        Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
+        Assert.Equal(1, Elenco().Select("name='Anna Bianchi'").Length)
+
+        ' Moved to the trash from the card's actions, it leaves the list.
+        MMain.NT.PremoBottonePOPDettaglio(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {Scheda, "METTIINCESTINO"}}))
+        Assert.Empty(Elenco().Select("name='Anna Bianchi'"))
+        Assert.Equal(1L, MMain.NT.Sistema.Tabella("SELECT eli FROM contacts WHERE name='Anna Bianchi'").Rows(0)("eli"))
+        MMain.FM.Close()
+        MMain.FM = Nothing
+    End Sub
+
+End Class

@@ -57,6 +57,12 @@ Partial Friend Class CDettaglioMobile
         End Set
     End Property
 
+    ''' <summary>A card that opens on a new record runs the table's new-card scripts.</summary>
+    Protected Overrides Sub OnLoad(e As EventArgs)
+        MyBase.OnLoad(e)
+        If _GGUID = "" AndAlso Not IsNothing(_TabellaDB) AndAlso Not MMain.NT.AperturaNuovaScheda(Me, MMain.Errore) Then VisualizzaErrore(MMain.Errore.MessaggioErrore)
+    End Sub
+
     Private _GGUID As String = ""
     ''' <summary>The record shown ("" for a new one); setting it reads the record into the fields.</summary>
     Public Property GGUID As String Implements IDettaglio.GGUID

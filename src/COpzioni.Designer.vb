@@ -27,6 +27,7 @@ Partial Class COpzioni
         Me.XtraTabPage2 = New DevExpress.XtraTab.XtraTabPage()
         Me.XtraTabPage3 = New DevExpress.XtraTab.XtraTabPage()
         Me.XtraTabPage4 = New DevExpress.XtraTab.XtraTabPage()
+        Me.XtraTabPage12 = New DevExpress.XtraTab.XtraTabPage()
         Me.XtraTabPage9 = New DevExpress.XtraTab.XtraTabPage()
         Me.XtraTabPage10 = New DevExpress.XtraTab.XtraTabPage()
         Me.XtraTabPage11 = New DevExpress.XtraTab.XtraTabPage()
@@ -40,6 +41,7 @@ Partial Class COpzioni
         Me.CEditorCampi1 = New Zenrerex.CEditorCampi()
         Me.CEditorModuli1 = New Zenrerex.CEditorModuli()
         Me.CEditorElenchi1 = New Zenrerex.CEditorElenchi()
+        Me.CEditorScript1 = New Zenrerex.CEditorScript()
         Me.CEditorScriptLUA1 = New Zenrerex.CEditorScriptLUA()
         Me.CElencoStampe1 = New Zenrerex.CElencoStampe()
         Me.CEditorDataBase1 = New Zenrerex.CEditorDataBase()
@@ -55,6 +57,7 @@ Partial Class COpzioni
         Me.ContenitoreTAB.TabPages.Add(Me.XtraTabPage2)
         Me.ContenitoreTAB.TabPages.Add(Me.XtraTabPage3)
         Me.ContenitoreTAB.TabPages.Add(Me.XtraTabPage4)
+        Me.ContenitoreTAB.TabPages.Add(Me.XtraTabPage12)
         Me.ContenitoreTAB.TabPages.Add(Me.XtraTabPage9)
         Me.ContenitoreTAB.TabPages.Add(Me.XtraTabPage10)
         Me.ContenitoreTAB.TabPages.Add(Me.XtraTabPage11)
@@ -68,6 +71,7 @@ Partial Class COpzioni
         Me.XtraTabPage2.Text = "FIELDS"
         Me.XtraTabPage3.Text = "MODULES"
         Me.XtraTabPage4.Text = "LISTS"
+        Me.XtraTabPage12.Text = "SCRIPT"
         Me.XtraTabPage9.Text = "SCRIPTLUA"
         Me.XtraTabPage10.Text = "PRINTS"
         Me.XtraTabPage11.Text = "DATABASE"
@@ -89,6 +93,8 @@ Partial Class COpzioni
         Me.XtraTabPage3.Controls.Add(Me.CEditorModuli1)
         Me.CEditorElenchi1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.XtraTabPage4.Controls.Add(Me.CEditorElenchi1)
+        Me.CEditorScript1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.XtraTabPage12.Controls.Add(Me.CEditorScript1)
         Me.CEditorScriptLUA1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.XtraTabPage9.Controls.Add(Me.CEditorScriptLUA1)
         Me.CElencoStampe1.Dock = System.Windows.Forms.DockStyle.Fill
@@ -113,6 +119,7 @@ Partial Class COpzioni
     Friend WithEvents XtraTabPage2 As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents XtraTabPage3 As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents XtraTabPage4 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents XtraTabPage12 As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents XtraTabPage9 As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents XtraTabPage10 As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents XtraTabPage11 As DevExpress.XtraTab.XtraTabPage
@@ -126,6 +133,7 @@ Partial Class COpzioni
     Friend WithEvents CEditorCampi1 As Zenrerex.CEditorCampi
     Friend WithEvents CEditorModuli1 As Zenrerex.CEditorModuli
     Friend WithEvents CEditorElenchi1 As Zenrerex.CEditorElenchi
+    Friend WithEvents CEditorScript1 As Zenrerex.CEditorScript
     Friend WithEvents CEditorScriptLUA1 As Zenrerex.CEditorScriptLUA
     Friend WithEvents CElencoStampe1 As Zenrerex.CElencoStampe
     Friend WithEvents CEditorDataBase1 As Zenrerex.CEditorDataBase

@@ -16,13 +16,14 @@ Partial Friend Class COpzioni
         XtraTabPage6.Text = MMain.NT.TR("USERCATEGORIES")
         XtraTabPage7.Text = MMain.NT.TR("SETTINGS")
         XtraTabPage8.Text = MMain.NT.TR("CONSTANTS")
+        XtraTabPage12.Text = MMain.NT.TR("SCRIPT")
         XtraTabPage9.Text = MMain.NT.TR("SCRIPTLUA")
         XtraTabPage10.Text = MMain.NT.TR("PRINTS")
         XtraTabPage11.Text = MMain.NT.TR("DATABASE")
         XtraTabPage15.Text = MMain.NT.TR("INFO")
         XtraTabPage21.Text = MMain.NT.TR("IMPORT")
         PannelliOpzioni.AddRange(New IOpzioni() {CEditorTabelle1, CEditorCampi1, CEditorModuli1, CEditorElenchi1, CEditorUtenti1, CEditorCategorieUtenti1,
-                                  CEditorSettaggi1, CEditorCostanti1, CEditorScriptLUA1, CEditorDataBase1})
+                                  CEditorSettaggi1, CEditorCostanti1, CEditorScript1, CEditorScriptLUA1, CEditorDataBase1})
     End Sub
 
     ''' <summary>The tabs whose panel has been loaded.</summary>
@@ -64,6 +65,10 @@ Partial Friend Class COpzioni
             CEditorElenchi1.PrimoCaricamento = True
             Esito = CEditorElenchi1.CaricaElenchi(errore)
         End If
+        If Pagina Is XtraTabPage12 Then
+            CEditorScript1.PrimoCaricamento = True
+            Esito = CEditorScript1.CaricaScript(errore)
+        End If
         If Pagina Is XtraTabPage9 Then
             CEditorScriptLUA1.PrimoCaricamento = True
             Esito = CEditorScriptLUA1.CaricaScript(errore)
@@ -81,7 +86,7 @@ Partial Friend Class COpzioni
     Friend Sub ImpostaOpzioni()
         If MMain.NT.Sistema.OpzioniAdmin Then Exit Sub
         For Each Pagina As DevExpress.XtraTab.XtraTabPage In {XtraTabPage1, XtraTabPage2, XtraTabPage3, XtraTabPage4, XtraTabPage6, XtraTabPage8,
-                                                              XtraTabPage9, XtraTabPage10, XtraTabPage11, XtraTabPage21}
+                                                              XtraTabPage12, XtraTabPage9, XtraTabPage10, XtraTabPage11, XtraTabPage21}
             ContenitoreTAB.TabPages.Remove(Pagina)
         Next
     End Sub

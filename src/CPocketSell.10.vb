@@ -284,7 +284,7 @@ Partial Class CPocketSell
             ' Closing scripts are indexed as table name plus "-13".
             If NT.Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & 13) Then
                 Dim SCRIPT As IScript = NT.Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & 13)
-                If SCRIPT.Execute(FM, NT, DB, Me, errore) = False Then
+                If SCRIPT.Execute(FM, NT, DB, Dettaglio, errore) = False Then
                     ' If a script fails, the user is asked whether to close anyway. Answering No
                     ' stops here with nothing torn down.
                     If MsgBox(errore.MessaggioErrore & vbCrLf & NT.TR("CLOSE") & "?", vbQuestion + vbYesNo + vbCritical, NomeProgramma) = MsgBoxResult.No Then

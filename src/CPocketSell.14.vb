@@ -458,9 +458,7 @@ Partial Friend Class CPocketSell
                     ' and the script type.
                     If NT.Sistema.IndiceScript.ContainsKey(Det.NomeTabella & "-" & TipoScript.S10_EsecuzioneStampa) Then
                         Dim S As IScript = NT.Sistema.IndiceScript(Det.NomeTabella & "-" & TipoScript.S10_EsecuzioneStampa)
-                        ' The compiled print and print-mail scripts receive this object, while the
-                        ' delete scripts receive the detail itself.
-                        If S.Execute(FM, NT, DB, Me, Errore) = False Then
+                        If S.Execute(FM, NT, DB, Det, Errore) = False Then
                             FM.VisualizzaErrore(Errore.MessaggioErrore)
                             Exit Sub
                         End If
@@ -508,7 +506,7 @@ Partial Friend Class CPocketSell
 
                     If NT.Sistema.IndiceScript.ContainsKey(Det.NomeTabella & "-" & TipoScript.S11_InvioStampaMail) Then
                         Dim S As IScript = NT.Sistema.IndiceScript(Det.NomeTabella & "-" & TipoScript.S11_InvioStampaMail)
-                        If S.Execute(FM, NT, DB, Me, Errore) = False Then
+                        If S.Execute(FM, NT, DB, Det, Errore) = False Then
                             FM.VisualizzaErrore(Errore.MessaggioErrore)
                             Exit Sub
                         End If

@@ -617,9 +617,9 @@ Friend Class CSistema
     End Function
 
     ''' <summary>
-    ''' Loads what the open system runs: its tables, constants, compiled scripts (so_scripts) and Lua
-    ''' scripts (so_scriptslua, Windows client only) the user may run (scriptenable; all for SuperU),
-    ''' and the sections and tools of the libraries.
+    ''' Loads what the open system runs: its tables, constants, compiled scripts (so_scripts, every one:
+    ''' the permission tree grants only Lua scripts) and the Lua scripts (so_scriptslua, Windows client
+    ''' only) the user may run (scriptenable; all for SuperU), and the sections and tools of the libraries.
     ''' </summary>
     Public Sub ProcedureInizio(SuperU As Boolean, ByRef errore As CPocketSell.CErrore)
         errore.Reset()
@@ -637,10 +637,10 @@ Friend Class CSistema
         Dim TS As DataTable = Tabella("SELECT * FROM so_scripts WHERE eli=0 ORDER BY ind")
         If Not IsNothing(TS) Then
             For Each R As DataRow In TS.Rows
-                If TS.Columns.Contains("scriptenable") AndAlso Not SuperU AndAlso Not MMain.NT.NPER(CDbl(MMain.DB.ControllaNull(TS.Columns("scriptenable"), R("scriptenable"))), Me) Then Continue For
                 Dim Tipo As CPocketSell.TipoScript = CInt(R("scripttype"))
                 Dim E As New CPocketSell.CErrore
-                Dim S As IScript = MMain.NT.GeneraScript(CStr(MMain.DB.ControllaNull(TS.Columns("scriptbody"), R("scriptbody"))), False, Tipo, E)
+                ' The body is stored encrypted, as the script editor writes it (FEditorScript).
+                Dim S As IScript = MMain.NT.GeneraScript(MMain.NT.DECRIPTA(CStr(MMain.DB.ControllaNull(TS.Columns("scriptbody"), R("scriptbody"))), ""), False, Tipo, E)
                 If IsNothing(S) Then
                     If E.CodiceErrore <> "E000" Then MMain.ScriviErrorLog("Script " & R("tablename") & "-" & R("scriptname") & ": " & E.MessaggioErrore, False)
                     Continue For

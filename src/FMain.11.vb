@@ -344,6 +344,7 @@ Partial Friend Class FMain
             NT.Sistema.VersionePRO = False
             NT.ControllaChiavi(NT.Sistema)
             NT.AccountAttuale = Account
+            NT.Sistema.ProcedureInizio(NT.SuperU, Errore)
             DB.CaricaTabelleBase(NT.Sistema, Errore)
 
             AggiornaTitoloForm()

@@ -173,6 +173,8 @@ Friend Module MMain
             NT.Sistema = Sistema
             NT.ControllaChiavi(NT.Sistema)
         End If
+        ' The system's compiled and Lua scripts, tables and constants, which the main window's load runs from.
+        NT.Sistema.ProcedureInizio(NT.SuperU, Errore)
         FM = New FMain
         Application.Run(FM)
     End Sub

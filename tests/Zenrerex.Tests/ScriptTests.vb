@@ -40,10 +40,20 @@ Public Class ScriptTests
             "End Class"
         Dim S As IScript = MMain.NT.GeneraScript(Corpo, False, CPocketSell.TipoScript.NuovaScheda, Errore)
         Assert.True(S IsNot Nothing, Errore.MessaggioErrore)
-        ' A card runs its card scripts as Execute(FM, NT, DB, card, errore).
-        Dim Scheda As New CDettaglio
-        Assert.True(S.Execute(MMain.FM, MMain.NT, MMain.DB, Scheda, Errore), Errore.MessaggioErrore)
+        ' Registered as the system registers its scripts, it runs when a card opens on a new record of its table.
+        MMain.LUA = New CLUA
+        MMain.CE = New CEspressioni
+        Programma(Path.Combine(Path.GetTempPath(), "zenrerex-script-" & Guid.NewGuid.ToString("N")))
+        Dim Sistema As CSistema = SistemaConClienti(New CPocketSell.CSettaggi With {.NomeAccount = "mario@mail.example"}, "Strong-Pass-123", Errore)
+        Sistema.IndiceScript.Add("clienti-" & CInt(CPocketSell.TipoScript.NuovaScheda), S)
+        Dim Scheda As New CDettaglioMobile With {.TabellaDB = MMain.DB.CreaCTabellaDB(Sistema, "clienti"), .GGUID = ""}
+        Using Finestra As New Form
+            Finestra.Controls.Add(Scheda)
+            Finestra.Show()
+            Application.DoEvents()
+        End Using
         Assert.Equal("Order 042", Scheda.Etichetta)
+        Sistema.CN.Close()
     End Sub
 
     <Fact>

@@ -1292,7 +1292,8 @@ Friend Class CDati
         {"so_dbversion", {({"version", "I"})}},
         {"lo_file", {({"gguid", "T"}), ({"gguidrif", "T"}), ({"tablename", "T"}), ({"filename", "T"}), ({"type", "I"}), ({"file", "BIN"}), ({"tid", "D"}), ({"ut", "T"}), ({"uta", "M"}), ({"arc", "I"})}},
         {"lo_syncbox", {({"tablename", "T"}), ({"gguid", "T"}), ({"typeoperation", "I"}), ({"hav", "I"})}},
-        {"lo_cleanbox", {({"gguidrif", "T"}), ({"tablename", "T"}), ({"tid", "D"}), ({"arc", "I"}), ({"ut", "T"}), ({"uta", "M"})}}}
+        {"lo_cleanbox", {({"gguidrif", "T"}), ({"tablename", "T"}), ({"tid", "D"}), ({"arc", "I"}), ({"ut", "T"}), ({"uta", "M"})}},
+        {"lo_cleanfile", {({"gguidrif", "T"}), ({"tablename", "T"}), ({"tid", "D"})}}}
 
     ''' <summary>The record columns every so_ table and every data table has.</summary>
     Friend Shared ReadOnly ColonneRecord As String()() = {({"gguid", "T"}), ({"ind", "I"}), ({"tid", "D"}), ({"eli", "I"}), ({"arc", "I"}), ({"ut", "T"}), ({"uta", "M"}), ({"utc", "T"}), ({"tidc", "D"}), ({"exp", "M"}), ({"gguidp", "T"}), ({"tap", "T"}), ({"dsp", "T"}), ({"dsc", "M"}), ({"dsq1", "D"}), ({"dsq2", "D"}), ({"param", "M"})}
@@ -1566,6 +1567,10 @@ Friend Class CDati
             Case TipoCampo.SottoTabella, TipoCampo.Albero
                 Lista.Add({N, Testo})
                 Lista.Add({"gguid_" & N, Testo})
+            Case TipoCampo.StatoDocumento
+                ' dat_ keeps the movements applied for the state (CSincro.CalcolaDocumento).
+                Lista.Add({N, Testo})
+                Lista.Add({"dat_" & N, Memo})
             Case Else
                 Lista.Add({N, Testo})
         End Select

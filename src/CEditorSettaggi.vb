@@ -143,7 +143,7 @@ Partial Class CEditorSettaggi
     ''' One handler serves two rows: row53 opens FWeb, and any other focused row opens the currency
     ''' picker.
     ''' </summary>
-    Private Sub RepositoryItemHyperLinkEdit1_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit1_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit1.Click
         Try
 
             If VGridControl3.FocusedRow.Equals(row53) Then

@@ -209,6 +209,10 @@ Partial Friend Class FMain
                 If NT.CBOX(NT.TR("DBSYNC"), FMessaggio.TipoPulsanti.OKAnnulla, FMessaggio.TipoIcona.Info, "OK") = FMessaggio.TipoMessaggio.Annulla Then Exit Sub
             End If
             If (Sistema.StringaDataBase = "") Then
+                ' A cloud database with no local copy yet gets one from DUMMY.mdb, as a new system does (FStart.CreaSistemaLocale).
+                Sistema.PercorsoDataBase = NT.PercorsoDataBase & Sistema.NomeSistema & ".mdb"
+                Sistema.StringaDataBase = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Sistema.PercorsoDataBase & ";Persist Security Info=False;Jet OLEDB:Database Password=<DB_PASSWORD>"
+                If Not File.Exists(Sistema.PercorsoDataBase) Then File.Copy(NT.PercorsoProgramma & "Data\DUMMY.mdb", Sistema.PercorsoDataBase)
                 If DB.CreaDataBaseBase(Sistema, NT.Sistema.NomeUtente, NT.Sistema.PassWordUtente, False, Errore, False) = False Then VisualizzaErrore(Errore.MessaggioErrore)
                 If Sistema.Cloud = False Then
                     If DB.CreaDataBaseBase(Sistema, NT.Sistema.NomeUtente, NT.Sistema.PassWordUtente, False, Errore, False) = False Then VisualizzaErrore(Errore.MessaggioErrore)

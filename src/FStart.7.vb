@@ -415,6 +415,9 @@ Partial Class FStart
 				Me.Close()
 				Exit Sub
 			End If
+			' The account becomes the default one the start opens, as a password login makes it (CSincro.AggiungiAccountPocketSell).
+			NT.AccountDefault = SAccount.NomeAccount
+			NT.DBDefault = If(SAccount.Sistemi.Count > 0, SAccount.Sistemi(0).Etichetta, "")
 			Dim Par As Dictionary(Of String, Object) = New Dictionary(Of String, Object)
 
 			Dim path As String = ""

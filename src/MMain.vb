@@ -142,13 +142,7 @@ Friend Module MMain
             If Not IsNothing(Account) Then NT.AccountMCP = Account
         End If
 
-        Dim Sistema As CSistema = Nothing
-        ' DBDefault holds the label of the account's first database (CSincro), "" when it had none then.
-        If NT.AccountMCP.ContainsKey(NT.AccountDefault) Then
-            For Each S As CSistema In NT.AccountMCP(NT.AccountDefault).Sistemi
-                If S.Etichetta = NT.DBDefault OrElse IsNothing(Sistema) Then Sistema = S
-            Next
-        End If
+        Dim Sistema As CSistema = SistemaDefault()
         If IsNothing(Sistema) OrElse Not Sistema.ApriSistema("", "", Errore, True, False) Then
             Dim F As New FStart
             F.Storia = FStart.TipoStoria.NuovaInstallazione
@@ -167,6 +161,15 @@ Friend Module MMain
                     NT.ControllaChiavi(NT.Sistema)
                 End If
             End If
+            ' A login to an account that has databases closes the wizard on none: the default one opens as at the start.
+            If IsNothing(NT.Sistema) AndAlso IsNothing(F.SSistema) Then
+                Sistema = SistemaDefault()
+                If Not IsNothing(Sistema) AndAlso Sistema.ApriSistema("", "", Errore, True, False) Then
+                    NT.AccountAttuale = NT.AccountDefault
+                    NT.Sistema = Sistema
+                    NT.ControllaChiavi(NT.Sistema)
+                End If
+            End If
             If IsNothing(NT.Sistema) Then Exit Sub
         Else
             NT.AccountAttuale = NT.AccountDefault
@@ -178,5 +181,35 @@ Friend Module MMain
         FM = New FMain
         Application.Run(FM)
     End Sub
+
+    ''' <summary>
+    ''' The default account's default database (DBDefault holds the label of its first one, CSincro; "" when it had
+    ''' none then). A cloud database with no local copy yet (the account's, logged in on another machine) first gets
+    ''' one, filled by a full download, as FMain.ApriDatabase does. Nothing when there is none, or on an error.
+    ''' </summary>
+    Friend Function SistemaDefault() As CSistema
+        If Not NT.AccountMCP.ContainsKey(NT.AccountDefault) Then Return Nothing
+        Dim Account As CPocketSell.CSettaggi = NT.AccountMCP(NT.AccountDefault)
+        Dim Sistema As CSistema = Nothing
+        For Each S As CSistema In Account.Sistemi
+            If S.Etichetta = NT.DBDefault OrElse IsNothing(Sistema) Then Sistema = S
+        Next
+        If IsNothing(Sistema) OrElse Not Sistema.Cloud OrElse Sistema.StringaDataBase <> "" Then Return Sistema
+        Sistema.PercorsoDataBase = NT.PercorsoDataBase & Sistema.NomeSistema & ".mdb"
+        Sistema.StringaDataBase = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Sistema.PercorsoDataBase & ";Persist Security Info=False;Jet OLEDB:Database Password=<DB_PASSWORD>"
+        If Not IO.File.Exists(Sistema.PercorsoDataBase) Then IO.File.Copy(NT.PercorsoProgramma & "Data\DUMMY.mdb", Sistema.PercorsoDataBase)
+        ' Its user is the account, as on the machine that made it (CSincro.CreaNuovoCloudZero); an owner gets the users too.
+        Sistema.NomeUtente = Account.NomeAccount
+        Sistema.UtenteDefault = Account.NomeAccount
+        Sistema.OpzioniAdmin = Sistema.Amministratore
+        Dim Sincro As New CSincro
+        DB.DASINCRONIZZARE = True
+        If Not DB.CreaDataBaseBase(Sistema, "", "", True, Errore, True) OrElse Not Sincro.Sincronizza(Account, Sistema, Errore) OrElse
+            Not DB.CreaDataBaseBase(Sistema, "", "", True, Errore, True) Then Return Nothing
+        Sistema.LeggiSettaggiSO(Errore)
+        Sincro.ScaricaWelcome(Account, Sistema)
+        If Not Sistema.SalvaSettaggiSO(Errore) OrElse Not NT.SalvaSettaggiMCP(NT.AccountMCP, NT.CNMCP, Errore) Then Return Nothing
+        Return Sistema
+    End Function
 
 End Module

@@ -1364,7 +1364,8 @@ Friend Class CDati
                         Cmd.Parameters.AddWithValue("@utc", NomeUtente)
                         Cmd.Parameters.AddWithValue("@tidc", Tid)
                         Cmd.Parameters.AddWithValue("@u", NomeUtente)
-                        Cmd.Parameters.AddWithValue("@p", MMain.NT.ConvertiPassWordPHP(PassWordUtente))
+                        ' Callers hand on either the typed password (FStart) or an open system's stored hash (NT.Sistema.PassWordUtente).
+                        Cmd.Parameters.AddWithValue("@p", If(PassWordUtente.StartsWith("$2"), PassWordUtente, MMain.NT.ConvertiPassWordPHP(PassWordUtente)))
                         Cmd.Parameters.AddWithValue("@c", CDbl(-1))
                         Cmd.Parameters.AddWithValue("@param", Param.ToString(Formatting.None))
                         Cmd.ExecuteNonQuery()

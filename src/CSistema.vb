@@ -530,10 +530,20 @@ Friend Class CSistema
     ''' <summary>Checks a user name and password against so_localusers.</summary>
     Public Function ControllaUtente(Utente As String, Password As String, ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
+        ' The login window of a database switch (FMain.ApriDatabase) checks the user before the system opens.
+        Try
+            If IsNothing(CN) Then CN = New OleDbConnection
+            If CN.State = ConnectionState.Closed Then
+                CN.ConnectionString = Replace(StringaDataBase, "**VOLUME**", MMain.NT.VolumeProgramma)
+                CN.Open()
+            End If
+        Catch ex As Exception
+            ' A database that can't be opened fails the check below (ES05).
+        End Try
         Dim T As DataTable = Tabella("SELECT * FROM so_localusers WHERE username=? AND eli=0", Utente)
         If IsNothing(T) Then
             errore.CodiceErrore = "ES05"
-            errore.MessaggioErrore = MMain.NT.TR("NODBCORRECT")
+            errore.MessaggioErrore = MMain.NT.TRI("NODBCORRECT")
             Return False
         End If
         If T.Rows.Count = 0 OrElse Not MMain.NT.ControllaPassWordPHP(Password, CStr(MMain.DB.ControllaNull(T.Columns("password_hash"), T.Rows(0)("password_hash")))) Then

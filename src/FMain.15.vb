@@ -101,7 +101,10 @@ Partial Friend Class FMain
                 Case "NUOVODATABASE", "NUOVODATABASECLOUD"
                     Dim F As New FStart
                     F.Storia = IIf(CStr(Tag(0)) = "NUOVODATABASE", FStart.TipoStoria.AggiungiDataBase, FStart.TipoStoria.NuovoDataBaseCloud)
+                    ' The database is added to the current account, and opened once made, as a template file's is (CPocketSell.InstallaFilePacchetto).
+                    F.SAccount = NT.AccountMCP(NT.AccountAttuale)
                     F.ShowDialog()
+                    If Not IsNothing(F.SSistema) AndAlso F.SSistema IsNot NT.Sistema Then ApriDatabase(F.SSistema.NomeSistema, NT.AccountAttuale, F.NuovoDatabase)
                 Case "APRIDATABASE"
                     ApriDatabase(CStr(Tag(1)), NT.AccountAttuale)
             End Select

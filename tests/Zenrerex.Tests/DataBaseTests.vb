@@ -51,6 +51,28 @@ Public Class DataBaseTests
     End Sub
 
     <Fact>
+    Public Sub NuovoDataBaseConUnSistemaAperto_PrendeIlSuoUtenteEDChiedeLaSuaPassword()
+        Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "mario@mail.example", .PasswordAccount = "Strong-Pass-123"}
+        Dim F As New FStart
+        F.CTestone7.TestoInserito = "My shop"
+        F.CTestone2.TestoInserito = Account.NomeAccount
+        F.CTestone3.TestoInserito = Account.PasswordAccount
+        Dim Primo As CSistema = F.CreaSistemaLocale(Account, New Dictionary(Of String, Object), False, Errore)
+        Assert.True(Primo.ApriSistema(Account.NomeAccount, Account.PasswordAccount, Errore, False, True), Errore.MessaggioErrore)
+        MMain.NT.Sistema = Primo
+        ' Added to the account from the main window (FStart AggiungiDataBase): the open system's user and password.
+        Dim G As New FStart With {.SAccount = Account}
+        G.CTestone7.TestoInserito = "Store"
+        Dim Secondo As CSistema = G.CreaSistemaLocale(Account, New Dictionary(Of String, Object), False, Errore)
+        Secondo.CN.Close()
+        ' The switch's login window checks the user before the system opens (FMain.ApriDatabase).
+        Assert.True(Secondo.ControllaUtente(Account.NomeAccount, Account.PasswordAccount, Errore), Errore.MessaggioErrore)
+        Assert.False(Secondo.ControllaUtente(Account.NomeAccount, "wrong", Errore))
+        Secondo.CN.Close()
+        Primo.CN.Close()
+    End Sub
+
+    <Fact>
     Public Sub ArchivioAccount_SalvaERicarica()
         MMain.NT.PercorsoMCP = MMain.NT.PercorsoDataBase & "MCP.mdb"
         Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "mario@mail.example", .MailAccount = "mario@mail.example", .TokenAccount = "t1"}

@@ -266,7 +266,8 @@ Class CRipartitore
             'LOOKUP
             Dim t As DataTable = NT.Sistema.Tabella("SELECT allocatorname FROM so_allocators WHERE eli=0 ORDER BY allocatorname")
             For Each r As DataRow In t.Rows
-                TextEdit1.Properties.Items.Add(New CDati.CValoriElenco With {.Valore = CStr(r("allocatorname")), .Descrizione = NT.TRD(CStr(r("allocatorname")))})
+                listavalori.Add(New CDati.CValoriElenco With {.Valore = CStr(r("allocatorname")), .Descrizione = NT.TRD(CStr(r("allocatorname")))})
+                TextEdit1.Properties.Items.Add(listavalori(listavalori.Count - 1))
             Next
 
             _Bloccato = False

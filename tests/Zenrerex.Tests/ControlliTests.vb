@@ -1,0 +1,178 @@
+Imports System.IO
+Imports Newtonsoft.Json.Linq
+
+''' <summary>The field controls of a card (date, lists, allocator), the views page, the reminders, the SQL console and the field picker, on a database made from a template package.</summary>
+Public Class ControlliTests
+
+    Private ReadOnly Cartella As String = Path.Combine(Path.GetTempPath(), "zenrerex-ctl-" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly Errore As New CPocketSell.CErrore
+
+    ''' <summary>The basic template with a single-choice, a multi-choice and an allocator field, their stored lists and an allocator, installed as the wizard does, and the main window open on it.</summary>
+    Private Function Programma() As CDati.CModulo
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        MMain.LUA = New CLUA
+        MMain.CE = New CEspressioni
+        Installazione.Programma(Cartella)
+        Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "mario@mail.example", .PasswordAccount = "Strong-Pass-123"}
+        Dim J As JObject = JObject.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "template", "BASICEN.json")))
+        Dim Campo = Function(Nome As String, Tipo As Integer, Param As String) New JObject From {{"gguid", "f-" & Nome}, {"ind", 100 + Tipo}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "contacts"}, {"fieldname", Nome}, {"fieldlabel", Nome}, {"fieldtype", Tipo}, {"displayable", -1}, {"editable", -1}, {"eliminable", -1}, {"param", Param}}
+        CType(J("fields"), JArray).Add(Campo("stato", CDati.TipoCampo.Elenco, "{""glist"":""L1"",""STYLE"":{""TF"":0}}"))
+        CType(J("fields"), JArray).Add(Campo("tags", CDati.TipoCampo.ElencoCheck, "{""glist"":""L2"",""STYLE"":{""TF"":0}}"))
+        CType(J("fields"), JArray).Add(Campo("rip", CDati.TipoCampo.RipartitoreValore, "{""STYLE"":{""TF"":0}}"))
+        Dim Riga = Function(Tab As String, G As String, Valori As JObject) New JObject From {{"tablename", Tab}, {"gguid", G}, {"command", "insert"}, {"cvalues", Valori}}
+        CType(J("sync_box"), JArray).Add(Riga("so_lists", "L1", New JObject From {{"eli", 0}, {"listname", "Status"}, {"param", "{""values"":[{""v"":""N""},{""v"":""C""}]}"}}))
+        CType(J("sync_box"), JArray).Add(Riga("so_lists", "L2", New JObject From {{"eli", 0}, {"listname", "Tags"}, {"param", "{""values"":[{""v"":""A""},{""v"":""B""},{""v"":""C""}]}"}}))
+        CType(J("sync_box"), JArray).Add(Riga("so_allocators", "R1", New JObject From {{"eli", 0}, {"allocatorname", "half"}, {"param", "[{""P"":50,""G"":30,""F"":0},{""P"":50,""G"":60,""F"":0}]"}}))
+        Dim Viste As String = "{""VIEWS"":[{""gguid"":""v1"",""title"":""Names"",""default"":true,""tables"":[""contacts""],""fields"":[""name""]}]}"
+        CType(J("sync_box"), JArray).Add(Riga("so_forms", "M2", New JObject From {{"ind", 2}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "contacts"}, {"formtype", CInt(CDati.TipoModulo.Vista)}, {"formlabel", "Views"}, {"formgroup", ""}, {"formicon", "0"}, {"displayable", -1}, {"clienttype", 3}, {"barbutton", 0}, {"param", Viste}}))
+        Dim Pacchetto As String = Path.Combine(Cartella, "LISTS.zenrerex")
+        Using Z As New Ionic.Zip.ZipFile
+            Z.AddEntry("estrazione.txt", J.ToString)
+            Z.Save(Pacchetto)
+        End Using
+        Dim F As New FStart With {.SAccount = Account}
+        F.CTestone7.TestoInserito = "Shop"
+        Assert.True(F.CreaDBDaTemplate(Pacchetto, False, Errore), Errore.MessaggioErrore)
+        Assert.True(F.SSistema.ApriSistema("", "", Errore, True, True), Errore.MessaggioErrore)
+        MMain.NT.AccountAttuale = Account.NomeAccount
+        MMain.NT.Sistema = F.SSistema
+        ' Translations of the database: the lists show them and store the raw value.
+        MMain.NT.TraduzioniDataBase = New Dictionary(Of String, String) From {{"N", "New"}, {"C", "Closed"}, {"half", "Half and half"}}
+        MMain.FM = New FMain
+        MMain.FM.Show()
+        Application.DoEvents()
+        Return MMain.FM.Moduli.Single(Function(M) M.TipoModulo = CDati.TipoModulo.Anagrafica)
+    End Function
+
+    Private Sub Chiudi()
+        MMain.FM.Close()
+        MMain.FM = Nothing
+    End Sub
+
+    ''' <summary>Presses a button of a field's editor, by its index, as a click on it does.</summary>
+    Private Shared Sub Premi(Editor As DevExpress.XtraEditors.ButtonEdit, Indice As Integer)
+        Dim Metodo = GetType(DevExpress.XtraEditors.ButtonEdit).GetMethod("PremiBottone", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        Metodo.Invoke(Editor, {Editor.Properties.Buttons(Indice)})
+        Application.DoEvents()
+    End Sub
+
+    <Fact>
+    Public Sub CampiDellaScheda_DataElenchiRipartitore_SalvanoIlValoreGrezzo()
+        Dim Modulo = Programma()
+        Dim Scheda As IDettaglio = MMain.FM.AggiungiDettaglio(Nothing, "", Modulo, Nothing, Nothing, Errore)
+        Assert.True(Scheda IsNot Nothing, Errore.MessaggioErrore)
+        Scheda.ElencoCampi("name")(False) = "Anna"
+
+        ' LV-1: the calendar drop-down writes the chosen day; typed text is read by the mask.
+        Dim Data As CDataV = Scheda.ElencoCampi("birthday").Controllo
+        Premi(Data.TextEdit1, 0)
+        Dim Box As New CBoxData With {.ControlloPadre = Data}
+        Box.CalendarControl1.EditValue = New Date(1990, 3, 4)
+        Box.SimpleButton1.PerformClick()
+        Assert.Equal(New Date(1990, 3, 4), Scheda.ElencoCampi("birthday")(False))
+
+        ' LV-2: the list shows the translation and stores the raw value; the clear button empties it.
+        Dim Elenco As CElenco = Scheda.ElencoCampi("stato").Controllo
+        Assert.Equal({"New", "Closed"}, Elenco.TextEdit1.Properties.Items.Cast(Of Object).Select(Function(I) I.ToString).ToArray)
+        Elenco.TextEdit1.SelectedIndex = 1
+        Assert.Equal("C", Scheda.ElencoCampi("stato")(False))
+
+        ' LV-3: the checked codes are stored comma-separated.
+        Dim Multi As CElencoCheck = Scheda.ElencoCampi("tags").Controllo
+        Multi.TextEdit1.Text = "A, C"
+        Assert.Equal("A, C", Scheda.ElencoCampi("tags")(False))
+
+        ' LV-9: the allocator is stored by its name, not by its translation.
+        Dim Rip As CRipartitore = Scheda.ElencoCampi("rip").Controllo
+        Assert.Equal("Half and half", Rip.TextEdit1.Properties.Items(0).ToString)
+        Rip.TextEdit1.SelectedIndex = 0
+        Assert.Equal("half", Scheda.ElencoCampi("rip")(False))
+
+        Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
+        Dim R As DataRow = MMain.NT.Sistema.Tabella("SELECT * FROM contacts WHERE name='Anna'").Rows(0)
+        Assert.Equal(New Date(1990, 3, 4), CDate(R("birthday")))
+        Assert.Equal({"C", "A, C", "half"}, {R("stato"), R("tags"), R("rip")})
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub PaginaViste_MostraLaVistaSalvata_SalvaIlModulo()
+        Programma()
+        Dim Scheda As IDettaglio = MMain.FM.AggiungiDettaglio(Nothing, "", MMain.FM.Moduli.First(Function(M) M.TipoModulo = CDati.TipoModulo.Anagrafica), Nothing, Nothing, Errore)
+        Scheda.ElencoCampi("name")(False) = "Anna"
+        Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
+
+        ' LV-6: the module's menu entry opens its saved view, which reads its table.
+        MMain.FM.SelezioneVoceMenu(MMain.FM.VociMenu.First(Function(V) Not IsNothing(V.Modulo) AndAlso V.Modulo.TipoModulo = CDati.TipoModulo.Vista))
+        Dim Pagina As CVista = MMain.FM.ContenitoreTAB.TabPages.Cast(Of DevExpress.XtraTab.XtraTabPage).Select(Function(P) P.Controls(0)).OfType(Of CVista).Single
+        Dim Editor As CEditorVista = Pagina.XtraTabControl1.SelectedTabPage.Controls(0)
+        Assert.Equal("Names", Pagina.XtraTabControl1.SelectedTabPage.Text)
+        Assert.Equal({"Anna"}, Editor.CTabella3.TabellaDati.Rows.Cast(Of DataRow).Select(Function(R) R("name")).ToArray)
+        Assert.Contains("contacts", Pagina.ElencoTabelle)
+
+        ' LV-6a: edit, then save: the views are written into the module's so_forms row.
+        Dim Clic = Sub(B As Control) GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(B, {EventArgs.Empty})
+        Clic(Pagina.SimpleButton2)
+        Assert.Equal(MMain.NT.TR("SAVE"), Pagina.SimpleButton2.Text)
+        Clic(Pagina.SimpleButton2)
+        Dim Param As JObject = JObject.Parse(MMain.NT.Sistema.Tabella("SELECT param FROM so_forms WHERE gguid='M2'").Rows(0)("param"))
+        Assert.Equal("v1", Param("VIEWS")(0)("gguid").ToString)
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub ConsoleSQL_MostraLaSelect_RifiutaLaModificaSenzaSuperutente()
+        Programma()
+        Dim Console As New CSQL
+        ' LV-8: Enter runs a SELECT into the grid.
+        Console.ButtonEdit1.Text = "SELECT listname FROM so_lists ORDER BY listname"
+        Premi(Console.ButtonEdit1, 0)
+        Assert.Equal({"Status", "Tags"}, CType(Console.Griglia.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(R) R(0)).ToArray)
+        ' A change needs the super user: refused, nothing runs.
+        MMain.NT.SuperU = False
+        Console.ButtonEdit1.Text = "DELETE FROM so_lists"
+        Premi(Console.ButtonEdit1, 0)
+        Assert.Equal(2, MMain.NT.Sistema.Tabella("SELECT * FROM so_lists").Rows.Count)
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub Promemoria_NuovoDallaScheda_EntraNellElenco()
+        Programma()
+        Dim Scheda As IDettaglio = MMain.FM.AggiungiDettaglio(Nothing, "", MMain.FM.Moduli.First(Function(M) M.TipoModulo = CDati.TipoModulo.Anagrafica), Nothing, Nothing, Errore)
+        Scheda.ElencoCampi("name")(False) = "Anna"
+        Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
+        ' LV-7/7a: the card's reminders page; its add button opens FPromemoria, whose OK saves the reminder.
+        Scheda.VisualizzaPromemoria()
+        Dim Pannello As CPromemoria = CType(Scheda, Control).Controls.Find("AccordionControl2", True).Single.Parent
+        QuandoSiApre(Of FPromemoria)(Sub(F)
+                                          F.TestoTitolo.Text = "Call [name]"
+                                          F.SimpleButtonOK.PerformClick()
+                                      End Sub)
+        Dim Righe As Integer = Pannello.AccordionControl2.Elements.Count
+        GetType(DevExpress.XtraBars.Navigation.AccordionControl).GetMethod("OnContextButtonClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Pannello.AccordionControl2, {Pannello.AccordionControlElement5.ContextButtons(0), Rectangle.Empty})
+        Assert.Equal("Call Anna", MMain.NT.Sistema.Tabella("SELECT notificationtitle FROM so_notifications").Rows(0)(0))
+        Assert.Equal(Righe + 1, Pannello.AccordionControl2.Elements.Count)
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub SelettoreCampo_DoppioClic_RestituisceIlCampoDellaRiga()
+        Programma()
+        ' LV-4: a row per field, resolved to its definition; a double-click hands it back.
+        Dim Selettore As New CSelettoreCampo
+        Dim Scelto As Object() = Nothing
+        AddHandler Selettore.ClickRiga, Sub(S, R, O) Scelto = O
+        Selettore.AggiungiRiga("contacts", "birthday", New Object() {Nothing, Nothing, Nothing})
+        Selettore.ApplicaTabella()
+        Selettore.VistaGriglia.FocusedRowHandle = 0
+        Dim Evento As [Delegate] = GetType(DevExpress.XtraGrid.Views.Grid.GridView).GetField("DoubleClickEvent", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Selettore.VistaGriglia)
+        Evento.DynamicInvoke(Selettore.VistaGriglia, EventArgs.Empty)
+        Assert.Equal("[birthday]", Scelto(0))
+        Assert.Equal("Birthday", CType(Scelto(2), CDati.CCampo).EtichettaCampo)
+        Chiudi()
+    End Sub
+
+End Class

@@ -238,6 +238,8 @@ Partial Friend Class CRigaVerticale
         If TextEdit1.Visible Then TextEdit1.Focus()
     End Sub
     Private Sub TextEdit1_Leave(sender As Object, e As EventArgs) Handles TextEdit1.Leave
+        ' The focus colour (NT.FocusCampo) goes when the field is left, as in the date and list fields.
+        Me.BackColor = TextEdit1.Properties.Appearance.BackColor
         RaiseEvent CampoLasciato(Campo)
     End Sub
 

@@ -48,8 +48,9 @@ Friend Partial Class CPocketSell
                     ste = My.Settings.IndirizzoServer & "_master/?action=stat&system=" & LCase(SiglaProgramma) & "&ida=" & NT.IDAnonimo & "&user_mail=" & NT.Sistema.NomeUtente & "&event=open&lang=" & Lingua & "&seed=" & NT.Sistema.Seme & "&locale=" & NT.Lingua & "_" & UCase(NT.Localita) & "&dos=Windows" & Dos
                 End If
                 ' The request is not awaited. The catch only covers errors raised while building
-                ' it, such as a missing AccountMCP key, and nothing here can stop startup.
-                CreaConnessioneHTTP(ste).GetResponseAsync()
+                ' it, such as a missing AccountMCP key, and nothing here can stop startup. The reply
+                ' is closed when it arrives, so it does not hold one of the host's connections.
+                CreaConnessioneHTTP(ste).GetResponseAsync().ContinueWith(Sub(Esito) If Esito.Status = TaskStatus.RanToCompletion Then Esito.Result.Close())
             End If
         Catch ex As Exception
         End Try

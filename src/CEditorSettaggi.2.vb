@@ -144,7 +144,9 @@ Partial Class CEditorSettaggi
             row49.Properties.Value = NT.Sistema.TabellaTraduzioniDataBase
             row51.Properties.Value = NT.Sistema.CampoChiaveTraduzioniDataBase
             row50.Properties.Value = NT.Sistema.CampoSpecialeTraduzioniDataBase
-
+            For Each G As DevExpress.XtraVerticalGrid.VGridControl In {VGridControl1, VGridControl2, VGridControl3}
+                NotaValori(G.Rows)
+            Next
 
             VGridControl1.EndDataUpdate()
             VGridControl2.EndDataUpdate()

@@ -248,6 +248,9 @@ Partial Class CEditorSettaggi
 
             ' Its outcome is not checked: Salva returns True unless it throws.
             NT.Sistema.CaricaTraduzioneDataBase()
+            For Each G As DevExpress.XtraVerticalGrid.VGridControl In {VGridControl1, VGridControl2, VGridControl3}
+                NotaValori(G.Rows)
+            Next
 
         Catch ex As Exception
             ' Any exception during assignment, saving or reloading ends here. Values assigned

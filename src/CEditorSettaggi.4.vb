@@ -9,7 +9,7 @@ Partial Friend Class CEditorSettaggi
     ''' Restores the 22 colour rows from NT.ColoriDefault indexes 1 to 22. Row N takes index N, so
     ''' adding a colour row means extending both together. Begin/EndDataUpdate batch the repaint.
     ''' </summary>
-    Private Sub SimpleButton4_Click(sender As Object, e As EventArgs)
+    Private Sub SimpleButton4_Click(sender As Object, e As EventArgs) Handles SimpleButton4.Click
         VGridControl1.BeginDataUpdate()
         row1.Properties.Value = NT.ColoriDefault(1)
         row2.Properties.Value = NT.ColoriDefault(2)
@@ -39,7 +39,7 @@ Partial Friend Class CEditorSettaggi
 
 
 
-    Private Sub RepositoryItemButtonEdit1_ButtonPressed(sender As Object, e As ButtonPressedEventArgs)
+    Private Sub RepositoryItemButtonEdit1_ButtonPressed(sender As Object, e As ButtonPressedEventArgs) Handles RepositoryItemButtonEdit1.ButtonPressed
         Dim f As New FolderBrowserDialog
 
 
@@ -51,7 +51,7 @@ Partial Friend Class CEditorSettaggi
 
     End Sub
 
-    Private Sub SimpleButton3_Click(sender As Object, e As EventArgs)
+    Private Sub SimpleButton3_Click(sender As Object, e As EventArgs) Handles SimpleButton3.Click
 
 
         If Not NT.LinkRedirect("setting", Errore) Then
@@ -61,7 +61,7 @@ Partial Friend Class CEditorSettaggi
     End Sub
 
 
-    Private Sub RepositoryItemHyperLinkEdit2_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit2_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit2.Click
 
 
         Try

@@ -4,16 +4,31 @@ Partial Class CEditorSettaggi
     Inherits System.Windows.Forms.UserControl
     Implements IOpzioni
 
+    ''' <summary>The value of every row as CaricaSettaggi showed it (or Salva stored it).</summary>
+    Private ReadOnly ValoriCaricati As New Dictionary(Of DevExpress.XtraVerticalGrid.Rows.BaseRow, Object)
+
     ''' <summary>
     ''' True when the recalculate-on-sync value in the grid differs from the stored system setting,
-    ''' so the caller knows there is a pending change.
+    ''' or any other row differs from the value it was loaded with, so the caller knows there is a
+    ''' pending change.
     ''' </summary>
     Public ReadOnly Property MODATT As Boolean Implements IOpzioni.MODATT
         Get
             If NT.Sistema.RielaboraDatiCloud2 <> row.Properties.Value Then Return True
+            For Each R As DevExpress.XtraVerticalGrid.Rows.BaseRow In ValoriCaricati.Keys
+                If Not Object.Equals(R.Properties.Value, ValoriCaricati(R)) Then Return True
+            Next
             Return False
         End Get
     End Property
+
+    ''' <summary>Notes the current value of the rows and of their child rows.</summary>
+    Private Sub NotaValori(Righe As DevExpress.XtraVerticalGrid.Rows.VGridRows)
+        For Each R As DevExpress.XtraVerticalGrid.Rows.BaseRow In Righe
+            ValoriCaricati(R) = R.Properties.Value
+            NotaValori(R.ChildRows)
+        Next
+    End Sub
 
     Sub New()
         InitializeComponent()

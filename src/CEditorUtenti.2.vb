@@ -120,6 +120,7 @@ Partial Friend Class CEditorUtenti
             riga("password_hash") = CStr(Jusergrant("password"))
             riga("id") = CSng(Jusergrant("id"))
             riga("usercloud") = 1
+            riga("admin") = 0
 
             riga("param") = param
             riga("email_utente") = riga("usermail")
@@ -146,13 +147,13 @@ Partial Friend Class CEditorUtenti
                                     "[param]," &
                                     "usercloud," &
                                     "utc," &
-                                    "tidc) VALUES (" _
+                                    "tidc,admin) VALUES (" _
                                     & "'" & NT.CONVAP(CStr(riga("gguid"))) & "'," &
                                     riga("ind") & "," &
                                     "'" & param & "'," &
                                     "1," &
                                     "'" & NT.CONVAP(NT.Sistema.NomeUtente) & "'," &
-                                    NT.NTID() & ")", errore, "285", False) = False Then
+                                    NT.NTID() & ",0)", errore, "285", False) = False Then
                 Return False
             End If
 
@@ -270,6 +271,9 @@ Partial Friend Class CEditorUtenti
             Dim riga As DataRow
             riga = CTabella1.AggiungiRiga(True)
             CTabella1.VistaGriglia.BeginDataUpdate()
+            ' No gguid yet: Salva inserts the row. The admin flag is read by every row's style.
+            riga("gguid") = ""
+            riga("admin") = 0
             riga("username") = f.Valore("NOME")
             ' Only the hash of the password is kept in the row. The repeated password is not read
             ' here.
@@ -292,6 +296,7 @@ Partial Friend Class CEditorUtenti
             riga("iniziali_utente") = CStr(f.Valore("INIZIALI"))
             riga("nome_utente") = CStr(f.Valore("NOME2"))
             riga("usermail") = ""
+            riga("email_utente") = ""
 
             riga("colore") = -1
 

@@ -107,6 +107,14 @@ Partial Friend Class CEditorUtenti
                 c.OptionsColumn.FixedWidth = True
                 c.ToolTip = ""
                 If IsNothing(c) Then Return False
+
+                ' The option flags are the integers 1/0 of the rows, not Booleans.
+                For Each cc As GridColumn In CTabella1.VistaGriglia.Columns
+                    If TypeOf cc.ColumnEdit Is DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit Then
+                        CType(cc.ColumnEdit, DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit).ValueChecked = 1
+                        CType(cc.ColumnEdit, DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit).ValueUnchecked = 0
+                    End If
+                Next
             End If
 
             Dim t As DataTable

@@ -40,7 +40,7 @@ Partial Friend Class CEditorUtenti
                     If Riga("nome_utente") <> "" Then
                         If IndiciUtente.Contains(UCase(Riga("nome_utente"))) Then
                             errore.CodiceErrore = "DUPUSER"
-                            errore.MessaggioErrore = MMain.NT.TR("DUPUSER") & " (" & Riga("iniziali_utente") & ")"
+                            errore.MessaggioErrore = MMain.NT.TR("DUPUSER") & " (" & Riga("nome_utente") & ")"
                             Return False
                         Else
                             IndiciUtente.Add(UCase(Riga("nome_utente")))
@@ -107,7 +107,7 @@ Partial Friend Class CEditorUtenti
                         Riga("NN") = True
                         Riga("ind") = MMain.DB.RecuperaIND("so_localusers", MMain.NT.Sistema)
                         Dim ggg As String = Guid.NewGuid.ToString
-                        If MMain.NT.Sistema.EseguiSQL("INSERT INTO so_localusers(gguid, ind,[param],usercloud,utc,tidc,[username]) VALUES ('" & ggg & "'," & Riga("ind") & ",'',0,'" & MMain.NT.CONVAP(MMain.NT.Sistema.NomeUtente) & "'," & MMain.NT.NTID() & ",'" & MMain.NT.CONVAP(Riga("username")) & "')", errore, "295", False) = False Then Return False
+                        If MMain.NT.Sistema.EseguiSQL("INSERT INTO so_localusers(gguid, ind,[param],usercloud,utc,tidc,[username],admin) VALUES ('" & ggg & "'," & Riga("ind") & ",'',0,'" & MMain.NT.CONVAP(MMain.NT.Sistema.NomeUtente) & "'," & MMain.NT.NTID() & ",'" & MMain.NT.CONVAP(Riga("username")) & "',0)", errore, "295", False) = False Then Return False
                         ' The new GUID must be stored on the row before the UPDATE, whose WHERE
                         ' clause matches on gguid.
                         Riga("gguid") = ggg
@@ -128,7 +128,7 @@ Partial Friend Class CEditorUtenti
                         SQL &= "ut='" & MMain.NT.CONVAP(MMain.NT.Sistema.NomeUtente) & "',"
                         SQL &= "optionsadmin=" & Riga("opzioni_admin") & ","
                         SQL &= "optionsbase=" & Riga("opzioni_base") & ","
-                        SQL &= "usermail='" & MMain.NT.CONVAP(Riga("usermail")) & "',"
+                        SQL &= "usermail='" & MMain.NT.CONVAP(Riga("email_utente")) & "',"
                         SQL &= "color=" & Riga("colore") & ","
                         SQL &= "id=" & Riga("id").ToString & ","
                         SQL &= "password_hash='" & Riga("password_hash") & "',"

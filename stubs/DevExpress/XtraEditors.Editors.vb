@@ -384,6 +384,9 @@ Namespace DevExpress.XtraEditors
             tendina.Items.Add(host)
             AddHandler tendina.Closed, Sub(s, e)
                                            If chiusa IsNot Nothing Then chiusa()
+                                           ' Mono's message loop keeps sending keys to a drop-down closed in code (Application.KeyboardCapture).
+                                           Dim cattura = GetType(Application).GetProperty("KeyboardCapture", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+                                           If cattura IsNot Nothing AndAlso cattura.GetValue(Nothing) Is tendina Then cattura.SetValue(Nothing, Nothing)
                                            tendina.Dispose()
                                        End Sub
             tendina.Show(Me, New Point(0, Height))

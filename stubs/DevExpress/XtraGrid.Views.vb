@@ -133,6 +133,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             Dim f = GridControl.Filtro
             mEditor = New EditorInCella(g, AddressOf ValoreDaEditor)
             AddHandler g.CellFormatting, AddressOf FormattaCella
+            AddHandler g.CellPainting, AddressOf DisegnaCasella
             AddHandler f.CellFormatting, AddressOf FormattaFiltro
             AddHandler g.CellBeginEdit, AddressOf InizioModifica
             AddHandler g.CellClick, AddressOf ClickCella
@@ -445,6 +446,17 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 e.FormattingApplied = True
             End If
             Stile(e.RowIndex, c, e.CellStyle)
+        End Sub
+
+        ''' <summary>Mono's check box cell ticks only Boolean values: a check column over other values (1/0) is drawn from ValueChecked.</summary>
+        Private Sub DisegnaCasella(sender As Object, e As DataGridViewCellPaintingEventArgs)
+            If e.RowIndex < 0 OrElse e.ColumnIndex < 0 OrElse TypeOf e.Value Is Boolean Then Return
+            Dim c = Colonna(e.ColumnIndex)
+            Dim chk = If(c Is Nothing, Nothing, TryCast(c.ColumnEdit, RepositoryItemCheckEdit))
+            If chk Is Nothing Then Return
+            e.Paint(e.ClipBounds, DataGridViewPaintParts.All And Not DataGridViewPaintParts.ContentForeground)
+            ControlPaint.DrawCheckBox(e.Graphics, New Rectangle(e.CellBounds.X + (e.CellBounds.Width - 13) \ 2, e.CellBounds.Y + (e.CellBounds.Height - 13) \ 2, 13, 13), If(chk.IsChecked(e.Value), ButtonState.Checked, ButtonState.Normal) Or ButtonState.Flat)
+            e.Handled = True
         End Sub
 
         Private Sub FormattaFiltro(sender As Object, e As DataGridViewCellFormattingEventArgs)

@@ -1,0 +1,71 @@
+Imports System.IO
+
+''' <summary>The users and settings panels of the options page on a new local system, as COpzioni loads them and FMain saves them.</summary>
+Public Class OpzioniTests
+
+    Private ReadOnly Cartella As String = Path.Combine(Path.GetTempPath(), "zenrerex-options-" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly Errore As New CPocketSell.CErrore
+    Private Const Password As String = "Strong-Pass-123"
+
+    Public Sub New()
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        MMain.LUA = New CLUA
+        MMain.CE = New CEspressioni
+        Programma(Cartella)
+        Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "anna@mail.example", .PasswordAccount = Password}
+        SistemaConClienti(Account, Password, Errore)
+    End Sub
+
+    <Fact>
+    Public Sub UtenteLocale_AggiuntoESalvato_SiRicaricaConLeSueOpzioni()
+        ' The owner, who sees the first user's row as well.
+        MMain.NT.Sistema.Amministratore = True
+        MMain.FM = New FMain
+        Dim P As New CEditorUtenti
+        Assert.True(P.CaricaUtenti(Errore), Errore.MessaggioErrore)
+        QuandoSiApre(Of FSceltaSuVGriglia)(Sub(F)
+                                              F.Valore("NOME") = "luca"
+                                              F.Valore("P1") = "Luca#2026pass"
+                                              F.Valore("P2") = "Luca#2026pass"
+                                              F.Valore("NOME2") = "Luca Rossi"
+                                              F.Valore("INIZIALI") = "LR"
+                                              F.SimpleButton2.PerformClick()
+                                          End Sub)
+        P.CTabella1.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = "AGGIUNGI").PerformClick()
+        Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
+
+        Dim Riga As DataRow = MMain.NT.Sistema.Tabella("SELECT * FROM so_localusers WHERE username='luca'").Rows(0)
+        Assert.Equal(2L, Riga("id"))
+        Assert.Equal(0L, Riga("admin"))
+        Assert.True(MMain.NT.ControllaPassWordPHP("Luca#2026pass", CStr(Riga("password_hash"))))
+        ' The panel loads the saved user again; the first user's option flags (1) show ticked.
+        Assert.True(P.CaricaUtenti(Errore), Errore.MessaggioErrore)
+        Assert.Equal(2, P.CTabella1.TabellaDati.Rows.Count)
+        Dim Base = CType(P.CTabella1.VistaGriglia.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn).Single(Function(C) C.FieldName = "opzioni_base").ColumnEdit, DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit)
+        Assert.True(Base.IsChecked(P.CTabella1.TabellaDati.Rows(0)("opzioni_base")))
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub Impostazioni_LaLinguaScelta_SiSalvaEIlProgrammaLaRilegge()
+        Dim P As New CEditorSettaggi
+        Assert.True(P.CaricaSettaggi(Errore), Errore.MessaggioErrore)
+        Assert.False(P.MODATT)
+        P.row32.Properties.Value = "it"
+        ' Leaving the options page asks to save the panel only when it reports a change.
+        Assert.True(P.MODATT)
+        Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
+        Assert.False(P.MODATT)
+
+        ' The next start reads the account store again (MMain.Main).
+        MMain.NT.Lingua = "en"
+        Assert.NotNull(MMain.NT.CaricaSettaggiMCP(MMain.NT.CNMCP, Errore))
+        Assert.Equal("it", MMain.NT.Lingua)
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
+End Class

@@ -97,7 +97,7 @@ Partial Class CPocketSell
                                 Case "exp"
                                     'lasciamo vuoto
                                 Case "ind"
-                                    dettaglioDup.ElencoCampi(campo)(False) = DB.RecuperaIND(Dettaglio.NomeTabella, Sistema)
+                                    dettaglioDup.ElencoCampi(campo)(False) = DB.RecuperaIND(NomeTabella, Sistema)
                                 Case "tap"
                                     'lasciamo vuoto
                                 Case "dsp"

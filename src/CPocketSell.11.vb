@@ -146,6 +146,7 @@ Partial Friend Class CPocketSell
                         Dettaglio.BLOCCAMODATT = True
                         If Not MMain.CE.CalcolaEspressioniDettaglio(Dettaglio, MMain.Errore) Then
                             Dettaglio.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                            Dettaglio.BLOCCAMODATT = False
                             Return
                         End If
                         Dettaglio.BLOCCAMODATT = False

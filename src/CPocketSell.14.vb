@@ -535,6 +535,7 @@ Partial Friend Class CPocketSell
                     ' 0.
                     If Not DB.InserisciInArchivio(NT.Sistema, Det, CInt(Val(e.Item.Tag(2))), Errore) Then
                         FM.VisualizzaErrore(Errore.MessaggioErrore)
+                        Exit Sub
                     End If
                     Det.MODATT = True
                     FM.VisualizzaWarning(TR("CARDARCHIVED"))
@@ -563,7 +564,7 @@ Partial Friend Class CPocketSell
 
                 Case "RIPRISTINA"
                     cont = "32"
-                    If Not DB.RipristinaDaCestino(Det, Errore) Then FM.VisualizzaErrore(Errore.MessaggioErrore)
+                    If Not DB.RipristinaDaCestino(Det, Errore) Then FM.VisualizzaErrore(Errore.MessaggioErrore) : Exit Sub
                     FM.VisualizzaWarning(TR("RESTOREDCARD"))
 
                 Case "METTIINCESTINO"

@@ -231,7 +231,7 @@ Partial Friend Class CPocketSell
 
                         ' TC is the field type in the source table, while the check below uses the
                         ' target table's field type.
-                        If cam("TC") = CDati.TipoCampo.SottoTabella And rig.Table.Columns.Contains("gguid_" & cam("NC")) Then
+                        If (cam("TC") = CDati.TipoCampo.SottoTabella Or cam("TC") = CDati.TipoCampo.Albero) And rig.Table.Columns.Contains("gguid_" & cam("NC")) Then
                             rig.Item("gguid_" & cam("NC")) = cam("SO")(0)
                         End If
                         If cam("TC") = CDati.TipoCampo.StatoDocumento And rig.Table.Columns.Contains("dat_" & cam("NC")) Then

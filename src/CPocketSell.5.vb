@@ -329,7 +329,7 @@ Partial Friend Class CPocketSell
         End If
 
         ' Only 1 (bold) and 2 (italic) change the font. Any other value keeps the current font.
-        Select Case Campo.Stile("TF")
+        Select Case If(Campo.Stile.ContainsKey("TF"), Campo.Stile("TF"), 0)
             Case 1
                 ControlloCampo.Properties.Appearance.Font = New Font(FontCampoMobile.Name, FontCampoMobile.Size, FontStyle.Bold)
             Case 2

@@ -1,0 +1,282 @@
+Imports System.IO
+Imports Newtonsoft.Json.Linq
+
+''' <summary>The commands of a record card (its Actions menu through NT.PremoBottonePOPDettaglio), on a database made from the basic template.</summary>
+Public Class ComandiSchedaTests
+
+    Private ReadOnly Cartella As String = Path.Combine(Path.GetTempPath(), "zenrerex-cmd-" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly Errore As New CPocketSell.CErrore
+
+    ''' <summary>The basic template installed as the wizard does, the main window open on it, and a saved card of contacts.</summary>
+    Private Function Scheda(Optional Modifica As Action(Of JObject) = Nothing) As IDettaglio
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        MMain.LUA = New CLUA
+        MMain.CE = New CEspressioni
+        Installazione.Programma(Cartella)
+        Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "mario@mail.example", .PasswordAccount = "Strong-Pass-123"}
+        Dim J As JObject = JObject.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "template", "BASICEN.json")))
+        If Not IsNothing(Modifica) Then Modifica(J)
+        Dim Pacchetto As String = Path.Combine(Cartella, "CMD.zenrerex")
+        Using Z As New Ionic.Zip.ZipFile
+            Z.AddEntry("estrazione.txt", J.ToString)
+            Z.Save(Pacchetto)
+        End Using
+        Dim F As New FStart With {.SAccount = Account}
+        F.CTestone7.TestoInserito = "Shop"
+        Assert.True(F.CreaDBDaTemplate(Pacchetto, False, Errore), Errore.MessaggioErrore)
+        Assert.True(F.SSistema.ApriSistema("", "", Errore, True, True), Errore.MessaggioErrore)
+        MMain.NT.AccountAttuale = Account.NomeAccount
+        MMain.NT.AccountMCP = New Dictionary(Of String, CPocketSell.CSettaggi) From {{Account.NomeAccount, Account}}
+        Account.Sistemi.Add(F.SSistema)
+        F.SSistema.ProcedureInizio(False, Errore)
+        MMain.NT.Sistema = F.SSistema
+        MMain.FM = New FMain
+        MMain.FM.Show()
+        Application.DoEvents()
+        Dim D As IDettaglio = MMain.FM.AggiungiDettaglio(Nothing, "", MMain.FM.Moduli.Single(Function(M) M.NomeTabella = "contacts"), Nothing, Nothing, Errore)
+        Assert.True(D IsNot Nothing, Errore.MessaggioErrore)
+        D.ElencoCampi("name")(False) = "Anna Bianchi"
+        D.ElencoCampi("email")(False) = "anna@mail.example"
+        Assert.True(D.Salva(Errore), Errore.MessaggioErrore)
+        Return D
+    End Function
+
+    Private Sub Chiudi()
+        MMain.FM.Close()
+        MMain.FM = Nothing
+    End Sub
+
+    ''' <summary>The entries of the pop-up menu as FMain holds it, sub-menus opened.</summary>
+    Private Shared Function Voci() As List(Of DevExpress.XtraBars.BarItem)
+        Dim Tutte As New List(Of DevExpress.XtraBars.BarItem)
+        Dim Apri As Action(Of IEnumerable(Of DevExpress.XtraBars.BarItem)) = Nothing
+        Apri = Sub(Elenco)
+                   For Each V In Elenco
+                       Tutte.Add(V)
+                       If TypeOf V Is DevExpress.XtraBars.BarSubItem Then Apri(CType(V, DevExpress.XtraBars.BarSubItem).Items)
+                   Next
+               End Sub
+        Apri(MMain.FM.BottoniMenuPop)
+        Return Tutte
+    End Function
+
+    ''' <summary>Clicks the menu entry whose command is Comando, as the pop-up does.</summary>
+    Private Shared Sub Premi(Comando As String, Optional Quale As Func(Of Object(), Boolean) = Nothing)
+        Dim Voce = Voci.First(Function(V) TypeOf V.Tag Is Object() AndAlso CType(V.Tag, Object()).Length > 1 AndAlso CStr(CType(V.Tag, Object())(1)) = Comando AndAlso (IsNothing(Quale) OrElse Quale(V.Tag)))
+        MMain.NT.PremoBottonePOPDettaglio(Voce, New DevExpress.XtraBars.ItemClickEventArgs(Voce))
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>The cards open in floating windows.</summary>
+    Private Shared Function Schede() As List(Of IDettaglio)
+        Return Application.OpenForms.Cast(Of Form).SelectMany(Function(F) F.Controls.Cast(Of Control)).OfType(Of IDettaglio).ToList
+    End Function
+
+    Private Shared Function Comandi() As String()
+        Return Voci.Where(Function(V) TypeOf V.Tag Is Object()).Select(Function(V) CStr(CType(V.Tag, Object())(1))).ToArray
+    End Function
+
+    <Fact>
+    Public Sub MenuAzioni_SenzaChiaveOffreLAggiornamento_LaChiavePRODaCestinoEArchivi()
+        Dim D = Scheda()
+        Dim Bottone As New Button
+        CType(D, Control).Controls.Add(Bottone)
+        MMain.NT.ControllaChiavi(MMain.NT.Sistema)
+        MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
+        Assert.Equal({"ELIMINADEFINITIVAMENTE", "PASSSAABASIC", "INVIAMAIL", "DUPLICA", "PASSSAABASIC"}, Comandi())
+
+        ' PS-24: a PRO key of this PC in the account's key ring.
+        MMain.NT.Sistema.PortaChiavi.Add(New JObject From {{"PC", MMain.NT.SerialePC}, {"CH", "0c7aa758-74c8-4aba-8825-a9a4d15e03ed"}})
+        MMain.NT.ControllaChiavi(MMain.NT.Sistema)
+        MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
+        Assert.Equal({"METTIINCESTINO", "ELIMINADEFINITIVAMENTE", "NUOVOARCHIVIO", "INVIAMAIL", "DUPLICA"}, Comandi())
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub Archivi_NuovoSpostaERimuove()
+        Dim D = Scheda()
+        Dim Bottone As New Button
+        CType(D, Control).Controls.Add(Bottone)
+        MMain.NT.Sistema.VersioneStandard = True
+        MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
+        QuandoSiApre(Of FInputBox)(Sub(F)
+                                       F.TextBox1.Text = "Old"
+                                       F.Button2.PerformClick()
+                                   End Sub)
+        Premi("NUOVOARCHIVIO")
+        Assert.Equal(1, CInt(D.ElencoCampi("arc")(False)))
+        Assert.True(D.Salva(Errore), Errore.MessaggioErrore)
+        Assert.Equal(1L, MMain.NT.Sistema.Tabella("SELECT arc FROM contacts").Rows(0)(0))
+
+        ' The rebuilt menu lists the archive and the way out of it.
+        MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
+        Assert.Contains(Voci, Function(V) V.Caption = "Old")
+        Premi("ARCHIVIO", Function(T) CStr(T(2)) = "0")
+        Assert.Equal(0L, MMain.NT.Sistema.Tabella("SELECT arc FROM contacts").Rows(0)(0))
+        Assert.True(D.Salva(Errore), Errore.MessaggioErrore)
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub Cestino_RipristinaPoiEliminaDefinitivamente()
+        Dim D = Scheda()
+        Dim GGUID As String = D.ElencoCampi("gguid")(False)
+        Dim Modulo = MMain.FM.Moduli.Single(Function(M) M.NomeTabella = "contacts")
+        Assert.True(MMain.DB.EliminaPerCestino(MMain.NT.Sistema, D, Errore), Errore.MessaggioErrore)
+        Assert.True(D.ChiudiDettaglio(Errore), Errore.MessaggioErrore)
+        D = MMain.FM.AggiungiDettaglio(Nothing, GGUID, Modulo, Nothing, Nothing, Errore)
+        Dim Bottone As New Button
+        CType(D, Control).Controls.Add(Bottone)
+        MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
+        Assert.Equal({"ELIMINADEFINITIVAMENTE", "RIPRISTINA"}, Comandi().Take(2).ToArray)
+        Premi("RIPRISTINA")
+        Assert.Equal(0L, MMain.NT.Sistema.Tabella("SELECT eli FROM contacts").Rows(0)(0))
+
+        MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
+        Premi("ELIMINADEFINITIVAMENTE")
+        Assert.Equal(0, MMain.NT.Sistema.Tabella("SELECT * FROM contacts").Rows.Count)
+        Assert.DoesNotContain(MMain.FM.ContenitoreTAB.TabPages.Cast(Of DevExpress.XtraTab.XtraTabPage).SelectMany(Function(P) P.Controls.Cast(Of Control)), Function(C) C Is D)
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub Chiusura_ConModifiche_ChiedeESalva()
+        Dim D = Scheda()
+        Dim Bottone As New Button
+        CType(D, Control).Controls.Add(Bottone)
+        D.ElencoCampi("name").Controllo(False) = "Anna Rossi"
+        MMain.NT.PulsanteChiudiDettaglio(D, Bottone)
+        Assert.Equal({"SALVAECHIUDI", "CHIUDI"}, Comandi())
+        Premi("SALVAECHIUDI")
+        Assert.Equal("Anna Rossi", MMain.NT.Sistema.Tabella("SELECT name FROM contacts").Rows(0)(0))
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub ArchivioERipristino_SeIlDatabaseRifiuta_MostranoLErrore()
+        Dim D = Scheda()
+        MMain.NT.Sistema.CN.Close()
+        Dim Voce As New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {D, "ARCHIVIO", "1"}}
+        MMain.NT.PremoBottonePOPDettaglio(Voce, New DevExpress.XtraBars.ItemClickEventArgs(Voce))
+        Assert.False(D.MODATT)
+        Assert.NotEqual(MMain.NT.TR("CARDARCHIVED"), MMain.FM.NavButton2.Caption)
+        Voce.Tag = New Object() {D, "RIPRISTINA"}
+        MMain.NT.PremoBottonePOPDettaglio(Voce, New DevExpress.XtraBars.ItemClickEventArgs(Voce))
+        Assert.NotEqual(MMain.NT.TR("RESTOREDCARD"), MMain.FM.NavButton2.Caption)
+        MMain.NT.Sistema.CN.Open()
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub DuplicaInAltraTabella_PrendeIlContatoreDellaDestinazione()
+        Dim D = Scheda(Sub(J)
+                           CType(J("tables"), JArray).Add(New JObject From {{"gguid", "t-leads"}, {"ind", 2}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "leads"}, {"tablelabel", "Leads"}, {"tabletype", 0}, {"displayable", -1}, {"editable", -1}, {"eliminable", -1}, {"syncyes", -1}, {"syncsel", -1}, {"param", "{}"}})
+                           CType(J("fields"), JArray).Add(New JObject From {{"gguid", "f-leads"}, {"ind", 10}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "leads"}, {"fieldname", "name"}, {"fieldlabel", "Name"}, {"fieldtype", 1}, {"displayable", -1}, {"editable", -1}, {"eliminable", -1}, {"param", "{}"}})
+                           CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "leads"}, {"gguid", "L7"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 7}, {"eli", 0}, {"name", "Old lead"}}}})
+                       End Sub)
+        Dim Bottone As New Button
+        CType(D, Control).Controls.Add(Bottone)
+        MMain.NT.Sistema.VersionePRO = True
+        D.TabelleDuplicazioni.Add(New Object() {"Leads", "leads"})
+        MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
+        Dim Prima = Schede()
+        Premi("DUPLICA", Function(T) CStr(CType(T(2), Object())(1)) = "leads")
+        Dim Copia As IDettaglio = Schede.Except(Prima).Single
+        Assert.Equal("leads", Copia.NomeTabella)
+        Assert.Equal("Anna Bianchi", Copia.ElencoCampi("name")(False))
+        Assert.Equal(8, CInt(Copia.ElencoCampi("ind")(False)))
+        Assert.True(Copia.Salva(Errore), Errore.MessaggioErrore)
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub Espressione_CheFallisce_NonBloccaLaScheda()
+        Dim D = Scheda(Sub(J) CType(J("fields"), JArray).Add(New JObject From {{"gguid", "f-calc"}, {"ind", 90}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "contacts"}, {"fieldname", "calc"}, {"fieldlabel", "Calc"}, {"fieldtype", CInt(CDati.TipoCampo.NumeroVirgola)}, {"displayable", -1}, {"editable", -1}, {"eliminable", -1}, {"param", "{""exp"":""[phone] * 2""}"}}))
+        D.ElencoCampi("phone").Controllo(False) = "12"
+        Assert.Equal(24, CDbl(D.ElencoCampi("calc")(False)))
+        D.ElencoCampi("phone").Controllo(False) = "a b"
+        D.ElencoCampi("phone").Controllo(False) = "3"
+        Assert.Equal(6, CDbl(D.ElencoCampi("calc")(False)))
+        Assert.True(D.Salva(Errore), Errore.MessaggioErrore)
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub RigheDellaTabella_CopiaIncollaModificaEdElimina()
+        Dim D = Scheda()
+        Dim Tabella As New CTabella With {.Dock = DockStyle.Fill}
+        CType(D, Control).Controls.Add(Tabella)
+        Dim Dati As New DataTable
+        For Each C In {"gguid", "cat", "gguid_cat", "price", "pmod"}
+            Dati.Columns.Add(C, GetType(String))
+        Next
+        Dati.Columns.Add("ind", GetType(Integer))
+        Dati.Columns.Add("NN", GetType(Boolean))
+        Dati.Rows.Add("r1", "Shoes", "node-1", "10", "", 1, False)
+        Tabella.TabellaDati = Dati
+        Tabella.ElencoCampi.Add("cat", New CDati.CCampoControllo With {.NomeCampo = "cat", .TipoCampo = CDati.TipoCampo.Albero})
+        Tabella.ElencoCampi.Add("price", New CDati.CCampoControllo With {.NomeCampo = "price", .TipoCampo = CDati.TipoCampo.Testo})
+        Application.DoEvents()
+
+        ' PS-9: the row menu copies the row and pastes it after the focused one, tree link and all.
+        Tabella.VistaGriglia.FocusedRowHandle = 0
+        MMain.NT.ClickDestroRigaDettaglioTabella(Tabella, Dati.Rows(0), False, Nothing)
+        Premi("COPIARIGHETABELLA")
+        MMain.NT.ClickDestroRigaDettaglioTabella(Tabella, Dati.Rows(0), False, Nothing)
+        Premi("INCOLLARIGHETABELLA")
+        Assert.Equal(2, Dati.Rows.Count)
+        Assert.Equal({"Shoes", "node-1"}, {Dati.Rows(1)("cat"), Dati.Rows(1)("gguid_cat")})
+
+        ' PS-10: a +% modifier marks the selected rows.
+        Tabella.ModificatoriValori.Add(New JObject From {{"DESC", "Price"}, {"CPMOD", "[pmod]"}})
+        Tabella.VistaGriglia.FocusedRowHandle = 1
+        MMain.NT.PulsanteModificatoriTabella(Tabella)
+        QuandoSiApre(Of FInputBox)(Sub(F)
+                                       F.TextBox1.Text = "2,5"
+                                       F.Button2.PerformClick()
+                                   End Sub)
+        Premi("MOD_AUMENTAPER")
+        Assert.Equal("PP2.5", Dati.Rows(1)("pmod"))
+
+        MMain.NT.ClickDestroRigaDettaglioTabella(Tabella, Dati.Rows(1), False, Nothing)
+        Premi("ELIMINARIGHEDETTAGLIO")
+        Assert.Equal(1, Dati.Select().Length)
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub Stampa_RiempieICampiEApreLAnteprima()
+        Dim Corpo As String = "ZTXDOC1" & vbLf & "Dear " & ChrW(1) & "{""NC"":""name"",""TC"":1,""MS"":""""}" & ChrW(2) & "x" & ChrW(3) & "."
+        Dim Param As String = New JObject From {{"body", Convert.ToBase64String(Text.Encoding.Unicode.GetBytes(Corpo))}}.ToString
+        Dim D = Scheda(Sub(J) CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_prints"}, {"gguid", "P1"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 1}, {"eli", 0}, {"tablename", "contacts"}, {"printname", "Letter"}, {"printtype", 0}, {"param", Param}}}}))
+        Dim Bottone As New Button
+        CType(D, Control).Controls.Add(Bottone)
+        MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
+        Premi("STAMPA")
+        Dim Anteprima As FAnteprimaStampa = Application.OpenForms.OfType(Of FAnteprimaStampa).Single
+        Assert.Equal("Dear Anna Bianchi.", Anteprima.Testo.Text)
+        Assert.Equal({"anna@mail.example"}, Anteprima.ElencoMail)
+        Anteprima.Close()
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub CampoPulsante_ImpostaUnCampoECalcolaUnEspressione()
+        Dim Campo = Function(Nome As String, Tipo As CDati.TipoCampo, Param As String) New JObject From {{"gguid", "f-" & Nome}, {"ind", 90}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "contacts"}, {"fieldname", Nome}, {"fieldlabel", Nome}, {"fieldtype", CInt(Tipo)}, {"displayable", -1}, {"editable", -1}, {"eliminable", -1}, {"param", Param}}
+        Dim Azioni As String = "{""actions"":[{""type"":3,""param"":""[phone]=555""},{""type"":4,""param"":""[calc]=[phone]*2""}]}"
+        Dim D = Scheda(Sub(J)
+                           CType(J("fields"), JArray).Add(Campo("calc", CDati.TipoCampo.NumeroVirgola, "{}"))
+                           CType(J("fields"), JArray).Add(Campo("btn", CDati.TipoCampo.Pulsante, Azioni))
+                       End Sub)
+        MMain.NT.PulsanteAzioniPulsante(D, D.ElencoCampi("btn"))
+        Assert.Equal("555", D.ElencoCampi("phone")(False))
+        Assert.Equal(1110, CDbl(D.ElencoCampi("calc")(False)))
+        Assert.True(D.MODATT)
+        Assert.True(D.Salva(Errore), Errore.MessaggioErrore)
+        Chiudi()
+    End Sub
+
+End Class

@@ -81,6 +81,7 @@ Friend Class CBoxAlbero
         Catch ex As Exception
             errore.CodiceErrore = "E167"
             errore.MessaggioErrore = ex.Message
+            Return False
         End Try
 
         Return True

@@ -233,7 +233,7 @@ Friend Class CBoxGPS
                     _VistaGrigliaPadre.RefreshRow(_VistaGrigliaPadre.FocusedRowHandle)
                 End If
                 ' When both parents are set, both paths run before this single confirmation.
-                FM.VisualizzaConferma("Punto GPS acquisito")
+                FM.VisualizzaConferma(NT.TR("GPSACQUIRED"))
                 Contenitore.Close()
             End If
         End If

@@ -524,10 +524,10 @@ Friend Class CBoxWebView
             For Each link In LinkPagina ' Rimuove le istruzioni NIOS non displayable dal corpo html
                 If IsNothing(link.Json) = False Then
                     ' A "displayable" value must convert with CDbl, and when NPER returns False
-                    ' the captured tag text is cut from the page. A non-numeric value throws and
-                    ' ends preparation in the outer Catch.
+                    ' the whole anchor, its text included, is cut from the page. A non-numeric
+                    ' value throws and ends preparation in the outer Catch.
                     If link.Json.TryGetValue("displayable", Nothing) = True AndAlso MMain.NT.NPER(CDbl(link.Json("displayable"))) = False Then
-                        corpohtml = Replace(corpohtml, link.TagCompleto, "")
+                        corpohtml = Regex.Replace(corpohtml, Regex.Escape(link.TagCompleto) & "[^>]*>.*?</a\s*>", "", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
                     End If
                 End If
             Next
@@ -535,10 +535,10 @@ Friend Class CBoxWebView
 
             For Each link In LinkPagina
                 Dim gguid As String = Guid.NewGuid.ToString()
-                ' Replace rewrites every occurrence of the href. If two links share one href, the
-                ' first pass rewrites both, and only the first link's LinkFake appears in the
-                ' page.
-                corpohtml = Replace(corpohtml, link.Href, "https://" & gguid)
+                ' Only the href inside the link's own tag is rewritten. If two links share one
+                ' tag, the first pass rewrites both, and only the first link's LinkFake appears
+                ' in the page.
+                corpohtml = Replace(corpohtml, link.TagCompleto, Replace(link.TagCompleto, link.Href, "https://" & gguid))
                 ' The navigation events report the normalized address, which adds a slash after a
                 ' bare host. The stored value carries that slash so it compares equal to e.Uri.
                 link.LinkFake = "https://" & gguid & "/"
@@ -682,14 +682,14 @@ Friend Class CBoxWebView
             For Each link In LinksNios ' Rimuove le istruzioni NIOS non displayable dal corpo html
                 If IsNothing(link.Json) = False Then
                     If link.Json.TryGetValue("displayable", Nothing) = True AndAlso MMain.NT.NPER(CDbl(link.Json("displayable"))) = False Then
-                        corpohtml = Replace(corpohtml, link.TagCompleto, "")
+                        corpohtml = Regex.Replace(corpohtml, Regex.Escape(link.TagCompleto) & "[^>]*>.*?</a\s*>", "", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
                     End If
                 End If
             Next
 
             For Each link In LinksNios
                 Dim gguid As String = Guid.NewGuid.ToString()
-                corpohtml = Replace(corpohtml, link.Href, "https://" & gguid)
+                corpohtml = Replace(corpohtml, link.TagCompleto, Replace(link.TagCompleto, link.Href, "https://" & gguid))
                 link.LinkFake = "https://" & gguid & "/"
                 LinkPagina.Add(link)
             Next

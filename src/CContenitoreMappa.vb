@@ -70,10 +70,8 @@ Public Class CContenitoreMappa
             End If
 
 
-            Dim query As String = "SELECT * FROM rapportini WHERE eli=0 AND year(inizio)>=" & inizio.Year.ToString & " AND month(inizio)>=" & inizio.Month.ToString & " AND day(inizio)>=" & inizio.Day.ToString
-            query &= " AND year(fine)<=" & fine.Year.ToString & " AND month(fine)<=" & fine.Month.ToString & " AND day(fine)<=" & fine.Day.ToString
-            query &= " ORDER BY inizio"
-            Dim tabella As DataTable = NT.Sistema.Tabella(query)
+            Dim query As String = "SELECT * FROM rapportini WHERE eli=0 AND inizio>=? AND fine<=? ORDER BY inizio"
+            Dim tabella As DataTable = NT.Sistema.Tabella(query, inizio, fine)
             Dim tabellarapportini As DataTable = Me.TabellaRapportini()
 
             For Each rapp As DataRow In tabella.Rows
@@ -98,7 +96,7 @@ Public Class CContenitoreMappa
                         rigat.Item("datafine") = New Date(dtif.Year, dtif.Month, dtif.Day)
                         rigat.Item("orafine") = New Date(dtif.Year, dtif.Month, dtif.Day, dtif.Hour, dtif.Minute, 0)
                     End If
-                    If rapp.Item("lat_sede") <> 0 And rapp.Item("lng_sede") <> 0 Then
+                    If Not IsDBNull(rapp.Item("lat_sede")) AndAlso Not IsDBNull(rapp.Item("lng_sede")) AndAlso rapp.Item("lat_sede") <> 0 AndAlso rapp.Item("lng_sede") <> 0 Then
                         Dim callout As New MapCallout
                         callout.Location = New GeoPoint(rigat.Item("lat_sede"), rigat.Item("lng_sede"))
                         ' Colours come from colorestati, which CreaGrigliaRapportini fills. A
@@ -153,7 +151,7 @@ Public Class CContenitoreMappa
             ' assignments.
             bloccocalendario = True
             'Si prende la data minima e massima di tutti i rapportini (non cancellati)
-            Dim tabella As DataTable = NT.Sistema.Tabella("SELECT inizio from rapportini where eli=0 order by inizio")
+            Dim tabella As DataTable = NT.Sistema.Tabella("SELECT inizio from rapportini where eli=0 and inizio is not null order by inizio")
             ' With no reports, both calendars fall back to today.
             If tabella.Rows.Count = 0 Then
                 MonthCalendar1.SelectionStart = Now

@@ -1560,8 +1560,14 @@ Friend Class CDati
                 Lista.Add({N, "INTEGER"})
             Case TipoCampo.NumeroVirgola, TipoCampo.Valuta, TipoCampo.Percentuale, TipoCampo.NumeroInteroBIG, TipoCampo.CategorieUtenti
                 Lista.Add({N, IIf(Access, "DOUBLE", "FLOAT")})
-            Case TipoCampo.Nota, TipoCampo.Html, TipoCampo.File, TipoCampo.ElencoCheck, TipoCampo.PosizioneGeografica, TipoCampo.RipartitoreValore
+            Case TipoCampo.Nota, TipoCampo.Html, TipoCampo.File, TipoCampo.ElencoCheck, TipoCampo.RipartitoreValore
                 Lista.Add({N, Memo})
+            Case TipoCampo.PosizioneGeografica
+                ' lat_, lng_ and dat_ keep the position the field finds (CPosizioneGeografica).
+                Lista.Add({N, Memo})
+                Lista.Add({"lat_" & N, IIf(Access, "DOUBLE", "FLOAT")})
+                Lista.Add({"lng_" & N, IIf(Access, "DOUBLE", "FLOAT")})
+                Lista.Add({"dat_" & N, Memo})
             Case TipoCampo.Immagine, TipoCampo.Firma
                 Lista.Add({N, Memo})
                 Lista.Add({"thumb_" & N, Binario})

@@ -361,6 +361,7 @@ Friend Class CPosizioneGeografica : Implements IControlloCampo
                     PosZer.Add("lat", Risultato(0)("location")("lat"))
                     PosZer.Add("lng", Risultato(0)("location")("lng"))
                     ValoreCampo(False) = Risultato(0)("formatted").ToString
+                    _ElencoCampi(_Campo.NomeCampo).ValoreCampo(False) = _ValoreCampo
                     _ElencoCampi("dat_" & _Campo.NomeCampo).ValoreCampo(False) = Newtonsoft.Json.JsonConvert.SerializeObject(PosZer)
                     _ElencoCampi("lat_" & _Campo.NomeCampo).ValoreCampo(False) = Risultato(0)("location")("lat").ToObject(Of Double)
                     _ElencoCampi("lng_" & _Campo.NomeCampo).ValoreCampo(False) = Risultato(0)("location")("lng").ToObject(Of Double)
@@ -375,7 +376,7 @@ Friend Class CPosizioneGeografica : Implements IControlloCampo
                             MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore) : Exit Sub
                         End If
                     End If
-                    MMain.FM.VisualizzaConferma(MMain.NT.TR("")) : Exit Sub
+                    MMain.FM.VisualizzaConferma(MMain.NT.TR("GPSACQUIRED")) : Exit Sub
                 Else
                     Dim Lista As New CBoxGPS
                     Dim Contenitore As New ToolStripDropDown

@@ -14,6 +14,8 @@ Public Class ComandiSchedaTests
         MMain.Errore = New CPocketSell.CErrore
         MMain.LUA = New CLUA
         MMain.CE = New CEspressioni
+        ' A program that starts has no card windows open (other tests' cards may still be listed).
+        MMain.FormAttivi.Clear()
         Installazione.Programma(Cartella)
         Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "mario@mail.example", .PasswordAccount = "Strong-Pass-123"}
         Dim J As JObject = JObject.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "template", "BASICEN.json")))

@@ -95,14 +95,12 @@ Namespace Global.System.Data.OleDb
                 Next
             ElseIf Schema = OleDbSchemaGuid.Columns Then
                 Risultato.Columns.Add("COLUMN_NAME")
-                Risultato.Columns.Add("ORDINAL_POSITION", GetType(Long))
-                Risultato.Columns.Add("DATA_TYPE")
                 For Each Nome As String In Tabelle
                     Using Cmd As New SqliteCommand("PRAGMA table_info([" & Nome & "])", Motore)
                         Using Lettore As SqliteDataReader = Cmd.ExecuteReader()
                             While Lettore.Read()
                                 Dim Colonna As String = Lettore.GetString(1)
-                                If IsNothing(R(3)) OrElse String.Equals(Colonna, R(3), StringComparison.OrdinalIgnoreCase) Then Risultato.Rows.Add(Nothing, Nothing, Nome, Colonna, Lettore.GetInt64(0) + 1, Lettore.GetString(2))
+                                If IsNothing(R(3)) OrElse String.Equals(Colonna, R(3), StringComparison.OrdinalIgnoreCase) Then Risultato.Rows.Add(Nothing, Nothing, Nome, Colonna)
                             End While
                         End Using
                     End Using

@@ -2,13 +2,14 @@
 Public Class TabellaTests
 
     Private ReadOnly F As New Form
-    Private ReadOnly Tabella As New CTabella With {.Dock = DockStyle.Fill}
+    Private ReadOnly Tabella As CTabella
 
     Public Sub New()
         MMain.NT = New CPocketSell
         MMain.NT.Lingua = "en"
         MMain.DB = New CDati
         MMain.CE = New CEspressioni
+        Tabella = New CTabella With {.Dock = DockStyle.Fill}
         Dim Dati As New DataTable
         Dati.Columns.Add("gguid", GetType(String))
         Dati.Columns.Add("ind", GetType(Integer))

@@ -993,6 +993,7 @@ Friend Class CDati
     Public Function EliminaDefinitivamente(Sistema As CSistema, NomeTabella As String, GGUID As String, ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
+            If Not AnnullaMovimenti(Sistema, NomeTabella, GGUID, errore) Then Return False
             Using Cmd As New OleDbCommand("DELETE FROM " & NomeTabella & " WHERE gguid=?", Sistema.CN)
                 Cmd.Parameters.AddWithValue("@g", GGUID)
                 Cmd.ExecuteNonQuery()
@@ -1026,6 +1027,7 @@ Friend Class CDati
         errore.Reset()
         Try
             Dim GGUID As String = CStr(Dettaglio.ElencoCampi("gguid")(False))
+            If Eli = 1 AndAlso Not AnnullaMovimenti(Sistema, Dettaglio.NomeTabella, GGUID, errore) Then Return False
             Using Cmd As New OleDbCommand("UPDATE " & Dettaglio.NomeTabella & " SET eli=?, tid=?, ut=? WHERE gguid=?", Sistema.CN)
                 Cmd.Parameters.AddWithValue("@e", Eli)
                 Cmd.Parameters.AddWithValue("@t", MMain.NT.NTID())
@@ -1034,6 +1036,10 @@ Friend Class CDati
                 Cmd.ExecuteNonQuery()
             End Using
             If Dettaglio.ElencoCampi.ContainsKey("eli") Then Dettaglio.ElencoCampi("eli")(False) = Eli
+            If Eli = 0 Then
+                DocumentiInSospesoDaControllare.Add(Dettaglio.NomeTabella & "|" & GGUID)
+                If Not ControllaDocumentiInSospeso(Sistema, errore) Then Return False
+            End If
             If Sistema.Cloud Then SalvainSyncBOX(Sistema, Dettaglio.NomeTabella, GGUID, 0)
         Catch ex As Exception
             errore.CodiceErrore = "EDB16"
@@ -1066,6 +1072,7 @@ Friend Class CDati
             Riga("gguid") = GGUID
             If Schema.Columns.Contains("tid") Then Riga("tid") = MMain.NT.NTID()
             If Schema.Columns.Contains("ut") Then Riga("ut") = Sistema.NomeUtente
+            If Not AnnullaMovimenti(Sistema, Dettaglio.NomeTabella, GGUID, errore) Then Return False
             Dim Esiste As DataTable = Sistema.Tabella("SELECT gguid FROM " & Dettaglio.NomeTabella & " WHERE gguid=?", GGUID)
             If (IsNothing(Esiste) OrElse Esiste.Rows.Count = 0) AndAlso Schema.Columns.Contains("ind") AndAlso (IsDBNull(Riga("ind")) OrElse CInt(Riga("ind")) = 0) Then
                 Riga("ind") = RecuperaIND(Dettaglio.NomeTabella, Sistema)
@@ -1095,6 +1102,8 @@ Friend Class CDati
                 If Not InserisciFile(Sistema, Dettaglio.NomeTabella, F.GGUIDRif, F.NomeFile, F.Dati, F.Tipo, MMain.NT.NTID(), errore) Then Return False
             Next
             Dettaglio.ElencoTEMPFile.Clear()
+            DocumentiInSospesoDaControllare.Add(Dettaglio.NomeTabella & "|" & GGUID)
+            If Not ControllaDocumentiInSospeso(Sistema, errore) Then Return False
             Dettaglio.MODATT = False
         Catch ex As Exception
             errore.CodiceErrore = "EDB17"
@@ -1102,6 +1111,19 @@ Friend Class CDati
             Return False
         End Try
         Return True
+    End Function
+
+    ''' <summary>
+    ''' Undoes the stock movements that a stored document's state made (as sync undoes a changed
+    ''' document's), before the document is saved again, trashed or deleted.
+    ''' </summary>
+    Private Function AnnullaMovimenti(Sistema As CSistema, NomeTabella As String, GGUID As String, ByRef errore As CPocketSell.CErrore) As Boolean
+        Dim Sincro As New CSincro
+        Dim TabelleRicalcolo As New Dictionary(Of String, CSincro.DatTabellaRicalcolo)
+        Sincro.EstraiDocumentiStato(Sistema, TabelleRicalcolo, New Dictionary(Of String, String), New List(Of String))
+        Dim Inversi As New Dictionary(Of String, CSincro.DatRicalcoloInverso)
+        Sincro.AggiungiARicalcoliInversi(Sistema, Inversi, NomeTabella, GGUID, TabelleRicalcolo)
+        Return Inversi.Count = 0 OrElse Sincro.RicalcolaDocumentoInverso(Sistema, Inversi, errore)
     End Function
 
     ''' <summary>

@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>A document state with movements (CS-25): CalcolaDocumento moves the stock, the inverse recalculation undoes it.</summary>
+''' <summary>A document state with movements (CS-25): saving a document's card in a state with movements moves the stock; another state, or deleting it, undoes that.</summary>
 Public Class MovimentiTests
 
     Private ReadOnly Cartella As String = Path.Combine(Path.GetTempPath(), "zenrerex-mov-" & Guid.NewGuid.ToString("N"))
@@ -17,6 +17,7 @@ Public Class MovimentiTests
         MMain.Errore = New CPocketSell.CErrore
         MMain.DB = New CDati
         MMain.FM = Nothing
+        MMain.CE = New CEspressioni
     End Sub
 
     ''' <summary>A table as a package makes it, with its fields as the card designer saves them.</summary>
@@ -58,29 +59,28 @@ Public Class MovimentiTests
         Tabella("articoli_rows", New CDati.CCampo("articolo", "Item", CDati.TipoCampo.SottoTabella), New CDati.CCampo("quantita", "Qty", CDati.TipoCampo.NumeroVirgola))
         Tabella("documenti", Stato)
         Tabella("documenti_rows", New CDati.CCampo("articolo", "Item", CDati.TipoCampo.SottoTabella), New CDati.CCampo("quantita", "Qty", CDati.TipoCampo.NumeroVirgola))
-        ' The column where CalcolaDocumento notes the movements it made (ColonneCampo gives a state field none).
-        Assert.True(MMain.DB.CreaTabellaBase(S, "documenti", {({"dat_stato", "M"})}, Errore), Errore.MessaggioErrore)
 
         Dim Bici As String = Riga("articoli", "qta", 1)
         Dim Ruota As String = Riga("articoli", "qta", 20)
         Riga("articoli_rows", "gguidp", Bici, "articolo", "Wheel", "gguid_articolo", Ruota, "quantita", 2)
-        Dim Documento As String = Riga("documenti", "stato", "Done")
+        Dim Documento As String = Riga("documenti", "stato", "Draft")
         Riga("documenti_rows", "gguidp", Documento, "articolo", "Bike", "gguid_articolo", Bici, "quantita", 3)
 
-        MMain.DB.DocumentiInSospesoDaControllare.Add("documenti|" & Documento)
-        Assert.True(MMain.DB.ControllaDocumentiInSospeso(S, Errore), Errore.MessaggioErrore)
+        ' The document's card saved in "Done" moves the stock; saved back in "Draft", or deleted, it undoes that.
+        MMain.NT.Sistema = S
+        Assert.True(S.EseguiSQL("INSERT INTO so_tables (gguid, tablename, eli) VALUES ('DOC', 'documenti', 0)", Errore, "T1"), Errore.MessaggioErrore)
+        Dim Scheda As New CDettaglioMobile With {.TabellaDB = MMain.DB.CreaCTabellaDB(S, "documenti"), .GGUID = Documento}
+        Scheda.ElencoCampi("stato")(False) = "Done"
+        Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
         Assert.Equal(4.0, Qta(Bici))
         Assert.Equal(14.0, Qta(Ruota))
-
-        ' Back to Draft, as a sync takes a changed document: its old movements are undone, the new state's applied.
-        Dim Sincro As New CSincro
-        Dim TabelleRicalcolo As New Dictionary(Of String, CSincro.DatTabellaRicalcolo)
-        Sincro.EstraiDocumentiStato(S, TabelleRicalcolo, New Dictionary(Of String, String), New List(Of String))
-        Dim Inversi As New Dictionary(Of String, CSincro.DatRicalcoloInverso)
-        Sincro.AggiungiARicalcoliInversi(S, Inversi, "documenti", Documento, TabelleRicalcolo)
-        Assert.True(S.EseguiSQL("UPDATE documenti SET stato='Draft'", Errore, "T1"), Errore.MessaggioErrore)
-        Assert.True(Sincro.RicalcolaDocumentoInverso(S, Inversi, Errore), Errore.MessaggioErrore)
-        Assert.True(Sincro.CalcolaDocumento(S, Documento, "documenti", Errore), Errore.MessaggioErrore)
+        Scheda.ElencoCampi("stato")(False) = "Draft"
+        Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
+        Assert.Equal(1.0, Qta(Bici))
+        Assert.Equal(20.0, Qta(Ruota))
+        Scheda.ElencoCampi("stato")(False) = "Done"
+        Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
+        Assert.True(MMain.DB.EliminaDefinitivamente(S, "documenti", Documento, Errore), Errore.MessaggioErrore)
         Assert.Equal(1.0, Qta(Bici))
         Assert.Equal(20.0, Qta(Ruota))
         S.CN.Close()

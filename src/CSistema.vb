@@ -570,6 +570,8 @@ Friend Class CSistema
             If Not IsNothing(V("categories")) Then CategoriaUtente = CDbl(V("categories"))
             If Not IsNothing(V("optionsadmin")) Then OpzioniAdmin = CBool(V("optionsadmin"))
             If Not IsNothing(V("optionsbase")) Then OpzioniBase = CBool(V("optionsbase"))
+            ' A local database's administrator is its user marked admin (a cloud one's comes from the account).
+            If Not Cloud AndAlso Not IsNothing(V("admin")) Then Amministratore = CBool(V("admin"))
             If Not IsNothing(V("password_hash")) Then PassWordUtente = CStr(V("password_hash"))
             ParametriUtente = New JObject
             If Not IsNothing(V("param")) AndAlso CStr(V("param")) <> "" Then

@@ -59,6 +59,8 @@ Public Class DataBaseTests
         F.CTestone3.TestoInserito = Account.PasswordAccount
         Dim Primo As CSistema = F.CreaSistemaLocale(Account, New Dictionary(Of String, Object), False, Errore)
         Assert.True(Primo.ApriSistema(Account.NomeAccount, Account.PasswordAccount, Errore, False, True), Errore.MessaggioErrore)
+        ' Its creator is the local database's administrator.
+        Assert.True(Primo.Amministratore)
         MMain.NT.Sistema = Primo
         ' Added to the account from the main window (FStart AggiungiDataBase): the open system's user and password.
         Dim G As New FStart With {.SAccount = Account}

@@ -1373,6 +1373,18 @@ Friend Class CDati
                 If T.Key.StartsWith("so_") Then Colonne = ColonneRecord.Concat(T.Value)
                 If Not CreaTabellaBase(Sistema, T.Key, Colonne, errore) Then Return False
             Next
+            ' The configuration tables (those a package copies, CSincro.EstraiDataBase) stand in so_tables too, so that sync sends their rows (CSincro.Estrai_SynBOX).
+            For Each Nome As String In {"so_counters", "so_lists", "so_schemes", "so_schemesmo", "so_prints", "so_scripts", "so_scriptslua", "so_forms", "so_allocators", "so_constant", "so_archives", "so_mails", "so_trees", "so_categories", "so_reports"}
+                If Sistema.Tabella("SELECT gguid FROM so_tables WHERE tablename=?", Nome).Rows.Count > 0 Then Continue For
+                Using Cmd As New OleDbCommand("INSERT INTO so_tables (gguid,ind,tid,eli,arc,ut,tablename,tablelabel,tabletype,displayable,editable,eliminable,syncyes,syncsel) VALUES (?,0,?,0,0,?,?,?,0,-1,-1,0,-1,-1)", Sistema.CN)
+                    Cmd.Parameters.AddWithValue("@g", GGUIDCORTO())
+                    Cmd.Parameters.AddWithValue("@t", MMain.NT.NTID())
+                    Cmd.Parameters.AddWithValue("@u", NomeUtente)
+                    Cmd.Parameters.AddWithValue("@n", Nome)
+                    Cmd.Parameters.AddWithValue("@l", Nome)
+                    Cmd.ExecuteNonQuery()
+                End Using
+            Next
             If Not Cloud AndAlso NomeUtente <> "" Then
                 Dim U As DataTable = Sistema.Tabella("SELECT COUNT(*) AS nr FROM so_localusers WHERE eli=0")
                 If Not IsNothing(U) AndAlso CInt(U.Rows(0)("nr")) = 0 Then

@@ -244,7 +244,7 @@ Module Master
         Dim D As New JObject From {{"name", Nome}, {"label", Etichetta}, {"seed", Seme}, {"size", "0"}, {"scadenza_tid", 0},
             {"owner", U("id")}, {"deleted", False}, {"tid", Tid()}, {"counters", New JObject},
             {"users", New JObject From {{Proprietario, New JObject From {{"gguid", Proprietario}, {"username", U("email")}, {"id", U("id")}, {"eli", 0},
-                {"admin", 1}, {"categories", 0}, {"param", "{""is_admin"":1,""is_user"":0}"}, {"tid", Tid()}}}}}}
+                {"admin", 1}, {"categories", -1}, {"param", "{""is_admin"":1,""is_user"":0}"}, {"tid", Tid()}}}}}}
         A.Database(Nome) = D
         A.Salva("database")
         Return D

@@ -122,7 +122,8 @@ Module Sync
     End Function
 
     Private Function Vive(D As JObject) As Integer
-        Return CType(Righe(D)("sync_box"), JObject).Properties.Count(Function(p) p.Value("command").ToString <> "delete")
+        ' The configuration tables' rows (so_forms, so_lists ...) are not records of the space.
+        Return CType(Righe(D)("sync_box"), JObject).Properties.Count(Function(p) p.Value("command").ToString <> "delete" AndAlso Not p.Value("tablename").ToString.StartsWith("so_"))
     End Function
 
     Private Function Dopo(Sezione As JToken, T As Double) As IOrderedEnumerable(Of JToken)
@@ -166,7 +167,7 @@ Module Sync
         Dim Box As JObject = R("sync_box")
         Dim Nuove As Integer = 0
         For Each X As JObject In If(B("sync_box"), New JArray)
-            If X("command").ToString <> "delete" AndAlso IsNothing(Box(X("tablename").ToString & "|" & X("gguid").ToString)) Then Nuove += 1
+            If X("command").ToString <> "delete" AndAlso Not X("tablename").ToString.StartsWith("so_") AndAlso IsNothing(Box(X("tablename").ToString & "|" & X("gguid").ToString)) Then Nuove += 1
         Next
         If Nuove > 0 AndAlso Vive(D) + Nuove > LimiteRecord Then Return KO("413", "The free cloud space holds " & LimiteRecord & " records")
         If Not Admin AndAlso (Not IsNothing(B("tables")) OrElse Not IsNothing(B("fields")) OrElse Not IsNothing(B("del_tables")) OrElse Not IsNothing(B("del_fields"))) Then

@@ -98,6 +98,8 @@ Public Class SincroTests
         Dim A As CSistema = SistemaCloud(Email)
         Dim AccountA As CPocketSell.CSettaggi = MMain.NT.AccountMCP(Email)
         Dim Riga As DataRow = SalvaCliente(A, Nothing, "Rossi", Errore)
+        ' A module of the database (so_forms) goes with it.
+        Assert.True(A.EseguiSQL("INSERT INTO so_forms (gguid, ind, tid, eli, arc, tablename, formtype, formlabel, displayable, clienttype) VALUES ('m1', 1, " & MMain.NT.NTID & ", 0, 0, 'clienti', 2, 'Customers', -1, 3)", Errore, "T1"), Errore.MessaggioErrore)
         Assert.True(MMain.DB.InserisciFile(A, "*welcome*", "welcome", "welcome.png", New Bitmap(4, 4), CDati.CTEMPFile.TipoFile.Immagine, MMain.NT.NTID, Errore), Errore.MessaggioErrore)
         Assert.True(New CSincro().Sincronizza(AccountA, A, Errore), Errore.MessaggioErrore)
 
@@ -112,6 +114,7 @@ Public Class SincroTests
         Dim Sincronizza = Sub(S As CSistema, Account As CPocketSell.CSettaggi) Assert.True(New CSincro().Sincronizza(Account, S, Errore), Errore.MessaggioErrore)
         Sincronizza(B, AccountB)
         Assert.Equal("Rossi", Nome())
+        Assert.Equal(1, B.Tabella("SELECT gguid FROM so_forms WHERE formlabel='Customers'").Rows.Count)
         ' After the first download the welcome images come down too (FMain.ApriDatabase).
         Assert.True(New CSincro().ScaricaWelcome(AccountB, B))
         Assert.NotNull(MMain.DB.RecuperaFile(B, "*welcome*", "welcome"))
@@ -150,7 +153,8 @@ Public Class SincroTests
         Assert.Equal(Replace(MMain.NT.TR("CONTACTDEALER"), "*D*", MMain.NomeProgramma), Messaggio)
         Assert.Contains(vbTab & "full@mail.example" & vbTab & "cloud space" & vbTab, File.ReadAllText(Path.Combine(Servizio.Cartella, "posta.txt")))
         Dim Spazio As Dictionary(Of String, Object) = New CSincro().RecuperaSpazioCloud(MMain.NT.AccountMCP("full@mail.example"), A, Errore)
-        Assert.Equal(Spazio("records_limit"), Spazio("records"))
+        ' The server holds what fitted before the block (1000 rows) that would have gone beyond the limit.
+        Assert.InRange(CInt(Spazio("records")), CInt(Spazio("records_limit")) - 1000, CInt(Spazio("records_limit")))
         A.CN.Close()
     End Sub
 

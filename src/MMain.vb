@@ -1,4 +1,4 @@
-''' <summary>
+﻿''' <summary>
 ''' The program's globals: the core objects, names and codes, links, flags, fonts and colours.
 ''' </summary>
 Friend Module MMain
@@ -176,9 +176,10 @@ Friend Module MMain
             NT.Sistema = Sistema
             NT.ControllaChiavi(NT.Sistema)
         End If
+        ' The main window is made first: the system's sections (the map) build their panels on it.
+        FM = New FMain
         ' The system's compiled and Lua scripts, tables and constants, which the main window's load runs from.
         NT.Sistema.ProcedureInizio(NT.SuperU, Errore)
-        FM = New FMain
         Application.Run(FM)
     End Sub
 

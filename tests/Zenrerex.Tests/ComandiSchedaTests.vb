@@ -281,4 +281,51 @@ Public Class ComandiSchedaTests
         Chiudi()
     End Sub
 
+    ''' <summary>PS-12: a Lua function of the table is offered in the card's actions menu and runs on the card.</summary>
+    <Fact>
+    Public Sub FunzioneLua_DalMenuAzioniSiEsegue()
+        Dim D = Scheda(Sub(J) CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_scriptslua"}, {"gguid", "S1"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 1}, {"eli", 0}, {"tablename", "contacts"}, {"scriptname", "Greet"}, {"scripttype", CInt(CPocketSell.TipoScript.AzioneScheda)}, {"scriptbody", "print('hello card')"}, {"scriptenable", -1}, {"scriptclient", 1}}}}))
+        Dim Bottone As New Button
+        CType(D, Control).Controls.Add(Bottone)
+        MMain.LUA.TestoConsole = New TextBox With {.Multiline = True}
+        MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
+        Assert.Contains(Voci, Function(V) V.Caption = "Greet")
+        Premi("SCRIPTLUA")
+        Assert.Contains("hello card", MMain.LUA.TestoConsole.Text)
+        Chiudi()
+    End Sub
+
+    ''' <summary>PS-20: the SQL console's export asks for a file and writes the grid there (CSV with ";").</summary>
+    <Fact>
+    Public Sub EsportaGriglia_ScriveIlFileScelto()
+        Scheda()
+        Dim Console As New CSQL
+        Dim Premi = Sub(Indice As Integer) GetType(DevExpress.XtraEditors.ButtonEdit).GetMethod("PremiBottone", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Console.ButtonEdit1, {Console.ButtonEdit1.Properties.Buttons(Indice)})
+        Console.ButtonEdit1.Text = "SELECT name, email FROM contacts"
+        Premi(0)
+        Dim Uscita As String = Path.Combine(Cartella, "contacts.csv")
+        Dim Attesa As New Timer With {.Interval = 100}
+        AddHandler Attesa.Tick, Sub()
+                                    Dim F As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(X) X.Visible AndAlso X.Text = MMain.NT.TR("SELECTFILENAME"))
+                                    If IsNothing(F) Then Exit Sub
+                                    Attesa.Stop()
+                                    Dim Nome As ComboBox = Nothing
+                                    Dim Cerca As Action(Of Control) = Nothing
+                                    Cerca = Sub(C)
+                                                For Each X As Control In C.Controls
+                                                    If TypeOf X Is ComboBox AndAlso X.Text.EndsWith("_Data") Then Nome = X
+                                                    Cerca(X)
+                                                Next
+                                            End Sub
+                                    Cerca(F)
+                                    Nome.Text = Uscita
+                                    CType(F.AcceptButton, Button).PerformClick()
+                                End Sub
+        Attesa.Start()
+        Premi(1)
+        Assert.Equal(MMain.NT.TR("EXPORTDATACOMPLETE"), MMain.FM.NavButton2.Caption)
+        Assert.Contains("Anna Bianchi;anna@mail.example", File.ReadAllText(Uscita))
+        Chiudi()
+    End Sub
+
 End Class

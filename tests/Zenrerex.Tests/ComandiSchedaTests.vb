@@ -328,4 +328,38 @@ Public Class ComandiSchedaTests
         Chiudi()
     End Sub
 
+    ''' <summary>DA-1: the floating card asks to save before it closes with changes, then reopens at the size it was left at.</summary>
+    <Fact>
+    Public Sub SchedaMobile_ChiedeDiSalvareERiapreAllaSuaDimensione()
+        Dim D = Scheda()
+        Dim GGUID As String = D.ElencoCampi("gguid")(False)
+        Dim F As FDettaglioA = CType(CType(D, Control).FindForm, FDettaglioA)
+        F.Size = New Size(640, 420)
+        D.ElencoCampi("name").Controllo(False) = "Anna Rossi"
+        F.Close()
+        Assert.Equal({"SALVAECHIUDI", "CHIUDI"}, Comandi())
+        Premi("SALVAECHIUDI")
+        Assert.DoesNotContain(F, MMain.FormAttivi)
+        Assert.Equal("Anna Rossi", MMain.NT.Sistema.Tabella("SELECT name FROM contacts").Rows(0)(0))
+        Dim Di = MMain.FM.AggiungiDettaglio(Nothing, GGUID, MMain.FM.Moduli.Single(Function(M) M.NomeTabella = "contacts"), Nothing, Nothing, Errore)
+        Assert.Equal(New Size(640, 420), CType(Di, Control).FindForm.Size)
+        Chiudi()
+    End Sub
+
+    ''' <summary>PS-21: the field picker lists the table's fields and gives back the one picked.</summary>
+    <Fact>
+    Public Sub SceltaCampo_DaIlCampoScelto()
+        Scheda()
+        Dim T As CDati.CTabellaDB = MMain.DB.CreaCTabellaDB(MMain.NT.Sistema, "contacts")
+        Dim Scelto As String = ""
+        QuandoSiApre(Of FSceltaSuTabella)(Sub(F)
+                                              F.CTabella1.VistaGriglia.FocusedRowHandle = 1
+                                              Scelto = F.CTabella1.VistaGriglia.GetDataRow(1)("nomecampo")
+                                              F.SimpleButtonOK.PerformClick()
+                                          End Sub)
+        Assert.Equal(T.ListaCampi(1), MMain.NT.SceltaCampo("contacts", T.ListaCampi.Select(Function(N) T.Campi(N)).ToList))
+        Assert.Equal(T.ListaCampi(1), Scelto)
+        Chiudi()
+    End Sub
+
 End Class

@@ -362,4 +362,19 @@ Public Class ComandiSchedaTests
         Chiudi()
     End Sub
 
+    ''' <summary>FM-24: closing the main window saves the settings, backs the database file up when asked to, and closes the database.</summary>
+    <Fact>
+    Public Sub ChiusuraProgramma_FaIlBackupEChiudeIlDatabase()
+        Scheda()
+        Dim S As CSistema = MMain.NT.Sistema
+        S.CartellaBackup = Cartella
+        S.TipoBackup = 1
+        MMain.FM.Close()
+        MMain.FM = Nothing
+        Using Z As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(Path.Combine(Cartella, "bk_" & S.NomeSistema & ".zip"))
+            Assert.Equal(Path.GetFileName(S.PercorsoDataBase), Z.Entries.Single.FileName)
+        End Using
+        Assert.Null(S.CN)
+    End Sub
+
 End Class

@@ -281,10 +281,13 @@ Public Class ComandiSchedaTests
         Chiudi()
     End Sub
 
-    ''' <summary>PS-12: a Lua function of the table is offered in the card's actions menu and runs on the card.</summary>
+    ''' <summary>PS-12: a Lua function of the table is offered in the card's actions menu and runs on the card; a row function of a grid on the card, in the grid's Scripts menu, on its row.</summary>
     <Fact>
     Public Sub FunzioneLua_DalMenuAzioniSiEsegue()
-        Dim D = Scheda(Sub(J) CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_scriptslua"}, {"gguid", "S1"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 1}, {"eli", 0}, {"tablename", "contacts"}, {"scriptname", "Greet"}, {"scripttype", CInt(CPocketSell.TipoScript.AzioneScheda)}, {"scriptbody", "print('hello card')"}, {"scriptenable", -1}, {"scriptclient", 1}}}}))
+        Dim D = Scheda(Sub(J)
+                           CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_scriptslua"}, {"gguid", "S1"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 1}, {"eli", 0}, {"tablename", "contacts"}, {"scriptname", "Greet"}, {"scripttype", CInt(CPocketSell.TipoScript.AzioneScheda)}, {"scriptbody", "print('hello card')"}, {"scriptenable", -1}, {"scriptclient", 1}}}})
+                           CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_scriptslua"}, {"gguid", "S2"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 2}, {"eli", 0}, {"tablename", "lines"}, {"scriptname", "Row"}, {"scripttype", CInt(CPocketSell.TipoScript.AzioneRigaTabella)}, {"scriptbody", "print('hello row')"}, {"scriptenable", -1}, {"scriptclient", 1}}}})
+                       End Sub)
         Dim Bottone As New Button
         CType(D, Control).Controls.Add(Bottone)
         MMain.LUA.TestoConsole = New TextBox With {.Multiline = True}
@@ -292,6 +295,11 @@ Public Class ComandiSchedaTests
         Assert.Contains(Voci, Function(V) V.Caption = "Greet")
         Premi("SCRIPTLUA")
         Assert.Contains("hello card", MMain.LUA.TestoConsole.Text)
+        Dim Tabella As New CTabella With {.NomeTabella = "lines", .Dettaglio = D}
+        CType(D, Control).Controls.Add(Tabella)
+        Tabella.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = "SCRIPT").PerformClick()
+        Premi("SCRIPTTABELLALUA")
+        Assert.Contains("hello row", MMain.LUA.TestoConsole.Text)
         Chiudi()
     End Sub
 

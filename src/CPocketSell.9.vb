@@ -519,13 +519,13 @@ Partial Class CPocketSell
     ''' <summary>
     ''' Returns the text after "data source" (matched case-insensitively), skipping the one
     ''' character that follows it, normally "=". E.g. "Provider=X;Data Source=C:\db\a.mdb;Persist
-    ''' Security Info=False" gives "C:\db\a.mdb". The path must be followed by ";", otherwise Mid
-    ''' gets a negative length and throws.
+    ''' Security Info=False" gives "C:\db\a.mdb". The path ends at the next ";" or at the end; a
+    ''' string without a data source (a cloud system not yet downloaded) gives "".
     ''' </summary>
     Public Function EstraiPercorsoDBAcces(ByVal StringaConnessione As String) As String
         Dim r As String = Trim(Mid(StringaConnessione, InStr(LCase(StringaConnessione), "data source") + 11))
         r = Mid(r, 2)
-        r = Trim(Mid(r, 1, InStr(r, ";") - 1))
+        r = Trim(Split(r, ";")(0))
         Return r
     End Function
 

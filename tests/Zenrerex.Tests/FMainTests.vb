@@ -1,5 +1,13 @@
-''' <summary>The main window's wait switch, under every name the code calls it by.</summary>
+Imports System.IO
+
+''' <summary>The main window's wait switch, under every name the code calls it by; the databases it makes.</summary>
 Public Class FMainTests
+    Implements IClassFixture(Of ServerAvviato)
+
+    Private ReadOnly Cartella As String = Path.Combine(Path.GetTempPath(), "zenrerex-fmain-" & Guid.NewGuid.ToString("N"))
+
+    Public Sub New(S As ServerAvviato)
+    End Sub
 
     <Fact>
     Public Sub VisualizzaAttesa_MostraEChiudeLaFinestraDiAttesa()
@@ -16,6 +24,37 @@ Public Class FMainTests
         MMain.FM("", "") = False
         Assert.False(MMain.FM.SplashScreenManager1.IsSplashFormVisible)
         MMain.FM.Dispose()
+        MMain.FM = Nothing
+    End Sub
+
+    ''' <summary>FM-13: a new cloud database made from the main window joins the account and its stored list; the user may leave it closed.</summary>
+    <Fact>
+    Public Sub GeneraCloudZero_IlNuovoDatabaseEntraNellAccount()
+        Dim Errore As New CPocketSell.CErrore
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        MMain.LUA = New CLUA
+        MMain.CE = New CEspressioni
+        Programma(Cartella)
+        MMain.ControllaMail = False
+        Dim Account As CPocketSell.CSettaggi = New CSincro().CreaAccountPocketSell("fm13@mail.example", "Strong-Pass-123", "", New Dictionary(Of String, Object), Errore)
+        MMain.ControllaMail = True
+        Assert.True(Account IsNot Nothing, Errore.MessaggioErrore)
+        MMain.NT.AccountMCP = New Dictionary(Of String, CPocketSell.CSettaggi) From {{Account.NomeAccount, Account}}
+        MMain.NT.AccountAttuale = Account.NomeAccount
+        Dim S As CSistema = SistemaConClienti(Account, "Strong-Pass-123", Errore)
+        Account.Sistemi.Add(S)
+        MMain.FM = New FMain
+        MMain.FM.Show()
+        QuandoSiApre(Of FMessaggio)(Sub(F) F.Close())
+        Assert.True(MMain.FM.GeneraCloudZero(S, False, "BASICEN", "Second", Errore), Errore.MessaggioErrore)
+        Assert.True(Account.Sistemi.Single(Function(X) X.Etichetta = "Second").Cloud)
+        Assert.Same(S, MMain.NT.Sistema)
+        Dim Letti = MMain.NT.CaricaSettaggiMCP(MMain.NT.CNMCP, Errore)
+        Assert.True(Letti IsNot Nothing, Errore.MessaggioErrore)
+        Assert.Contains(Letti(Account.NomeAccount).Sistemi, Function(X) X.Etichetta = "Second")
+        MMain.FM.Close()
         MMain.FM = Nothing
     End Sub
 

@@ -72,6 +72,8 @@ Public Class CContenitoreMappa
 
             Dim query As String = "SELECT * FROM rapportini WHERE eli=0 AND inizio>=? AND fine<=? ORDER BY inizio"
             Dim tabella As DataTable = NT.Sistema.Tabella(query, inizio, fine)
+            ' A database without reports (no rapportini table) shows none.
+            If IsNothing(tabella) Then Exit Sub
             Dim tabellarapportini As DataTable = Me.TabellaRapportini()
 
             For Each rapp As DataRow In tabella.Rows

@@ -46,6 +46,10 @@ Public Class ComandiSchedaTests
     End Function
 
     Private Sub Chiudi()
+        For Each F As Form In Application.OpenForms.Cast(Of Form).Where(Function(X) X IsNot MMain.FM).ToList
+            F.Dispose()
+        Next
+        If IsNothing(MMain.FM) Then Exit Sub
         MMain.FM.Close()
         MMain.FM = Nothing
     End Sub
@@ -383,6 +387,18 @@ Public Class ComandiSchedaTests
             Assert.Equal(Path.GetFileName(S.PercorsoDataBase), Z.Entries.Single.FileName)
         End Using
         Assert.Null(S.CN)
+        Chiudi()
+    End Sub
+
+    ''' <summary>BM-17: on a database without reports the service map section stays out, and no error shows.</summary>
+    <Fact>
+    Public Sub Mappa_SenzaRapportiniNonMostraErrori()
+        Scheda()
+        Dim Stato As String = MMain.FM.NavButton2.Caption
+        MMain.NT.Sistema.CaricaSezioniEsterne(Errore)
+        Assert.DoesNotContain(MMain.NT.Sistema.ListaSezioniEsterne.Values, Function(S) TypeOf S Is CSezioneMappa)
+        Assert.Equal(Stato, MMain.FM.NavButton2.Caption)
+        Chiudi()
     End Sub
 
 End Class

@@ -46,6 +46,10 @@ Public Class ComandiSchedaTests
     End Function
 
     Private Sub Chiudi()
+        For Each F As Form In Application.OpenForms.Cast(Of Form).Where(Function(X) X IsNot MMain.FM).ToList
+            F.Dispose()
+        Next
+        If IsNothing(MMain.FM) Then Exit Sub
         MMain.FM.Close()
         MMain.FM = Nothing
     End Sub
@@ -278,6 +282,122 @@ Public Class ComandiSchedaTests
         Assert.Equal(1110, CDbl(D.ElencoCampi("calc")(False)))
         Assert.True(D.MODATT)
         Assert.True(D.Salva(Errore), Errore.MessaggioErrore)
+        Chiudi()
+    End Sub
+
+    ''' <summary>PS-12: a Lua function of the table is offered in the card's actions menu and runs on the card; a row function of a grid on the card, in the grid's Scripts menu, on its row.</summary>
+    <Fact>
+    Public Sub FunzioneLua_DalMenuAzioniSiEsegue()
+        Dim D = Scheda(Sub(J)
+                           CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_scriptslua"}, {"gguid", "S1"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 1}, {"eli", 0}, {"tablename", "contacts"}, {"scriptname", "Greet"}, {"scripttype", CInt(CPocketSell.TipoScript.AzioneScheda)}, {"scriptbody", "print('hello card')"}, {"scriptenable", -1}, {"scriptclient", 1}}}})
+                           CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_scriptslua"}, {"gguid", "S2"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 2}, {"eli", 0}, {"tablename", "lines"}, {"scriptname", "Row"}, {"scripttype", CInt(CPocketSell.TipoScript.AzioneRigaTabella)}, {"scriptbody", "print('hello row')"}, {"scriptenable", -1}, {"scriptclient", 1}}}})
+                       End Sub)
+        Dim Bottone As New Button
+        CType(D, Control).Controls.Add(Bottone)
+        MMain.LUA.TestoConsole = New TextBox With {.Multiline = True}
+        MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
+        Assert.Contains(Voci, Function(V) V.Caption = "Greet")
+        Premi("SCRIPTLUA")
+        Assert.Contains("hello card", MMain.LUA.TestoConsole.Text)
+        Dim Tabella As New CTabella With {.NomeTabella = "lines", .Dettaglio = D}
+        CType(D, Control).Controls.Add(Tabella)
+        Tabella.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = "SCRIPT").PerformClick()
+        Premi("SCRIPTTABELLALUA")
+        Assert.Contains("hello row", MMain.LUA.TestoConsole.Text)
+        Chiudi()
+    End Sub
+
+    ''' <summary>PS-20: the SQL console's export asks for a file and writes the grid there (CSV with ";").</summary>
+    <Fact>
+    Public Sub EsportaGriglia_ScriveIlFileScelto()
+        Scheda()
+        Dim Console As New CSQL
+        Dim Premi = Sub(Indice As Integer) GetType(DevExpress.XtraEditors.ButtonEdit).GetMethod("PremiBottone", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Console.ButtonEdit1, {Console.ButtonEdit1.Properties.Buttons(Indice)})
+        Console.ButtonEdit1.Text = "SELECT name, email FROM contacts"
+        Premi(0)
+        Dim Uscita As String = Path.Combine(Cartella, "contacts.csv")
+        Dim Attesa As New Timer With {.Interval = 100}
+        AddHandler Attesa.Tick, Sub()
+                                    Dim F As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(X) X.Visible AndAlso X.Text = MMain.NT.TR("SELECTFILENAME"))
+                                    If IsNothing(F) Then Exit Sub
+                                    Attesa.Stop()
+                                    Dim Nome As ComboBox = Nothing
+                                    Dim Cerca As Action(Of Control) = Nothing
+                                    Cerca = Sub(C)
+                                                For Each X As Control In C.Controls
+                                                    If TypeOf X Is ComboBox AndAlso X.Text.EndsWith("_Data") Then Nome = X
+                                                    Cerca(X)
+                                                Next
+                                            End Sub
+                                    Cerca(F)
+                                    Nome.Text = Uscita
+                                    CType(F.AcceptButton, Button).PerformClick()
+                                End Sub
+        Attesa.Start()
+        Premi(1)
+        Assert.Equal(MMain.NT.TR("EXPORTDATACOMPLETE"), MMain.FM.NavButton2.Caption)
+        Assert.Contains("Anna Bianchi;anna@mail.example", File.ReadAllText(Uscita))
+        Chiudi()
+    End Sub
+
+    ''' <summary>DA-1: the floating card asks to save before it closes with changes, then reopens at the size it was left at.</summary>
+    <Fact>
+    Public Sub SchedaMobile_ChiedeDiSalvareERiapreAllaSuaDimensione()
+        Dim D = Scheda()
+        Dim GGUID As String = D.ElencoCampi("gguid")(False)
+        Dim F As FDettaglioA = CType(CType(D, Control).FindForm, FDettaglioA)
+        F.Size = New Size(640, 420)
+        D.ElencoCampi("name").Controllo(False) = "Anna Rossi"
+        F.Close()
+        Assert.Equal({"SALVAECHIUDI", "CHIUDI"}, Comandi())
+        Premi("SALVAECHIUDI")
+        Assert.DoesNotContain(F, MMain.FormAttivi)
+        Assert.Equal("Anna Rossi", MMain.NT.Sistema.Tabella("SELECT name FROM contacts").Rows(0)(0))
+        Dim Di = MMain.FM.AggiungiDettaglio(Nothing, GGUID, MMain.FM.Moduli.Single(Function(M) M.NomeTabella = "contacts"), Nothing, Nothing, Errore)
+        Assert.Equal(New Size(640, 420), CType(Di, Control).FindForm.Size)
+        Chiudi()
+    End Sub
+
+    ''' <summary>PS-21: the field picker lists the table's fields and gives back the one picked.</summary>
+    <Fact>
+    Public Sub SceltaCampo_DaIlCampoScelto()
+        Scheda()
+        Dim T As CDati.CTabellaDB = MMain.DB.CreaCTabellaDB(MMain.NT.Sistema, "contacts")
+        Dim Scelto As String = ""
+        QuandoSiApre(Of FSceltaSuTabella)(Sub(F)
+                                              F.CTabella1.VistaGriglia.FocusedRowHandle = 1
+                                              Scelto = F.CTabella1.VistaGriglia.GetDataRow(1)("nomecampo")
+                                              F.SimpleButtonOK.PerformClick()
+                                          End Sub)
+        Assert.Equal(T.ListaCampi(1), MMain.NT.SceltaCampo("contacts", T.ListaCampi.Select(Function(N) T.Campi(N)).ToList))
+        Assert.Equal(T.ListaCampi(1), Scelto)
+        Chiudi()
+    End Sub
+
+    ''' <summary>FM-24: closing the main window saves the settings, backs the database file up when asked to, and closes the database.</summary>
+    <Fact>
+    Public Sub ChiusuraProgramma_FaIlBackupEChiudeIlDatabase()
+        Scheda()
+        Dim S As CSistema = MMain.NT.Sistema
+        S.CartellaBackup = Cartella
+        S.TipoBackup = 1
+        MMain.FM.Close()
+        MMain.FM = Nothing
+        Using Z As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(Path.Combine(Cartella, "bk_" & S.NomeSistema & ".zip"))
+            Assert.Equal(Path.GetFileName(S.PercorsoDataBase), Z.Entries.Single.FileName)
+        End Using
+        Assert.Null(S.CN)
+        Chiudi()
+    End Sub
+
+    ''' <summary>BM-17: on a database without reports the service map section stays out, and no error shows.</summary>
+    <Fact>
+    Public Sub Mappa_SenzaRapportiniNonMostraErrori()
+        Scheda()
+        Dim Stato As String = MMain.FM.NavButton2.Caption
+        MMain.NT.Sistema.CaricaSezioniEsterne(Errore)
+        Assert.DoesNotContain(MMain.NT.Sistema.ListaSezioniEsterne.Values, Function(S) TypeOf S Is CSezioneMappa)
+        Assert.Equal(Stato, MMain.FM.NavButton2.Caption)
         Chiudi()
     End Sub
 

@@ -67,6 +67,48 @@ Partial Friend Class CBOXSottoTabella
     End Sub
 
     ''' <summary>
+    ''' Reads into the grid the rows of the linked table (param "ntab") that meet the field's
+    ''' condition (param "cond"), its [field] keys taking the current values of the card's fields
+    ''' and its other keys their values in Condizioni.
+    ''' </summary>
+    Public Function CaricaRighe(ByRef errore As CPocketSell.CErrore) As Boolean
+        errore.Reset()
+        Try
+            Dim NomeTabella As String = CStr(Campo.Parametri("ntab"))
+            Dim SQL As String = "SELECT * FROM " & NomeTabella & " WHERE eli=0 AND arc<9000"
+            If Campo.Parametri.ContainsKey("cond") AndAlso CStr(Campo.Parametri("cond")) <> "" Then
+                Dim Cond As String = CStr(Campo.Parametri("cond"))
+                For Each Chiave As String In New List(Of String)(Condizioni.Keys)
+                    Dim NomeCampo As String = Chiave.Trim("["c, "]"c)
+                    If Chiave.StartsWith("[") AndAlso Not IsNothing(ControlloPadre) AndAlso ControlloPadre.ElencoCampi.ContainsKey(NomeCampo) Then
+                        Condizioni(Chiave) = MMain.DB.PreparaCampoXSQL(ControlloPadre.ElencoCampi(NomeCampo).TipoCampo, MMain.NT.Sistema.TipoDB, ControlloPadre.ElencoCampi(NomeCampo)(False))
+                    End If
+                    If Not IsNothing(Condizioni(Chiave)) Then Cond = Replace(Cond, Chiave, Condizioni(Chiave))
+                Next
+                SQL &= " AND (" & Cond & ")"
+            End If
+            Dim Righe As DataTable = MMain.NT.Sistema.Tabella(SQL & " ORDER BY ind")
+            If IsNothing(Righe) Then Throw New Exception(MMain.NT.TR("NOTABLE") & " " & NomeTabella)
+            If IsNothing(Griglia.DataSource) AndAlso Not MMain.DB.GeneraGrigliaDati(MMain.NT.Sistema, NomeTabella, VistaGriglia, False, errore) Then Return False
+            Griglia.DataSource = Righe
+        Catch ex As Exception
+            errore.CodiceErrore = "E394"
+            errore.MessaggioErrore = ex.Message
+            Return False
+        End Try
+        Return True
+    End Function
+
+    ''' <summary>A left click on a row chooses it: its values go to the card or the grid row, and the box closes.</summary>
+    Private Sub VistaGriglia_MouseDown(sender As Object, e As MouseEventArgs) Handles VistaGriglia.MouseDown
+        Dim Info As DevExpress.XtraGrid.Views.Grid.ViewInfo.GridHitInfo = VistaGriglia.CalcHitInfo(New Point(e.X, e.Y))
+        If e.Button <> MouseButtons.Left OrElse Not Info.InRowCell OrElse VistaGriglia.IsFilterRow(Info.RowHandle) Then Exit Sub
+        CampiFatti.Clear()
+        SelezionataRiga(VistaGriglia.GetDataRow(Info.RowHandle), If(Campo.Parametri.ContainsKey("ABBI"), Campo.Parametri("ABBI"), Nothing), Griglia.DataSource, True, True)
+        If Not IsNothing(Contenitore) Then Contenitore.Close()
+    End Sub
+
+    ''' <summary>
     ''' Forgets the rows read with the old conditions, so the next opening reads them again.
     ''' </summary>
     Public Sub ResetAbbinamenti()

@@ -100,6 +100,7 @@ Partial Friend Class CDettaglio
             ElencoCampi.Clear()
             ElencoMail.Clear()
             TabelleAggiuntive.Clear()
+            SottoTabelleLocali.Clear()
             ChiaviEspressioni.Clear()
             ControlloUTA = Nothing
             Editabile = MMain.NT.NPER(_TabellaDB.Editabile)
@@ -174,7 +175,7 @@ Partial Friend Class CDettaglio
                 Next
             End If
             For Each NomeTabellaAggiuntiva As String In Tabelle
-                CreaTabellaAggiuntiva(NomeTabellaAggiuntiva)
+                If Not TabelleAggiuntive.ContainsKey(LCase(NomeTabellaAggiuntiva)) Then CreaTabellaAggiuntiva(NomeTabellaAggiuntiva)
             Next
 
             For Each Tab As CTab In Tabs
@@ -230,6 +231,14 @@ Partial Friend Class CDettaglio
         AddHandler Controllo.CambioValore, AddressOf ControlloCambioValore
         AddHandler Controllo.CampoLasciato, AddressOf ControlloCampoLasciato
         Cella.Controlli.Add(Controllo)
+        ' A sub-table field has its box on the card, whose conditions follow the card's fields;
+        ' an additional-table field hosts the grid of the table its param "ntab" names.
+        If Campo.TipoCampo = CDati.TipoCampo.SottoTabella Then
+            SottoTabelleLocali(Campo.NomeCampo) = New CBOXSottoTabella With {.Campo = Campo, .ControlloPadre = Controllo, .Condizioni = MMain.NT.EstraiDizionarioCondizioni(If(Campo.Parametri.ContainsKey("cond"), CStr(Campo.Parametri("cond")), ""))}
+        End If
+        If Campo.TipoCampo = CDati.TipoCampo.TabellaAggiuntiva AndAlso Campo.Parametri.ContainsKey("ntab") Then
+            CreaTabellaAggiuntiva(CStr(Campo.Parametri("ntab")), Controllo)
+        End If
 
         ' The row is as tall as its control with the gaps around it.
         Dim Altezza As Integer = If(Controllo.AltezzaControllo <> -1, Controllo.AltezzaControllo, CType(Controllo, Control).Height)
@@ -244,7 +253,7 @@ Partial Friend Class CDettaglio
         Select Case Tipo
             Case CDati.TipoCampo.Data
                 Return New CDataV
-            Case CDati.TipoCampo.Elenco
+            Case CDati.TipoCampo.Elenco, CDati.TipoCampo.ElencoStati
                 Return New CElenco
             Case CDati.TipoCampo.ElencoCheck
                 Return New CElencoCheck
@@ -279,8 +288,11 @@ Partial Friend Class CDettaglio
             .LarghezzaColonna = C.LarghezzaColonna, .ColoreTesto = C.ColoreTesto, .ColoreSfondo = C.ColoreSfondo}
     End Function
 
-    ''' <summary>A page with the grid of an additional table, its columns the fields the user may see.</summary>
-    Private Sub CreaTabellaAggiuntiva(NomeTabellaAggiuntiva As String)
+    ''' <summary>
+    ''' The grid of an additional table, its columns the fields the user may see: in the control
+    ''' of an additional-table field if given, else on a page of its own.
+    ''' </summary>
+    Private Sub CreaTabellaAggiuntiva(NomeTabellaAggiuntiva As String, Optional Controllo As CTabellaAggiuntiva = Nothing)
         Dim TDB As CDati.CTabellaDB = MMain.DB.CreaCTabellaDB(MMain.NT.Sistema, NomeTabellaAggiuntiva)
         If IsNothing(TDB) Then Exit Sub
         Dim Tabella As New CTabella With {.Dettaglio = Me, .Dock = DockStyle.Fill}
@@ -311,10 +323,15 @@ Partial Friend Class CDettaglio
             ChiaviEspressioni(If(Chiave.StartsWith("[") And Not Chiave.Contains("."), "[" & Tabella.NomeTabella & "." & Chiave.Substring(1), Chiave)) = Nothing
         Next
         AddHandler Tabella.CambioValoriTabella, AddressOf TabellaCambioValori
-        Dim Pagina As XtraTabPage = ContenitoreTAB.TabPages.Add
-        Pagina.Text = MMain.NT.TRD(If(TDB.Etichetta <> "", TDB.Etichetta, NomeTabellaAggiuntiva))
-        Tabella.PaginaTab = Pagina
-        Pagina.Controls.Add(Tabella)
+        If Not IsNothing(Controllo) Then
+            Tabella.PaginaTab = Controllo.PaginaTab
+            Controllo.Tabella = Tabella
+        Else
+            Dim Pagina As XtraTabPage = ContenitoreTAB.TabPages.Add
+            Pagina.Text = MMain.NT.TRD(If(TDB.Etichetta <> "", TDB.Etichetta, NomeTabellaAggiuntiva))
+            Tabella.PaginaTab = Pagina
+            Pagina.Controls.Add(Tabella)
+        End If
         TabelleAggiuntive(LCase(NomeTabellaAggiuntiva)) = Tabella
     End Sub
 

@@ -107,6 +107,7 @@ Partial Friend Class CDettaglioMobile
         ElencoCampi.Clear()
         ElencoMail.Clear()
         TabelleAggiuntive.Clear()
+        SottoTabelleLocali.Clear()
         ChiaviEspressioni.Clear()
         ControlloUTA = Nothing
 
@@ -145,6 +146,14 @@ Partial Friend Class CDettaglioMobile
             AddHandler Controllo.CampoLasciato, AddressOf ControlloCampoLasciato
             Sezione.Campi.Add(Campo)
             Sezione.PannelloContenitore.Controls.Add(CType(Controllo, Control))
+            ' A sub-table field has its box on the card, whose conditions follow the card's fields;
+            ' an additional-table field hosts the grid of the table its param "ntab" names.
+            If Campo.TipoCampo = CDati.TipoCampo.SottoTabella Then
+                SottoTabelleLocali(Campo.NomeCampo) = New CBOXSottoTabella With {.Campo = Campo, .ControlloPadre = Controllo, .Condizioni = MMain.NT.EstraiDizionarioCondizioni(If(Campo.Parametri.ContainsKey("cond"), CStr(Campo.Parametri("cond")), ""))}
+            End If
+            If Campo.TipoCampo = CDati.TipoCampo.TabellaAggiuntiva AndAlso Campo.Parametri.ContainsKey("ntab") Then
+                CreaTabellaAggiuntiva(CStr(Campo.Parametri("ntab")), Controllo)
+            End If
         Next
 
         ' Every other column of the table (gguid_, file_, dat_, thumb_ ... companions and the base
@@ -178,7 +187,7 @@ Partial Friend Class CDettaglioMobile
             Next
         End If
         For Each NomeTabellaAggiuntiva As String In Tabelle
-            CreaTabellaAggiuntiva(NomeTabellaAggiuntiva)
+            If Not TabelleAggiuntive.ContainsKey(LCase(NomeTabellaAggiuntiva)) Then CreaTabellaAggiuntiva(NomeTabellaAggiuntiva)
         Next
 
         ContenitoreTAB.SelectedTabPage = TABPrincipale
@@ -244,7 +253,7 @@ Partial Friend Class CDettaglioMobile
         Select Case Tipo
             Case CDati.TipoCampo.Data
                 Return New CDataV
-            Case CDati.TipoCampo.Elenco
+            Case CDati.TipoCampo.Elenco, CDati.TipoCampo.ElencoStati
                 Return New CElenco
             Case CDati.TipoCampo.ElencoCheck
                 Return New CElencoCheck
@@ -279,8 +288,11 @@ Partial Friend Class CDettaglioMobile
             .ColoreTesto = C.ColoreTesto, .ColoreSfondo = C.ColoreSfondo}
     End Function
 
-    ''' <summary>A page with the grid of an additional table, its columns the fields the user may see.</summary>
-    Private Sub CreaTabellaAggiuntiva(NomeTabellaAggiuntiva As String)
+    ''' <summary>
+    ''' The grid of an additional table, its columns the fields the user may see: in the control
+    ''' of an additional-table field if given, else on a page of its own.
+    ''' </summary>
+    Private Sub CreaTabellaAggiuntiva(NomeTabellaAggiuntiva As String, Optional Controllo As CTabellaAggiuntiva = Nothing)
         Dim TDB As CDati.CTabellaDB = MMain.DB.CreaCTabellaDB(SistemaCarica, NomeTabellaAggiuntiva)
         If IsNothing(TDB) Then Exit Sub
         Dim Tabella As New CTabella With {.Dettaglio = Me, .Dock = DockStyle.Fill}
@@ -311,7 +323,10 @@ Partial Friend Class CDettaglioMobile
             ChiaviEspressioni(If(Chiave.StartsWith("[") And Not Chiave.Contains("."), "[" & Tabella.NomeTabella & "." & Chiave.Substring(1), Chiave)) = Nothing
         Next
         AddHandler Tabella.CambioValoriTabella, AddressOf TabellaCambioValori
-        If Not IsNothing(LayoutDocumento) AndAlso LCase(NomeTabellaAggiuntiva) = LCase(_NomeTabella & MMain.NT.SuffissoRighe) Then
+        If Not IsNothing(Controllo) Then
+            Tabella.PaginaTab = Controllo.PaginaTab
+            Controllo.Tabella = Tabella
+        ElseIf Not IsNothing(LayoutDocumento) AndAlso LCase(NomeTabellaAggiuntiva) = LCase(_NomeTabella & MMain.NT.SuffissoRighe) Then
             ' A document's rows sit on its main page, between the upper and lower sections.
             Tabella.PaginaTab = TABPrincipale
             Tabella.Margin = New Padding(0)

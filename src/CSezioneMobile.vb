@@ -65,7 +65,7 @@ Partial Friend Class CSezioneMobile
                 End Select
                 If Campo.Altezza > 0 Then
                     H = Campo.Altezza
-                ElseIf Campo.TipoCampo = CDati.TipoCampo.Immagine Or Campo.TipoCampo = CDati.TipoCampo.Firma Then
+                ElseIf Campo.TipoCampo = CDati.TipoCampo.Immagine Or Campo.TipoCampo = CDati.TipoCampo.Firma Or Campo.TipoCampo = CDati.TipoCampo.TabellaAggiuntiva Then
                     H = AltezzaImmagine
                 Else
                     H = AltezzaCampo

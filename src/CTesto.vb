@@ -1,4 +1,5 @@
 Imports DevExpress.XtraEditors
+Imports DevExpress.XtraEditors.Controls
 Imports DevExpress.XtraTab
 
 ''' <summary>
@@ -184,6 +185,16 @@ Partial Friend Class CTesto
         Set(value As CDati.CCampoControllo)
             _Campo = value
             MMain.NT.StileControlloCampoMobile(TextEdit1, LabelControl1, value, Me)
+            ' A tree or sub-table field is written by its picker, a button field runs its actions:
+            ' each gets the button that opens or runs them (TextEdit1_ButtonPressed).
+            Select Case value.TipoCampo
+                Case CDati.TipoCampo.Albero, CDati.TipoCampo.SottoTabella
+                    TextEdit1.Properties.Buttons.Add(New EditorButton(ButtonPredefines.DropDown))
+                    TextEdit1.Properties.TextEditStyle = TextEditStyles.DisableTextEditor
+                Case CDati.TipoCampo.Pulsante
+                    TextEdit1.Properties.Buttons.Add(New EditorButton(ButtonPredefines.Glyph) With {.Caption = MMain.NT.TRD(value.EtichettaCampo)})
+                    TextEdit1.Properties.TextEditStyle = TextEditStyles.DisableTextEditor
+            End Select
         End Set
     End Property
 
@@ -209,6 +220,8 @@ Partial Friend Class CTesto
             Return _ValoreCampo
         End Get
         Set(value As Object)
+            ' The tree box hands its node as a CValoriElenco: the node's name is the value.
+            If TypeOf value Is CDati.CValoriElenco Then value = CType(value, CDati.CValoriElenco).Valore
             _Bloccato = BloccoMODATT
             _ValoreCampo = value
             TextEdit1.EditValue = If(IsDBNull(value), Nothing, value)
@@ -228,6 +241,40 @@ Partial Friend Class CTesto
             Me.Campo.ValoreCampo(False) = _ValoreCampo
             RaiseEvent CambioValore(Campo)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' The field's button: a button field runs its actions; a tree field opens the tree of its
+    ''' root (param "TREE") on its node; a sub-table field opens the card's box of the field
+    ''' (Dettaglio.SottoTabelleLocali) on the rows its condition allows.
+    ''' </summary>
+    Private Sub TextEdit1_ButtonPressed(sender As Object, e As ButtonPressedEventArgs) Handles TextEdit1.ButtonPressed
+        Dim Box As Control = Nothing
+        Dim Contenitore As New ToolStripDropDown
+        Select Case Campo.TipoCampo
+            Case CDati.TipoCampo.Pulsante
+                MMain.NT.PulsanteAzioniPulsante(Dettaglio, Campo)
+            Case CDati.TipoCampo.Albero
+                Dim Albero As New CBoxAlbero With {.Campo = Campo, .ControlloPadre = Me, .Contenitore = Contenitore}
+                If Not Albero.CaricaAlbero(If(Campo.Parametri.ContainsKey("TREE"), CStr(Campo.Parametri("TREE")), ""), MMain.Errore) Then
+                    MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                    Exit Sub
+                End If
+                If ElencoCampi.ContainsKey("gguid_" & Campo.NomeCampo) Then Albero.SelezionaGGUID(MMain.NT.CheckStringDBNull(ElencoCampi("gguid_" & Campo.NomeCampo)(False)) & "")
+                Box = Albero
+            Case CDati.TipoCampo.SottoTabella
+                If IsNothing(Dettaglio) OrElse Not Dettaglio.SottoTabelleLocali.ContainsKey(Campo.NomeCampo) Then Exit Sub
+                Dim SottoTabella As CBOXSottoTabella = Dettaglio.SottoTabelleLocali(Campo.NomeCampo)
+                If Not SottoTabella.CaricaRighe(MMain.Errore) Then
+                    MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                    Exit Sub
+                End If
+                SottoTabella.Contenitore = Contenitore
+                Box = SottoTabella
+        End Select
+        If IsNothing(Box) Then Exit Sub
+        Contenitore.Items.Add(New ToolStripControlHost(Box) With {.AutoSize = False, .Size = Box.Size})
+        Contenitore.Show(TextEdit1.PointToScreen(New Point(0, TextEdit1.Height)))
     End Sub
 
     Private Sub Controllo_Resize(sender As Object, e As EventArgs) Handles Me.Resize

@@ -24,8 +24,9 @@ Namespace DevExpress.XtraGrid.Views.Base
                 If mGriglia Is value Then Return
                 mGriglia = value
                 If value IsNot Nothing Then
-                    value.MainView = Me
-                    Collega()
+                    ' A further view of the grid leaves the main view the designer set in place.
+                    If value.MainView Is Nothing Then value.MainView = Me
+                    If value.MainView Is Me Then Collega()
                 End If
             End Set
         End Property

@@ -44,7 +44,7 @@ Public Class BoxTests
             {"data", New JObject From {{"TEMPLATE", 1}, {"SEED", "BOXES"}}},
             {"tables", New JArray(Tabella("places"), Tabella("customers"), Tabella("rapportini"))},
             {"fields", New JArray(Campo("places", "name", CDati.TipoCampo.Testo, ""), Campo("places", "address", CDati.TipoCampo.PosizioneGeografica, ""),
-                                  Campo("places", "area", CDati.TipoCampo.Albero, ""), Campo("places", "customer", CDati.TipoCampo.SottoTabella, ",""ntab"":""customers"",""ABBI"":[{""FROM"":""[name]""}]"),
+                                  Campo("places", "area", CDati.TipoCampo.Albero, ",""TREE"":""root"""), Campo("places", "customer", CDati.TipoCampo.SottoTabella, ",""ntab"":""customers"",""ABBI"":[{""FROM"":""[name]""}]"),
                                   Campo("customers", "name", CDati.TipoCampo.Testo, ""),
                                   Campo("rapportini", "cliente", CDati.TipoCampo.Testo, ""), Campo("rapportini", "tecnico", CDati.TipoCampo.Testo, ""), Campo("rapportini", "sede", CDati.TipoCampo.PosizioneGeografica, ""),
                                   Campo("rapportini", "stato", CDati.TipoCampo.Testo, ""), Campo("rapportini", "inizio", CDati.TipoCampo.Data, ""), Campo("rapportini", "fine", CDati.TipoCampo.Data, ""))},
@@ -170,6 +170,30 @@ Public Class BoxTests
         Assert.False(A.CaricaAlbero("nowhere", Errore))
         Assert.False(A.CaricaAlbero("x'y", Errore))
         Assert.Equal("E167", Errore.CodiceErrore)
+        Chiudi(S)
+    End Sub
+
+    ''' <summary>BM-1, sub-table picker: a card's tree field writes the node its tree box gives; its sub-table field's button opens the linked rows, a click on one writes it.</summary>
+    <Fact>
+    Public Sub SchedaAlberoESottoTabella_IPickerScrivonoNellaScheda()
+        Dim S As CSistema = Sistema()
+        Dim D As IDettaglio = Scheda()
+        D.ElencoCampi("name")(False) = "Depot"
+        ' The tree box as the field's button opens it, on the field's root.
+        Dim Area As CTesto = D.ElencoCampi("area").Controllo
+        Dim A As New CBoxAlbero With {.Contenitore = New ToolStripDropDown, .Campo = Area.Campo, .ControlloPadre = Area}
+        Assert.True(A.CaricaAlbero(Area.Campo.Parametri("TREE"), Errore), Errore.MessaggioErrore)
+        A.SelezionaGGUID("turin")
+        Premi(A.SimpleButton4)
+        Assert.Equal("Turin", Area.TextEdit1.Text)
+        Dim Cliente As CTesto = D.ElencoCampi("customer").Controllo
+        GetType(DevExpress.XtraEditors.ButtonEdit).GetMethod("PremiBottone", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Cliente.TextEdit1, {Cliente.TextEdit1.Properties.Buttons(0)})
+        Application.DoEvents()
+        CliccaRiga(D.SottoTabelleLocali("customer").Griglia, 1)
+        Assert.Equal("Verdi", Cliente.TextEdit1.Text)
+        Assert.True(D.Salva(Errore), Errore.MessaggioErrore)
+        Dim R As DataRow = S.Tabella("SELECT * FROM places WHERE name='Depot'").Rows(0)
+        Assert.Equal({"Turin", "turin", "Verdi", "c2"}, {R("area"), R("gguid_area"), R("customer"), R("gguid_customer")})
         Chiudi(S)
     End Sub
 

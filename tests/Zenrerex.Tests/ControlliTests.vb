@@ -21,6 +21,16 @@ Public Class ControlliTests
         CType(J("fields"), JArray).Add(Campo("stato", CDati.TipoCampo.Elenco, "{""glist"":""L1"",""STYLE"":{""TF"":0}}"))
         CType(J("fields"), JArray).Add(Campo("tags", CDati.TipoCampo.ElencoCheck, "{""glist"":""L2"",""STYLE"":{""TF"":0}}"))
         CType(J("fields"), JArray).Add(Campo("rip", CDati.TipoCampo.RipartitoreValore, "{""STYLE"":{""TF"":0}}"))
+        ' An additional-table field showing the table calls, and a button field whose action writes the notes.
+        CType(J("fields"), JArray).Add(Campo("calls", CDati.TipoCampo.TabellaAggiuntiva, "{""ntab"":""calls"",""STYLE"":{""TF"":0}}"))
+        CType(J("fields"), JArray).Add(Campo("dial", CDati.TipoCampo.Pulsante, "{""actions"":[{""type"":3,""param"":""[notes]=Called""}],""STYLE"":{""TF"":0}}"))
+        Dim Chiamate As JObject = J("tables")(0).DeepClone
+        Chiamate("gguid") = "t-calls"
+        Chiamate("tablename") = "calls"
+        CType(J("tables"), JArray).Add(Chiamate)
+        Dim Argomento As JObject = Campo("topic", CDati.TipoCampo.Testo, "{""STYLE"":{""TF"":0}}")
+        Argomento("tablename") = "calls"
+        CType(J("fields"), JArray).Add(Argomento)
         Dim Riga = Function(Tab As String, G As String, Valori As JObject) New JObject From {{"tablename", Tab}, {"gguid", G}, {"command", "insert"}, {"cvalues", Valori}}
         CType(J("sync_box"), JArray).Add(Riga("so_lists", "L1", New JObject From {{"eli", 0}, {"listname", "Status"}, {"param", "{""values"":[{""v"":""N""},{""v"":""C""}]}"}}))
         CType(J("sync_box"), JArray).Add(Riga("so_lists", "L2", New JObject From {{"eli", 0}, {"listname", "Tags"}, {"param", "{""values"":[{""v"":""A""},{""v"":""B""},{""v"":""C""}]}"}}))
@@ -94,6 +104,24 @@ Public Class ControlliTests
         Dim R As DataRow = MMain.NT.Sistema.Tabella("SELECT * FROM contacts WHERE name='Anna'").Rows(0)
         Assert.Equal(New Date(1990, 3, 4), CDate(R("birthday")))
         Assert.Equal({"C", "A, C", "half"}, {R("stato"), R("tags"), R("rip")})
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub CampiTabellaAggiuntivaEPulsante_SalvanoLeRigheEdEseguonoLeAzioni()
+        Dim Modulo = Programma()
+        Dim Scheda As IDettaglio = MMain.FM.AggiungiDettaglio(Nothing, "", Modulo, Nothing, Nothing, Errore)
+        Scheda.ElencoCampi("name")(False) = "Anna"
+        ' LV-5: the additional-table field hosts the grid of the table its param names; its rows are saved with the record.
+        Dim Griglia As CTabella = CType(Scheda.ElencoCampi("calls").Controllo, CTabellaAggiuntiva).Tabella
+        Assert.Same(Scheda.TabelleAggiuntive("calls"), Griglia)
+        Griglia.AggiungiRiga(False)("topic") = "Offer"
+        ' PS-14: the button field's button runs its actions, here writing the notes.
+        Premi(CType(Scheda.ElencoCampi("dial").Controllo, CTesto).TextEdit1, 0)
+        Assert.Equal("Called", CType(Scheda.ElencoCampi("notes").Controllo, CTesto).TextEdit1.Text)
+        Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
+        Assert.Equal("Called", MMain.NT.Sistema.Tabella("SELECT notes FROM contacts WHERE gguid=?", Scheda.GGUID).Rows(0)(0))
+        Assert.Equal("Offer", MMain.NT.Sistema.Tabella("SELECT topic FROM calls WHERE gguidp=?", Scheda.GGUID).Rows(0)(0))
         Chiudi()
     End Sub
 

@@ -349,7 +349,8 @@ Partial Friend Class CDettaglio
             Dati = MMain.NT.Sistema.Tabella("SELECT * FROM " & _NomeTabella & " WHERE gguid=?", _GGUID)
             If Not IsNothing(Dati) AndAlso Dati.Rows.Count > 0 Then Riga = Dati.Rows(0)
             For Each Campo As CDati.CCampoControllo In ElencoCampi.Values
-                Dim Valore As Object = DBNull.Value
+                ' A field without a column (a button, an additional table) has no value.
+                Dim Valore As Object = Nothing
                 ' A new record starts from each column's default, which the field checks compare against (CampoConfermato).
                 If Not IsNothing(Dati) AndAlso Dati.Columns.Contains(Campo.NomeCampo) Then Valore = If(IsNothing(Riga), MMain.DB.ValoreDefaultRiga(Dati.Columns(Campo.NomeCampo)), Riga(Campo.NomeCampo))
                 If IsNothing(Riga) And Campo.NomeCampo = "gguid" Then Valore = ""
@@ -373,6 +374,10 @@ Partial Friend Class CDettaglio
                 Else
                     Tabella.TabellaDati = MMain.NT.Sistema.Tabella("SELECT * FROM " & Tabella.NomeTabella & " WHERE gguidp=? AND eli=0 ORDER BY ind", _GGUID)
                 End If
+                ' A row added in the grid is saved live, so it is read again with the record.
+                For Each Colonna As String In {"eli", "arc"}
+                    If Not IsNothing(Tabella.TabellaDati) AndAlso Tabella.TabellaDati.Columns.Contains(Colonna) Then Tabella.TabellaDati.Columns(Colonna).DefaultValue = 0
+                Next
             Next
             If IsNothing(Riga) Then
                 Etichetta = _TabellaDB.EtichettaNuovo

@@ -273,8 +273,11 @@ Partial Friend Class CTesto
                 Box = SottoTabella
         End Select
         If IsNothing(Box) Then Exit Sub
-        Contenitore.Items.Add(New ToolStripControlHost(Box) With {.AutoSize = False, .Size = Box.Size})
+        Dim Ospite As New ToolStripControlHost(Box) With {.AutoSize = False, .Size = Box.Size}
+        Contenitore.Items.Add(Ospite)
         Contenitore.Show(TextEdit1.PointToScreen(New Point(0, TextEdit1.Height)))
+        ' Shown, the box has its scaled size: the drop-down takes it.
+        Ospite.Size = Box.Size
     End Sub
 
     Private Sub Controllo_Resize(sender As Object, e As EventArgs) Handles Me.Resize

@@ -119,9 +119,15 @@ Public Class ControlliTests
         ' PS-14: the button field's button runs its actions, here writing the notes.
         Premi(CType(Scheda.ElencoCampi("dial").Controllo, CTesto).TextEdit1, 0)
         Assert.Equal("Called", CType(Scheda.ElencoCampi("notes").Controllo, CTesto).TextEdit1.Text)
+        ' Leaving the button field (it has no column, so no value) confirms it without an error.
+        GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(CType(Scheda.ElencoCampi("dial").Controllo, CTesto).TextEdit1, {EventArgs.Empty})
+        Assert.NotEqual("E299", MMain.Errore.CodiceErrore)
         Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
         Assert.Equal("Called", MMain.NT.Sistema.Tabella("SELECT notes FROM contacts WHERE gguid=?", Scheda.GGUID).Rows(0)(0))
         Assert.Equal("Offer", MMain.NT.Sistema.Tabella("SELECT topic FROM calls WHERE gguidp=?", Scheda.GGUID).Rows(0)(0))
+        ' Read again, the record shows its saved row in the field.
+        Scheda.GGUID = Scheda.GGUID
+        Assert.Equal("Offer", Griglia.TabellaDati.Rows(0)("topic"))
         Chiudi()
     End Sub
 

@@ -23,6 +23,7 @@ Public Class ControlliTests
         CType(J("fields"), JArray).Add(Campo("rip", CDati.TipoCampo.RipartitoreValore, "{""STYLE"":{""TF"":0}}"))
         ' An additional-table field showing the table calls, and a button field whose action writes the notes.
         CType(J("fields"), JArray).Add(Campo("calls", CDati.TipoCampo.TabellaAggiuntiva, "{""ntab"":""calls"",""STYLE"":{""TF"":0}}"))
+        CType(J("fields"), JArray).Add(Campo("fase", CDati.TipoCampo.ElencoStati, "{""glist"":""L1"",""STYLE"":{""TF"":0}}"))
         CType(J("fields"), JArray).Add(Campo("dial", CDati.TipoCampo.Pulsante, "{""actions"":[{""type"":3,""param"":""[notes]=Called""}],""STYLE"":{""TF"":0}}"))
         Dim Chiamate As JObject = J("tables")(0).DeepClone
         Chiamate("gguid") = "t-calls"
@@ -112,6 +113,8 @@ Public Class ControlliTests
         Dim Modulo = Programma()
         Dim Scheda As IDettaglio = MMain.FM.AggiungiDettaglio(Nothing, "", Modulo, Nothing, Nothing, Errore)
         Scheda.ElencoCampi("name")(False) = "Anna"
+        ' A state-list field is a list of its stored list.
+        Assert.Equal(2, CType(Scheda.ElencoCampi("fase").Controllo, CElenco).TextEdit1.Properties.Items.Count)
         ' LV-5: the additional-table field hosts the grid of the table its param names; its rows are saved with the record.
         Dim Griglia As CTabella = CType(Scheda.ElencoCampi("calls").Controllo, CTabellaAggiuntiva).Tabella
         Assert.Same(Scheda.TabelleAggiuntive("calls"), Griglia)

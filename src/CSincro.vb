@@ -241,7 +241,7 @@ Partial Class CSincro
         End Try
         Return True
     End Function
-    Public Function TrasformaSistemaInLocale(ByRef Settaggi As CPocketSell.CSettaggi, ByRef Sistema As CSistema, ByRef errore As CPocketSell.CErrore, Optional ByVal ChiudiCN As Boolean = True) As Boolean
+    Public Function TrasformaSistemaInLocale(ByRef Settaggi As CPocketSell.CSettaggi, ByRef Sistema As CSistema, ByRef errore As CPocketSell.CErrore, Optional ByVal ChiudiCN As Boolean = False) As Boolean
 
         Dim Tabelle As DataTable
         Try

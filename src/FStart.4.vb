@@ -245,6 +245,7 @@ Partial Friend Class FStart
                         CC.ConnectionString = MemoEdit1.Text
                         CC.Open()
                     Catch ex As Exception
+                        Me("", "") = False
                         VisualizzaErrore(ex.Message)
                         Exit Sub
                     End Try
@@ -450,6 +451,8 @@ Partial Friend Class FStart
                         End If
 
                         Me("", "") = False
+                        ConfiguraDataBase()
+                        Exit Sub
                     End If
 
                     If RadioGroup3.SelectedIndex = 1 Then

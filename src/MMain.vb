@@ -196,6 +196,7 @@ Friend Module MMain
         Next
         If IsNothing(Sistema) OrElse Not Sistema.Cloud OrElse Sistema.StringaDataBase <> "" Then Return Sistema
         Sistema.PercorsoDataBase = NT.PercorsoDataBase & Sistema.NomeSistema & ".mdb"
+        Sistema.TipoDB = CDati.TipoDataBase.Access
         Sistema.StringaDataBase = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Sistema.PercorsoDataBase & ";Persist Security Info=False;Jet OLEDB:Database Password=<DB_PASSWORD>"
         If Not IO.File.Exists(Sistema.PercorsoDataBase) Then IO.File.Copy(NT.PercorsoProgramma & "Data\DUMMY.mdb", Sistema.PercorsoDataBase)
         ' Its user is the account, as on the machine that made it (CSincro.CreaNuovoCloudZero); an owner gets the users too.

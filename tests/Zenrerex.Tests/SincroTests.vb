@@ -218,4 +218,85 @@ Public Class SincroTests
         A.CN.Close()
     End Sub
 
+    <Fact>
+    Public Sub TokenScaduto_LaPasswordRichiestaDaUnNuovoAccesso()
+        Dim A As CSistema = SistemaCloud("expired@mail.example")
+        Dim Account As CPocketSell.CSettaggi = MMain.NT.AccountMCP("expired@mail.example")
+        MMain.FM = New FMain
+        Account.TokenAccount = "expired"
+        QuandoSiApre(Of FSceltaSuVGriglia)(Sub(F)
+                                              F.Valore("PASSWORD") = Password
+                                              F.SimpleButton2.PerformClick()
+                                          End Sub)
+        Assert.NotNull(New CSincro().RecuperMyNios(Account, Errore))
+        Assert.NotEqual("expired", Account.TokenAccount)
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        A.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub AggiornaAccount_PrendeIlDatabaseFattoAltrove_RinominaSulServer()
+        Dim A As CSistema = SistemaCloud("refresh@mail.example")
+        Dim Account As CPocketSell.CSettaggi = MMain.NT.AccountMCP("refresh@mail.example")
+        ' A database the account made on another machine.
+        Dim Altro As CSistema = New CSincro().CreaNuovoCloudZero(Account, "BASICEN", "Stock", Errore)
+        Assert.True(New CSincro().AggiornaAccount(Account, A, Errore), Errore.MessaggioErrore)
+        Assert.Equal({"Shop", "Stock"}, Account.Sistemi.Select(Function(S) S.Etichetta).OrderBy(Function(E) E))
+        Assert.True(New CSincro().RinominaSistema(Account, Altro, "Warehouse", Errore), Errore.MessaggioErrore)
+        Assert.Contains("Warehouse", New CSincro().LoginServer(Account.TokenAccount, Errore).Sistemi.Select(Function(S) S.Etichetta))
+        A.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub DatabaseLocale_InCloudEPoiDiNuovoLocale()
+        Programma(Path.Combine(Cartella, "A"))
+        MMain.ControllaMail = False
+        Dim Account As CPocketSell.CSettaggi = New CSincro().CreaAccountPocketSell("move@mail.example", Password, "", New Dictionary(Of String, Object), Errore)
+        MMain.ControllaMail = True
+        MMain.NT.AccountAttuale = "move@mail.example"
+        Dim A As CSistema = SistemaConClienti(Account, Password, Errore)
+        SalvaCliente(A, Nothing, "Rossi", Errore)
+        MMain.LUA = New CLUA
+        MMain.FM = New FMain
+        QuandoSiApre(Of FMessaggio)(Sub(F) F.Button1.PerformClick())
+        Assert.True(MMain.FM.GeneraCloudZero(A, True, "", "", Errore), Errore.MessaggioErrore)
+        Assert.True(A.Cloud)
+        ' The server lists it among the account's databases; turned local again, it no longer does and keeps its rows.
+        Assert.Contains(A.NomeSistema, New CSincro().LoginServer(Account.TokenAccount, Errore).Sistemi.Select(Function(S) S.NomeSistema))
+        Assert.True(MMain.FM.TrasformaInLocale(Errore), Errore.MessaggioErrore)
+        Assert.False(A.Cloud)
+        Assert.Empty(New CSincro().LoginServer(Account.TokenAccount, Errore).Sistemi)
+        Assert.Equal("Rossi", A.Tabella("SELECT nome FROM clienti").Rows(0)("nome"))
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        A.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub OspiteRimosso_LaCopiaLocaleSiElimina()
+        Dim A As CSistema = SistemaCloud("host@mail.example")
+        Dim Proprietario As CPocketSell.CSettaggi = MMain.NT.AccountMCP("host@mail.example")
+        Dim Invito As Dictionary(Of String, Object) = New CSincro().AggiungiAccountOspite(Proprietario, A, "visitor@mail.example", 0, New Dictionary(Of String, Object), Errore)
+        Dim Temporanea As Boolean
+        Dim Mittente As String = ""
+        ' The invitation sent again: a new temporary password.
+        Assert.True(New CSincro().InviaInvito(Proprietario, A, "visitor@mail.example", Temporanea, Mittente, Errore), Errore.MessaggioErrore)
+        Assert.True(Temporanea)
+        Assert.Equal("host@mail.example", Mittente)
+        ' The guest's program opens the database as the start does.
+        Programma(Path.Combine(Cartella, "G"))
+        Dim Ospite As CPocketSell.CSettaggi = New CSincro().LoginServer("visitor@mail.example", Servizio.UltimoCodice("visitor@mail.example").Split(" "c).Last, Errore)
+        MMain.NT.AccountMCP("visitor@mail.example") = Ospite
+        MMain.NT.AccountDefault = "visitor@mail.example"
+        Dim Copia As CSistema = MMain.SistemaDefault()
+        Copia.CN.Close()
+        Assert.True(File.Exists(Copia.PercorsoDataBase))
+        Assert.True(New CSincro().RimuoviAccountOspite(Proprietario, A, Invito("gguid").ToString, Errore), Errore.MessaggioErrore)
+        Assert.True(New CSincro().AggiornaAccount(Ospite, Nothing, Errore), Errore.MessaggioErrore)
+        Assert.Empty(Ospite.Sistemi)
+        Assert.False(File.Exists(Copia.PercorsoDataBase))
+        A.CN.Close()
+    End Sub
+
 End Class

@@ -295,4 +295,24 @@ Public Class FStartTests
         Assert.Empty(S.PortaChiavi)
     End Sub
 
+    <Fact>
+    Public Sub TemplateDaUnFilePacchetto_DiventaUnNuovoDatabase()
+        Dim A As CPocketSell.CSettaggi = Account("package@mail.example")
+        Dim Aperto As CSistema = SistemaConClienti(A, "Strong-Pass-123", Errore)
+        Dim Modello As String = Pacchetto("shop", Function(J) J.Replace("BASICEN", "SHOPEN"))
+        MMain.LUA = New CLUA
+        MMain.FM = New FMain
+        QuandoSiApre(Of FStart)(Sub(F)
+                                    Assert.Equal(3, F.RadioGroup3.SelectedIndex)
+                                    F.CTestone7.TestoInserito = "Shop 2"
+                                    Avanti(F)
+                                    ' Not opened now.
+                                    QuandoSiApre(Of FMessaggio)(Sub(M) M.Button1.PerformClick())
+                                End Sub)
+        Assert.True(MMain.NT.InstallaFilePacchetto(A, Aperto, Modello, Errore), Errore.MessaggioErrore)
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        Assert.Equal("SHOPEN", A.Sistemi.Single(Function(S) S.Etichetta = "Shop 2").Seme)
+    End Sub
+
 End Class

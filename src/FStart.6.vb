@@ -274,6 +274,8 @@ Partial Friend Class FStart
         CTestone7.PlaceHolder = NT.TR("DBNAME")
         CTestone10.PlaceHolder = NT.TR("DBNAME")
         CTestone9.PlaceHolder = NT.TR("PATHTEMPLATE")
+        CTestone11.PlaceHolder = NT.TR("INSERCODEMAIL")
+        HyperlinkLabelControl3.Text = NT.TR("RESENDNEWACCESCODE")
 
         RadioGroup2.Properties.Items(0).Description = NT.TR("CREATELOCALDB")
         RadioGroup2.Properties.Items(1).Description = NT.TR("CONNECTDBEXIST")

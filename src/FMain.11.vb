@@ -212,6 +212,7 @@ Partial Friend Class FMain
                 ' A cloud database with no local copy yet gets one from DUMMY.mdb, as a new system does (FStart.CreaSistemaLocale).
                 Sistema.PercorsoDataBase = NT.PercorsoDataBase & Sistema.NomeSistema & ".mdb"
                 Sistema.StringaDataBase = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Sistema.PercorsoDataBase & ";Persist Security Info=False;Jet OLEDB:Database Password=<DB_PASSWORD>"
+                Sistema.TipoDB = CDati.TipoDataBase.Access
                 If Not File.Exists(Sistema.PercorsoDataBase) Then File.Copy(NT.PercorsoProgramma & "Data\DUMMY.mdb", Sistema.PercorsoDataBase)
                 If DB.CreaDataBaseBase(Sistema, NT.Sistema.NomeUtente, NT.Sistema.PassWordUtente, False, Errore, False) = False Then VisualizzaErrore(Errore.MessaggioErrore)
                 If Sistema.Cloud = False Then

@@ -77,6 +77,9 @@ Namespace DevExpress.XtraEditors
         ''' <summary>In Vertical mode the height follows the text wrapped to the width.</summary>
         Private Sub AdattaAltezza()
             If mModo <> LabelAutoSizeMode.Vertical OrElse Width <= 0 Then Return
+            ' A label whose height its container sets (filled, or stretched in a table cell) keeps that height.
+            If Dock = DockStyle.Fill OrElse Dock = DockStyle.Left OrElse Dock = DockStyle.Right Then Return
+            If TypeOf Parent Is TableLayoutPanel AndAlso (Anchor And (AnchorStyles.Top Or AnchorStyles.Bottom)) = (AnchorStyles.Top Or AnchorStyles.Bottom) Then Return
             Dim flags As TextFormatFlags = TextFormatFlags.WordBreak
             If Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.NoWrap Then flags = TextFormatFlags.SingleLine
             Dim h As Integer = TextRenderer.MeasureText(Text, Font, New Size(Width - Padding.Horizontal, Integer.MaxValue), flags).Height + Padding.Vertical

@@ -106,7 +106,7 @@ Public Class FStartTests
                      Assert.False(F.Visible)
                  End Sub)
         Assert.False(F.SSistema.Cloud)
-        Assert.Equal({"contacts"}, F.SSistema.ElencoTabelle().Keys)
+        Assert.Equal({"contacts"}, F.SSistema.ElencoTabelle().Keys.Where(Function(T) Not T.StartsWith("so_")))
         Assert.Equal("Shop", MMain.NT.CaricaSettaggiMCP(MMain.NT.CNMCP, Errore)("local@mail.example").Sistemi.Single.Etichetta)
     End Sub
 
@@ -133,7 +133,7 @@ Public Class FStartTests
                  End Sub)
         Directory.Delete(Catalogo, True)
         Assert.Equal("SHOPEN", F.SSistema.Etichetta)
-        Assert.Equal({"contacts"}, F.SSistema.ElencoTabelle().Keys)
+        Assert.Equal({"contacts"}, F.SSistema.ElencoTabelle().Keys.Where(Function(T) Not T.StartsWith("so_")))
     End Sub
 
     <Fact>
@@ -178,7 +178,7 @@ Public Class FStartTests
                      Assert.False(F.Visible)
                  End Sub)
         Assert.Equal(500, CInt(F.SSistema.Tabella("SELECT countervalue FROM so_counters").Rows(0)(0)))
-        Assert.Equal({"contacts"}, F.SSistema.ElencoTabelle().Keys)
+        Assert.Equal({"contacts"}, F.SSistema.ElencoTabelle().Keys.Where(Function(T) Not T.StartsWith("so_")))
     End Sub
 
     <Fact>

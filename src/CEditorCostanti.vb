@@ -113,6 +113,7 @@ Friend Class CEditorCostanti
         Catch ex As Exception
             errore.CodiceErrore = "E195"
             errore.MessaggioErrore = ex.Message
+            Return False
         End Try
         Return True
     End Function
@@ -163,6 +164,7 @@ Friend Class CEditorCostanti
         Catch ex As Exception
             errore.CodiceErrore = "E196"
             errore.MessaggioErrore = ex.Message
+            Return False
         End Try
         Return True
     End Function

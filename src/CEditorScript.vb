@@ -80,6 +80,7 @@ Partial Friend Class CEditorScript
         Try
             ' A row added in the grid is stored with its columns' defaults (eli=0 ...), so the lists find it again.
             MMain.DB.RigaConValoriDefault("so_scripts", Riga, MMain.NT.Sistema, errore)
+            If CStr(Riga("gguid")) = "" Then Riga("gguid") = MMain.DB.GGUIDCORTO()
             Riga("tid") = MMain.NT.NTID()
             Riga("ut") = MMain.NT.Sistema.NomeUtente
             If Not MMain.DB.SalvaDatiRiga("so_scripts", Riga, MMain.NT.Sistema, errore, Nothing, MMain.NT.Sistema.Cloud) Then Return False
@@ -98,6 +99,7 @@ Partial Friend Class CEditorScript
         If IsNothing(Riga) Then Exit Sub
         ' The editor reads the body, name and table of a row just added in the grid as text.
         MMain.DB.RigaConValoriDefault("so_scripts", Riga, MMain.NT.Sistema, MMain.Errore)
+        If CStr(Riga("gguid")) = "" Then Riga("gguid") = MMain.DB.GGUIDCORTO()
         Dim F As New FEditorScript
         F.CEditor = Me
         F.Riga = Riga

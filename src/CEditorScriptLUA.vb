@@ -60,6 +60,7 @@ Partial Friend Class CEditorScriptLUA
                 If Riga.RowState = DataRowState.Deleted OrElse Riga("NN") <> True Then Continue For
                 ' A row added in the grid is stored with its columns' defaults (eli=0 ...), so the list finds it again.
                 MMain.DB.RigaConValoriDefault("so_scriptslua", Riga, Sistema, errore)
+                If CStr(Riga("gguid")) = "" Then Riga("gguid") = MMain.DB.GGUIDCORTO()
                 Riga("tid") = MMain.NT.NTID()
                 Riga("ut") = Sistema.NomeUtente
                 If Not MMain.DB.SalvaDatiRiga("so_scriptslua", Riga, Sistema, errore, Nothing, Sistema.Cloud) Then Return False
@@ -83,6 +84,8 @@ Partial Friend Class CEditorScriptLUA
     Private Sub VistaGriglia_DoubleClick(sender As Object, e As EventArgs)
         Dim Riga As DataRow = CTabella1.VistaGriglia.GetDataRow(CTabella1.VistaGriglia.FocusedRowHandle)
         If IsNothing(Riga) Then Exit Sub
+        ' A row just added in the grid gets its key before the editor may save it.
+        If CStr(Riga("gguid")) = "" Then Riga("gguid") = MMain.DB.GGUIDCORTO()
         Dim F As New FEditorScriptLUA
         F.Riga = Riga
         F.Show()

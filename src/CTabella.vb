@@ -327,12 +327,19 @@ Partial Friend Class CTabella
     End Property
 
     ''' <summary>
-    ''' Adds a new row at the end with a new gguid, the next "ind", NN True, and returns it.
+    ''' Adds a new row at the end with a new gguid (on a card; elsewhere none), the next "ind", NN True, and returns it.
     ''' DaCodice False (the Add button) also focuses it.
     ''' </summary>
     Public Function AggiungiRiga(DaCodice As Boolean) As DataRow
         Dim Riga As DataRow = _TabellaDati.NewRow
-        If _TabellaDati.Columns.Contains("gguid") Then Riga("gguid") = Guid.NewGuid.ToString
+        ' Outside a card (the option panels) a new row takes its columns' defaults and no gguid yet: the panel's save inserts it.
+        If IsNothing(_Dettaglio) Then
+            For Each C As DataColumn In _TabellaDati.Columns
+                Riga(C) = MMain.DB.ValoreDefaultRiga(C)
+            Next
+        ElseIf _TabellaDati.Columns.Contains("gguid") Then
+            Riga("gguid") = Guid.NewGuid.ToString
+        End If
         If _TabellaDati.Columns.Contains("ind") Then
             Dim Massimo As Integer = 0
             For Each r As DataRow In _TabellaDati.Rows

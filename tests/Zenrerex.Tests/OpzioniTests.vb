@@ -68,4 +68,32 @@ Public Class OpzioniTests
         MMain.NT.Sistema.CN.Close()
     End Sub
 
+    <Fact>
+    Public Sub Costanti_UnaNuovaCostanteSiSalvaEPoiSiElimina()
+        MMain.FM = New FMain
+        Dim P As New CEditorCostanti With {.Dock = DockStyle.Fill}
+        Dim F As New Form
+        F.Controls.Add(P)
+        F.Show()
+        Assert.True(P.CaricaCostanti(Errore), Errore.MessaggioErrore)
+        Dim Bottone = Function(Verbo As String) P.CTabella2.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = Verbo)
+        Bottone("AGGIUNGI").PerformClick()
+        P.CTabella2.TabellaDati.Rows(0)("constantkey") = "VAT"
+        P.CTabella2.TabellaDati.Rows(0)("constantvalue") = "22"
+        Assert.True(P.MODATT)
+        Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
+        Assert.Equal("22", MMain.DB.Costanti("$VAT"))
+        Assert.Equal(1, MMain.NT.Sistema.Tabella("SELECT * FROM so_constant WHERE constantkey='VAT' AND eli=0").Rows.Count)
+
+        ' The user selects the row and deletes it.
+        P.CTabella2.Griglia.Controls.OfType(Of DataGridView).First.Rows(0).Selected = True
+        Bottone("ELIMINA").PerformClick()
+        Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
+        Assert.Equal(0, MMain.NT.Sistema.Tabella("SELECT * FROM so_constant").Rows.Count)
+        F.Close()
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
 End Class

@@ -63,8 +63,9 @@ Partial Friend Class CEDettaglioMobile
                 rigadascrivere("schemetype") = Visualizzazione
                 rigadascrivere("displayable") = Permesso
                 rigadascrivere("schemename") = Label1.Text
+                rigadascrivere("tablename") = _NomeTabella
                 'Preparo la sICRO
-                Dim NewRow As Dictionary(Of String, Object) = New CSincro().Estrai_RigaXSynBOX(NT.Sistema, rigadascrivere, "so_schemesmo", TabSchema, NT.Sistema.ElencoTipoCampi("so_lists"), 0, Errore)
+                Dim NewRow As Dictionary(Of String, Object) = New CSincro().Estrai_RigaXSynBOX(NT.Sistema, rigadascrivere, "so_schemesmo", TabSchema, NT.Sistema.ElencoTipoCampi("so_schemesmo"), 0, Errore)
                 Dim sincro As New Dictionary(Of String, Object)
                 sincro.Add("tables", New List(Of Object))
                 sincro.Add("fields", New List(Of Object))
@@ -111,7 +112,7 @@ Partial Friend Class CEDettaglioMobile
                 End If
             ElseIf IDMenu = "NOMESCHEMA" Then
                 FaseDelProgramma = "4"
-                Dim Risposta As String = NT.CINPUT(NT.TR(""), Label1.Text)
+                Dim Risposta As String = NT.CINPUT(NT.TR("SCHEMANAME"), Label1.Text)
                 If Risposta = "" Then Exit Sub
                 NomeSchemaMobile = Risposta
                 Label1.Text = NomeSchemaMobile

@@ -14,6 +14,7 @@ Partial Friend Class CEditorTabelle
         InitializeComponent()
         Me.BackColor = MMain.NT.ColoreSfondo
         CTabella1.Sfondo = MMain.NT.ColoreSfondo
+        AddHandler CTabella1.VistaGriglia.DoubleClick, AddressOf VistaGriglia_DoubleClick
     End Sub
 
     ''' <summary>True when a row is flagged NN or the grid reports changes.</summary>
@@ -131,4 +132,16 @@ Partial Friend Class CEditorTabelle
         End Try
         Return True
     End Function
+
+    ''' <summary>A double click on a table opens the mobile schema editor of that table as a page of the main window; closing it comes back here.</summary>
+    Private Sub VistaGriglia_DoubleClick(sender As Object, e As EventArgs)
+        Dim Riga As DataRow = CTabella1.VistaGriglia.GetDataRow(CTabella1.VistaGriglia.FocusedRowHandle)
+        If IsNothing(Riga) Then Exit Sub
+        Dim Editor As New CEDettaglioMobile With {.Dock = DockStyle.Fill}
+        Editor.TABPrecedente = MMain.FM.ContenitoreTAB.SelectedTabPage
+        Editor.PaginaTAB = MMain.FM.ContenitoreTAB.TabPages.Add
+        Editor.PaginaTAB.Controls.Add(Editor)
+        Editor.NomeTabella = CStr(Riga("tablename"))
+        MMain.FM.ContenitoreTAB.SelectedTabPage = Editor.PaginaTAB
+    End Sub
 End Class

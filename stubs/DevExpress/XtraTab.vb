@@ -51,6 +51,9 @@ Namespace DevExpress.XtraTab
         End Sub
 
         Public Sub Remove(page As XtraTabPage)
+            ' Mono's TabControl keeps the index of a selected page removed from the end: the page before it is selected first.
+            Dim i As Integer = Pagine.IndexOf(page)
+            If i > 0 AndAlso i = Owner.SelectedIndex Then Owner.SelectedIndex = i - 1
             Pagine.Remove(page)
         End Sub
 

@@ -96,4 +96,37 @@ Public Class OpzioniTests
         MMain.NT.Sistema.CN.Close()
     End Sub
 
+    <Fact>
+    Public Sub SchemaMobile_SiApreDallaTabellaSiSalvaESiChiude()
+        ' The fields carry the style the field window gives them.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE so_fields SET param='{""STYLE"":{""L"":300,""CDS"":-1,""CDT"":-16777216,""CTE"":-12490271,""TF"":0}}'", Errore, "", False), Errore.MessaggioErrore)
+        MMain.FM = New FMain
+        MMain.FM.ApriOpzioni()
+        Assert.NotEqual(IntPtr.Zero, MMain.FM.ContenitoreTAB.Handle)
+        Dim Opzioni As DevExpress.XtraTab.XtraTabPage = MMain.FM.ContenitoreTAB.SelectedTabPage
+        Dim P As CEditorTabelle = MMain.FM.PaginaOpzioni.CEditorTabelle1
+        Assert.True(P.CaricaTabelle(Errore), Errore.MessaggioErrore)
+        ' A double click on the table's row opens its layout editor as a page of the main window.
+        Dim DG = P.CTabella1.Griglia.Controls.OfType(Of DataGridView).First
+        DG.CurrentCell = DG.Rows(0).Cells(DG.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index)
+        Dim Evento As [Delegate] = GetType(DevExpress.XtraGrid.Views.Grid.GridView).GetField("DoubleClickEvent", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(P.CTabella1.VistaGriglia)
+        Evento.DynamicInvoke(P.CTabella1.VistaGriglia, EventArgs.Empty)
+        Dim Editor As CEDettaglioMobile = MMain.FM.ContenitoreTAB.SelectedTabPage.Controls(0)
+        Assert.Equal({"nome", "prezzo"}, Editor.ElencoCampi.Keys.OrderBy(Function(K) K).ToArray)
+
+        Editor.NomeSchemaMobile = "Phone"
+        Assert.True(Editor.Salva(Errore), Errore.MessaggioErrore)
+        Dim Schema As DataRow = MMain.NT.Sistema.Tabella("SELECT * FROM so_schemesmo").Rows(0)
+        Assert.Equal("clienti", Schema("tablename"))
+        Assert.Contains("""NC"":""prezzo""", CStr(Schema("schemetable")))
+
+        Assert.False(Editor.MODATT)
+        Assert.True(Editor.ChiudiDettaglio(Errore), Errore.MessaggioErrore)
+        Assert.Same(Opzioni, MMain.FM.ContenitoreTAB.SelectedTabPage)
+        Assert.Equal(1, MMain.FM.ContenitoreTAB.TabPages.Count)
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
 End Class

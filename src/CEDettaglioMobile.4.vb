@@ -241,6 +241,9 @@ Partial Class CEDettaglioMobile
             ' discarded. The name is still returned.
             If _ElencoCampi.ContainsKey(CAMPO.Campo.NomeCampo) = False Then
                 _ElencoCampi.Add(CAMPO.Campo.NomeCampo, CAMPO)
+                ' The table's fields get it too, so InserisciCampi places it as it places the others.
+                _TabellaDB.Campi.Add(CAMPO.Campo.NomeCampo, CAMPO.Campo)
+                _TabellaDB.ListaCampi.Add(CAMPO.Campo.NomeCampo)
             End If
             Return CAMPO.Campo.NomeCampo
         Catch ex As Exception

@@ -113,6 +113,17 @@ Public Class OpzioniTests
         Evento.DynamicInvoke(P.CTabella1.VistaGriglia, EventArgs.Empty)
         Dim Editor As CEDettaglioMobile = MMain.FM.ContenitoreTAB.SelectedTabPage.Controls(0)
         Assert.Equal({"nome", "prezzo"}, Editor.ElencoCampi.Keys.OrderBy(Function(K) K).ToArray)
+        Assert.Same(Editor.CeSchemaMobile1, Editor.ElencoCampi("nome").Schema)
+
+        ' A field created from the editor's menu is stored and placed in the main section.
+        QuandoSiApre(Of FCampo)(Sub(F)
+                                    F.rowNome.Properties.Value = "citta"
+                                    F.rowEtichetta.Properties.Value = "City"
+                                    F.SimpleButton1.PerformClick()
+                                End Sub)
+        Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"CREACAMPO_PPRINCIPALE", Nothing}}))
+        Assert.Equal(1, MMain.NT.Sistema.Tabella("SELECT * FROM so_fields WHERE fieldname='citta'").Rows.Count)
+        Assert.Same(Editor.CeSchemaMobile1, Editor.ElencoCampi("citta").Schema)
 
         Editor.NomeSchemaMobile = "Phone"
         Assert.True(Editor.Salva(Errore), Errore.MessaggioErrore)

@@ -105,4 +105,28 @@ Public Class ServerTests
         F.Close()
     End Sub
 
+    <Fact>
+    Public Sub RichiestaAI_LaRispostaVieneDalPromptEDallaDescrizioneDelDataBase()
+        Dim Sincro As New CSincro
+        Dim Email As String = "ai@mail.example"
+        MMain.ControllaMail = False
+        Try
+            Sincro.CreaAccountPocketSell(Email, "Strong-Pass-789", "", Privacy(), Errore)
+        Finally
+            MMain.ControllaMail = True
+        End Try
+        MMain.NT.AccountMCP(Email) = Sincro.LoginServer(Email, "Strong-Pass-789", Errore)
+        MMain.NT.AccountAttuale = Email
+        MMain.NT.Sistema = New CSistema With {.NomeSistema = "shop", .ModelloAI = "base"}
+        MMain.Errore = New CPocketSell.CErrore
+        Dim AI As IAIZenrerex = New COpenAIZenrerex
+        Dim Risposta = AI.sendrequest("chat", "Which customers have an email?", "customers(name, email, phone)")
+        Assert.Equal("OK", CStr(Risposta("result")))
+        Assert.Equal("The request concerns: customers, email.", CStr(Risposta("answer")))
+        Assert.NotNull(Risposta("seconds"))
+
+        MMain.NT.AccountMCP(Email).TokenAccount = "expired"
+        Assert.Equal("KO", CStr(AI.sendrequest("chat", "Which customers?", "customers(name)")("result")))
+    End Sub
+
 End Class

@@ -140,4 +140,26 @@ Public Class OpzioniTests
         MMain.NT.Sistema.CN.Close()
     End Sub
 
+    <Fact>
+    Public Sub CategorieUtenti_UnaCategoriaRinominataSiSalva()
+        ' The categories past the eight reserved ones, as the database holds them.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("INSERT INTO so_categories (gguid,ind,tid,eli,arc,categoryname,bitwiseindex) VALUES ('c9',9,1,0,0,'category 9',9)", Errore, "", False), Errore.MessaggioErrore)
+        Dim P As New CEditorCategorieUtenti With {.Dock = DockStyle.Fill}
+        Dim F As New Form
+        F.Controls.Add(P)
+        F.Show()
+        Assert.True(P.CaricaCategorieUtenti(Errore), Errore.MessaggioErrore)
+        Dim DG = P.Griglia.Controls.OfType(Of DataGridView).First
+        Assert.Equal(1, DG.Rows.Count)
+        DG.CurrentCell = DG.Rows(0).Cells(DG.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index)
+        DG.CurrentCell.Value = "Staff"
+        Application.DoEvents()
+        Assert.True(P.MODATT)
+        Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
+        Assert.Equal("Staff", MMain.NT.Sistema.Tabella("SELECT categoryname FROM so_categories WHERE bitwiseindex=9").Rows(0)(0))
+        Assert.False(P.MODATT)
+        F.Close()
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
 End Class

@@ -112,8 +112,8 @@ Partial Friend Class CEditorUtenti
             riga("opzioni_admin") = 0
             riga("opzioni_base") = 0
             riga("opzioni_easy") = CInt(f.Valore("EASY"))
-            riga("iniziali_utente") = CStr(f.Valore("INIZIALI"))
-            riga("nome_utente") = CStr(f.Valore("NOME2"))
+            riga("iniziali_utente") = f.Valore("INIZIALI") & ""
+            riga("nome_utente") = f.Valore("NOME2") & ""
             riga("usermail") = CStr(Jusergrant("email"))
             riga("username") = riga("usermail")
             riga("colore") = -1
@@ -293,8 +293,8 @@ Partial Friend Class CEditorUtenti
             riga("opzioni_admin") = 0
             riga("opzioni_base") = 0
             riga("opzioni_easy") = 0
-            riga("iniziali_utente") = CStr(f.Valore("INIZIALI"))
-            riga("nome_utente") = CStr(f.Valore("NOME2"))
+            riga("iniziali_utente") = f.Valore("INIZIALI") & ""
+            riga("nome_utente") = f.Valore("NOME2") & ""
             riga("usermail") = ""
             riga("email_utente") = ""
 

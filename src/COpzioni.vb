@@ -133,6 +133,7 @@ Partial Friend Class COpzioni
         If VotoRicaricaNodiPermessi AndAlso e.Page Is XtraTabPage5 Then
             VotoRicaricaNodiPermessi = False
             CEditorUtenti1.CaricaNodiPermessi()
+            CEditorUtenti1.AggiornaNodiPermessi()
         End If
     End Sub
 End Class

@@ -30,7 +30,7 @@ Public Class OpzioniTests
                                               F.Valore("P1") = "Luca#2026pass"
                                               F.Valore("P2") = "Luca#2026pass"
                                               F.Valore("NOME2") = "Luca Rossi"
-                                              F.Valore("INIZIALI") = "LR"
+                                              ' No initials: they are optional.
                                               F.SimpleButton2.PerformClick()
                                           End Sub)
         P.CTabella1.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = "AGGIUNGI").PerformClick()

@@ -162,4 +162,25 @@ Public Class OpzioniTests
         MMain.NT.Sistema.CN.Close()
     End Sub
 
+    <Fact>
+    Public Sub Impostazioni_LaValutaSceltaVaAOgniCampoValuta()
+        ' The fields carry the parameters the field window gives them.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE so_fields SET param='{""STYLE"":{""L"":0}}'", Errore, "", False), Errore.MessaggioErrore)
+        MMain.FM = New FMain
+        MMain.FM.ApriOpzioni()
+        Dim P As CEditorSettaggi = MMain.FM.PaginaOpzioni.CEditorSettaggi1
+        P.VGridControl3.FocusedRow = P.row31
+        QuandoSiApre(Of FSceltaSuVGriglia)(Sub(F)
+                                              F.Valore("VALUTA") = "Euro (de-DE) - €"
+                                              F.SimpleButton2.PerformClick()
+                                          End Sub)
+        GetType(CEditorSettaggi).GetMethod("RepositoryItemHyperLinkEdit1_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(P, {P.row31, EventArgs.Empty})
+        Dim Parametri = MMain.NT.ConvertiInDizionario(MMain.NT.Sistema.Tabella("SELECT [param] FROM so_fields WHERE fieldname='prezzo'").Rows(0)(0))
+        Assert.Equal("de-DE", Parametri("CU1"))
+        Assert.Equal("€", Parametri("CU2"))
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
 End Class

@@ -183,4 +183,35 @@ Public Class OpzioniTests
         MMain.NT.Sistema.CN.Close()
     End Sub
 
+    <Fact>
+    Public Sub ScriptLua_UnoScriptAggiuntoSiScriveNellEditorESiSalva()
+        MMain.FM = New FMain
+        Dim P As New CEditorScriptLUA With {.Dock = DockStyle.Fill, .PrimoCaricamento = True}
+        Dim F As New Form
+        F.Controls.Add(P)
+        F.Show()
+        Assert.True(P.CaricaScript(Errore), Errore.MessaggioErrore)
+        P.CTabella1.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = "AGGIUNGI").PerformClick()
+        P.CTabella1.TabellaDati.Rows(0)("scriptname") = "greet"
+        ' A double click on the new row opens it in the Lua editor, which saves the text written there.
+        Dim DG = P.CTabella1.Griglia.Controls.OfType(Of DataGridView).First
+        DG.CurrentCell = DG.Rows(0).Cells(DG.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index)
+        Dim Evento As [Delegate] = GetType(DevExpress.XtraGrid.Views.Grid.GridView).GetField("DoubleClickEvent", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(P.CTabella1.VistaGriglia)
+        Evento.DynamicInvoke(P.CTabella1.VistaGriglia, EventArgs.Empty)
+        Dim Editor As FEditorScriptLUA = Application.OpenForms.OfType(Of FEditorScriptLUA).Single
+        Editor.RC.Text = "print('hello')"
+        Editor.SimpleButton2.PerformClick()
+        Editor.Close()
+        Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
+        Dim Righe As DataTable = MMain.NT.Sistema.Tabella("SELECT * FROM so_scriptslua")
+        Assert.Equal(1, Righe.Rows.Count)
+        Assert.Equal(36, CStr(Righe.Rows(0)("gguid")).Length)
+        Assert.Equal("print('hello')", Righe.Rows(0)("scriptbody"))
+        Assert.Equal("greet", Righe.Rows(0)("scriptname"))
+        F.Close()
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
 End Class

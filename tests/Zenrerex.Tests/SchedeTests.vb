@@ -48,4 +48,31 @@ Public Class SchedeTests
         MMain.FM = Nothing
     End Sub
 
+    <Fact>
+    Public Sub SchedaSchema_OgniCellaImpilaIlSuoCampoConIMarginiDelBordo()
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        MMain.LUA = New CLUA
+        MMain.CE = New CEspressioni
+        Programma(Cartella)
+        SistemaConClienti(New CPocketSell.CSettaggi With {.NomeAccount = "sara@mail.example", .PasswordAccount = "Strong-Pass-123"}, "Strong-Pass-123", Errore)
+        ' The fields take their table's permissions, as the field window gives them.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE so_fields SET displayable=-1, editable=-1", Errore, "", False), Errore.MessaggioErrore)
+        MMain.FM = New FMain
+        ' A card opened with a form schema lays its fields out one cell each (CCella.Allinea).
+        Dim Scheda As CDettaglio = MMain.FM.CaricaDettaglioSchema("clienti", "", "", Errore)
+        Dim F As New Form
+        F.Controls.Add(Scheda)
+        F.Show()
+        Dim G As Integer = MMain.GapControlloH
+        Assert.Equal(New Padding(2 * G, 2 * G, 2 * G, G), Scheda.ElencoCampi("nome").Controllo.Margini)
+        Assert.Equal(New Padding(2 * G, G, 2 * G, 2 * G), Scheda.ElencoCampi("prezzo").Controllo.Margini)
+        Assert.Equal(DockStyle.Fill, Scheda.ElencoCampi("prezzo").Controllo.DockC)
+        F.Close()
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
 End Class

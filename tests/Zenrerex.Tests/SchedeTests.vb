@@ -75,4 +75,28 @@ Public Class SchedeTests
         MMain.NT.Sistema.CN.Close()
     End Sub
 
+    <Fact>
+    Public Sub GuidaAI_IlLinkDiUnRecordNellaChatApreLaSuaScheda()
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        MMain.LUA = New CLUA
+        MMain.CE = New CEspressioni
+        Programma(Cartella)
+        Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "luca@mail.example", .PasswordAccount = "Strong-Pass-123", .TokenAccount = "t"}
+        SistemaConClienti(Account, "Strong-Pass-123", Errore)
+        MMain.NT.AccountMCP(Account.NomeAccount) = Account
+        MMain.NT.AccountAttuale = Account.NomeAccount
+        Dim Cliente As DataRow = SalvaCliente(MMain.NT.Sistema, Nothing, "Rossi", Errore)
+        MMain.FM = New FMain
+        MMain.FM.ApriGuidaAI()
+        Application.DoEvents()
+        MMain.FM.ContenitoreGuidaAI.WebView21.CoreWebView2.Navigate("https://assistant.example/chat/open_record/" & CStr(Cliente("gguid")) & "?tablename=clienti")
+        Dim Finestra As FDettaglioA = Application.OpenForms.OfType(Of FDettaglioA).Single(Function(F) CType(F.Controls(0), CDettaglioMobile).GGUID = CStr(Cliente("gguid")))
+        Finestra.Close()
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
 End Class

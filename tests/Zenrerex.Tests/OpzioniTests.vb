@@ -98,8 +98,8 @@ Public Class OpzioniTests
 
     <Fact>
     Public Sub SchemaMobile_SiApreDallaTabellaSiSalvaESiChiude()
-        ' The fields carry the style the field window gives them.
-        Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE so_fields SET param='{""STYLE"":{""L"":300,""CDS"":-1,""CDT"":-16777216,""CTE"":-12490271,""TF"":0}}'", Errore, "", False), Errore.MessaggioErrore)
+        ' The fields carry the style and the table's permissions the field window gives them.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE so_fields SET displayable=-1, param='{""STYLE"":{""L"":300,""CDS"":-1,""CDT"":-16777216,""CTE"":-12490271,""TF"":0}}'", Errore, "", False), Errore.MessaggioErrore)
         MMain.FM = New FMain
         MMain.FM.ApriOpzioni()
         Assert.NotEqual(IntPtr.Zero, MMain.FM.ContenitoreTAB.Handle)
@@ -124,6 +124,19 @@ Public Class OpzioniTests
         Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"CREACAMPO_PPRINCIPALE", Nothing}}))
         Assert.Equal(1, MMain.NT.Sistema.Tabella("SELECT * FROM so_fields WHERE fieldname='citta'").Rows.Count)
         Assert.Same(Editor.CeSchemaMobile1, Editor.ElencoCampi("citta").Schema)
+
+        ' Two named panels become two tabs, which the tab order dialog swaps.
+        Editor.ElencoCampi("nome").Campo.Pannello = "A"
+        Editor.ElencoCampi("prezzo").Campo.Pannello = "B"
+        Editor.InserisciCampi()
+        QuandoSiApre(Of FSceltaSuTabella)(Sub(F)
+                                              Dim Righe = F.CTabella1.Griglia.Controls.OfType(Of DataGridView).First
+                                              Righe.CurrentCell = Righe.Rows(1).Cells(Righe.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index)
+                                              F.CTabella1.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = "SU").PerformClick()
+                                              F.SimpleButtonOK.PerformClick()
+                                          End Sub)
+        Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"RIORDINATAB", Nothing}}))
+        Assert.Equal({"B", "A"}, Editor.ContenitoreTAB.TabPages.Cast(Of TabPage).Skip(1).Select(Function(T) T.Text).ToArray)
 
         Editor.NomeSchemaMobile = "Phone"
         Assert.True(Editor.Salva(Errore), Errore.MessaggioErrore)

@@ -97,7 +97,7 @@ Public Class OpzioniTests
     End Sub
 
     <Fact>
-    Public Sub SchemaMobile_SiApreDallaTabellaSiSalvaESiChiude()
+    Public Sub SchemaMobile_SiApreDallaTabellaSiSalvaESiElimina()
         ' The fields carry the style and the table's permissions the field window gives them.
         Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE so_fields SET displayable=-1, param='{""STYLE"":{""L"":300,""CDS"":-1,""CDT"":-16777216,""CTE"":-12490271,""TF"":0}}'", Errore, "", False), Errore.MessaggioErrore)
         MMain.FM = New FMain
@@ -145,7 +145,9 @@ Public Class OpzioniTests
         Assert.Contains("""NC"":""prezzo""", CStr(Schema("schemetable")))
 
         Assert.False(Editor.MODATT)
-        Assert.True(Editor.ChiudiDettaglio(Errore), Errore.MessaggioErrore)
+        ' Deleting the saved scheme closes the editor back onto the options page.
+        Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"ELIMINASCHEMA"}}))
+        Assert.Equal(0, MMain.NT.Sistema.Tabella("SELECT * FROM so_schemesmo").Rows.Count)
         Assert.Same(Opzioni, MMain.FM.ContenitoreTAB.SelectedTabPage)
         Assert.Equal(1, MMain.FM.ContenitoreTAB.TabPages.Count)
         MMain.FM.Dispose()

@@ -30,7 +30,7 @@ Public Class OpzioniTests
                                               F.Valore("P1") = "Luca#2026pass"
                                               F.Valore("P2") = "Luca#2026pass"
                                               F.Valore("NOME2") = "Luca Rossi"
-                                              F.Valore("INIZIALI") = "LR"
+                                              ' No initials: they are optional.
                                               F.SimpleButton2.PerformClick()
                                           End Sub)
         P.CTabella1.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = "AGGIUNGI").PerformClick()
@@ -65,6 +65,167 @@ Public Class OpzioniTests
         MMain.NT.Lingua = "en"
         Assert.NotNull(MMain.NT.CaricaSettaggiMCP(MMain.NT.CNMCP, Errore))
         Assert.Equal("it", MMain.NT.Lingua)
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub Costanti_UnaNuovaCostanteSiSalvaEPoiSiElimina()
+        MMain.FM = New FMain
+        Dim P As New CEditorCostanti With {.Dock = DockStyle.Fill}
+        Dim F As New Form
+        F.Controls.Add(P)
+        F.Show()
+        Assert.True(P.CaricaCostanti(Errore), Errore.MessaggioErrore)
+        Dim Bottone = Function(Verbo As String) P.CTabella2.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = Verbo)
+        Bottone("AGGIUNGI").PerformClick()
+        P.CTabella2.TabellaDati.Rows(0)("constantkey") = "VAT"
+        P.CTabella2.TabellaDati.Rows(0)("constantvalue") = "22"
+        Assert.True(P.MODATT)
+        Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
+        Assert.Equal("22", MMain.DB.Costanti("$VAT"))
+        Assert.Equal(1, MMain.NT.Sistema.Tabella("SELECT * FROM so_constant WHERE constantkey='VAT' AND eli=0").Rows.Count)
+
+        ' The user selects the row and deletes it.
+        P.CTabella2.Griglia.Controls.OfType(Of DataGridView).First.Rows(0).Selected = True
+        Bottone("ELIMINA").PerformClick()
+        Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
+        Assert.Equal(0, MMain.NT.Sistema.Tabella("SELECT * FROM so_constant").Rows.Count)
+        F.Close()
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub SchemaMobile_SiApreDallaTabellaSiSalvaESiElimina()
+        ' The fields carry the style and the table's permissions the field window gives them.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE so_fields SET displayable=-1, param='{""STYLE"":{""L"":300,""CDS"":-1,""CDT"":-16777216,""CTE"":-12490271,""TF"":0}}'", Errore, "", False), Errore.MessaggioErrore)
+        MMain.FM = New FMain
+        MMain.FM.ApriOpzioni()
+        Assert.NotEqual(IntPtr.Zero, MMain.FM.ContenitoreTAB.Handle)
+        Dim Opzioni As DevExpress.XtraTab.XtraTabPage = MMain.FM.ContenitoreTAB.SelectedTabPage
+        Dim P As CEditorTabelle = MMain.FM.PaginaOpzioni.CEditorTabelle1
+        Assert.True(P.CaricaTabelle(Errore), Errore.MessaggioErrore)
+        ' A double click on the table's row opens its layout editor as a page of the main window.
+        Dim DG = P.CTabella1.Griglia.Controls.OfType(Of DataGridView).First
+        DG.CurrentCell = DG.Rows(0).Cells(DG.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index)
+        Dim Evento As [Delegate] = GetType(DevExpress.XtraGrid.Views.Grid.GridView).GetField("DoubleClickEvent", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(P.CTabella1.VistaGriglia)
+        Evento.DynamicInvoke(P.CTabella1.VistaGriglia, EventArgs.Empty)
+        Dim Editor As CEDettaglioMobile = MMain.FM.ContenitoreTAB.SelectedTabPage.Controls(0)
+        Assert.Equal({"nome", "prezzo"}, Editor.ElencoCampi.Keys.OrderBy(Function(K) K).ToArray)
+        Assert.Same(Editor.CeSchemaMobile1, Editor.ElencoCampi("nome").Schema)
+
+        ' A field created from the editor's menu is stored and placed in the main section.
+        QuandoSiApre(Of FCampo)(Sub(F)
+                                    F.rowNome.Properties.Value = "citta"
+                                    F.rowEtichetta.Properties.Value = "City"
+                                    F.SimpleButton1.PerformClick()
+                                End Sub)
+        Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"CREACAMPO_PPRINCIPALE", Nothing}}))
+        Assert.Equal(1, MMain.NT.Sistema.Tabella("SELECT * FROM so_fields WHERE fieldname='citta'").Rows.Count)
+        Assert.Same(Editor.CeSchemaMobile1, Editor.ElencoCampi("citta").Schema)
+
+        ' Two named panels become two tabs, which the tab order dialog swaps.
+        Editor.ElencoCampi("nome").Campo.Pannello = "A"
+        Editor.ElencoCampi("prezzo").Campo.Pannello = "B"
+        Editor.InserisciCampi()
+        QuandoSiApre(Of FSceltaSuTabella)(Sub(F)
+                                              Dim Righe = F.CTabella1.Griglia.Controls.OfType(Of DataGridView).First
+                                              Righe.CurrentCell = Righe.Rows(1).Cells(Righe.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index)
+                                              F.CTabella1.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = "SU").PerformClick()
+                                              F.SimpleButtonOK.PerformClick()
+                                          End Sub)
+        Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"RIORDINATAB", Nothing}}))
+        Assert.Equal({"B", "A"}, Editor.ContenitoreTAB.TabPages.Cast(Of TabPage).Skip(1).Select(Function(T) T.Text).ToArray)
+
+        Editor.NomeSchemaMobile = "Phone"
+        Assert.True(Editor.Salva(Errore), Errore.MessaggioErrore)
+        Dim Schema As DataRow = MMain.NT.Sistema.Tabella("SELECT * FROM so_schemesmo").Rows(0)
+        Assert.Equal("clienti", Schema("tablename"))
+        Assert.Contains("""NC"":""prezzo""", CStr(Schema("schemetable")))
+
+        Assert.False(Editor.MODATT)
+        ' Deleting the saved scheme closes the editor back onto the options page.
+        Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"ELIMINASCHEMA"}}))
+        Assert.Equal(0, MMain.NT.Sistema.Tabella("SELECT * FROM so_schemesmo").Rows.Count)
+        Assert.Same(Opzioni, MMain.FM.ContenitoreTAB.SelectedTabPage)
+        Assert.Equal(1, MMain.FM.ContenitoreTAB.TabPages.Count)
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CategorieUtenti_UnaCategoriaRinominataSiSalva()
+        ' The categories past the eight reserved ones, as the database holds them.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("INSERT INTO so_categories (gguid,ind,tid,eli,arc,categoryname,bitwiseindex) VALUES ('c9',9,1,0,0,'category 9',9)", Errore, "", False), Errore.MessaggioErrore)
+        Dim P As New CEditorCategorieUtenti With {.Dock = DockStyle.Fill}
+        Dim F As New Form
+        F.Controls.Add(P)
+        F.Show()
+        Assert.True(P.CaricaCategorieUtenti(Errore), Errore.MessaggioErrore)
+        Dim DG = P.Griglia.Controls.OfType(Of DataGridView).First
+        Assert.Equal(1, DG.Rows.Count)
+        DG.CurrentCell = DG.Rows(0).Cells(DG.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index)
+        DG.CurrentCell.Value = "Staff"
+        Application.DoEvents()
+        Assert.True(P.MODATT)
+        Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
+        Assert.Equal("Staff", MMain.NT.Sistema.Tabella("SELECT categoryname FROM so_categories WHERE bitwiseindex=9").Rows(0)(0))
+        Assert.False(P.MODATT)
+        F.Close()
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub Impostazioni_LaValutaSceltaVaAOgniCampoValuta()
+        ' The fields carry the parameters the field window gives them.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE so_fields SET param='{""STYLE"":{""L"":0}}'", Errore, "", False), Errore.MessaggioErrore)
+        MMain.FM = New FMain
+        MMain.FM.ApriOpzioni()
+        Dim P As CEditorSettaggi = MMain.FM.PaginaOpzioni.CEditorSettaggi1
+        P.VGridControl3.FocusedRow = P.row31
+        QuandoSiApre(Of FSceltaSuVGriglia)(Sub(F)
+                                              F.Valore("VALUTA") = "Euro (de-DE) - €"
+                                              F.SimpleButton2.PerformClick()
+                                          End Sub)
+        GetType(CEditorSettaggi).GetMethod("RepositoryItemHyperLinkEdit1_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(P, {P.row31, EventArgs.Empty})
+        Dim Parametri = MMain.NT.ConvertiInDizionario(MMain.NT.Sistema.Tabella("SELECT [param] FROM so_fields WHERE fieldname='prezzo'").Rows(0)(0))
+        Assert.Equal("de-DE", Parametri("CU1"))
+        Assert.Equal("€", Parametri("CU2"))
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ScriptLua_UnoScriptAggiuntoSiScriveNellEditorESiSalva()
+        MMain.FM = New FMain
+        Dim P As New CEditorScriptLUA With {.Dock = DockStyle.Fill, .PrimoCaricamento = True}
+        Dim F As New Form
+        F.Controls.Add(P)
+        F.Show()
+        Assert.True(P.CaricaScript(Errore), Errore.MessaggioErrore)
+        P.CTabella1.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = "AGGIUNGI").PerformClick()
+        P.CTabella1.TabellaDati.Rows(0)("scriptname") = "greet"
+        ' A double click on the new row opens it in the Lua editor, which saves the text written there.
+        Dim DG = P.CTabella1.Griglia.Controls.OfType(Of DataGridView).First
+        DG.CurrentCell = DG.Rows(0).Cells(DG.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index)
+        Dim Evento As [Delegate] = GetType(DevExpress.XtraGrid.Views.Grid.GridView).GetField("DoubleClickEvent", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(P.CTabella1.VistaGriglia)
+        Evento.DynamicInvoke(P.CTabella1.VistaGriglia, EventArgs.Empty)
+        Dim Editor As FEditorScriptLUA = Application.OpenForms.OfType(Of FEditorScriptLUA).Single
+        Editor.RC.Text = "print('hello')"
+        Editor.SimpleButton2.PerformClick()
+        Editor.Close()
+        Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
+        Dim Righe As DataTable = MMain.NT.Sistema.Tabella("SELECT * FROM so_scriptslua")
+        Assert.Equal(1, Righe.Rows.Count)
+        Assert.Equal(36, CStr(Righe.Rows(0)("gguid")).Length)
+        Assert.Equal("print('hello')", Righe.Rows(0)("scriptbody"))
+        Assert.Equal("greet", Righe.Rows(0)("scriptname"))
+        F.Close()
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
         MMain.NT.Sistema.CN.Close()
     End Sub
 

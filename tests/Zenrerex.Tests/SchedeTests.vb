@@ -48,4 +48,55 @@ Public Class SchedeTests
         MMain.FM = Nothing
     End Sub
 
+    <Fact>
+    Public Sub SchedaSchema_OgniCellaImpilaIlSuoCampoConIMarginiDelBordo()
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        MMain.LUA = New CLUA
+        MMain.CE = New CEspressioni
+        Programma(Cartella)
+        SistemaConClienti(New CPocketSell.CSettaggi With {.NomeAccount = "sara@mail.example", .PasswordAccount = "Strong-Pass-123"}, "Strong-Pass-123", Errore)
+        ' The fields take their table's permissions, as the field window gives them.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE so_fields SET displayable=-1, editable=-1", Errore, "", False), Errore.MessaggioErrore)
+        MMain.FM = New FMain
+        ' A card opened with a form schema lays its fields out one cell each (CCella.Allinea).
+        Dim Scheda As CDettaglio = MMain.FM.CaricaDettaglioSchema("clienti", "", "", Errore)
+        Dim F As New Form
+        F.Controls.Add(Scheda)
+        F.Show()
+        Dim G As Integer = MMain.GapControlloH
+        Assert.Equal(New Padding(2 * G, 2 * G, 2 * G, G), Scheda.ElencoCampi("nome").Controllo.Margini)
+        Assert.Equal(New Padding(2 * G, G, 2 * G, 2 * G), Scheda.ElencoCampi("prezzo").Controllo.Margini)
+        Assert.Equal(DockStyle.Fill, Scheda.ElencoCampi("prezzo").Controllo.DockC)
+        F.Close()
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
+    <Fact>
+    Public Sub GuidaAI_IlLinkDiUnRecordNellaChatApreLaSuaScheda()
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        MMain.LUA = New CLUA
+        MMain.CE = New CEspressioni
+        Programma(Cartella)
+        Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "luca@mail.example", .PasswordAccount = "Strong-Pass-123", .TokenAccount = "t"}
+        SistemaConClienti(Account, "Strong-Pass-123", Errore)
+        MMain.NT.AccountMCP(Account.NomeAccount) = Account
+        MMain.NT.AccountAttuale = Account.NomeAccount
+        Dim Cliente As DataRow = SalvaCliente(MMain.NT.Sistema, Nothing, "Rossi", Errore)
+        MMain.FM = New FMain
+        MMain.FM.ApriGuidaAI()
+        Application.DoEvents()
+        MMain.FM.ContenitoreGuidaAI.WebView21.CoreWebView2.Navigate("https://assistant.example/chat/open_record/" & CStr(Cliente("gguid")) & "?tablename=clienti")
+        Dim Finestra As FDettaglioA = Application.OpenForms.OfType(Of FDettaglioA).Single(Function(F) CType(F.Controls(0), CDettaglioMobile).GGUID = CStr(Cliente("gguid")))
+        Finestra.Close()
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
 End Class

@@ -128,9 +128,13 @@ Public Class ControlliTests
         Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
         Assert.Equal("Called", MMain.NT.Sistema.Tabella("SELECT notes FROM contacts WHERE gguid=?", Scheda.GGUID).Rows(0)(0))
         Assert.Equal("Offer", MMain.NT.Sistema.Tabella("SELECT topic FROM calls WHERE gguidp=?", Scheda.GGUID).Rows(0)(0))
-        ' Read again, the record shows its saved row in the field.
+        ' Read again, the record shows its saved row in the field; an empty (NULL) column is left without an error.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE contacts SET phone=NULL WHERE gguid='" & Scheda.GGUID & "'", Errore, "T1"), Errore.MessaggioErrore)
         Scheda.GGUID = Scheda.GGUID
         Assert.Equal("Offer", Griglia.TabellaDati.Rows(0)("topic"))
+        MMain.Errore.Reset()
+        GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(CType(Scheda.ElencoCampi("phone").Controllo, CTesto).TextEdit1, {EventArgs.Empty})
+        Assert.NotEqual("E299", MMain.Errore.CodiceErrore)
         Chiudi()
     End Sub
 

@@ -100,6 +100,9 @@ Module Master
                 If IsNothing(U) Then Return Errore("not_logged", "Log in again")
                 Dim O As JObject = B("options")
                 Dim D As JObject = NuovoDatabase(U, O("dblabel").ToString, If(B("seed"), "").ToString)
+                ' A new database (not a local one moved up) of a template the server offers starts with its tables, fields and rows.
+                Dim Pacchetto As JObject = If(CBool(If(O("upgrade"), False)), Nothing, Modello(D("seed").ToString, Q("lang")))
+                If Not IsNothing(Pacchetto) Then Sync.Spedisci(D, Pacchetto, True)
                 Dim R As JObject = Fatto()
                 R("db") = New JObject From {{"seed", D("seed")}, {"name", D("name")}, {"label", D("label")}, {"size", D("size")},
                                             {"scadenza_tid", D("scadenza_tid")}, {"owner", New JObject From {{"id", U("id")}, {"email", U("email")}}}}
@@ -265,6 +268,18 @@ Module Master
                 End Using
             End Using
             Return M.ToArray
+        End Using
+    End Function
+
+    ''' <summary>The package of a template the server offers, as template_download gives it, or Nothing.</summary>
+    Private Function Modello(Seme As String, Lingua As String) As JObject
+        Dim P As String = Path.Combine(A.CartellaTemplate(If(Lingua, "EN")), Path.GetFileName(Seme & ".zenrerex"))
+        Dim Dati As Byte() = If(File.Exists(P), File.ReadAllBytes(P), If(Seme = "BASICEN", TemplateBase(Seme), Nothing))
+        If IsNothing(Dati) Then Return Nothing
+        Using Z As New IO.Compression.ZipArchive(New MemoryStream(Dati))
+            Using L As New StreamReader(Z.GetEntry("estrazione.txt").Open())
+                Return JObject.Parse(L.ReadToEnd)
+            End Using
         End Using
     End Function
 

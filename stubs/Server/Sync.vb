@@ -162,7 +162,7 @@ Module Sync
     ''' Send: the client's tables, fields, users, deletions, sync_box rows and files, all stamped with one new tid.
     ''' New records beyond the free tier's limit are refused with 413.
     ''' </summary>
-    Private Function Spedisci(D As JObject, B As JObject, Admin As Boolean) As JObject
+    Friend Function Spedisci(D As JObject, B As JObject, Admin As Boolean) As JObject
         Dim R As JObject = Righe(D)
         Dim Box As JObject = R("sync_box")
         Dim Nuove As Integer = 0

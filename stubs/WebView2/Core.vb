@@ -53,7 +53,8 @@ Namespace Microsoft.Web.WebView2.Core
 
         Private Shared Function Normalizza(indirizzo As String) As String
             Dim u As Uri = Nothing
-            If System.Uri.TryCreate(indirizzo, UriKind.Absolute, u) Then Return u.AbsoluteUri
+            ' As a browser does, only web and file addresses are normalised; another scheme (template://SEED) stays as written.
+            If System.Uri.TryCreate(indirizzo, UriKind.Absolute, u) AndAlso {"http", "https", "file"}.Contains(u.Scheme) Then Return u.AbsoluteUri
             Return indirizzo
         End Function
 
@@ -129,7 +130,7 @@ Namespace Microsoft.Web.WebView2.Core
             Dim indirizzo = c.Href
             Dim baseUri As Uri = Nothing
             Dim assoluto As Uri = Nothing
-            If _Source <> "about:blank" AndAlso System.Uri.TryCreate(_Source, UriKind.Absolute, baseUri) AndAlso System.Uri.TryCreate(baseUri, indirizzo, assoluto) Then
+            If _Source <> "about:blank" AndAlso Not System.Uri.IsWellFormedUriString(indirizzo, UriKind.Absolute) AndAlso System.Uri.TryCreate(_Source, UriKind.Absolute, baseUri) AndAlso System.Uri.TryCreate(baseUri, indirizzo, assoluto) Then
                 indirizzo = assoluto.AbsoluteUri
             End If
             indirizzo = Normalizza(indirizzo)

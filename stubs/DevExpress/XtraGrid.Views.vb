@@ -343,8 +343,10 @@ Namespace DevExpress.XtraGrid.Views.Grid
             g.AllowUserToOrderColumns = OptionsCustomization.AllowColumnMoving
             g.RowHeadersVisible = OptionsView.ShowIndicator
             f.RowHeadersVisible = OptionsView.ShowIndicator
-            f.Visible = OptionsView.ShowAutoFilterRow AndAlso f.Columns.Count > 0
-            g.ColumnHeadersVisible = OptionsView.ShowColumnHeaders AndAlso Not f.Visible
+            ' What is set, not f.Visible, which stays False while the grid's form is not shown yet.
+            Dim ConFiltro As Boolean = OptionsView.ShowAutoFilterRow AndAlso f.Columns.Count > 0
+            f.Visible = ConFiltro
+            g.ColumnHeadersVisible = OptionsView.ShowColumnHeaders AndAlso Not ConFiltro
             f.ColumnHeadersVisible = OptionsView.ShowColumnHeaders
             f.AllowUserToResizeColumns = OptionsCustomization.AllowColumnResizing
             If mRowHeight > 0 Then

@@ -44,6 +44,12 @@ Namespace DevExpress.XtraGrid
             Size = New Size(400, 200)
         End Sub
 
+        ''' <summary>Shown, the grid measures its rows again (they have no height while its form is hidden).</summary>
+        Protected Overrides Sub OnVisibleChanged(e As EventArgs)
+            MyBase.OnVisibleChanged(e)
+            If Visible AndAlso TypeOf mVista Is GridView Then CType(mVista, GridView).ApplicaOpzioni()
+        End Sub
+
         ''' <summary>The view that shows the data; set by the designer on both sides.</summary>
         Public Property MainView As BaseView
             Get

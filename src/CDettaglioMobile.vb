@@ -106,6 +106,9 @@ Partial Friend Class CDettaglioMobile
         End If
         ElencoCampi.Clear()
         ElencoMail.Clear()
+        ' The table's mail templates, as the e-mail menu offers them: name, gguid, mailwindows (so_mails).
+        Dim Modelli As DataTable = SistemaCarica.Tabella("SELECT mailname, gguid, mailwindows FROM so_mails WHERE tablename=? AND eli=0 ORDER BY mailname", _NomeTabella)
+        ElencoTemplateMail = If(IsNothing(Modelli), New List(Of Object()), Modelli.Rows.Cast(Of DataRow).Select(Function(R) New Object() {R("mailname"), R("gguid"), R("mailwindows")}).ToList)
         TabelleAggiuntive.Clear()
         SottoTabelleLocali.Clear()
         ChiaviEspressioni.Clear()

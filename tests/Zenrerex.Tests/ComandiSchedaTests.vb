@@ -93,11 +93,23 @@ Public Class ComandiSchedaTests
         MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
         Assert.Equal({"ELIMINADEFINITIVAMENTE", "PASSSAABASIC", "INVIAMAIL", "DUPLICA", "PASSSAABASIC"}, Comandi())
 
-        ' PS-24: a PRO key of this PC in the account's key ring.
-        MMain.NT.Sistema.PortaChiavi.Add(New JObject From {{"PC", MMain.NT.SerialePC}, {"CH", "0c7aa758-74c8-4aba-8825-a9a4d15e03ed"}})
+        ' PS-24: a cloud database has both editions (the check's own rule).
+        MMain.NT.Sistema.Cloud = True
         MMain.NT.ControllaChiavi(MMain.NT.Sistema)
         MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
         Assert.Equal({"METTIINCESTINO", "ELIMINADEFINITIVAMENTE", "NUOVOARCHIVIO", "INVIAMAIL", "DUPLICA"}, Comandi())
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub InviaMail_OgniIndirizzoOffreIModelliDellaTabella()
+        Dim D = Scheda(Sub(J) CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_mails"}, {"gguid", "M1"}, {"command", "insert"}, {"cvalues", New JObject From {{"eli", 0}, {"tablename", "contacts"}, {"mailname", "Welcome"}, {"mailwindows", 0}}}}))
+        Dim Bottone As New Button
+        CType(D, Control).Controls.Add(Bottone)
+        D.ElencoCampi("email")(False) = "anna@mail.example"
+        MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
+        ' PS-7: the address's submenu: a plain mail, then the table's template (so_mails).
+        Assert.Contains(Voci, Function(V) V.Caption = "Welcome" AndAlso CStr(CType(V.Tag, Object())(1)) = "INVIAMAILTEMPLATE")
         Chiudi()
     End Sub
 
@@ -106,7 +118,8 @@ Public Class ComandiSchedaTests
         Dim D = Scheda()
         Dim Bottone As New Button
         CType(D, Control).Controls.Add(Bottone)
-        MMain.NT.Sistema.VersioneStandard = True
+        MMain.NT.Sistema.Cloud = True
+        MMain.NT.ControllaChiavi(MMain.NT.Sistema)
         MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
         QuandoSiApre(Of FInputBox)(Sub(F)
                                        F.TextBox1.Text = "Old"
@@ -185,7 +198,8 @@ Public Class ComandiSchedaTests
                        End Sub)
         Dim Bottone As New Button
         CType(D, Control).Controls.Add(Bottone)
-        MMain.NT.Sistema.VersionePRO = True
+        MMain.NT.Sistema.Cloud = True
+        MMain.NT.ControllaChiavi(MMain.NT.Sistema)
         D.TabelleDuplicazioni.Add(New Object() {"Leads", "leads"})
         MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
         Dim Prima = Schede()

@@ -1,4 +1,4 @@
-﻿''' <summary>
+''' <summary>
 ''' The program's globals: the core objects, names and codes, links, flags, fonts and colours.
 ''' </summary>
 Friend Module MMain

@@ -1475,6 +1475,11 @@ Friend Class CDati
                     Col.ColumnEdit = New DevExpress.XtraEditors.Repository.RepositoryItemHyperLinkEdit
                 Case TipoCampo.NumeroIntero, TipoCampo.NumeroInteroBIG, TipoCampo.NumeroVirgola, TipoCampo.Valuta, TipoCampo.Percentuale
                     Col.ColumnEdit = New DevExpress.XtraEditors.Repository.RepositoryItemSpinEdit
+                Case TipoCampo.SottoTabella, TipoCampo.Albero
+                    ' A sub-table or tree cell is written by the field's picker, opened by its button.
+                    Dim Scelta As New DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit With {.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor}
+                    If Not IsNothing(Tabella) Then AddHandler Scelta.ButtonPressed, Sub(S, E) Tabella.ApriSceltaCampo(Campo, CType(S, Control))
+                    Col.ColumnEdit = Scelta
             End Select
             VistaGriglia.Columns.Add(Col)
             Col.Visible = Not Nascosta

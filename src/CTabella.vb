@@ -327,6 +327,37 @@ Partial Friend Class CTabella
     End Property
 
     ''' <summary>
+    ''' Opens under the cell's editor the picker of a sub-table or tree field (CBOXSottoTabella,
+    ''' CBoxAlbero) for the focused row, which the picker writes the choice into.
+    ''' </summary>
+    Public Sub ApriSceltaCampo(Campo As CDati.CCampo, Editor As Control)
+        Dim Riga As DataRow = VistaGriglia.GetDataRow(VistaGriglia.FocusedRowHandle)
+        If IsNothing(Riga) Then Exit Sub
+        Dim Contenitore As New ToolStripDropDown
+        Dim CampoControllo As New CDati.CCampoControllo With {.NomeCampo = Campo.NomeCampo, .NomeTabella = Campo.NomeTabella, .TipoCampo = Campo.TipoCampo, .Parametri = Campo.Parametri}
+        Dim Box As Control
+        If Campo.TipoCampo = CDati.TipoCampo.Albero Then
+            Dim Albero As New CBoxAlbero With {.Campo = CampoControllo, .TabellaPadre = Me, .RigaAttuale = Riga, .Contenitore = Contenitore}
+            If Not Albero.CaricaAlbero(If(Campo.Parametri.ContainsKey("TREE"), CStr(Campo.Parametri("TREE")), ""), MMain.Errore) Then
+                MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                Exit Sub
+            End If
+            Box = Albero
+        Else
+            Dim SottoTabella As New CBOXSottoTabella With {.Campo = CampoControllo, .TabellaPadre = Me, .RigaAttuale = Riga, .Contenitore = Contenitore}
+            If Not SottoTabella.CaricaRighe(MMain.Errore) Then
+                MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                Exit Sub
+            End If
+            Box = SottoTabella
+        End If
+        Dim Ospite As New ToolStripControlHost(Box) With {.AutoSize = False, .Size = Box.Size}
+        Contenitore.Items.Add(Ospite)
+        Contenitore.Show(Editor.PointToScreen(New Point(0, Editor.Height)))
+        Ospite.Size = Box.Size
+    End Sub
+
+    ''' <summary>
     ''' Adds a new row at the end with a new gguid (on a card; elsewhere none), the next "ind", NN True, and returns it.
     ''' DaCodice False (the Add button) also focuses it.
     ''' </summary>

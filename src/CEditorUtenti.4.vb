@@ -33,6 +33,8 @@ Partial Friend Class CEditorUtenti
 
                 CTabella1.Modificabile(CTabella.TipoBottone.Aggiungi) = True
                 CTabella1.Modificabile(CTabella.TipoBottone.Elimina) = True
+                CTabella1.VisualizzaBottone(CTabella.TipoBottone.Su) = False
+                CTabella1.VisualizzaBottone(CTabella.TipoBottone.Giu) = False
 
                 CTabella1.SelezioneMultipla = False
 

@@ -229,4 +229,134 @@ Public Class OpzioniTests
         MMain.NT.Sistema.CN.Close()
     End Sub
 
+    ''' <summary>Once the folder dialog opens, picks Cartella in its tree and confirms.</summary>
+    Private Sub QuandoSiApreCartella(Cartella As String)
+        Dim Attesa As New Timer With {.Interval = 100}
+        AddHandler Attesa.Tick, Sub()
+                                    For Each F As Form In Application.OpenForms
+                                        Dim Albero As Control = F.Controls.Cast(Of Control).FirstOrDefault(Function(C) C.GetType.Name = "FolderBrowserTreeView")
+                                        If IsNothing(Albero) OrElse Not F.Visible Then Continue For
+                                        Attesa.Stop()
+                                        Dim Dialogo As Object = Albero.GetType.GetField("parentDialog", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Albero)
+                                        GetType(FolderBrowserDialog).GetField("selectedPath", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(Dialogo, Cartella)
+                                        F.Controls.OfType(Of Button).Single(Function(B) B.Text = "OK").PerformClick()
+                                        Exit Sub
+                                    Next
+                                End Sub
+        Attesa.Start()
+    End Sub
+
+    ''' <summary>A customer whose photo field holds an image, as a card stores it: the bytes in lo_file, the reference in the field.</summary>
+    Private Sub ClienteConFoto()
+        Dim Campo As New CDati.CCampo(CDati.TipoCampo.Immagine, "foto", "Photo", 100) With {.NomeTabella = "clienti"}
+        Assert.True(MMain.DB.SalvaCampo(Campo, MMain.NT.Sistema, Errore, True, False, False), Errore.MessaggioErrore)
+        Assert.True(MMain.DB.InserisciFile(MMain.NT.Sistema, "clienti", "f1", "scan.png", New Bitmap(400, 200), CDati.CTEMPFile.TipoFile.Immagine, MMain.NT.NTID, Errore), Errore.MessaggioErrore)
+        Dim Riga As DataRow = MMain.DB.AggiungiRigaVuota(MMain.NT.Sistema, MMain.NT.Sistema.Tabella("SELECT * FROM clienti WHERE 1=0"), Errore)
+        Riga("foto") = "{""gguidfile"":""f1"",""nomefile"":""scan.png""}"
+        SalvaCliente(MMain.NT.Sistema, Riga, "Anna", Errore)
+    End Sub
+
+    ''' <summary>ED-7: the users table's export button is within reach of a 620-pixel panel and writes the file chosen.</summary>
+    <Fact>
+    Public Sub Utenti_EsportaTabella_IlPulsanteSiRaggiungeEScriveIlFile()
+        MMain.FM = New FMain
+        Dim P As New CEditorUtenti With {.Dock = DockStyle.Fill}
+        Dim Finestra As New Form With {.Width = 620}
+        Finestra.Controls.Add(P)
+        Finestra.Show()
+        Assert.True(P.CaricaUtenti(Errore), Errore.MessaggioErrore)
+        Application.DoEvents()
+        Dim Bottone As Button = P.CTabella1.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = "ESPORTATABELLA")
+        Assert.True(Bottone.Visible AndAlso Bottone.Right <= P.CTabella1.PannelloBottoni.ClientSize.Width, "button at " & Bottone.Right & " of " & P.CTabella1.PannelloBottoni.ClientSize.Width)
+        Dim Uscita As String = Path.Combine(Cartella, "users.csv")
+        Dim Attesa As New Timer With {.Interval = 100}
+        AddHandler Attesa.Tick, Sub()
+                                    Dim F As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(X) X.Visible AndAlso X.Text = MMain.NT.TR("SELECTFILENAME"))
+                                    If IsNothing(F) Then Exit Sub
+                                    Attesa.Stop()
+                                    Dim Nome As ComboBox = Nothing
+                                    Dim Cerca As Action(Of Control) = Nothing
+                                    Cerca = Sub(C)
+                                                For Each X As Control In C.Controls
+                                                    If TypeOf X Is ComboBox AndAlso X.Text.Contains(MMain.NT.TR("USERS")) Then Nome = X
+                                                    Cerca(X)
+                                                Next
+                                            End Sub
+                                    Cerca(F)
+                                    Nome.Text = Uscita
+                                    CType(F.AcceptButton, Button).PerformClick()
+                                End Sub
+        Attesa.Start()
+        Bottone.PerformClick()
+        Assert.Equal(MMain.NT.TR("EXPORTDATACOMPLETE"), MMain.FM.NavButton2.Caption)
+        Assert.Contains(MMain.NT.Sistema.NomeUtente, File.ReadAllText(Uscita))
+        Finestra.Close()
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
+    ''' <summary>ED-18: the backup folder row takes the folder chosen in its dialog, and the settings keep it.</summary>
+    <Fact>
+    Public Sub Impostazioni_LaCartellaDiBackupSceltaSiSalva()
+        MMain.FM = New FMain
+        MMain.FM.ApriOpzioni()
+        Dim P As CEditorSettaggi = MMain.FM.PaginaOpzioni.CEditorSettaggi1
+        Dim Backup As String = Directory.CreateDirectory(Path.Combine(Cartella, "backup")).FullName
+        P.VGridControl2.FocusedRow = P.row23
+        QuandoSiApreCartella(Backup)
+        GetType(CEditorSettaggi).GetMethod("RepositoryItemButtonEdit1_ButtonPressed", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(P, {P.row23, New DevExpress.XtraEditors.Controls.ButtonPressedEventArgs(New DevExpress.XtraEditors.Controls.EditorButton)})
+        Assert.Equal(Backup, P.row23.Properties.Value)
+        Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
+        Assert.Equal(Backup, MMain.NT.Sistema.CartellaBackup)
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
+    ''' <summary>ED-23: exporting all files writes each record's image into an empty folder, under its table and record.</summary>
+    <Fact>
+    Public Sub Impostazioni_EsportaTuttiIFile_ScriveLImmagineDelRecord()
+        ClienteConFoto()
+        MMain.FM = New FMain
+        MMain.FM.ApriOpzioni()
+        Dim P As CEditorSettaggi = MMain.FM.PaginaOpzioni.CEditorSettaggi1
+        Dim Uscita As String = Directory.CreateDirectory(Path.Combine(Cartella, "export")).FullName
+        P.VGridControl2.FocusedRow = P.row35
+        QuandoSiApre(Of FMessaggio)(Sub(F)
+                                        QuandoSiApreCartella(Uscita)
+                                        F.Button2.PerformClick()
+                                    End Sub)
+        GetType(CEditorSettaggi).GetMethod("RepositoryItemHyperLinkEdit2_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(P, {P.row35, EventArgs.Empty})
+        Assert.Equal(MMain.NT.TR("ENDEXPORTFILE"), MMain.FM.NavButton2.Caption)
+        Dim Scritto As String = Directory.GetFiles(Uscita, "*", SearchOption.AllDirectories).Single
+        Assert.Equal("foto_scan.png", Path.GetFileName(Scritto))
+        Assert.StartsWith(Path.Combine(Uscita, "clienti"), Scritto)
+        Assert.Equal(MMain.DB.RecuperaFile(MMain.NT.Sistema, "clienti", "f1"), File.ReadAllBytes(Scritto))
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
+    ''' <summary>ED-24: rebuilding the thumbnails writes each image, scaled to the thumbnail size, into its thumb_ column.</summary>
+    <Fact>
+    Public Sub Impostazioni_RicreaMiniature_ScriveLaMiniaturaInScala()
+        ClienteConFoto()
+        MMain.FM = New FMain
+        MMain.FM.ApriOpzioni()
+        Dim P As CEditorSettaggi = MMain.FM.PaginaOpzioni.CEditorSettaggi1
+        P.VGridControl2.FocusedRow = P.row38
+        QuandoSiApre(Of FMessaggio)(Sub(F) F.Button2.PerformClick())
+        GetType(CEditorSettaggi).GetMethod("RepositoryItemHyperLinkEdit2_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(P, {P.row38, EventArgs.Empty})
+        Assert.Equal(MMain.NT.TR("OPERATIONPERFORMED"), MMain.FM.NavButton2.Caption)
+        Dim Miniatura As Byte() = MMain.NT.Sistema.Tabella("SELECT thumb_foto FROM clienti").Rows(0)(0)
+        Using Immagine As Image = Image.FromStream(New MemoryStream(Miniatura))
+            Assert.Equal(MMain.NT.Sistema.DimensioneThumb, Immagine.Width)
+            Assert.Equal(MMain.NT.Sistema.DimensioneThumb \ 2, Immagine.Height)
+        End Using
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        MMain.NT.Sistema.CN.Close()
+    End Sub
+
 End Class

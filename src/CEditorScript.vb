@@ -78,8 +78,7 @@ Partial Friend Class CEditorScript
     Public Function SalvaRiga(Riga As DataRow, ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
-            ' A row added in the grid is stored with its columns' defaults (eli=0 ...), so the lists find it again.
-            MMain.DB.RigaConValoriDefault("so_scripts", Riga, MMain.NT.Sistema, errore)
+            ' A row added in the grid (CTabella.AggiungiRiga) gets its key when it is first saved.
             If CStr(Riga("gguid")) = "" Then Riga("gguid") = MMain.DB.GGUIDCORTO()
             Riga("tid") = MMain.NT.NTID()
             Riga("ut") = MMain.NT.Sistema.NomeUtente
@@ -97,8 +96,7 @@ Partial Friend Class CEditorScript
     Private Sub VistaGriglia_DoubleClick(sender As Object, e As EventArgs)
         Dim Riga As DataRow = CTabella1.VistaGriglia.GetDataRow(CTabella1.VistaGriglia.FocusedRowHandle)
         If IsNothing(Riga) Then Exit Sub
-        ' The editor reads the body, name and table of a row just added in the grid as text.
-        MMain.DB.RigaConValoriDefault("so_scripts", Riga, MMain.NT.Sistema, MMain.Errore)
+        ' A row just added in the grid gets its key before the editor may save it.
         If CStr(Riga("gguid")) = "" Then Riga("gguid") = MMain.DB.GGUIDCORTO()
         Dim F As New FEditorScript
         F.CEditor = Me

@@ -58,8 +58,7 @@ Partial Friend Class CEditorScriptLUA
             Dim Sistema As CSistema = MMain.NT.Sistema
             For Each Riga As DataRow In CTabella1.TabellaDati.Rows
                 If Riga.RowState = DataRowState.Deleted OrElse Riga("NN") <> True Then Continue For
-                ' A row added in the grid is stored with its columns' defaults (eli=0 ...), so the list finds it again.
-                MMain.DB.RigaConValoriDefault("so_scriptslua", Riga, Sistema, errore)
+                ' A row added in the grid (CTabella.AggiungiRiga) gets its key when it is first saved.
                 If CStr(Riga("gguid")) = "" Then Riga("gguid") = MMain.DB.GGUIDCORTO()
                 Riga("tid") = MMain.NT.NTID()
                 Riga("ut") = Sistema.NomeUtente

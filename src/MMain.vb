@@ -147,23 +147,19 @@ Friend Module MMain
             Dim F As New FStart
             F.Storia = FStart.TipoStoria.NuovaInstallazione
             F.ShowDialog()
-            ' A database the wizard created and closed on (an empty template) is opened as the start opens one,
-            ' as the account's list holds it after the server refreshed it (FStart.CreaDBDaTemplate).
-            If IsNothing(NT.Sistema) AndAlso Not IsNothing(F.SSistema) AndAlso NT.AccountMCP.ContainsKey(NT.AccountDefault) Then
-                Sistema = F.SSistema
-                For Each S As CSistema In NT.AccountMCP(NT.AccountDefault).Sistemi
-                    If S.NomeSistema = F.SSistema.NomeSistema Then Sistema = S
-                Next
-                If Sistema IsNot F.SSistema AndAlso Not IsNothing(F.SSistema.CN) Then F.SSistema.CN.Close()
-                If Sistema.ApriSistema("", "", Errore, True, False) Then
-                    NT.AccountAttuale = NT.AccountDefault
-                    NT.Sistema = Sistema
-                    NT.ControllaChiavi(NT.Sistema)
+            ' The database the wizard created and closed on (an empty template), as the account's list holds it after the
+            ' server refreshed it (FStart.CreaDBDaTemplate), or after a login that closed it on none the default one, is
+            ' opened as the start opens one.
+            If IsNothing(NT.Sistema) AndAlso NT.AccountMCP.ContainsKey(NT.AccountDefault) Then
+                If IsNothing(F.SSistema) Then
+                    Sistema = SistemaDefault()
+                Else
+                    Sistema = F.SSistema
+                    For Each S As CSistema In NT.AccountMCP(NT.AccountDefault).Sistemi
+                        If S.NomeSistema = F.SSistema.NomeSistema Then Sistema = S
+                    Next
+                    If Sistema IsNot F.SSistema AndAlso Not IsNothing(F.SSistema.CN) Then F.SSistema.CN.Close()
                 End If
-            End If
-            ' A login to an account that has databases closes the wizard on none: the default one opens as at the start.
-            If IsNothing(NT.Sistema) AndAlso IsNothing(F.SSistema) Then
-                Sistema = SistemaDefault()
                 If Not IsNothing(Sistema) AndAlso Sistema.ApriSistema("", "", Errore, True, False) Then
                     NT.AccountAttuale = NT.AccountDefault
                     NT.Sistema = Sistema

@@ -125,10 +125,7 @@ Module Master
                 Return Fatto()
             Case "products_template" : Return Catalogo(Q)
             Case "template_download"
-                Dim P As String = Path.Combine(A.CartellaTemplate(Q("lang")), Path.GetFileName(Q("seed") & ".zenrerex"))
-                If File.Exists(P) Then Return File.ReadAllBytes(P)
-                If Q("seed") = "BASICEN" Then Return TemplateBase(Q("seed"))
-                Return Nothing
+                Return PacchettoTemplate(Q("seed"), Q("lang"))
             Case "geocoding" : Return Luoghi.Geocodifica(B, Q)
             Case "mynios_package_list"
                 Dim U As JObject = A.UtenteDaToken(Q("token"))
@@ -271,10 +268,17 @@ Module Master
         End Using
     End Function
 
-    ''' <summary>The package of a template the server offers, as template_download gives it, or Nothing.</summary>
-    Private Function Modello(Seme As String, Lingua As String) As JObject
+    ''' <summary>The package file of a template the server offers (its catalogue's, else the basic one it ships), or Nothing.</summary>
+    Private Function PacchettoTemplate(Seme As String, Lingua As String) As Byte()
         Dim P As String = Path.Combine(A.CartellaTemplate(If(Lingua, "EN")), Path.GetFileName(Seme & ".zenrerex"))
-        Dim Dati As Byte() = If(File.Exists(P), File.ReadAllBytes(P), If(Seme = "BASICEN", TemplateBase(Seme), Nothing))
+        If File.Exists(P) Then Return File.ReadAllBytes(P)
+        If Seme = "BASICEN" Then Return TemplateBase(Seme)
+        Return Nothing
+    End Function
+
+    ''' <summary>The contents of a template's package (PacchettoTemplate), or Nothing.</summary>
+    Private Function Modello(Seme As String, Lingua As String) As JObject
+        Dim Dati As Byte() = PacchettoTemplate(Seme, Lingua)
         If IsNothing(Dati) Then Return Nothing
         Using Z As New IO.Compression.ZipArchive(New MemoryStream(Dati))
             Using L As New StreamReader(Z.GetEntry("estrazione.txt").Open())

@@ -184,6 +184,8 @@ Partial Friend Class CSincro
                 Sistema.Cloud = True
                 Sistema.NomeUtente = Settaggi.NomeAccount
                 Sistema.PassWordUtente = NT.ConvertiPassWordPHP(Settaggi.PasswordAccount)
+                ' Its owner administers it, as a new cloud database's (CreaNuovoCloudZero), from the first sync on.
+                Sistema.Amministratore = True
                 Sistema.UtenteDefault = Sistema.NomeUtente
                 Sistema.IDUtente = Settaggi.IdAccount
                 Sistema.NomeSistema = jresp("name").ToString

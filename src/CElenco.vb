@@ -278,11 +278,12 @@ Friend Class CElenco
         Set(ByVal value As CDati.CCampoControllo)
             _Campo = value
             ' Without a "glist" parameter there is no list to load. The editor is disabled, its
-            ' drop-down and clear buttons are turned off, and an error text is shown instead.
+            ' drop-down, clear and edit-list buttons are turned off, and an error text is shown instead.
             If Not _Campo.Parametri.ContainsKey("glist") Then
                 TextEdit1.Enabled = False
                 TextEdit1.Properties.Buttons(0).Enabled = False
                 TextEdit1.Properties.Buttons(1).Enabled = False
+                TextEdit1.Properties.Buttons(2).Enabled = False
                 TextEdit1.Text = NT.TR("ERRORKEYLIST")
             Else
                 listavalori.Clear()

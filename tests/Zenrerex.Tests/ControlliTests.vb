@@ -24,6 +24,7 @@ Public Class ControlliTests
         ' An additional-table field showing the table calls, and a button field whose action writes the notes.
         CType(J("fields"), JArray).Add(Campo("calls", CDati.TipoCampo.TabellaAggiuntiva, "{""ntab"":""calls"",""STYLE"":{""TF"":0}}"))
         CType(J("fields"), JArray).Add(Campo("fase", CDati.TipoCampo.ElencoStati, "{""glist"":""L1"",""STYLE"":{""TF"":0}}"))
+        CType(J("fields"), JArray).Add(Campo("senzalista", CDati.TipoCampo.Elenco, "{""STYLE"":{""TF"":0}}"))
         CType(J("fields"), JArray).Add(Campo("dial", CDati.TipoCampo.Pulsante, "{""actions"":[{""type"":3,""param"":""[notes]=Called""}],""STYLE"":{""TF"":0}}"))
         Dim Chiamate As JObject = J("tables")(0).DeepClone
         Chiamate("gguid") = "t-calls"
@@ -89,6 +90,10 @@ Public Class ControlliTests
         Assert.Equal({"New", "Closed"}, Elenco.TextEdit1.Properties.Items.Cast(Of Object).Select(Function(I) I.ToString).ToArray)
         Elenco.TextEdit1.SelectedIndex = 1
         Assert.Equal("C", Scheda.ElencoCampi("stato")(False))
+        ' A list field made with no list says so and offers none of its buttons, the edit-list one neither.
+        Dim SenzaLista As CElenco = Scheda.ElencoCampi("senzalista").Controllo
+        Assert.Equal(MMain.NT.TR("ERRORKEYLIST"), SenzaLista.TextEdit1.Text)
+        Assert.DoesNotContain(SenzaLista.TextEdit1.Properties.Buttons.Cast(Of DevExpress.XtraEditors.Controls.EditorButton), Function(B) B.Enabled)
 
         ' LV-3: the checked codes are stored comma-separated.
         Dim Multi As CElencoCheck = Scheda.ElencoCampi("tags").Controllo

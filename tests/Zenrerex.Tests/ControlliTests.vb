@@ -193,13 +193,16 @@ Public Class ControlliTests
         ' LV-7/7a: the card's reminders page; its add button opens FPromemoria, whose OK saves the reminder.
         Scheda.VisualizzaPromemoria()
         Dim Pannello As CPromemoria = CType(Scheda, Control).Controls.Find("AccordionControl2", True).Single.Parent
+        Dim Avvisi As String = ""
         QuandoSiApre(Of FPromemoria)(Sub(F)
+                                          Avvisi = F.TipoAvviso.Items(0) & "|" & F.TipoAvviso.Items(9)
                                           F.TestoTitolo.Text = "Call [name]"
                                           F.SimpleButtonOK.PerformClick()
                                       End Sub)
         Dim Righe As Integer = Pannello.AccordionControl2.Elements.Count
         GetType(DevExpress.XtraBars.Navigation.AccordionControl).GetMethod("OnContextButtonClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Pannello.AccordionControl2, {Pannello.AccordionControlElement5.ContextButtons(0), Rectangle.Empty})
         Assert.Equal("Call Anna", MMain.NT.Sistema.Tabella("SELECT notificationtitle FROM so_notifications").Rows(0)(0))
+        Assert.Equal("None|1 week before", Avvisi)
         Assert.Equal(Righe + 1, Pannello.AccordionControl2.Elements.Count)
         Chiudi()
     End Sub

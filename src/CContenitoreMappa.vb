@@ -153,7 +153,7 @@ Public Class CContenitoreMappa
             ' assignments.
             bloccocalendario = True
             'Si prende la data minima e massima di tutti i rapportini (non cancellati)
-            Dim tabella As DataTable = NT.Sistema.Tabella("SELECT inizio from rapportini where eli=0 and inizio is not null order by inizio")
+            Dim tabella As DataTable = NT.Sistema.Tabella("SELECT inizio, fine from rapportini where eli=0 and inizio is not null order by inizio")
             ' With no reports, both calendars fall back to today.
             If tabella.Rows.Count = 0 Then
                 MonthCalendar1.SelectionStart = Now
@@ -161,10 +161,12 @@ Public Class CContenitoreMappa
                 MonthCalendar1.SelectionEnd = Now
                 MonthCalendar2.SelectionEnd = Now
             Else
-                ' The query is ordered by inizio, so the first row is the earliest report and the
-                ' last row is the latest.
+                ' The query is ordered by inizio, so the first row is the earliest report; the range
+                ' ends on the latest end (the latest start where no report has one), as the loading
+                ' query filters on fine.
                 MonthCalendar1.SelectionStart = tabella.Rows.Item(0).Item("inizio")
-                MonthCalendar2.SelectionStart = tabella.Rows.Item(tabella.Rows.Count - 1).Item("inizio")
+                Dim ultimafine As Object = tabella.Compute("MAX(fine)", "")
+                MonthCalendar2.SelectionStart = If(IsDBNull(ultimafine), tabella.Rows.Item(tabella.Rows.Count - 1).Item("inizio"), ultimafine)
                 ' Each calendar is narrowed to a single day, because only SelectionStart is read
                 ' when loading.
                 MonthCalendar1.SelectionEnd = MonthCalendar1.SelectionStart

@@ -293,7 +293,7 @@ Public Class BoxTests
         Chiudi(S)
     End Sub
 
-    ''' <summary>BM-17, BM-18: the map module lists the reports of the whole range (one not yet dated aside) with a callout for each located one; a double click on a callout opens the report.</summary>
+    ''' <summary>BM-17, BM-18: the map module lists the reports of the whole range, to the last one's end the day after its start (one not yet dated aside), with a callout for each located one; a double click on a callout opens the report.</summary>
     <Fact>
     Public Sub Mappa_RapportiniNelPeriodoEApertura()
         Dim S As CSistema = Sistema()
@@ -302,7 +302,7 @@ Public Class BoxTests
                              R("cliente") = G
                              R("stato") = "open"
                              R("inizio") = Inizio
-                             R("fine") = If(IsDBNull(Inizio), DBNull.Value, CDate(Inizio).AddHours(8))
+                             R("fine") = If(IsDBNull(Inizio), DBNull.Value, CDate(Inizio).AddHours(30))
                              R("lat_sede") = Lat
                              R("lng_sede") = Lat
                              R("tid") = MMain.NT.NTID

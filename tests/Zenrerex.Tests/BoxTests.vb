@@ -322,13 +322,14 @@ Public Class BoxTests
         Assert.Equal(2, M.ElementiMappa.Items.Count)
         M.MapControl1.Refresh()
         Application.DoEvents()
+        Dim Aperte As Integer = Application.OpenForms.OfType(Of FDettaglioA).Count
         For Y As Integer = 0 To M.MapControl1.Height - 1 Step 4
             For X As Integer = 0 To M.MapControl1.Width - 1 Step 8
-                If Application.OpenForms.OfType(Of FDettaglioA).Any Then Exit For
+                If Application.OpenForms.OfType(Of FDettaglioA).Count > Aperte Then Exit For
                 GetType(Control).GetMethod("OnMouseDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(M.MapControl1, {New MouseEventArgs(MouseButtons.Left, 2, X, Y, 0)})
             Next
         Next
-        Assert.Contains(Application.OpenForms.OfType(Of FDettaglioA), Function(F) F.Controls.OfType(Of IDettaglio).Any(Function(D) D.ElencoCampi("cliente")(False) = "jan" Or D.ElencoCampi("cliente")(False) = "mar"))
+        Assert.Contains(Application.OpenForms.OfType(Of FDettaglioA), Function(F) F.Controls.OfType(Of IDettaglio).Any(Function(D) D.ElencoCampi.ContainsKey("cliente") AndAlso (D.ElencoCampi("cliente")(False) = "jan" Or D.ElencoCampi("cliente")(False) = "mar")))
         Chiudi(S)
     End Sub
 

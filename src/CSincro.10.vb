@@ -194,7 +194,7 @@ Partial Friend Class CSincro
                         DatTabella.SottoTabella = New List(Of String)
                         DatTabella.Parametri = parametri
                         TabelleRicalcolo.Add(riga("tablename"), DatTabella)
-                    Else
+                    ElseIf Not TabelleRicalcolo(riga("tablename")).NomiCampi.Contains(riga("fieldname")) Then
                         TabelleRicalcolo(riga("tablename")).NomiCampi.Add(riga("fieldname"))
                     End If
                     If Not CampiSottoRicalcolo.Contains(riga("tablename") & "-" & riga("fieldname")) Then

@@ -52,9 +52,9 @@ Public Class MovimentiTests
         S = F.CreaSistemaLocale(New CPocketSell.CSettaggi With {.NomeAccount = "mario@mail.example"}, New Dictionary(Of String, Object), False, Errore)
         Assert.True(S IsNot Nothing, Errore.MessaggioErrore)
 
-        ' "Done" makes the rows' articles (+1 each) out of their components (-1 times the bill of materials).
+        ' "Done" makes the rows' articles (+1 each) out of their components (-1 times the bill of materials); "Shipped", another state with movements, takes them out.
         Dim Stato As New CDati.CCampo("stato", "State", CDati.TipoCampo.StatoDocumento)
-        Stato.Parametri("state") = Newtonsoft.Json.Linq.JArray.Parse("[{""v"":""Draft"",""mov"":[]},{""v"":""Done"",""mov"":[{""TA"":""documenti_rows"",""M"":""1"",""MD"":""-1"",""CR"":""articolo"",""CQ"":""quantita"",""TP"":""articoli"",""CP"":""qta"",""TD"":""articoli_rows""}]}]")
+        Stato.Parametri("state") = Newtonsoft.Json.Linq.JArray.Parse("[{""v"":""Draft"",""mov"":[]},{""v"":""Shipped"",""mov"":[{""TA"":""documenti_rows"",""M"":""-1"",""MD"":""0"",""CR"":""articolo"",""CQ"":""quantita"",""TP"":""articoli"",""CP"":""qta"",""TD"":""articoli_rows""}]},{""v"":""Done"",""mov"":[{""TA"":""documenti_rows"",""M"":""1"",""MD"":""-1"",""CR"":""articolo"",""CQ"":""quantita"",""TP"":""articoli"",""CP"":""qta"",""TD"":""articoli_rows""}]}]")
         Tabella("articoli", New CDati.CCampo("qta", "Qty", CDati.TipoCampo.NumeroVirgola))
         Tabella("articoli_rows", New CDati.CCampo("articolo", "Item", CDati.TipoCampo.SottoTabella), New CDati.CCampo("quantita", "Qty", CDati.TipoCampo.NumeroVirgola))
         Tabella("documenti", Stato)

@@ -32,6 +32,13 @@ Partial Friend Class FMain
                     If Not SincronizzaMAIN(Errore) Then VisualizzaErrore(Errore.MessaggioErrore)
                 Case "AUMENTACLOUD"
                     UpgradeCloud()
+                Case "SPAZIOCLOUD"
+                    Dim Spazio As Dictionary(Of String, Object) = New CSincro().RecuperaSpazioCloud(NT.AccountMCP(NT.AccountAttuale), NT.Sistema, Errore)
+                    If IsNothing(Spazio) Then
+                        VisualizzaErrore(Errore.MessaggioErrore)
+                    Else
+                        NT.CBOX(NT.TR("SPACEUTILES") & vbCrLf & Join(Spazio.Where(Function(x) Not {"result", "code", "message"}.Contains(x.Key)).Select(Function(x) x.Key & ": " & CStr(x.Value)).ToArray, vbCrLf), FMessaggio.TipoPulsanti.OK, FMessaggio.TipoIcona.Info, "OK")
+                    End If
                 Case "PASSSAABASIC"
                     UpgradeVersione(False)
                 Case "PASSAALCLOUD"

@@ -147,14 +147,20 @@ Public Class SincroTests
                                         F.Close()
                                     End Sub)
         MMain.FM.SincronizzaMAIN(Errore)
-        MMain.FM.Dispose()
-        MMain.FM = Nothing
         ' The replacement server sells nothing: no store link, the offer goes by mail and the user to the dealer.
         Assert.Equal(Replace(MMain.NT.TR("CONTACTDEALER"), "*D*", MMain.NomeProgramma), Messaggio)
         Assert.Contains(vbTab & "full@mail.example" & vbTab & "cloud space" & vbTab, File.ReadAllText(Path.Combine(Servizio.Cartella, "posta.txt")))
-        Dim Spazio As Dictionary(Of String, Object) = New CSincro().RecuperaSpazioCloud(MMain.NT.AccountMCP("full@mail.example"), A, Errore)
-        ' The server holds what fitted before the block (1000 rows) that would have gone beyond the limit.
-        Assert.InRange(CInt(Spazio("records")), CInt(Spazio("records_limit")) - 1000, CInt(Spazio("records_limit")))
+        ' The sync menu's "Space used" shows that the server holds what fitted before the block (1000 rows) that would have gone beyond the limit.
+        QuandoSiApre(Of FMessaggio)(Sub(F)
+                                        Messaggio = F.Label1.Text
+                                        F.Close()
+                                    End Sub)
+        MMain.FM.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"SPAZIOCLOUD"}}))
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        Dim Numero = Function(Chiave As String) CInt(Text.RegularExpressions.Regex.Match(Messaggio, "(?m)^" & Chiave & ": (\d+)").Groups(1).Value)
+        Assert.StartsWith(MMain.NT.TR("SPACEUTILES"), Messaggio)
+        Assert.InRange(Numero("records"), Numero("records_limit") - 1000, Numero("records_limit"))
         A.CN.Close()
     End Sub
 

@@ -205,6 +205,8 @@ Partial Class CPocketSell
                         End If
 
                         SistemaAccount.TID = SIS("TID")
+                        If SIS.TryGetValue("TIDR", Nothing) Then SistemaAccount.TIDRecord = SIS("TIDR")
+                        If SIS.TryGetValue("TIDXF", Nothing) Then SistemaAccount.TIDXFile = SIS("TIDXF")
                         SistemaAccount.IDUtente = SETTAGGIO.IdAccount
                         SistemaAccount.UtenteDefault = SIS("UTDEF")
 

@@ -441,6 +441,8 @@ Partial Class CPocketSell
                     Dati3.Add("ISP", l.Cloud)
                     Dati3.Add("T", l.TipoDB)
                     Dati3.Add("TID", l.TID)
+                    Dati3.Add("TIDR", l.TIDRecord)
+                    Dati3.Add("TIDXF", l.TIDXFile)
                     Dati3.Add("UTDEF", l.UtenteDefault)
                     Dati3.Add("CSCAD", l.ScadenzaTid)
                     Dati3.Add("TCLOUD", l.TaglioCloud)

@@ -504,6 +504,8 @@ Partial Class CSincro
                         Continue For
                     End If
                     Valori("gguid") = GGUID
+                    ' Stamped now, as InstallaPacchettoDati does, so that the next sync sends the row.
+                    Valori("tid") = MMain.NT.NTID
                     If Prima.Rows.Count > 0 Then
                         ListaAggiornamentiDati.Add(Chiave)
                         If Not ScriviRiga(Sistema, Tab, Valori, "gguid=?", {GGUID}, errore) Then Return False

@@ -55,6 +55,8 @@ Partial Friend Class CSincro
                                 SistemaServer.PercorsoDataBase = s.PercorsoDataBase
                                 SistemaServer.TID = s.TID
                                 SistemaServer.TIDServer = s.TIDServer
+                                SistemaServer.TIDRecord = s.TIDRecord
+                                SistemaServer.TIDXFile = s.TIDXFile
                                 SistemaServer.UtenteDefault = s.UtenteDefault
                                 s.TaglioCloud = SistemaServer.TaglioCloud
                                 s.ScadenzaTid = SistemaServer.ScadenzaTid

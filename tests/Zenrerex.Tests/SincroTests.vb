@@ -119,6 +119,20 @@ Public Class SincroTests
         Assert.True(New CSincro().ScaricaWelcome(AccountB, B))
         Assert.NotNull(MMain.DB.RecuperaFile(B, "*welcome*", "welcome"))
 
+        ' On A a file and a package's module, then a restart (its sync stamps as the account file gives them back): the next sync brings both to B.
+        Assert.True(MMain.DB.InserisciFile(A, "*welcome*", "welcome1", "welcome1.png", New Bitmap(4, 4), CDati.CTEMPFile.TipoFile.Immagine, MMain.NT.NTID, Errore), Errore.MessaggioErrore)
+        Dim Modulo As New Dictionary(Of String, Object) From {{"sync_box", JArray.Parse("[{tablename:'so_forms',gguid:'m2',cvalues:{gguid:'m2',tid:1,eli:0,tablename:'clienti',formtype:2,formlabel:'Clients'}}]")}}
+        Assert.True(New CSincro().InstallaPacchetto(AccountA, A, True, Modulo, False, True, False, False, Errore), Errore.MessaggioErrore)
+        Assert.True(MMain.NT.SalvaSettaggiMCP(MMain.NT.AccountMCP, MMain.NT.CNMCP, Errore), Errore.MessaggioErrore)
+        Dim Letto As CSistema = MMain.NT.CaricaSettaggiMCP(MMain.NT.CNMCP, Errore)(Email).Sistemi.Single
+        A.TIDRecord = Letto.TIDRecord
+        A.TIDXFile = Letto.TIDXFile
+        Sincronizza(A, AccountA)
+        Sincronizza(B, AccountB)
+        Assert.Equal(1, B.Tabella("SELECT gguid FROM so_forms WHERE formlabel='Clients'").Rows.Count)
+        Assert.True(New CSincro().ScaricaWelcome(AccountB, B))
+        Assert.NotNull(MMain.DB.RecuperaFile(B, "*welcome*", "welcome1"))
+
         ' An edit, then a deletion, made on A.
         SalvaCliente(A, Riga, "Rossi Srl", Errore)
         Sincronizza(A, AccountA)

@@ -187,6 +187,8 @@ Friend Module MMain
     Friend Function SistemaDefault() As CSistema
         If Not NT.AccountMCP.ContainsKey(NT.AccountDefault) Then Return Nothing
         Dim Account As CPocketSell.CSettaggi = NT.AccountMCP(NT.AccountDefault)
+        ' The account's list is refreshed from the server first: a database no longer shared with it loses its local copy there.
+        If Account.UtenteRegistrato Then Call New CSincro().AggiornaAccount(Account, , Errore)
         Dim Sistema As CSistema = Nothing
         For Each S As CSistema In Account.Sistemi
             If S.Etichetta = NT.DBDefault OrElse IsNothing(Sistema) Then Sistema = S

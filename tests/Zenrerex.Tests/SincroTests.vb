@@ -317,7 +317,8 @@ Public Class SincroTests
         Copia.CN.Close()
         Assert.True(File.Exists(Copia.PercorsoDataBase))
         Assert.True(New CSincro().RimuoviAccountOspite(Proprietario, A, Invito("gguid").ToString, Errore), Errore.MessaggioErrore)
-        Assert.True(New CSincro().AggiornaAccount(Ospite, Nothing, Errore), Errore.MessaggioErrore)
+        ' The guest's next start refreshes its list and finds nothing left to open.
+        Assert.Null(MMain.SistemaDefault())
         Assert.Empty(Ospite.Sistemi)
         Assert.False(File.Exists(Copia.PercorsoDataBase))
         A.CN.Close()

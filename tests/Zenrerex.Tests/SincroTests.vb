@@ -119,6 +119,20 @@ Public Class SincroTests
         Assert.True(New CSincro().ScaricaWelcome(AccountB, B))
         Assert.NotNull(MMain.DB.RecuperaFile(B, "*welcome*", "welcome"))
 
+        ' On A a file and a package's module, then a restart (its sync stamps as the account file gives them back): the next sync brings both to B.
+        Assert.True(MMain.DB.InserisciFile(A, "*welcome*", "welcome1", "welcome1.png", New Bitmap(4, 4), CDati.CTEMPFile.TipoFile.Immagine, MMain.NT.NTID, Errore), Errore.MessaggioErrore)
+        Dim Modulo As New Dictionary(Of String, Object) From {{"sync_box", JArray.Parse("[{tablename:'so_forms',gguid:'m2',cvalues:{gguid:'m2',tid:1,eli:0,tablename:'clienti',formtype:2,formlabel:'Clients'}}]")}}
+        Assert.True(New CSincro().InstallaPacchetto(AccountA, A, True, Modulo, False, True, False, False, Errore), Errore.MessaggioErrore)
+        Assert.True(MMain.NT.SalvaSettaggiMCP(MMain.NT.AccountMCP, MMain.NT.CNMCP, Errore), Errore.MessaggioErrore)
+        Dim Letto As CSistema = MMain.NT.CaricaSettaggiMCP(MMain.NT.CNMCP, Errore)(Email).Sistemi.Single
+        A.TIDRecord = Letto.TIDRecord
+        A.TIDXFile = Letto.TIDXFile
+        Sincronizza(A, AccountA)
+        Sincronizza(B, AccountB)
+        Assert.Equal(1, B.Tabella("SELECT gguid FROM so_forms WHERE formlabel='Clients'").Rows.Count)
+        Assert.True(New CSincro().ScaricaWelcome(AccountB, B))
+        Assert.NotNull(MMain.DB.RecuperaFile(B, "*welcome*", "welcome1"))
+
         ' An edit, then a deletion, made on A.
         SalvaCliente(A, Riga, "Rossi Srl", Errore)
         Sincronizza(A, AccountA)
@@ -147,14 +161,20 @@ Public Class SincroTests
                                         F.Close()
                                     End Sub)
         MMain.FM.SincronizzaMAIN(Errore)
-        MMain.FM.Dispose()
-        MMain.FM = Nothing
         ' The replacement server sells nothing: no store link, the offer goes by mail and the user to the dealer.
         Assert.Equal(Replace(MMain.NT.TR("CONTACTDEALER"), "*D*", MMain.NomeProgramma), Messaggio)
         Assert.Contains(vbTab & "full@mail.example" & vbTab & "cloud space" & vbTab, File.ReadAllText(Path.Combine(Servizio.Cartella, "posta.txt")))
-        Dim Spazio As Dictionary(Of String, Object) = New CSincro().RecuperaSpazioCloud(MMain.NT.AccountMCP("full@mail.example"), A, Errore)
-        ' The server holds what fitted before the block (1000 rows) that would have gone beyond the limit.
-        Assert.InRange(CInt(Spazio("records")), CInt(Spazio("records_limit")) - 1000, CInt(Spazio("records_limit")))
+        ' The sync menu's "Space used" shows that the server holds what fitted before the block (1000 rows) that would have gone beyond the limit.
+        QuandoSiApre(Of FMessaggio)(Sub(F)
+                                        Messaggio = F.Label1.Text
+                                        F.Close()
+                                    End Sub)
+        MMain.FM.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"SPAZIOCLOUD"}}))
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        Dim Numero = Function(Chiave As String) CInt(Text.RegularExpressions.Regex.Match(Messaggio, "(?m)^" & Chiave & ": (\d+)").Groups(1).Value)
+        Assert.StartsWith(MMain.NT.TR("SPACEUTILES"), Messaggio)
+        Assert.InRange(Numero("records"), Numero("records_limit") - 1000, Numero("records_limit"))
         A.CN.Close()
     End Sub
 
@@ -297,7 +317,8 @@ Public Class SincroTests
         Copia.CN.Close()
         Assert.True(File.Exists(Copia.PercorsoDataBase))
         Assert.True(New CSincro().RimuoviAccountOspite(Proprietario, A, Invito("gguid").ToString, Errore), Errore.MessaggioErrore)
-        Assert.True(New CSincro().AggiornaAccount(Ospite, Nothing, Errore), Errore.MessaggioErrore)
+        ' The guest's next start refreshes its list and finds nothing left to open.
+        Assert.Null(MMain.SistemaDefault())
         Assert.Empty(Ospite.Sistemi)
         Assert.False(File.Exists(Copia.PercorsoDataBase))
         A.CN.Close()

@@ -81,8 +81,8 @@ Partial Friend Class FSceltaSuVGriglia
     End Sub
 
     ''' <summary>
-    ''' The value of a row: a String for text, password and list rows (Nothing while empty), a
-    ''' 1 or 0 for a check row, the checked names joined by ", " for a category row.
+    ''' The value of a row: the text of a text or password row ("" while empty), the item chosen in
+    ''' a list row, a 1 or 0 for a check row, the checked names joined by ", " for a category row.
     ''' </summary>
     Public Property Valore(Chiave As String) As Object
         Get
@@ -103,7 +103,6 @@ Partial Friend Class FSceltaSuVGriglia
                 Case TipoRiga.Elenco
                     Return CType(c, ComboBox).SelectedItem
                 Case Else
-                    If c.Text = "" Then Return Nothing
                     Return c.Text
             End Select
         End Get

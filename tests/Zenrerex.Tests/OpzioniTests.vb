@@ -25,15 +25,20 @@ Public Class OpzioniTests
         MMain.FM = New FMain
         Dim P As New CEditorUtenti
         Assert.True(P.CaricaUtenti(Errore), Errore.MessaggioErrore)
+        Dim SenzaNomeRifiutato As Boolean = False
         QuandoSiApre(Of FSceltaSuVGriglia)(Sub(F)
-                                              F.Valore("NOME") = "luca"
                                               F.Valore("P1") = "Luca#2026pass"
                                               F.Valore("P2") = "Luca#2026pass"
+                                              ' Without a user name, OK keeps the window open.
+                                              F.SimpleButton2.PerformClick()
+                                              SenzaNomeRifiutato = Not F.ValoriControllati AndAlso F.ChiusoConX
+                                              F.Valore("NOME") = "luca"
                                               F.Valore("NOME2") = "Luca Rossi"
                                               ' No initials: they are optional.
                                               F.SimpleButton2.PerformClick()
                                           End Sub)
         P.CTabella1.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = "AGGIUNGI").PerformClick()
+        Assert.True(SenzaNomeRifiutato)
         Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
 
         Dim Riga As DataRow = MMain.NT.Sistema.Tabella("SELECT * FROM so_localusers WHERE username='luca'").Rows(0)

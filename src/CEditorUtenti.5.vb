@@ -190,12 +190,12 @@ Partial Friend Class CEditorUtenti
                            })
                         SQL = "UPDATE so_users SET tid=" & Riga("tid") & ","
                         SQL &= "ut='" & MMain.NT.CONVAP(MMain.NT.Sistema.NomeUtente) & "',"
-                        SQL &= "categories=" & Riga("categories") & ",param='" & MMain.NT.CONVAP(NewRigaJ) & "' WHERE id=" & Riga("id").ToString
+                        SQL &= "categories=" & Riga("categories") & ",param='" & MMain.NT.CONVAP(NewRigaJ) & "' WHERE gguid='" & Riga("gguid") & "'"
 
                         If MMain.NT.Sistema.EseguiSQL(SQL, errore, "294", False) = False Then Return False
 
 
-                        MMain.DB.SalvainSyncBOX(MMain.NT.Sistema, "so_users", "*" & Riga("id").ToString, 0)
+                        MMain.DB.SalvainSyncBOX(MMain.NT.Sistema, "so_users", Riga("gguid"), 0)
                         Riga("NN") = False
                         ' Saving the current user's own row also updates the running session's
                         ' category, id, gguid, easy flag, initials and display name.

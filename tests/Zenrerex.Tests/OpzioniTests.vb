@@ -25,6 +25,8 @@ Public Class OpzioniTests
         MMain.FM = New FMain
         Dim P As New CEditorUtenti
         Assert.True(P.CaricaUtenti(Errore), Errore.MessaggioErrore)
+        ' A cloud user with the server's id 2, the id the new local user gets too.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("INSERT INTO so_users (gguid,id,username,categories,[param]) VALUES ('b2',2,'bruno@mail.example',0,'{}')", Errore, "", False), Errore.MessaggioErrore)
         Dim SenzaNomeRifiutato As Boolean = False
         QuandoSiApre(Of FSceltaSuVGriglia)(Sub(F)
                                               F.Valore("P1") = "Luca#2026pass"
@@ -45,6 +47,7 @@ Public Class OpzioniTests
         Assert.Equal(2L, Riga("id"))
         Assert.Equal(0L, Riga("admin"))
         Assert.True(MMain.NT.ControllaPassWordPHP("Luca#2026pass", CStr(Riga("password_hash"))))
+        Assert.Equal("{}", MMain.NT.Sistema.Tabella("SELECT [param] FROM so_users WHERE gguid='b2'").Rows(0)(0))
         ' The panel loads the saved user again; the first user's option flags (1) show ticked.
         Assert.True(P.CaricaUtenti(Errore), Errore.MessaggioErrore)
         Assert.Equal(2, P.CTabella1.TabellaDati.Rows.Count)

@@ -141,6 +141,12 @@ Partial Friend Class CEditorTabelle
         Editor.TABPrecedente = MMain.FM.ContenitoreTAB.SelectedTabPage
         Editor.PaginaTAB = MMain.FM.ContenitoreTAB.TabPages.Add
         Editor.PaginaTAB.Controls.Add(Editor)
+        ' The table's saved layout for the editor's permission and view opens in place of the default one.
+        Dim Schema As DataTable = MMain.NT.Sistema.Tabella("SELECT gguid, schemename FROM so_schemesmo WHERE tablename=? AND displayable=? AND schemetype=?", CStr(Riga("tablename")), Editor.Permesso, CInt(Editor.Visualizzazione))
+        If Not IsNothing(Schema) AndAlso Schema.Rows.Count > 0 Then
+            Editor.GGUIDSchemaMobile = CStr(Schema.Rows(0)("gguid"))
+            Editor.NomeSchemaMobile = Schema.Rows(0)("schemename").ToString
+        End If
         Editor.NomeTabella = CStr(Riga("tablename"))
         MMain.FM.ContenitoreTAB.SelectedTabPage = Editor.PaginaTAB
     End Sub

@@ -90,6 +90,7 @@ Partial Friend Class FCampo
             Campo.Stile("CDS") = MMain.NT.ColoreSfondoCampo.ToArgb
             Campo.Stile("CDT") = MMain.NT.ColoreTestoCampo.ToArgb
             Campo.Stile("CTE") = MMain.NT.ColoreEtichettaCampo.ToArgb
+            Campo.Stile("L") = CInt(Campo.Larghezza)
         Else
             Campo.EtichettaCampo = Testo(rowEtichetta)
         End If

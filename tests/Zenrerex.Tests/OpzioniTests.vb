@@ -146,13 +146,23 @@ Public Class OpzioniTests
         Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"RIORDINATAB", Nothing}}))
         Assert.Equal({"B", "A"}, Editor.ContenitoreTAB.TabPages.Cast(Of TabPage).Skip(1).Select(Function(T) T.Text).ToArray)
 
-        Editor.NomeSchemaMobile = "Phone"
+        QuandoSiApre(Of FInputBox)(Sub(F)
+                                       F.TextBox1.Text = "Phone"
+                                       F.Button2.PerformClick()
+                                   End Sub)
+        Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"NOMESCHEMA"}}))
         Assert.True(Editor.Salva(Errore), Errore.MessaggioErrore)
         Dim Schema As DataRow = MMain.NT.Sistema.Tabella("SELECT * FROM so_schemesmo").Rows(0)
         Assert.Equal("clienti", Schema("tablename"))
         Assert.Contains("""NC"":""prezzo""", CStr(Schema("schemetable")))
 
         Assert.False(Editor.MODATT)
+        ' Closed and opened again, the editor shows the saved scheme.
+        Assert.True(Editor.ChiudiDettaglio(Errore), Errore.MessaggioErrore)
+        Evento.DynamicInvoke(P.CTabella1.VistaGriglia, EventArgs.Empty)
+        Editor = MMain.FM.ContenitoreTAB.SelectedTabPage.Controls(0)
+        Assert.Equal("Phone", Editor.Label1.Text)
+        Assert.Equal("A", Editor.ElencoCampi("nome").Campo.Pannello)
         ' Deleting the saved scheme closes the editor back onto the options page.
         Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"ELIMINASCHEMA"}}))
         Assert.Equal(0, MMain.NT.Sistema.Tabella("SELECT * FROM so_schemesmo").Rows.Count)

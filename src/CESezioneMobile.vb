@@ -35,12 +35,13 @@ Partial Friend Class CESezioneMobile
     End Sub
 
     ''' <summary>
-    ''' Sorts the fields (slots 1 on) by their Indice and puts their controls in that order.
+    ''' Sorts the fields (slots 1 on) by their Indice, once each, puts their controls in that order
+    ''' and lays them out.
     ''' </summary>
     Public Sub RiallineaIndiciCampi()
         Dim Lista As New List(Of CCampoMobileDummy)
         For i = 1 To UBound(ElencoCampiLocali)
-            If Not IsNothing(ElencoCampiLocali(i)) Then Lista.Add(ElencoCampiLocali(i))
+            If Not IsNothing(ElencoCampiLocali(i)) AndAlso Not Lista.Contains(ElencoCampiLocali(i)) Then Lista.Add(ElencoCampiLocali(i))
         Next
         ' A stable sort keeps fields with the same Indice in the order they were added.
         Dim Ordinati As List(Of CCampoMobileDummy) = Lista.OrderBy(Function(c) c.Campo.Indice).ToList
@@ -49,6 +50,7 @@ Partial Friend Class CESezioneMobile
             ElencoCampiLocali(i + 1) = Ordinati(i)
             PannelloContenitore.Controls.SetChildIndex(Ordinati(i), i)
         Next
+        AllineaCampi()
     End Sub
 
     ''' <summary>

@@ -132,6 +132,14 @@ Public Class OpzioniTests
         Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"CREACAMPO_PPRINCIPALE", Nothing}}))
         Assert.Equal(1, MMain.NT.Sistema.Tabella("SELECT * FROM so_fields WHERE fieldname='citta'").Rows.Count)
         Assert.Same(Editor.CeSchemaMobile1, Editor.ElencoCampi("citta").Schema)
+        ' Inserted after "prezzo" from that field's menu, it shows below it at once.
+        QuandoSiApre(Of FSceltaSuTabella)(Sub(F)
+                                              Dim Righe = F.CTabella1.Griglia.Controls.OfType(Of DataGridView).First
+                                              Righe.CurrentCell = Righe.Rows(2).Cells(Righe.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index)
+                                              F.SimpleButtonOK.PerformClick()
+                                          End Sub)
+        Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"CDOPO", Editor.ElencoCampi("prezzo")}}))
+        Assert.True(Editor.ElencoCampi("citta").Top > Editor.ElencoCampi("prezzo").Top)
 
         ' Two named panels become two tabs, which the tab order dialog swaps.
         Editor.ElencoCampi("nome").Campo.Pannello = "A"

@@ -25,21 +25,29 @@ Public Class OpzioniTests
         MMain.FM = New FMain
         Dim P As New CEditorUtenti
         Assert.True(P.CaricaUtenti(Errore), Errore.MessaggioErrore)
+        ' A cloud user with the server's id 2, the id the new local user gets too.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("INSERT INTO so_users (gguid,id,username,categories,[param]) VALUES ('b2',2,'bruno@mail.example',0,'{}')", Errore, "", False), Errore.MessaggioErrore)
+        Dim SenzaNomeRifiutato As Boolean = False
         QuandoSiApre(Of FSceltaSuVGriglia)(Sub(F)
-                                              F.Valore("NOME") = "luca"
                                               F.Valore("P1") = "Luca#2026pass"
                                               F.Valore("P2") = "Luca#2026pass"
+                                              ' Without a user name, OK keeps the window open.
+                                              F.SimpleButton2.PerformClick()
+                                              SenzaNomeRifiutato = Not F.ValoriControllati AndAlso F.ChiusoConX
+                                              F.Valore("NOME") = "luca"
                                               F.Valore("NOME2") = "Luca Rossi"
                                               ' No initials: they are optional.
                                               F.SimpleButton2.PerformClick()
                                           End Sub)
         P.CTabella1.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = "AGGIUNGI").PerformClick()
+        Assert.True(SenzaNomeRifiutato)
         Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
 
         Dim Riga As DataRow = MMain.NT.Sistema.Tabella("SELECT * FROM so_localusers WHERE username='luca'").Rows(0)
         Assert.Equal(2L, Riga("id"))
         Assert.Equal(0L, Riga("admin"))
         Assert.True(MMain.NT.ControllaPassWordPHP("Luca#2026pass", CStr(Riga("password_hash"))))
+        Assert.Equal("{}", MMain.NT.Sistema.Tabella("SELECT [param] FROM so_users WHERE gguid='b2'").Rows(0)(0))
         ' The panel loads the saved user again; the first user's option flags (1) show ticked.
         Assert.True(P.CaricaUtenti(Errore), Errore.MessaggioErrore)
         Assert.Equal(2, P.CTabella1.TabellaDati.Rows.Count)
@@ -124,6 +132,14 @@ Public Class OpzioniTests
         Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"CREACAMPO_PPRINCIPALE", Nothing}}))
         Assert.Equal(1, MMain.NT.Sistema.Tabella("SELECT * FROM so_fields WHERE fieldname='citta'").Rows.Count)
         Assert.Same(Editor.CeSchemaMobile1, Editor.ElencoCampi("citta").Schema)
+        ' Inserted after "prezzo" from that field's menu, it shows below it at once.
+        QuandoSiApre(Of FSceltaSuTabella)(Sub(F)
+                                              Dim Righe = F.CTabella1.Griglia.Controls.OfType(Of DataGridView).First
+                                              Righe.CurrentCell = Righe.Rows(2).Cells(Righe.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index)
+                                              F.SimpleButtonOK.PerformClick()
+                                          End Sub)
+        Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"CDOPO", Editor.ElencoCampi("prezzo")}}))
+        Assert.True(Editor.ElencoCampi("citta").Top > Editor.ElencoCampi("prezzo").Top)
 
         ' Two named panels become two tabs, which the tab order dialog swaps.
         Editor.ElencoCampi("nome").Campo.Pannello = "A"
@@ -138,13 +154,23 @@ Public Class OpzioniTests
         Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"RIORDINATAB", Nothing}}))
         Assert.Equal({"B", "A"}, Editor.ContenitoreTAB.TabPages.Cast(Of TabPage).Skip(1).Select(Function(T) T.Text).ToArray)
 
-        Editor.NomeSchemaMobile = "Phone"
+        QuandoSiApre(Of FInputBox)(Sub(F)
+                                       F.TextBox1.Text = "Phone"
+                                       F.Button2.PerformClick()
+                                   End Sub)
+        Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"NOMESCHEMA"}}))
         Assert.True(Editor.Salva(Errore), Errore.MessaggioErrore)
         Dim Schema As DataRow = MMain.NT.Sistema.Tabella("SELECT * FROM so_schemesmo").Rows(0)
         Assert.Equal("clienti", Schema("tablename"))
         Assert.Contains("""NC"":""prezzo""", CStr(Schema("schemetable")))
 
         Assert.False(Editor.MODATT)
+        ' Closed and opened again, the editor shows the saved scheme.
+        Assert.True(Editor.ChiudiDettaglio(Errore), Errore.MessaggioErrore)
+        Evento.DynamicInvoke(P.CTabella1.VistaGriglia, EventArgs.Empty)
+        Editor = MMain.FM.ContenitoreTAB.SelectedTabPage.Controls(0)
+        Assert.Equal("Phone", Editor.Label1.Text)
+        Assert.Equal("A", Editor.ElencoCampi("nome").Campo.Pannello)
         ' Deleting the saved scheme closes the editor back onto the options page.
         Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"ELIMINASCHEMA"}}))
         Assert.Equal(0, MMain.NT.Sistema.Tabella("SELECT * FROM so_schemesmo").Rows.Count)

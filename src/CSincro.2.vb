@@ -45,7 +45,7 @@ Partial Friend Class CSincro
                             If s.CN.State = ConnectionState.Closed Then s.CN.Open()
                             If s.CN.State = ConnectionState.Open Then
                                 s.LeggiSettaggiSO(errore)
-                                ' Local-only fields (database type, path, TIDs, default user) are
+                                ' Local-only fields (database type, path, TIDs, default user, backup) are
                                 ' copied onto the server copy, because that copy replaces the
                                 ' local one at the end. Plan, expiry and owner data flow the other
                                 ' way.
@@ -58,6 +58,8 @@ Partial Friend Class CSincro
                                 SistemaServer.TIDRecord = s.TIDRecord
                                 SistemaServer.TIDXFile = s.TIDXFile
                                 SistemaServer.UtenteDefault = s.UtenteDefault
+                                SistemaServer.CartellaBackup = s.CartellaBackup
+                                SistemaServer.TipoBackup = s.TipoBackup
                                 s.TaglioCloud = SistemaServer.TaglioCloud
                                 s.ScadenzaTid = SistemaServer.ScadenzaTid
                                 s.MailPropietario = SistemaServer.MailPropietario

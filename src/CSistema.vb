@@ -594,7 +594,8 @@ Friend Class CSistema
 
     ''' <summary>
     ''' Opens the system's database and its user: the connection (the **VOLUME** placeholder becomes
-    ''' the program's volume), the user check (skipped only when UsaUtenteDefault is asked), the
+    ''' the program's volume), the user check (skipped when UsaUtenteDefault is asked, or when it is
+    ''' reopened with the user and password it holds, as the start wizard returns to it), the
     ''' user's row, the settings and colours.
     ''' </summary>
     Public Function ApriSistema(Utente As String, Password As String, ByRef errore As CPocketSell.CErrore, UsaUtenteDefault As Boolean, Silenzioso As Boolean) As Boolean
@@ -604,7 +605,7 @@ Friend Class CSistema
             If CN.State <> ConnectionState.Closed Then CN.Close()
             CN.ConnectionString = Replace(StringaDataBase, "**VOLUME**", MMain.NT.VolumeProgramma)
             CN.Open()
-            If Not UsaUtenteDefault Then
+            If Not UsaUtenteDefault AndAlso Not (Utente = NomeUtente AndAlso Password = PassWordUtente) Then
                 If Not ControllaUtente(Utente, Password, errore) Then
                     CN.Close()
                     Return False

@@ -203,6 +203,7 @@ Public Class FStartTests
                  End Sub)
         Assert.Equal(1, F.SSistema.Tabella("SELECT * FROM info").Rows.Count)
         Assert.Same(Aperto, MMain.NT.Sistema)
+        Assert.Equal(ConnectionState.Open, Aperto.CN.State)
         Assert.False(MMain.SaltaControlloGratis)
     End Sub
 

@@ -72,7 +72,7 @@ Public Class ServerTests
         End Try
         Assert.True(Sincro.InviaCodiceOTP(Email, Errore))
         Assert.Null(Sincro.ControllaCodiceOTP(Email, "000000x", Errore))
-        Assert.NotEqual("E000", Errore.CodiceErrore)
+        Assert.Equal("OTPNOTVALID - Access code not valid or expired.", Errore.MessaggioErrore)
         Dim Account As CPocketSell.CSettaggi = Sincro.ControllaCodiceOTP(Email, Servizio.UltimoCodice(Email), Errore)
         Assert.Equal(Email, Account.NomeAccount)
         Assert.NotEqual("", Account.TokenAccount)

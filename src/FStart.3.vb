@@ -564,9 +564,8 @@ Partial Class FStart
                     End If
                     TextEdit1.Properties.Items.Add(P("code").ToString & " " & P("dial_code").ToString)
                 Next
+                TextEdit1.Text = S
             End If
-            ' When the list is already filled, S stays empty, so a later call clears the text.
-            TextEdit1.Text = S
         Catch ex As Exception
 
         End Try

@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>The start on a second machine: the wizard's logins to an existing account, then the database the start opens.</summary>
+''' <summary>The start on a second machine: the wizard's logins to an existing account, then the database the start opens; a sign-up.</summary>
 Public Class AvvioTests
     Implements IClassFixture(Of ServerAvviato)
 
@@ -108,6 +108,29 @@ Public Class AvvioTests
         Assert.Equal("guest@mail.example", MMain.NT.AccountDefault)
         Assert.Equal("Shared", MMain.NT.AccountMCP("guest@mail.example").Sistemi.Single.Etichetta)
         Assert.Null(New CSincro().LoginServer("guest@mail.example", Temporanea, Errore))
+    End Sub
+
+    <Fact>
+    Public Sub Iscrizione_IndietroDallaPaginaDelCodice_IlPrefissoResta()
+        Dim F As FStart = Macchina("E")
+        MMain.NT.Localita = "it"
+        F.Show()
+        F.XtraTabControl1.SelectedTabPage = F.XtraTabPage5
+        F.CTestone12.TestoInserito = "phone@mail.example"
+        Utente.Clicca(F.TileNavPane1, F.NavAvanti)
+        F.CTestone4.TestoInserito = "Nuova#Password1"
+        F.CTestone6.TestoInserito = "3331234567"
+        F.CheckEdit1.Checked = True
+        F.CheckEdit2.Checked = True
+        F.CheckEdit4.Checked = True
+        Utente.Clicca(F.TileNavPane1, F.NavAvanti)
+        Assert.Same(F.XtraTabPage20, F.XtraTabControl1.SelectedTabPage)
+        Utente.Clicca(F.TileNavPane1, F.NavIndietro)
+        Assert.Equal("IT +39", F.TextEdit1.Text)
+        ' Sent again, the sign-up keeps the telephone with its prefix.
+        Utente.Clicca(F.TileNavPane1, F.NavAvanti)
+        Assert.Equal("+393331234567", Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(Path.Combine(Servizio.Cartella, "utenti.json")))("phone@mail.example")("telephone").ToString)
+        F.Close()
     End Sub
 
 End Class

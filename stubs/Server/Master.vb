@@ -268,9 +268,10 @@ Module Master
         End Using
     End Function
 
-    ''' <summary>The package file of a template the server offers (its catalogue's, else the basic one it ships), or Nothing.</summary>
+    ''' <summary>The package file of a template the server offers (its catalogue's in the language, else in English, else the basic one it ships), or Nothing.</summary>
     Private Function PacchettoTemplate(Seme As String, Lingua As String) As Byte()
         Dim P As String = Path.Combine(A.CartellaTemplate(If(Lingua, "EN")), Path.GetFileName(Seme & ".zenrerex"))
+        If Not File.Exists(P) Then P = Path.Combine(A.CartellaTemplate("EN"), Path.GetFileName(Seme & ".zenrerex"))
         If File.Exists(P) Then Return File.ReadAllBytes(P)
         If Seme = "BASICEN" Then Return TemplateBase(Seme)
         Return Nothing

@@ -226,9 +226,13 @@ Public Class FStartTests
     End Sub
 
     <Fact>
-    Public Sub NuovoDatabaseCloud_DalTemplateDiBase()
+    Public Sub NuovoDatabaseCloud_DalTemplateDelCatalogoInglese_InItaliano()
         Dim A As CPocketSell.CSettaggi = Account("cloudnew@mail.example")
         MMain.NT.Sistema = SistemaConClienti(A, "Strong-Pass-123", Errore)
+        MMain.NT.Lingua = "it"
+        Dim Catalogo As String = Path.Combine(Servizio.Cartella, "template", "EN")
+        Directory.CreateDirectory(Catalogo)
+        File.Copy(Pacchetto("shop", Function(J) J.Replace("""contacts""", """items""")), Path.Combine(Catalogo, "SHOPEN.zenrerex"), True)
         MMain.FM = New FMain
         ' Not opened now.
         QuandoSiApre(Of FMessaggio)(Sub(M) M.Button1.PerformClick())
@@ -240,9 +244,14 @@ Public Class FStartTests
                  End Sub)
         MMain.FM.Dispose()
         MMain.FM = Nothing
+        Directory.Delete(Catalogo, True)
         Dim Nuovo As CSistema = A.Sistemi.Single(Function(S) S.Etichetta = "Stock")
         Assert.True(Nuovo.Cloud)
-        Assert.Equal("BASICEN", Nuovo.Seme)
+        Assert.Equal("SHOPEN", Nuovo.Seme)
+        ' Its first copy on this machine comes with the template's table.
+        MMain.NT.AccountDefault = A.NomeAccount
+        MMain.NT.DBDefault = "Stock"
+        Assert.Contains("items", MMain.SistemaDefault().ElencoTabelle().Keys)
     End Sub
 
     <Fact>

@@ -39,6 +39,14 @@ Partial Friend Class FMain
                     Else
                         NT.CBOX(NT.TR("SPACEUTILES") & vbCrLf & Join(Spazio.Where(Function(x) Not {"result", "code", "message"}.Contains(x.Key)).Select(Function(x) x.Key & ": " & CStr(x.Value)).ToArray, vbCrLf), FMessaggio.TipoPulsanti.OK, FMessaggio.TipoIcona.Info, "OK")
                     End If
+                Case "SPAZIOGRATIS"
+                    ' A free local database: each limited table's records against its limit.
+                    Dim Limiti As DataTable = DB.EstraiLimitiGratis(NT.Sistema, Errore)
+                    If IsNothing(Limiti) Then
+                        VisualizzaErrore(Errore.MessaggioErrore)
+                    Else
+                        NT.CBOX(NT.TR("SPACEUTILES") & vbCrLf & Join(Limiti.Rows.Cast(Of DataRow).Select(Function(x) x("tablename") & ": " & x("NR") & " / " & x("LIM")).ToArray, vbCrLf), FMessaggio.TipoPulsanti.OK, FMessaggio.TipoIcona.Info, "OK")
+                    End If
                 Case "PASSSAABASIC"
                     UpgradeVersione(False)
                 Case "PASSAALCLOUD"

@@ -58,4 +58,31 @@ Public Class FMainTests
         MMain.FM = Nothing
     End Sub
 
+    ''' <summary>The help menu's "Space used" on a free local database: each limited table's records against its limit.</summary>
+    <Fact>
+    Public Sub SpazioGratis_IRecordControIlLimite()
+        Dim Errore As New CPocketSell.CErrore
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        MMain.LUA = New CLUA
+        Programma(Cartella)
+        MMain.ControllaMail = False
+        Dim Account As CPocketSell.CSettaggi = New CSincro().CreaAccountPocketSell("spazio@mail.example", "Strong-Pass-123", "", New Dictionary(Of String, Object), Errore)
+        MMain.ControllaMail = True
+        Dim S As CSistema = SistemaConClienti(Account, "Strong-Pass-123", Errore)
+        SalvaCliente(S, Nothing, "Rossi", Errore)
+        S.LimitiDati = New Newtonsoft.Json.Linq.JObject From {{"clienti", 100}}
+        MMain.FM = New FMain
+        Dim Messaggio As String = ""
+        QuandoSiApre(Of FMessaggio)(Sub(F)
+                                        Messaggio = F.Label1.Text
+                                        F.Close()
+                                    End Sub)
+        MMain.FM.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"SPAZIOGRATIS"}}))
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
+        Assert.Contains("clienti: 1 / 100", Messaggio)
+    End Sub
+
 End Class

@@ -41,6 +41,9 @@ Partial Friend Class CEditorScriptLUA
                 PrimoCaricamento = False
             End If
             CTabella1.TabellaDati = MMain.NT.Sistema.Tabella("SELECT * FROM so_scriptslua WHERE eli=0 ORDER BY tablename, scriptname")
+            ' A new script runs on this client (scriptclient bit 1) for every user category, as the start loads them (CSistema.ProcedureInizio).
+            CTabella1.TabellaDati.Columns("scriptclient").DefaultValue = 1
+            CTabella1.TabellaDati.Columns("scriptenable").DefaultValue = -1
         Catch ex As Exception
             errore.CodiceErrore = "E274"
             errore.MessaggioErrore = ex.Message

@@ -223,6 +223,8 @@ Public Class OpzioniTests
         Assert.Equal(36, CStr(Righe.Rows(0)("gguid")).Length)
         Assert.Equal("print('hello')", Righe.Rows(0)("scriptbody"))
         Assert.Equal("greet", Righe.Rows(0)("scriptname"))
+        ' Saved, it is among the scripts the system runs (SC-1).
+        Assert.Contains(MMain.NT.Sistema.ElencoScriptLUA, Function(S) S.NomeScript = "greet")
         F.Close()
         MMain.FM.Dispose()
         MMain.FM = Nothing

@@ -119,10 +119,17 @@ Friend Class CLUA
         End Sub
     End Class
 
-    ''' <summary>The database a script works on ("database").</summary>
+    ''' <summary>The database a script works on ("database"): the open system (NT.Sistema).</summary>
     <MoonSharpUserData>
     Friend Class CGestoreDataBase
         Public Property Sistema As CSistema
+            Get
+                Return MMain.NT.Sistema
+            End Get
+            Set(value As CSistema)
+                MMain.NT.Sistema = value
+            End Set
+        End Property
     End Class
 
     ''' <summary>The error a script reports ("error"): empty or "E000" = none.</summary>
@@ -139,6 +146,8 @@ Friend Class CLUA
 
     Public Sub New()
         UserData.RegisterAssembly(GetType(CLUA).Assembly)
+        ' The objects the wrappers hold (a card, a grid, the system ...) are reachable as their members name them.
+        UserData.RegistrationPolicy = Interop.InteropRegistrationPolicy.Automatic
     End Sub
 
     ''' <summary>A script with the program's globals and no body yet.</summary>

@@ -225,7 +225,7 @@ Public Class BoxTests
     ''' <summary>BM-8, BM-9, BM-10: the report page opens a script report (filter script), runs it, lists its actions, runs one, prints; a double click on a row with tap and gguid opens the record.</summary>
     <Fact>
     Public Sub ElencoReport_EseguiAzioniStampaEApreIlRecord()
-        Dim Corpo As New JObject From {{"REP1", "print('filters ready')"}, {"REP2", "print('processed')"}, {"REP3", ""}, {"NAME", "Visits"},
+        Dim Corpo As New JObject From {{"REP1", "print('filters ready')"}, {"REP2", "reporttable.VistaGriglia.GridControl.DataSource = database.Sistema.Tabella(""SELECT 'customers' AS tap, gguid, name FROM customers ORDER BY ind"")"}, {"REP3", ""}, {"NAME", "Visits"},
                                        {"ACTIONS", New JArray(New JObject From {{"NAME", "Mark"}, {"REP", "print('marked')"}})}}
         Dim S As CSistema = Sistema(New JObject From {{"BODY", MMain.NT.CRIPTA(Corpo.ToString, "")}}.ToString)
         MMain.LUA.TestoConsole = New TextBox With {.Multiline = True}
@@ -234,16 +234,15 @@ Public Class BoxTests
         E.ListaReport.SelectedIndex = 0
         Assert.Contains("filters ready", MMain.LUA.TestoConsole.Text)
         Premi(E.SimpleButton2)
-        Assert.Contains("processed", MMain.LUA.TestoConsole.Text)
-        Premi(E.SimpleButton1)
         Dim Rep As CReportScript = E.SplitContainer1.Panel2.Controls.OfType(Of CReportScript).Single
+        Assert.Equal(2, Rep.VistaGriglia.RowCount)
+        Premi(E.SimpleButton1)
         Dim Voci As List(Of DevExpress.XtraBars.BarItem) = MMain.FM.BottoniMenuPop.Cast(Of DevExpress.XtraBars.BarItem).ToList
         Assert.Equal({"Mark", MMain.NT.TR("EXPORT"), MMain.NT.TR("PRINTER")}, Voci.Select(Function(V) V.Caption))
         Rep.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(Voci(0)))
         Assert.Contains("marked", MMain.LUA.TestoConsole.Text)
 
-        ' The results (as a processing script leaves them) printed, and a row opened.
-        Rep.Griglia.DataSource = S.Tabella("SELECT 'customers' AS tap, gguid, name FROM customers ORDER BY ind")
+        ' The results the processing script left printed, and a row opened.
         Rep.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(Voci(2)))
         Assert.Contains(Application.OpenForms.Cast(Of Form), Function(F) F.Text = "Preview" AndAlso F.Controls.OfType(Of DataGridView).Any)
         Mostra(Rep)

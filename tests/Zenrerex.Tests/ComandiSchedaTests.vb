@@ -303,8 +303,8 @@ Public Class ComandiSchedaTests
     <Fact>
     Public Sub FunzioneLua_DalMenuAzioniSiEsegue()
         Dim D = Scheda(Sub(J)
-                           CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_scriptslua"}, {"gguid", "S1"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 1}, {"eli", 0}, {"tablename", "contacts"}, {"scriptname", "Greet"}, {"scripttype", CInt(CPocketSell.TipoScript.AzioneScheda)}, {"scriptbody", "print('hello card')"}, {"scriptenable", -1}, {"scriptclient", 1}}}})
-                           CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_scriptslua"}, {"gguid", "S2"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 2}, {"eli", 0}, {"tablename", "lines"}, {"scriptname", "Row"}, {"scripttype", CInt(CPocketSell.TipoScript.AzioneRigaTabella)}, {"scriptbody", "print('hello row')"}, {"scriptenable", -1}, {"scriptclient", 1}}}})
+                           CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_scriptslua"}, {"gguid", "S1"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 1}, {"eli", 0}, {"tablename", "contacts"}, {"scriptname", "Greet"}, {"scripttype", CInt(CPocketSell.TipoScript.AzioneScheda)}, {"scriptbody", "print('hello ' .. dataview.Dettaglio.NomeTabella)"}, {"scriptenable", -1}, {"scriptclient", 1}}}})
+                           CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_scriptslua"}, {"gguid", "S2"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 2}, {"eli", 0}, {"tablename", "lines"}, {"scriptname", "Row"}, {"scripttype", CInt(CPocketSell.TipoScript.AzioneRigaTabella)}, {"scriptbody", "print('hello row of ' .. tableview.Tabella.NomeTabella)"}, {"scriptenable", -1}, {"scriptclient", 1}}}})
                        End Sub)
         Dim Bottone As New Button
         CType(D, Control).Controls.Add(Bottone)
@@ -312,12 +312,12 @@ Public Class ComandiSchedaTests
         MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
         Assert.Contains(Voci, Function(V) V.Caption = "Greet")
         Premi("SCRIPTLUA")
-        Assert.Contains("hello card", MMain.LUA.TestoConsole.Text)
+        Assert.Contains("hello contacts", MMain.LUA.TestoConsole.Text)
         Dim Tabella As New CTabella With {.NomeTabella = "lines", .Dettaglio = D}
         CType(D, Control).Controls.Add(Tabella)
         Tabella.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = "SCRIPT").PerformClick()
         Premi("SCRIPTTABELLALUA")
-        Assert.Contains("hello row", MMain.LUA.TestoConsole.Text)
+        Assert.Contains("hello row of lines", MMain.LUA.TestoConsole.Text)
         Chiudi()
     End Sub
 

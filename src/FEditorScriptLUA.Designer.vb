@@ -24,6 +24,10 @@ Partial Class FEditorScriptLUA
         Me.SplitContainer1 = New System.Windows.Forms.SplitContainer()
         Me.RC = New FastColoredTextBoxNS.FastColoredTextBox()
         Me.Console = New System.Windows.Forms.TextBox()
+        Me.XtraTabControl1 = New DevExpress.XtraTab.XtraTabControl()
+        Me.XtraTabPage1 = New DevExpress.XtraTab.XtraTabPage()
+        Me.XtraTabPage2 = New DevExpress.XtraTab.XtraTabPage()
+        Me.CSQL1 = New Zenrerex.CSQL()
         Me.LabelErrore = New System.Windows.Forms.Label()
         Me.PannelloBottoni = New System.Windows.Forms.FlowLayoutPanel()
         Me.SimpleButton1 = New DevExpress.XtraEditors.SimpleButton()
@@ -38,7 +42,13 @@ Partial Class FEditorScriptLUA
         Me.SplitContainer1.Orientation = System.Windows.Forms.Orientation.Horizontal
         Me.SplitContainer1.SplitterDistance = 420
         Me.SplitContainer1.Panel1.Controls.Add(Me.RC)
-        Me.SplitContainer1.Panel2.Controls.Add(Me.Console)
+        Me.SplitContainer1.Panel2.Controls.Add(Me.XtraTabControl1)
+        Me.XtraTabControl1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.XtraTabControl1.TabPages.Add(Me.XtraTabPage1)
+        Me.XtraTabControl1.TabPages.Add(Me.XtraTabPage2)
+        Me.XtraTabPage1.Controls.Add(Me.Console)
+        Me.XtraTabPage2.Controls.Add(Me.CSQL1)
+        Me.CSQL1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.RC.Dock = System.Windows.Forms.DockStyle.Fill
         Me.Console.Dock = System.Windows.Forms.DockStyle.Fill
         Me.Console.Multiline = True
@@ -73,6 +83,10 @@ Partial Class FEditorScriptLUA
     Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
     Friend WithEvents RC As FastColoredTextBoxNS.FastColoredTextBox
     Friend WithEvents Console As System.Windows.Forms.TextBox
+    Friend WithEvents XtraTabControl1 As DevExpress.XtraTab.XtraTabControl
+    Friend WithEvents XtraTabPage1 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents XtraTabPage2 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents CSQL1 As Zenrerex.CSQL
     Friend WithEvents LabelErrore As System.Windows.Forms.Label
     Friend WithEvents PannelloBottoni As System.Windows.Forms.FlowLayoutPanel
     Friend WithEvents SimpleButton1 As DevExpress.XtraEditors.SimpleButton

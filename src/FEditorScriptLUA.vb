@@ -7,6 +7,10 @@ Partial Friend Class FEditorScriptLUA
         Me.BackColor = MMain.NT.ColoreSfondo
         SimpleButton1.Text = MMain.NT.TR("RUN")
         SimpleButton2.Text = MMain.NT.TR("SAVE")
+        XtraTabPage1.Text = MMain.NT.TR("CONSOLE")
+        XtraTabPage2.Text = MMain.NT.TR("SQLCONSOLE")
+        ' The SQL console shows its errors in this window's status line.
+        CSQL1.Editor = Me
     End Sub
 
     ''' <summary>Shows an error message in the window's status line.</summary>

@@ -166,8 +166,9 @@ Public Class ControlliTests
     <Fact>
     Public Sub ConsoleSQL_MostraLaSelect_RifiutaLaModificaSenzaSuperutente()
         Programma()
-        Dim Console As New CSQL
-        ' LV-8: Enter runs a SELECT into the grid.
+        ' LV-8: the SQL console is a page of the Lua editor, whose status line shows its errors; Enter runs a SELECT into the grid.
+        Dim Editor As New FEditorScriptLUA
+        Dim Console As CSQL = Editor.CSQL1
         Console.ButtonEdit1.Text = "SELECT listname FROM so_lists ORDER BY listname"
         Premi(Console.ButtonEdit1, 0)
         Assert.Equal({"Status", "Tags"}, CType(Console.Griglia.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(R) R(0)).ToArray)
@@ -175,7 +176,9 @@ Public Class ControlliTests
         MMain.NT.SuperU = False
         Console.ButtonEdit1.Text = "DELETE FROM so_lists"
         Premi(Console.ButtonEdit1, 0)
+        Assert.Equal("NO SQL UPDATE/INSERT/DELETE/DROP!", Editor.LabelErrore.Text)
         Assert.Equal(2, MMain.NT.Sistema.Tabella("SELECT * FROM so_lists").Rows.Count)
+        Editor.Dispose()
         Chiudi()
     End Sub
 

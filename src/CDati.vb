@@ -1051,7 +1051,7 @@ Friend Class CDati
 
     ''' <summary>
     ''' Saves a card: its fields into its row (insert when new), its extra tables' rows (linked by
-    ''' gguidp) and its waiting files; then the card is no longer modified.
+    ''' gguidp) and its waiting files; then the card is no longer modified and the open lists show it.
     ''' </summary>
     Public Function SalvaDettaglio(Sistema As CSistema, Dettaglio As IDettaglio, ByRef errore As CPocketSell.CErrore, Sincronizza As Boolean) As Boolean
         errore.Reset()
@@ -1105,6 +1105,8 @@ Friend Class CDati
             DocumentiInSospesoDaControllare.Add(Dettaglio.NomeTabella & "|" & GGUID)
             If Not ControllaDocumentiInSospeso(Sistema, errore) Then Return False
             Dettaglio.MODATT = False
+            ' The open lists of the table show the saved record, and the card its title (FM-10).
+            If Not IsNothing(MMain.FM) AndAlso Not MMain.FM.AggiornaAnagrafiche(Dettaglio, errore) Then Return False
         Catch ex As Exception
             errore.CodiceErrore = "EDB17"
             errore.MessaggioErrore = ex.Message

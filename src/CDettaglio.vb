@@ -414,8 +414,6 @@ Partial Friend Class CDettaglio
         If Not MMain.DB.SalvaDettaglio(MMain.NT.Sistema, Me, errore, True) Then Return False
         ' A new record has its gguid once saved.
         If ElencoCampi.ContainsKey("gguid") Then _GGUID = CStr(ElencoCampi("gguid")(False))
-        ' The open lists of the table show the saved record, and the card its title (FM-10).
-        If Not IsNothing(MMain.FM) AndAlso Not MMain.FM.AggiornaAnagrafiche(Me, errore) Then Return False
         Return True
     End Function
 

@@ -437,8 +437,6 @@ Partial Friend Class CDettaglioMobile
         If Not MMain.DB.SalvaDettaglio(SistemaSalva, Me, errore, True) Then Return False
         ' A new record has its gguid once saved.
         If ElencoCampi.ContainsKey("gguid") Then _GGUID = CStr(ElencoCampi("gguid")(False))
-        ' The open lists of the table show the saved record, and the card its title (FM-10).
-        If Not IsNothing(MMain.FM) AndAlso Not MMain.FM.AggiornaAnagrafiche(Me, errore) Then Return False
         Return True
     End Function
 

@@ -80,6 +80,11 @@ Public Class ComandiSchedaTests
         Return Application.OpenForms.Cast(Of Form).SelectMany(Function(F) F.Controls.Cast(Of Control)).OfType(Of IDettaglio).ToList
     End Function
 
+    ''' <summary>The module's list page.</summary>
+    Private Shared Function Elenco() As CAnagrafica
+        Return MMain.FM.ContenitoreTAB.TabPages.Cast(Of DevExpress.XtraTab.XtraTabPage).Select(Function(P) P.Controls(0)).OfType(Of CAnagrafica).Single
+    End Function
+
     Private Shared Function Comandi() As String()
         Return Voci.Where(Function(V) TypeOf V.Tag Is Object()).Select(Function(V) CStr(CType(V.Tag, Object())(1))).ToArray
     End Function
@@ -171,6 +176,7 @@ Public Class ComandiSchedaTests
         Assert.Equal({"SALVAECHIUDI", "CHIUDI"}, Comandi())
         Premi("SALVAECHIUDI")
         Assert.Equal("Anna Rossi", MMain.NT.Sistema.Tabella("SELECT name FROM contacts").Rows(0)(0))
+        Assert.Single(Elenco.Tabella.TabellaDati.Select("name='Anna Rossi'"))
         Chiudi()
     End Sub
 

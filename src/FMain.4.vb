@@ -729,6 +729,8 @@ Partial Friend Class FMain
                         End If
                     End If
                 Next
+                ' The cards still open keep their group, which Elements.Clear took out of the menu.
+                If Not IsNothing(MenuAperti) Then AccordionControl1.Elements.Add(MenuAperti)
                 AccordionControl1.EndUpdate()
 
 

@@ -132,6 +132,8 @@ Public Class ComandiSchedaTests
                                    End Sub)
         Premi("NUOVOARCHIVIO")
         Assert.Equal(1, CInt(D.ElencoCampi("arc")(False)))
+        ' FM-3: the rebuilt menu keeps the open card's group.
+        Assert.Contains(MMain.FM.MenuAperti, MMain.FM.AccordionControl1.Elements.Cast(Of DevExpress.XtraBars.Navigation.AccordionControlElement))
         Assert.True(D.Salva(Errore), Errore.MessaggioErrore)
         Assert.Equal(1L, MMain.NT.Sistema.Tabella("SELECT arc FROM contacts").Rows(0)(0))
 

@@ -31,6 +31,8 @@ Partial Class CAnagrafica
         Me.FlowLayoutGalleria = New System.Windows.Forms.FlowLayoutPanel()
         Me.MonthCalendarAgenda = New System.Windows.Forms.MonthCalendar()
         Me.ListViewAgenda = New System.Windows.Forms.ListView()
+        Me.PannelloArchivi = New System.Windows.Forms.FlowLayoutPanel()
+        Me.BottoneArchivi = New DevExpress.XtraEditors.SimpleButton()
         Dim ImageTilesLayer1 As DevExpress.XtraMap.ImageTilesLayer = New DevExpress.XtraMap.ImageTilesLayer()
         Dim BingMapDataProvider1 As DevExpress.XtraMap.BingMapDataProvider = New DevExpress.XtraMap.BingMapDataProvider()
         Me.SuspendLayout()
@@ -77,8 +79,16 @@ Partial Class CAnagrafica
         Me.LabelTotali.Height = 22
         Me.LabelTotali.Visible = False
         Me.LabelTotali.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.BottoneArchivi.Name = "BottoneArchivi"
+        Me.BottoneArchivi.AutoSize = True
+        Me.BottoneArchivi.MinimumSize = New System.Drawing.Size(180, 0)
+        Me.PannelloArchivi.Dock = System.Windows.Forms.DockStyle.Top
+        Me.PannelloArchivi.AutoSize = True
+        Me.PannelloArchivi.Visible = False
+        Me.PannelloArchivi.Controls.Add(Me.BottoneArchivi)
         Me.Controls.Add(Me.XtraTabControl1)
         Me.Controls.Add(Me.LabelTotali)
+        Me.Controls.Add(Me.PannelloArchivi)
         Me.Name = "CAnagrafica"
         Me.ResumeLayout(False)
     End Sub
@@ -96,4 +106,6 @@ Partial Class CAnagrafica
     Friend WithEvents FlowLayoutGalleria As System.Windows.Forms.FlowLayoutPanel
     Friend WithEvents MonthCalendarAgenda As System.Windows.Forms.MonthCalendar
     Friend WithEvents ListViewAgenda As System.Windows.Forms.ListView
+    Friend WithEvents PannelloArchivi As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents BottoneArchivi As DevExpress.XtraEditors.SimpleButton
 End Class

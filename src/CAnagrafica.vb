@@ -30,6 +30,9 @@ Partial Friend Class CAnagrafica
             _VoceMenu = value
             Cestino = value.Cestino
             NumeroArchivio = value.NumeroArchivio
+            ' A module whose entry shows archives offers its list, archives and recycle bin above the page.
+            PannelloArchivi.Visible = If(value.Padre, value).VisualizzaArchivi
+            BottoneArchivi.Text = MMain.NT.TR("ARCHIVE1") & If(IsNothing(value.Padre), "", ": " & value.Etichetta)
             If Primo Then
                 ' The columns come from the table's fields; only Tabella modules edit in the grid.
                 CTabella1.TabellaDB = value.Modulo.TabellaDB
@@ -97,7 +100,20 @@ Partial Friend Class CAnagrafica
         Select Case e.Item.Tag(0)
             Case "AGGIORNA"
                 If Not CaricaDati(_VoceMenu.StringaSQL, MMain.Errore) Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+            Case "VOCEMENU"
+                MMain.FM.SelezioneVoceMenu(e.Item.Tag(1))
         End Select
+    End Sub
+
+    ''' <summary>The module's entries (its list, each archive and the recycle bin, FMain.GeneraMenu): the one chosen is shown.</summary>
+    Private Sub BottoneArchivi_Click(sender As Object, e As EventArgs) Handles BottoneArchivi.Click
+        MMain.FM.ResettaPopMenu()
+        Dim Principale As FMain.CVoceMenu = If(_VoceMenu.Padre, _VoceMenu)
+        For Each Voce As FMain.CVoceMenu In {Principale}.Concat(Principale.Archivi.Values)
+            AddHandler MMain.FM.AggiungiVocePopMenu(Voce.Etichetta, {"VOCEMENU", Voce}, If(Voce.Cestino = 0, My.Resources.Resources.folder232, My.Resources.Resources.trash_can32), True).ItemClick, AddressOf PremoBottonePOP
+        Next
+        MMain.FM.PM.AddItems(MMain.FM.BottoniMenuPop.ToArray)
+        MMain.FM.PM.ShowPopup(BottoneArchivi.PointToScreen(New Point(0, BottoneArchivi.Height)))
     End Sub
 
     ''' <summary>Sums every numeric column of the rows shown and lists the totals under the grid.</summary>

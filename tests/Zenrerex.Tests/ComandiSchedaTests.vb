@@ -136,6 +136,11 @@ Public Class ComandiSchedaTests
         Assert.Contains(MMain.FM.MenuAperti, MMain.FM.AccordionControl1.Elements.Cast(Of DevExpress.XtraBars.Navigation.AccordionControlElement))
         Assert.True(D.Salva(Errore), Errore.MessaggioErrore)
         Assert.Equal(1L, MMain.NT.Sistema.Tabella("SELECT arc FROM contacts").Rows(0)(0))
+        ' The list page offers the archive, which shows the record.
+        Elenco.BottoneArchivi.PerformClick()
+        Dim Archivio = MMain.FM.BottoniMenuPop.Single(Function(V) V.Caption = "Old")
+        Elenco.PremoBottonePOP(Archivio, New DevExpress.XtraBars.ItemClickEventArgs(Archivio))
+        Assert.Single(Elenco.Tabella.TabellaDati.Select("name='Anna Bianchi'"))
 
         ' The rebuilt menu lists the archive and the way out of it.
         MMain.NT.PulsanteAzioniDettaglio(D, Bottone)

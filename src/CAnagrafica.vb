@@ -320,9 +320,11 @@ Partial Friend Class CAnagrafica
         ApriRecord(CStr(ListViewAgenda.SelectedItems(0).Tag))
     End Sub
 
-    ''' <summary>The page handles the grid's Add button: a new record opens as a new card.</summary>
+    ''' <summary>The page handles the grid's Add button: a new record opens as a new card; the grid has no Delete button.</summary>
     Private Sub CAnagrafica_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         CTabella1.Modificabile(CTabella.TipoBottone.Aggiungi) = True
+        ' A record is deleted through its card (Actions, Delete), as it is added through one.
+        CTabella1.VisualizzaBottone(CTabella.TipoBottone.Elimina) = False
         AddHandler CTabella1.VistaGriglia.DoubleClick, AddressOf VistaGriglia_DoubleClick
     End Sub
 

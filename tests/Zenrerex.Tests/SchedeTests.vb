@@ -34,6 +34,8 @@ Public Class SchedeTests
         ' The side menu's module opens its list page; the quick-add button opens a new card.
         Dim Modulo As CDati.CModulo = MMain.FM.Moduli.Single(Function(M) M.NomeTabella = "contacts")
         Dim Elenco = Function() CType(MMain.FM.ContenitoreTAB.TabPages.Cast(Of DevExpress.XtraTab.XtraTabPage).Select(Function(P) P.Controls(0)).OfType(Of CAnagrafica).Single.Tabella.Griglia.DataSource, DataTable)
+        ' A record leaves the list through its card: the list page has no Delete button.
+        Assert.False(MMain.FM.ContenitoreTAB.TabPages.Cast(Of DevExpress.XtraTab.XtraTabPage).Select(Function(P) P.Controls(0)).OfType(Of CAnagrafica).Single.Tabella.VisualizzaBottone(CTabella.TipoBottone.Elimina))
         Dim Scheda As IDettaglio = MMain.FM.AggiungiDettaglio(Nothing, "", Modulo, Nothing, Nothing, Errore)
         Assert.True(Scheda IsNot Nothing, Errore.MessaggioErrore)
         Scheda.ElencoCampi("name")(False) = "Anna Bianchi"

@@ -80,6 +80,11 @@ Public Class ComandiSchedaTests
         Return Application.OpenForms.Cast(Of Form).SelectMany(Function(F) F.Controls.Cast(Of Control)).OfType(Of IDettaglio).ToList
     End Function
 
+    ''' <summary>The module's list page.</summary>
+    Private Shared Function Elenco() As CAnagrafica
+        Return MMain.FM.ContenitoreTAB.TabPages.Cast(Of DevExpress.XtraTab.XtraTabPage).Select(Function(P) P.Controls(0)).OfType(Of CAnagrafica).Single
+    End Function
+
     Private Shared Function Comandi() As String()
         Return Voci.Where(Function(V) TypeOf V.Tag Is Object()).Select(Function(V) CStr(CType(V.Tag, Object())(1))).ToArray
     End Function
@@ -127,8 +132,15 @@ Public Class ComandiSchedaTests
                                    End Sub)
         Premi("NUOVOARCHIVIO")
         Assert.Equal(1, CInt(D.ElencoCampi("arc")(False)))
+        ' FM-3: the rebuilt menu keeps the open card's group.
+        Assert.Contains(MMain.FM.MenuAperti, MMain.FM.AccordionControl1.Elements.Cast(Of DevExpress.XtraBars.Navigation.AccordionControlElement))
         Assert.True(D.Salva(Errore), Errore.MessaggioErrore)
         Assert.Equal(1L, MMain.NT.Sistema.Tabella("SELECT arc FROM contacts").Rows(0)(0))
+        ' The list page offers the archive, which shows the record.
+        Elenco.BottoneArchivi.PerformClick()
+        Dim Archivio = MMain.FM.BottoniMenuPop.Single(Function(V) V.Caption = "Old")
+        Elenco.PremoBottonePOP(Archivio, New DevExpress.XtraBars.ItemClickEventArgs(Archivio))
+        Assert.Single(Elenco.Tabella.TabellaDati.Select("name='Anna Bianchi'"))
 
         ' The rebuilt menu lists the archive and the way out of it.
         MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
@@ -171,6 +183,7 @@ Public Class ComandiSchedaTests
         Assert.Equal({"SALVAECHIUDI", "CHIUDI"}, Comandi())
         Premi("SALVAECHIUDI")
         Assert.Equal("Anna Rossi", MMain.NT.Sistema.Tabella("SELECT name FROM contacts").Rows(0)(0))
+        Assert.Single(Elenco.Tabella.TabellaDati.Select("name='Anna Rossi'"))
         Chiudi()
     End Sub
 

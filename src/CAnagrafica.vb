@@ -326,6 +326,15 @@ Partial Friend Class CAnagrafica
         ' A record is deleted through its card (Actions, Delete), as it is added through one.
         CTabella1.VisualizzaBottone(CTabella.TipoBottone.Elimina) = False
         AddHandler CTabella1.VistaGriglia.DoubleClick, AddressOf VistaGriglia_DoubleClick
+        AddHandler CTabella1.VistaGriglia.CellValueChanged, AddressOf VistaGriglia_CellValueChanged
+    End Sub
+
+    ''' <summary>A Tabella module's cell edited in the grid is written to its record at once and queued for sync.</summary>
+    Private Sub VistaGriglia_CellValueChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs)
+        Dim Riga As DataRow = CTabella1.VistaGriglia.GetDataRow(e.RowHandle)
+        If Not Editabile OrElse IsNothing(Riga) OrElse IsNothing(e.Column) OrElse Not _VoceMenu.Modulo.TabellaDB.Campi.ContainsKey(e.Column.FieldName) Then Exit Sub
+        Riga("tid") = MMain.NT.NTID()
+        If Not MMain.DB.SalvaDatiRiga(_VoceMenu.Modulo.NomeTabella, Riga, MMain.NT.Sistema, MMain.Errore, New List(Of String) From {e.Column.FieldName, "tid"}, True) Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
     End Sub
 
     Private Sub CTabella1_EventoBottonePremuto(sender As Object, e As DevExpress.XtraBars.Docking2010.ButtonEventArgs, Verbo As String) Handles CTabella1.EventoBottonePremuto

@@ -39,6 +39,7 @@ Public Class ControlliTests
         CType(J("sync_box"), JArray).Add(Riga("so_allocators", "R1", New JObject From {{"eli", 0}, {"allocatorname", "half"}, {"param", "[{""P"":50,""G"":30,""F"":0},{""P"":50,""G"":60,""F"":0}]"}}))
         Dim Viste As String = "{""VIEWS"":[{""gguid"":""v1"",""title"":""Names"",""default"":true,""tables"":[""contacts""],""fields"":[""name""]}]}"
         CType(J("sync_box"), JArray).Add(Riga("so_forms", "M2", New JObject From {{"ind", 2}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "contacts"}, {"formtype", CInt(CDati.TipoModulo.Vista)}, {"formlabel", "Views"}, {"formgroup", ""}, {"formicon", "0"}, {"displayable", -1}, {"clienttype", 3}, {"barbutton", 0}, {"param", Viste}}))
+        CType(J("sync_box"), JArray).Add(Riga("so_forms", "M3", New JObject From {{"ind", 3}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "calls"}, {"formtype", CInt(CDati.TipoModulo.Tabella)}, {"formlabel", "Calls"}, {"formgroup", ""}, {"formicon", "0"}, {"displayable", -1}, {"clienttype", 3}, {"barbutton", 0}, {"param", "{}"}}))
         Dim Pacchetto As String = Path.Combine(Cartella, "LISTS.zenrerex")
         Using Z As New Ionic.Zip.ZipFile
             Z.AddEntry("estrazione.txt", J.ToString)
@@ -165,6 +166,20 @@ Public Class ControlliTests
         Clic(Pagina.SimpleButton2)
         Dim Param As JObject = JObject.Parse(MMain.NT.Sistema.Tabella("SELECT param FROM so_forms WHERE gguid='M2'").Rows(0)("param"))
         Assert.Equal("v1", Param("VIEWS")(0)("gguid").ToString)
+        Chiudi()
+    End Sub
+
+    <Fact>
+    Public Sub PaginaTabella_UnaCellaCambiataSiSalva()
+        Programma()
+        ' FM-4: a Tabella module's list is edited in its grid; a changed cell is written to its record.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("INSERT INTO calls (gguid, tid, eli, arc, topic) VALUES ('c1', 1, 0, 0, 'Offer')", Errore, "T1"), Errore.MessaggioErrore)
+        MMain.FM.SelezioneVoceMenu(MMain.FM.VociMenu.First(Function(V) Not IsNothing(V.Modulo) AndAlso V.Modulo.TipoModulo = CDati.TipoModulo.Tabella))
+        Dim Pagina As CAnagrafica = MMain.FM.ContenitoreTAB.TabPages.Cast(Of DevExpress.XtraTab.XtraTabPage).Select(Function(P) P.Controls(0)).OfType(Of CAnagrafica).First(Function(A) A.TipoModulo = CDati.TipoModulo.Tabella)
+        Dim Griglia As DataGridView = Pagina.Tabella.VistaGriglia.GridControl.Controls.OfType(Of DataGridView).First
+        Griglia.Rows(0).Cells(Griglia.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.DataPropertyName = "topic").Index).Value = "Order"
+        Application.DoEvents()
+        Assert.Equal("Order", MMain.NT.Sistema.Tabella("SELECT topic FROM calls WHERE gguid='c1'").Rows(0)(0))
         Chiudi()
     End Sub
 

@@ -1020,7 +1020,9 @@ Friend Class CDati
 
     ''' <summary>Takes a card back from the trash (eli=0).</summary>
     Public Function RipristinaDaCestino(Dettaglio As IDettaglio, ByRef errore As CPocketSell.CErrore) As Boolean
-        Return ImpostaCestino(MMain.NT.Sistema, Dettaglio, 0, errore)
+        If Not ImpostaCestino(MMain.NT.Sistema, Dettaglio, 0, errore) Then Return False
+        ' The open lists show it back, as the trash's caller refreshes them after EliminaPerCestino.
+        Return IsNothing(MMain.FM) OrElse MMain.FM.AggiornaAnagrafiche(Dettaglio, errore)
     End Function
 
     Private Function ImpostaCestino(Sistema As CSistema, Dettaglio As IDettaglio, Eli As Integer, ByRef errore As CPocketSell.CErrore) As Boolean

@@ -157,6 +157,8 @@ Public Class ComandiSchedaTests
         Dim GGUID As String = D.ElencoCampi("gguid")(False)
         Dim Modulo = MMain.FM.Moduli.Single(Function(M) M.NomeTabella = "contacts")
         Assert.True(MMain.DB.EliminaPerCestino(MMain.NT.Sistema, D, Errore), Errore.MessaggioErrore)
+        Assert.True(MMain.FM.AggiornaAnagrafiche(D, Errore), Errore.MessaggioErrore)
+        Assert.Empty(Elenco.Tabella.TabellaDati.Rows)
         Assert.True(D.ChiudiDettaglio(Errore), Errore.MessaggioErrore)
         D = MMain.FM.AggiungiDettaglio(Nothing, GGUID, Modulo, Nothing, Nothing, Errore)
         Dim Bottone As New Button
@@ -165,6 +167,7 @@ Public Class ComandiSchedaTests
         Assert.Equal({"ELIMINADEFINITIVAMENTE", "RIPRISTINA"}, Comandi().Take(2).ToArray)
         Premi("RIPRISTINA")
         Assert.Equal(0L, MMain.NT.Sistema.Tabella("SELECT eli FROM contacts").Rows(0)(0))
+        Assert.Single(Elenco.Tabella.TabellaDati.Rows)
 
         MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
         Premi("ELIMINADEFINITIVAMENTE")

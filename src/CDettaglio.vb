@@ -354,8 +354,8 @@ Partial Friend Class CDettaglio
             For Each Campo As CDati.CCampoControllo In ElencoCampi.Values
                 ' A field without a column (a button, an additional table) has no value.
                 Dim Valore As Object = Nothing
-                ' A new record starts from each column's default, which the field checks compare against (CampoConfermato).
-                If Not IsNothing(Dati) AndAlso Dati.Columns.Contains(Campo.NomeCampo) Then Valore = If(IsNothing(Riga), MMain.DB.ValoreDefaultRiga(Dati.Columns(Campo.NomeCampo)), If(IsDBNull(Riga(Campo.NomeCampo)), MMain.DB.ValoreDefaultRiga(Dati.Columns(Campo.NomeCampo)), Riga(Campo.NomeCampo)))
+                ' A new record, and an empty column of a saved one, start from the column's default, which the field checks compare against (CampoConfermato).
+                If Not IsNothing(Dati) AndAlso Dati.Columns.Contains(Campo.NomeCampo) Then Valore = If(IsNothing(Riga) OrElse IsDBNull(Riga(Campo.NomeCampo)), MMain.DB.ValoreDefaultRiga(Dati.Columns(Campo.NomeCampo)), Riga(Campo.NomeCampo))
                 If IsNothing(Riga) And Campo.NomeCampo = "gguid" Then Valore = ""
                 Campo(False) = Valore
                 Campo.ValoreCampoOLD = Valore

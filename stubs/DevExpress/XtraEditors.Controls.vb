@@ -20,7 +20,7 @@ Namespace DevExpress.XtraEditors.Controls
         Clear
         Ellipsis
         DropDown
-        Combo
+        Combo = -5
         SpinUp
         SpinDown
     End Enum

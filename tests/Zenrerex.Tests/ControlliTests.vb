@@ -101,10 +101,14 @@ Public Class ControlliTests
         Multi.TextEdit1.Text = "A, C"
         Assert.Equal("A, C", Scheda.ElencoCampi("tags")(False))
 
-        ' LV-9: the allocator is stored by its name, not by its translation.
+        ' LV-9: the allocator's button drops down the allocators; the one clicked is stored by its name, not by its translation.
         Dim Rip As CRipartitore = Scheda.ElencoCampi("rip").Controllo
-        Assert.Equal("Half and half", Rip.TextEdit1.Properties.Items(0).ToString)
-        Rip.TextEdit1.SelectedIndex = 0
+        Premi(Rip.TextEdit1, 0)
+        Dim Tendina As ToolStripDropDown = GetType(Application).GetProperty("KeyboardCapture", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        Dim Lista As ListBox = CType(Tendina.Items(0), ToolStripControlHost).Control
+        Assert.Equal({"Half and half"}, Lista.Items.Cast(Of String))
+        Lista.SelectedIndex = 0
+        GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Lista, {New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)})
         Assert.Equal("half", Scheda.ElencoCampi("rip")(False))
 
         Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)

@@ -141,8 +141,10 @@ Module Sync
         Dim R As JObject = Righe(D)
         Dim Riga As List(Of JToken) = Dopo(R("sync_box"), T).ThenBy(Function(x) x("tablename").ToString & "|" & x("gguid").ToString).ToList
         Dim Risposta As JObject = OK()
-        Risposta("tid_sync") = D("tid")
         Risposta("restore") = T > CDbl(D("tid"))
+        ' The stamp of this sync, which the client keeps as its last sync: what is written later is stamped after it.
+        Risposta("tid_sync") = A.NuovoTid(D)
+        A.Salva("database")
         Risposta("sync_box_total") = Riga.Count
         Risposta("sync_box") = New JArray(Riga.Skip(Da).Take(Quante))
         For Each Sezione As String In {"tables", "fields", "del_tables", "del_fields"}

@@ -152,9 +152,19 @@ Public Class SincroTests
         MMain.NT.AccountAttuale = "full@mail.example"
         ' The owner, as the account refresh after the move marks it (FMain.GeneraCloudZero).
         A.Amministratore = True
-        Assert.True(A.EseguiSQL("INSERT INTO clienti (gguid, tid, eli, nome) WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i+1 FROM n WHERE i<=5000) SELECT 'g' || i, " & MMain.NT.NTID & ", 0, 'c' || i FROM n", Errore, "T1"))
         MMain.LUA = New CLUA
         MMain.FM = New FMain
+        ' FM-8: a sync from the sync menu shows its own time in the title, also the third, which has nothing to send (the
+        ' second, a second later, sends what the first wrote in its own second).
+        Dim Menu = Sub(Voce As String) MMain.FM.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {Voce}}))
+        Menu("SINCRONIZZA")
+        Threading.Thread.Sleep(1000)
+        Menu("SINCRONIZZA")
+        Dim Prima As Double = A.TID
+        Menu("SINCRONIZZA")
+        Assert.True(A.TID > Prima)
+        Assert.Contains(MMain.NT.TR("LASTSYNC") & CType(MMain.NT.NumToTid(A.TID, False).ToLocalTime, String), MMain.FM.Text)
+        Assert.True(A.EseguiSQL("INSERT INTO clienti (gguid, tid, eli, nome) WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i+1 FROM n WHERE i<=5000) SELECT 'g' || i, " & MMain.NT.NTID & ", 0, 'c' || i FROM n", Errore, "T1"))
         Dim Messaggio As String = ""
         QuandoSiApre(Of FMessaggio)(Sub(F)
                                         Messaggio = F.Label1.Text
@@ -169,7 +179,7 @@ Public Class SincroTests
                                         Messaggio = F.Label1.Text
                                         F.Close()
                                     End Sub)
-        MMain.FM.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"SPAZIOCLOUD"}}))
+        Menu("SPAZIOCLOUD")
         MMain.FM.Dispose()
         MMain.FM = Nothing
         Dim Numero = Function(Chiave As String) CInt(Text.RegularExpressions.Regex.Match(Messaggio, "(?m)^" & Chiave & ": (\d+)").Groups(1).Value)

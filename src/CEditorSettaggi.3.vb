@@ -70,16 +70,17 @@ Partial Class CEditorSettaggi
 
             NT.Proxy = CType(row26.Properties.Value, String)
             NT.PortaProxy = CType(row27.Properties.Value, String)
-            NT.Lingua = CType(row32.Properties.Value, String)
 
-            ' The backup type is matched against the translated display text. A value matching
-            ' neither text leaves TipoBackup unchanged.
+            ' The backup type is matched against the translated display text, in the language the list
+            ' was filled in, so the new language is set after. A value matching neither text leaves
+            ' TipoBackup unchanged.
             If row24.Properties.Value = NT.TR("NOTHINGBACKUP") Then
                 NT.Sistema.TipoBackup = CSistema.TipoBackupSistema.NoBackup
             End If
             If row24.Properties.Value = NT.TR("CLOSEPRBACKUP") Then
                 NT.Sistema.TipoBackup = CSistema.TipoBackupSistema.CloseProgramBackup
             End If
+            NT.Lingua = CType(row32.Properties.Value, String)
 
             NT.Sistema.CartellaBackup = CType(row23.Properties.Value, String)
             NT.Sistema.ChiaveAI = CType(row43.Properties.Value, String)

@@ -64,10 +64,13 @@ Public Class OpzioniTests
         Assert.True(P.CaricaSettaggi(Errore), Errore.MessaggioErrore)
         Assert.False(P.MODATT)
         P.row32.Properties.Value = "it"
+        ' The backup type chosen in the same save (ED-16), as the list shows it in the language of before.
+        P.row24.Properties.Value = MMain.NT.TR("CLOSEPRBACKUP")
         ' Leaving the options page asks to save the panel only when it reports a change.
         Assert.True(P.MODATT)
         Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
         Assert.False(P.MODATT)
+        Assert.Equal(CInt(CSistema.TipoBackupSistema.CloseProgramBackup), MMain.NT.Sistema.TipoBackup)
 
         ' The next start reads the account store again (MMain.Main).
         MMain.NT.Lingua = "en"

@@ -340,7 +340,6 @@ Partial Friend Class CAnagrafica
     Private Sub CTabella1_EventoBottonePremuto(sender As Object, e As DevExpress.XtraBars.Docking2010.ButtonEventArgs, Verbo As String) Handles CTabella1.EventoBottonePremuto
         Select Case Verbo
             Case "AGGIUNGI"
-                If Not Editabile Then Exit Sub
                 MMain.FM.AggiungiDettaglio(Me, "", _VoceMenu.Modulo, PaginaTAB, Nothing, MMain.Errore)
                 If MMain.Errore.CodiceErrore <> "" Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
         End Select

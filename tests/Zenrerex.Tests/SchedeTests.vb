@@ -41,6 +41,10 @@ Public Class SchedeTests
         Scheda.ElencoCampi("name")(False) = "Anna Bianchi"
         Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
         Assert.Equal(1, Elenco().Select("name='Anna Bianchi'").Length)
+        ' With a record in the list, the list page's Add opens a new card too, on a module that is not a Tabella.
+        Dim Aperte As Integer = MMain.FormAttivi.Count
+        MMain.FM.ContenitoreTAB.TabPages.Cast(Of DevExpress.XtraTab.XtraTabPage).Select(Function(P) P.Controls(0)).OfType(Of CAnagrafica).Single.Tabella.PannelloBottoni.Controls.OfType(Of Button).Single(Function(B) CStr(B.Tag) = "AGGIUNGI").PerformClick()
+        Assert.Equal(Aperte + 1, MMain.FormAttivi.Count)
 
         ' Moved to the trash from the card's actions, it leaves the list.
         MMain.NT.PremoBottonePOPDettaglio(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {Scheda, "METTIINCESTINO"}}))

@@ -1053,7 +1053,8 @@ Friend Class CDati
 
     ''' <summary>
     ''' Saves a card: its fields into its row (insert when new), its extra tables' rows (linked by
-    ''' gguidp) and its waiting files; then the card is no longer modified and the open lists show it.
+    ''' gguidp; the deleted ones removed) and its waiting files; then the card is no longer modified
+    ''' and the open lists show it.
     ''' </summary>
     Public Function SalvaDettaglio(Sistema As CSistema, Dettaglio As IDettaglio, ByRef errore As CPocketSell.CErrore, Sincronizza As Boolean) As Boolean
         errore.Reset()
@@ -1087,14 +1088,17 @@ Friend Class CDati
 
             For Each T As CTabella In Dettaglio.TabelleAggiuntive.Values
                 If IsNothing(T.TabellaDati) Then Continue For
+                For Each R As DataRow In T.RigheEliminate
+                    If Not EliminaDefinitivamenteLight(Sistema, T.NomeTabella, CStr(R("gguid")), errore) Then Return False
+                Next
+                T.RigheEliminate.Clear()
                 For Each R As DataRow In T.TabellaDati.Rows
                     Select Case R.RowState
-                        Case DataRowState.Deleted
-                            If Not EliminaDefinitivamenteLight(Sistema, T.NomeTabella, CStr(R("gguid", DataRowVersion.Original)), errore) Then Return False
                         Case DataRowState.Added, DataRowState.Modified
                             If R.Table.Columns.Contains("gguidp") Then R("gguidp") = GGUID
                             If R.Table.Columns.Contains("tid") Then R("tid") = MMain.NT.NTID()
                             If Not SalvaDatiRiga(T.NomeTabella, R, Sistema, errore, Nothing, Sincronizza) Then Return False
+                            If R.Table.Columns.Contains("NN") Then R("NN") = False
                     End Select
                 Next
                 T.TabellaDati.AcceptChanges()

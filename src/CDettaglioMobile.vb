@@ -520,10 +520,9 @@ Partial Friend Class CDettaglioMobile
     ''' <summary>True offers no reminders for the record.</summary>
     Public Property BloccaPromemoria As Boolean = False Implements IDettaglio.BloccaPromemoria
 
-    ''' <summary>True when a row of an additional table was added, changed or deleted.</summary>
+    ''' <summary>True when a row of an additional table is marked changed (NN); deleting a row marks the card itself (MODATT).</summary>
     Public Function MODATTTabelleAggiuntive() As Boolean Implements IDettaglio.MODATTTabelleAggiuntive
         For Each Tabella As CTabella In TabelleAggiuntive.Values
-            If Tabella.MODATT Or Tabella.RigheEliminate.Count > 0 Then Return True
             If Not IsNothing(Tabella.TabellaDati) AndAlso Tabella.TabellaDati.Columns.Contains("NN") Then
                 For Each Riga As DataRow In Tabella.TabellaDati.Rows
                     If Riga.RowState <> DataRowState.Deleted AndAlso Not IsDBNull(Riga("NN")) AndAlso CBool(Riga("NN")) Then Return True

@@ -389,9 +389,8 @@ Partial Friend Class CTabella
     End Function
 
     ''' <summary>
-    ''' Deletes the selected rows (or the focused one): readable copies go to RigheEliminate, the
-    ''' card is told, and the rows are marked deleted in TabellaDati (saved rows stay there, as
-    ''' Deleted, until the card is saved).
+    ''' Deletes the selected rows (or the focused one): their copies go to RigheEliminate, the card
+    ''' is told, and the rows leave TabellaDati.
     ''' </summary>
     Public Sub EliminaRighe()
         If IsNothing(_TabellaDati) Then Exit Sub
@@ -413,7 +412,7 @@ Partial Friend Class CTabella
             Dim Copia As DataRow = _TabellaDati.NewRow
             Copia.ItemArray = r.ItemArray
             RigheEliminate.Add(Copia)
-            r.Delete()
+            _TabellaDati.Rows.Remove(r)
             If Not IsNothing(Dettaglio) Then MMain.NT.ControlloRigaEliminataTabella(Dettaglio, Me, Copia)
         Next
         VistaGriglia.EndDataUpdate()

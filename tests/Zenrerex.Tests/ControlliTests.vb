@@ -141,6 +141,18 @@ Public Class ControlliTests
         MMain.Errore.Reset()
         GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(CType(Scheda.ElencoCampi("phone").Controllo, CTesto).TextEdit1, {EventArgs.Empty})
         Assert.NotEqual("E299", MMain.Errore.CodiceErrore)
+        ' PS-13: a saved row deleted goes with the save, after which the card has nothing to ask; one deleted and closed with No lets the card close (E136).
+        Griglia.VistaGriglia.FocusedRowHandle = 0
+        Griglia.EliminaRighe()
+        Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
+        Assert.Equal(0, MMain.NT.Sistema.Tabella("SELECT topic FROM calls WHERE gguidp=?", Scheda.GGUID).Rows.Count)
+        Griglia.AggiungiRiga(False)("topic") = "Visit"
+        Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
+        Assert.False(Scheda.MODATT Or Scheda.MODATTTabelleAggiuntive())
+        Griglia.EliminaRighe()
+        Dim Finestra As Form = CType(Scheda, Control).FindForm
+        Assert.True(Scheda.ChiudiDettaglio(Errore), Errore.MessaggioErrore)
+        Assert.DoesNotContain(Finestra, MMain.FormAttivi)
         Chiudi()
     End Sub
 

@@ -18,6 +18,8 @@ Public Class TabellaTests
         For i As Integer = 1 To 3
             Dati.Rows.Add("g" & i, i, False, "row " & i)
         Next
+        ' Saved rows, as a card reads them.
+        Dati.AcceptChanges()
         F.Controls.Add(Tabella)
         F.Show()
         Tabella.TabellaDati = Dati
@@ -48,10 +50,13 @@ Public Class TabellaTests
         Dim Errore As New CPocketSell.CErrore
         Tabella.VistaGriglia.FocusedRowHandle = 1
         Assert.True(MMain.NT.CopiaRigheTabella(Tabella, False, Errore))
+        ' PS-9: a row deleted before the paste leaves the grid, and the paste renumbers the rest (E291).
+        Tabella.VistaGriglia.FocusedRowHandle = 2
+        Tabella.EliminaRighe()
         Tabella.VistaGriglia.FocusedRowHandle = 0
-        Assert.True(MMain.NT.IncollaRigheTabella(Tabella, Errore))
-        Assert.Equal({"row 1", "row 2", "row 2", "row 3"}, Nomi())
-        Assert.Equal({1, 2, 3, 4}, Tabella.TabellaDati.Rows.Cast(Of DataRow).Select(Function(R) CInt(R("ind"))).ToArray)
+        Assert.True(MMain.NT.IncollaRigheTabella(Tabella, Errore), Errore.MessaggioErrore)
+        Assert.Equal({"row 1", "row 2", "row 2"}, Nomi())
+        Assert.Equal({1, 2, 3}, Tabella.TabellaDati.Rows.Cast(Of DataRow).Select(Function(R) CInt(R("ind"))).ToArray)
         F.Close()
     End Sub
 

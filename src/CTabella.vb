@@ -363,14 +363,11 @@ Partial Friend Class CTabella
     ''' </summary>
     Public Function AggiungiRiga(DaCodice As Boolean) As DataRow
         Dim Riga As DataRow = _TabellaDati.NewRow
-        ' Outside a card (the option panels) a new row takes its columns' defaults and no gguid yet: the panel's save inserts it.
-        If IsNothing(_Dettaglio) Then
-            For Each C As DataColumn In _TabellaDati.Columns
-                Riga(C) = MMain.DB.ValoreDefaultRiga(C)
-            Next
-        ElseIf _TabellaDati.Columns.Contains("gguid") Then
-            Riga("gguid") = Guid.NewGuid.ToString
-        End If
+        ' A new row takes its columns' defaults, as a card's new record does; outside a card (the option panels) no gguid yet: the panel's save inserts it.
+        For Each C As DataColumn In _TabellaDati.Columns
+            Riga(C) = MMain.DB.ValoreDefaultRiga(C)
+        Next
+        If Not IsNothing(_Dettaglio) AndAlso _TabellaDati.Columns.Contains("gguid") Then Riga("gguid") = Guid.NewGuid.ToString
         If _TabellaDati.Columns.Contains("ind") Then
             Dim Massimo As Integer = 0
             For Each r As DataRow In _TabellaDati.Rows

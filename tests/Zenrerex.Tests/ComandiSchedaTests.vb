@@ -243,7 +243,7 @@ Public Class ComandiSchedaTests
     <Fact>
     Public Sub RigheDellaTabella_CopiaIncollaModificaEdElimina()
         Dim D = Scheda()
-        Dim Tabella As New CTabella With {.Dock = DockStyle.Fill}
+        Dim Tabella As New CTabella With {.Dock = DockStyle.Fill, .Dettaglio = D}
         CType(D, Control).Controls.Add(Tabella)
         Dim Dati As New DataTable
         For Each C In {"gguid", "cat", "gguid_cat", "price", "pmod"}
@@ -280,6 +280,14 @@ Public Class ComandiSchedaTests
         MMain.NT.ClickDestroRigaDettaglioTabella(Tabella, Dati.Rows(1), False, Nothing)
         Premi("ELIMINARIGHEDETTAGLIO")
         Assert.Equal(1, Dati.Select().Length)
+
+        ' PS-9: a row added with the grid's Add, its tree link empty, is copied and pasted too (E293).
+        Tabella.AggiungiRiga(False)("price") = "7"
+        MMain.NT.ClickDestroRigaDettaglioTabella(Tabella, Dati.Rows(1), False, Nothing)
+        Premi("COPIARIGHETABELLA")
+        MMain.NT.ClickDestroRigaDettaglioTabella(Tabella, Dati.Rows(1), False, Nothing)
+        Premi("INCOLLARIGHETABELLA")
+        Assert.Equal({"10", "7", "7"}, Dati.Rows.Cast(Of DataRow).Select(Function(R) R("price")).ToArray)
         Chiudi()
     End Sub
 

@@ -363,14 +363,11 @@ Partial Friend Class CTabella
     ''' </summary>
     Public Function AggiungiRiga(DaCodice As Boolean) As DataRow
         Dim Riga As DataRow = _TabellaDati.NewRow
-        ' Outside a card (the option panels) a new row takes its columns' defaults and no gguid yet: the panel's save inserts it.
-        If IsNothing(_Dettaglio) Then
-            For Each C As DataColumn In _TabellaDati.Columns
-                Riga(C) = MMain.DB.ValoreDefaultRiga(C)
-            Next
-        ElseIf _TabellaDati.Columns.Contains("gguid") Then
-            Riga("gguid") = Guid.NewGuid.ToString
-        End If
+        ' A new row takes its columns' defaults, as a card's new record does; outside a card (the option panels) no gguid yet: the panel's save inserts it.
+        For Each C As DataColumn In _TabellaDati.Columns
+            Riga(C) = MMain.DB.ValoreDefaultRiga(C)
+        Next
+        If Not IsNothing(_Dettaglio) AndAlso _TabellaDati.Columns.Contains("gguid") Then Riga("gguid") = Guid.NewGuid.ToString
         If _TabellaDati.Columns.Contains("ind") Then
             Dim Massimo As Integer = 0
             For Each r As DataRow In _TabellaDati.Rows
@@ -389,9 +386,8 @@ Partial Friend Class CTabella
     End Function
 
     ''' <summary>
-    ''' Deletes the selected rows (or the focused one): readable copies go to RigheEliminate, the
-    ''' card is told, and the rows are marked deleted in TabellaDati (saved rows stay there, as
-    ''' Deleted, until the card is saved).
+    ''' Deletes the selected rows (or the focused one): their copies go to RigheEliminate, the card
+    ''' is told, and the rows leave TabellaDati.
     ''' </summary>
     Public Sub EliminaRighe()
         If IsNothing(_TabellaDati) Then Exit Sub
@@ -413,7 +409,7 @@ Partial Friend Class CTabella
             Dim Copia As DataRow = _TabellaDati.NewRow
             Copia.ItemArray = r.ItemArray
             RigheEliminate.Add(Copia)
-            r.Delete()
+            _TabellaDati.Rows.Remove(r)
             If Not IsNothing(Dettaglio) Then MMain.NT.ControlloRigaEliminataTabella(Dettaglio, Me, Copia)
         Next
         VistaGriglia.EndDataUpdate()

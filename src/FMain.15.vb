@@ -80,7 +80,7 @@ Partial Friend Class FMain
                 Case "YOUTUBE"
                     Process.Start(LinkCanaleYOUTUBE)
                 Case "RICHIEDIASSISTENZA"
-                    Process.Start(LinkSupporto)
+                    InviaRichiesta()
                 Case "ASSISTENZAREMOTA"
                     Process.Start(LinkSupportoOnLine)
                 Case "GUIDAAI"

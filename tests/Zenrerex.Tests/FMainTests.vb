@@ -5,8 +5,45 @@ Public Class FMainTests
     Implements IClassFixture(Of ServerAvviato)
 
     Private ReadOnly Cartella As String = Path.Combine(Path.GetTempPath(), "zenrerex-fmain-" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly Servizio As ServerAvviato
 
     Public Sub New(S As ServerAvviato)
+        Servizio = S
+    End Sub
+
+    ''' <summary>A local system of the account anna@mail.example, open in a shown main window.</summary>
+    Private Function FinestraConSistema() As CSistema
+        Dim Errore As New CPocketSell.CErrore
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        MMain.LUA = New CLUA
+        MMain.CE = New CEspressioni
+        Programma(Cartella)
+        Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "anna@mail.example", .PasswordAccount = "Strong-Pass-123"}
+        MMain.NT.AccountMCP = New Dictionary(Of String, CPocketSell.CSettaggi) From {{Account.NomeAccount, Account}}
+        MMain.NT.AccountAttuale = Account.NomeAccount
+        Dim S As CSistema = SistemaConClienti(Account, "Strong-Pass-123", Errore)
+        Account.Sistemi.Add(S)
+        MMain.FM = New FMain
+        MMain.FM.Show()
+        Return S
+    End Function
+
+    Private Shared Sub Premi(Comando As String)
+        MMain.FM.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {Comando}}))
+    End Sub
+
+    ''' <summary>FM-14: Help, "Ask for assistance" sends the server a support request with the user and the program's data.</summary>
+    <Fact>
+    Public Sub RichiediAssistenza_LaRichiestaArrivaAlServer()
+        FinestraConSistema()
+        Premi("RICHIEDIASSISTENZA")
+        MMain.FM.Close()
+        MMain.FM = Nothing
+        Dim Richiesta As String = File.ReadAllText(Path.Combine(Servizio.Cartella, "assistenza.json"))
+        Assert.Contains("""email"": ""anna@mail.example""", Richiesta)
+        Assert.Contains(""": ""Versione""", Richiesta)
     End Sub
 
     <Fact>

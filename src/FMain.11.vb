@@ -178,14 +178,14 @@ Partial Friend Class FMain
 
     End Sub
 
-    Public Sub ApriDatabase(ByVal NomeSistema As String, ByVal Account As String, Optional ByVal NuovoDatabase As Boolean = False)
+    Public Sub ApriDatabase(ByVal NomeSistema As String, ByVal Account As String, Optional ByVal NuovoDatabase As Boolean = False, Optional ByVal CambiaUtente As Boolean = False)
 
         Errore.Reset()
 
         Try
             Dim Sistema As CSistema
 
-            If NT.Sistema.NomeSistema = NomeSistema Then Exit Sub
+            If NT.Sistema.NomeSistema = NomeSistema And Not CambiaUtente Then Exit Sub
 
             If NT.SINCRONIZZO = True Then
                 NT.CBOX(NT.TR("SYNCONWORK"), FMessaggio.TipoPulsanti.OK, FMessaggio.TipoIcona.Critico, "OK")
@@ -338,7 +338,7 @@ Partial Friend Class FMain
                 If PaginaOpzioni.CElencoStampe1.ContenitoreTAB.TabPages.Count > 0 Then PaginaOpzioni.CElencoStampe1.ContenitoreTAB.TabPages.Clear()
             End If
 
-            If NT.Sistema.CN.State <> ConnectionState.Closed Then
+            If NT.Sistema IsNot Sistema AndAlso NT.Sistema.CN.State <> ConnectionState.Closed Then
                 NT.Sistema.SalvaSettaggi(Errore)
                 NT.Sistema.SalvaSettaggiSO(Errore)
                 NT.Sistema.CN.Close()

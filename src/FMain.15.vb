@@ -81,6 +81,8 @@ Partial Friend Class FMain
                     Process.Start(LinkCanaleYOUTUBE)
                 Case "RICHIEDIASSISTENZA"
                     InviaRichiesta()
+                Case "CAMBIOUTENTE"
+                    ApriDatabase(NT.Sistema.NomeSistema, NT.AccountAttuale, , True)
                 Case "ASSISTENZAREMOTA"
                     Process.Start(LinkSupportoOnLine)
                 Case "GUIDAAI"

@@ -46,6 +46,37 @@ Public Class FMainTests
         Assert.Contains(""": ""Versione""", Richiesta)
     End Sub
 
+    ''' <summary>FM-14: Help, "Change user" asks the open database's sign-in: a wrong password (ES06), then closing the box, keep the user; the user who signs in becomes the current one.</summary>
+    <Fact>
+    Public Sub CambioUtente_ChiEntraDiventaLUtenteAttuale()
+        Dim Errore As New CPocketSell.CErrore
+        Dim S As CSistema = FinestraConSistema()
+        ' A second user, luca, with the first one's password.
+        Assert.True(S.EseguiSQL("INSERT INTO so_localusers (gguid,id,eli,username,password_hash,optionsadmin) SELECT 'u2',2,0,'luca',password_hash,0 FROM so_localusers WHERE eli=0", Errore, "", False), Errore.MessaggioErrore)
+        Dim Messaggio As String = ""
+        Dim Entra = Sub(Password As String)
+                        QuandoSiApre(Of FSceltaSuVGriglia)(Sub(F)
+                                                              F.Valore("NOME") = "luca"
+                                                              F.Valore("PASSWORD") = Password
+                                                              F.SimpleButton2.PerformClick()
+                                                              Messaggio = MMain.FM.NavButton2.Caption
+                                                              If F.Visible Then F.Close()
+                                                          End Sub)
+                        Premi("CAMBIOUTENTE")
+                    End Sub
+        Entra("wrong")
+        Assert.StartsWith("ES06", Messaggio)
+        Assert.Equal("anna@mail.example", MMain.NT.Sistema.NomeUtente)
+        Entra("Strong-Pass-123")
+        Assert.Equal("luca", MMain.NT.Sistema.NomeUtente)
+        Assert.False(MMain.NT.Sistema.OpzioniAdmin)
+        Assert.EndsWith(": luca", MMain.FM.NavButton11.Caption)
+        ' The database stays open to write.
+        SalvaCliente(MMain.NT.Sistema, Nothing, "Rossi", Errore)
+        MMain.FM.Close()
+        MMain.FM = Nothing
+    End Sub
+
     <Fact>
     Public Sub VisualizzaAttesa_MostraEChiudeLaFinestraDiAttesa()
         MMain.NT = New CPocketSell

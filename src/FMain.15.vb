@@ -80,7 +80,9 @@ Partial Friend Class FMain
                 Case "YOUTUBE"
                     Process.Start(LinkCanaleYOUTUBE)
                 Case "RICHIEDIASSISTENZA"
-                    Process.Start(LinkSupporto)
+                    InviaRichiesta()
+                Case "CAMBIOUTENTE"
+                    ApriDatabase(NT.Sistema.NomeSistema, NT.AccountAttuale, , True)
                 Case "ASSISTENZAREMOTA"
                     Process.Start(LinkSupportoOnLine)
                 Case "GUIDAAI"

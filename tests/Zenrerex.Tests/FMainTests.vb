@@ -5,8 +5,76 @@ Public Class FMainTests
     Implements IClassFixture(Of ServerAvviato)
 
     Private ReadOnly Cartella As String = Path.Combine(Path.GetTempPath(), "zenrerex-fmain-" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly Servizio As ServerAvviato
 
     Public Sub New(S As ServerAvviato)
+        Servizio = S
+    End Sub
+
+    ''' <summary>A local system of the account anna@mail.example, open in a shown main window.</summary>
+    Private Function FinestraConSistema() As CSistema
+        Dim Errore As New CPocketSell.CErrore
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        MMain.LUA = New CLUA
+        MMain.CE = New CEspressioni
+        Programma(Cartella)
+        Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "anna@mail.example", .PasswordAccount = "Strong-Pass-123"}
+        MMain.NT.AccountMCP = New Dictionary(Of String, CPocketSell.CSettaggi) From {{Account.NomeAccount, Account}}
+        MMain.NT.AccountAttuale = Account.NomeAccount
+        Dim S As CSistema = SistemaConClienti(Account, "Strong-Pass-123", Errore)
+        Account.Sistemi.Add(S)
+        MMain.FM = New FMain
+        MMain.FM.Show()
+        Return S
+    End Function
+
+    Private Shared Sub Premi(Comando As String)
+        MMain.FM.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {Comando}}))
+    End Sub
+
+    ''' <summary>FM-14: Help, "Ask for assistance" sends the server a support request with the user and the program's data.</summary>
+    <Fact>
+    Public Sub RichiediAssistenza_LaRichiestaArrivaAlServer()
+        FinestraConSistema()
+        Premi("RICHIEDIASSISTENZA")
+        MMain.FM.Close()
+        MMain.FM = Nothing
+        Dim Richiesta As String = File.ReadAllText(Path.Combine(Servizio.Cartella, "assistenza.json"))
+        Assert.Contains("""email"": ""anna@mail.example""", Richiesta)
+        Assert.Contains(""": ""Versione""", Richiesta)
+    End Sub
+
+    ''' <summary>FM-14: Help, "Change user" asks the open database's sign-in: a wrong password (ES06), then closing the box, keep the user; the user who signs in becomes the current one.</summary>
+    <Fact>
+    Public Sub CambioUtente_ChiEntraDiventaLUtenteAttuale()
+        Dim Errore As New CPocketSell.CErrore
+        Dim S As CSistema = FinestraConSistema()
+        ' A second user, luca, with the first one's password.
+        Assert.True(S.EseguiSQL("INSERT INTO so_localusers (gguid,id,eli,username,password_hash,optionsadmin) SELECT 'u2',2,0,'luca',password_hash,0 FROM so_localusers WHERE eli=0", Errore, "", False), Errore.MessaggioErrore)
+        Dim Messaggio As String = ""
+        Dim Entra = Sub(Password As String)
+                        QuandoSiApre(Of FSceltaSuVGriglia)(Sub(F)
+                                                              F.Valore("NOME") = "luca"
+                                                              F.Valore("PASSWORD") = Password
+                                                              F.SimpleButton2.PerformClick()
+                                                              Messaggio = MMain.FM.NavButton2.Caption
+                                                              If F.Visible Then F.Close()
+                                                          End Sub)
+                        Premi("CAMBIOUTENTE")
+                    End Sub
+        Entra("wrong")
+        Assert.StartsWith("ES06", Messaggio)
+        Assert.Equal("anna@mail.example", MMain.NT.Sistema.NomeUtente)
+        Entra("Strong-Pass-123")
+        Assert.Equal("luca", MMain.NT.Sistema.NomeUtente)
+        Assert.False(MMain.NT.Sistema.OpzioniAdmin)
+        Assert.EndsWith(": luca", MMain.FM.NavButton11.Caption)
+        ' The database stays open to write.
+        SalvaCliente(MMain.NT.Sistema, Nothing, "Rossi", Errore)
+        MMain.FM.Close()
+        MMain.FM = Nothing
     End Sub
 
     <Fact>

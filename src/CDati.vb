@@ -1484,6 +1484,9 @@ Friend Class CDati
                     Dim Scelta As New DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit With {.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor}
                     If Not IsNothing(Tabella) Then AddHandler Scelta.ButtonPressed, Sub(S, E) Tabella.ApriSceltaCampo(Campo, CType(S, Control))
                     Col.ColumnEdit = Scelta
+                Case TipoCampo.File
+                    ' A file cell shows the file's name, which the table keeps in file_<field>.
+                    Col.FieldName = "file_" & Campo.NomeCampo
             End Select
             VistaGriglia.Columns.Add(Col)
             Col.Visible = Not Nascosta
@@ -1603,8 +1606,11 @@ Friend Class CDati
                 Lista.Add({N, "INTEGER"})
             Case TipoCampo.NumeroVirgola, TipoCampo.Valuta, TipoCampo.Percentuale, TipoCampo.NumeroInteroBIG, TipoCampo.CategorieUtenti
                 Lista.Add({N, IIf(Access, "DOUBLE", "FLOAT")})
-            Case TipoCampo.Nota, TipoCampo.Html, TipoCampo.File, TipoCampo.ElencoCheck, TipoCampo.RipartitoreValore
+            Case TipoCampo.Nota, TipoCampo.Html, TipoCampo.ElencoCheck, TipoCampo.RipartitoreValore
                 Lista.Add({N, Memo})
+            Case TipoCampo.File
+                Lista.Add({N, Memo})
+                Lista.Add({"file_" & N, Testo})
             Case TipoCampo.PosizioneGeografica
                 ' lat_, lng_ and dat_ keep the position the field finds (CPosizioneGeografica).
                 Lista.Add({N, Memo})

@@ -73,9 +73,9 @@ Partial Friend Class CETabellaMobile
             If IsNothing(TabellaDB) Then Return True
             VistaGriglia.CloseEditor()
             For Each Colonna As DevExpress.XtraGrid.Columns.GridColumn In VistaGriglia.Columns
-                If Not TabellaDB.Campi.ContainsKey(Colonna.FieldName) Then Continue For
+                If Not TabellaDB.Campi.ContainsKey(CType(Colonna.Tag, CDati.CCampo).NomeCampo) Then Continue For
                 If Colonna.VisibleIndex < 0 Then Continue For
-                Dim Campo As CDati.CCampo = TabellaDB.Campi(Colonna.FieldName)
+                Dim Campo As CDati.CCampo = TabellaDB.Campi(CType(Colonna.Tag, CDati.CCampo).NomeCampo)
                 Dim Indice As Integer = (Colonna.VisibleIndex + 1) * 10
                 If Campo.Indice <> Indice Then
                     Campo.Indice = Indice

@@ -204,7 +204,7 @@ Partial Friend Class CFile
 #End Region
 
     Private _ValoreCampo As Object = Nothing
-    ''' <summary>The attached file: JSON {gguidfile, filename}; its name is also kept in the field file_&lt;field&gt;.</summary>
+    ''' <summary>The attached file: JSON {gguidfile, nomefile}; its name is also kept in the field file_&lt;field&gt;.</summary>
     Public Property ValoreCampo(BloccoMODATT As Boolean) As Object Implements IControlloCampo.ValoreCampo
         Get
             Return _ValoreCampo
@@ -234,22 +234,22 @@ Partial Friend Class CFile
         RaiseEvent CambioValore(Campo)
     End Sub
 
-    ''' <summary>The name of the attached file: the field file_&lt;field&gt;, or the name in the value.</summary>
+    ''' <summary>The name of the attached file: the name in the value, or the field file_&lt;field&gt;.</summary>
     Private Function NomeAllegato() As String
+        Dim Valore As Dictionary(Of String, Object) = Nothing
+        If Not IsNothing(_ValoreCampo) AndAlso Not IsDBNull(_ValoreCampo) Then Valore = MMain.NT.ConvertiInDizionario(_ValoreCampo)
+        If Not IsNothing(Valore) AndAlso Valore.ContainsKey("nomefile") Then Return CStr(Valore("nomefile"))
         If ElencoCampi.ContainsKey("file_" & Campo.NomeCampo) Then
             Dim Nome As Object = ElencoCampi("file_" & Campo.NomeCampo)(False)
             If Not IsNothing(Nome) AndAlso Not IsDBNull(Nome) Then Return CStr(Nome)
         End If
-        Dim Valore As Dictionary(Of String, Object) = Nothing
-        If Not IsNothing(_ValoreCampo) AndAlso Not IsDBNull(_ValoreCampo) Then Valore = MMain.NT.ConvertiInDizionario(_ValoreCampo)
-        If Not IsNothing(Valore) AndAlso Valore.ContainsKey("filename") Then Return CStr(Valore("filename"))
         Return ""
     End Function
 
     ''' <summary>
     ''' Keeps a file picked or drawn in a field until the card is saved: a new file key, the file in
     ''' the card's ElencoTEMPFile (replacing an unsaved one of the same key), and the field value
-    ''' JSON {gguidfile, filename} returned.
+    ''' JSON {gguidfile, nomefile} returned.
     ''' </summary>
     Friend Shared Function Allega(Controllo As IControlloCampo, Dati As Byte(), NomeFile As String, Tipo As CDati.CTEMPFile.TipoFile) As String
         Dim Chiave As String = ""
@@ -262,7 +262,7 @@ Partial Friend Class CFile
             Controllo.Dettaglio.ElencoTEMPFile.RemoveAll(Function(f) f.GGUIDRif = Chiave)
             Controllo.Dettaglio.ElencoTEMPFile.Add(New CDati.CTEMPFile With {.NomeTabella = Controllo.Campo.NomeTabella, .GGUIDRif = Chiave, .NomeFile = NomeFile, .Tipo = Tipo, .Dati = Dati})
         End If
-        Return Newtonsoft.Json.JsonConvert.SerializeObject(New Dictionary(Of String, Object) From {{"gguidfile", Chiave}, {"filename", NomeFile}})
+        Return Newtonsoft.Json.JsonConvert.SerializeObject(New Dictionary(Of String, Object) From {{"gguidfile", Chiave}, {"nomefile", NomeFile}})
     End Function
 
     Private Sub Controllo_Resize(sender As Object, e As EventArgs) Handles Me.Resize

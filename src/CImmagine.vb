@@ -206,7 +206,7 @@ Partial Friend Class CImmagine
 #End Region
 
     Private _ValoreCampo As Object = Nothing
-    ''' <summary>The image: JSON {gguidfile, filename} of the stored file.</summary>
+    ''' <summary>The image: JSON {gguidfile, nomefile} of the stored file.</summary>
     Public Property ValoreCampo(BloccoMODATT As Boolean) As Object Implements IControlloCampo.ValoreCampo
         Get
             Return _ValoreCampo

@@ -319,7 +319,7 @@ Partial Class CSincro
         Return ScriviRiga(Sistema, Tab, Valori, Nothing, Nothing, errore)
     End Function
 
-    ''' <summary>The file a file or image field names ({"gguidfile", "filename"}): fetched when it changed, dropped when emptied.</summary>
+    ''' <summary>The file a file or image field names ({"gguidfile", "nomefile"}): fetched when it changed, dropped when emptied.</summary>
     Private Function RiceviFile(Settaggi As CPocketSell.CSettaggi, Sistema As CSistema, Tab As String, Campo As String, GGUID As String, Esiste As Boolean, Valore As String, TIDRiga As Double, ByRef errore As CPocketSell.CErrore) As Boolean
         Dim GGUIDFile As String = ""
         Dim Esito As ConfrontoFile
@@ -340,7 +340,7 @@ Partial Class CSincro
                     Return errore.CodiceErrore = ""
                 End If
                 Dim Param As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Replace(Valore, "\", "\\"))
-                Dim NomeFile As String = If(Param.ContainsKey("filename"), CStr(Param("filename")), GGUIDFile)
+                Dim NomeFile As String = If(Param.ContainsKey("nomefile"), CStr(Param("nomefile")), GGUIDFile)
                 Dim Tipo As CDati.CTEMPFile.TipoFile = If(Sistema.ElencoTipoCampi(Tab)(Campo) = CDati.TipoCampo.File, CDati.CTEMPFile.TipoFile.File, CDati.CTEMPFile.TipoFile.Immagine)
                 Return MMain.DB.InserisciFile(Sistema, Tab, GGUIDFile, NomeFile, Dati, Tipo, TIDRiga, errore)
             Case ConfrontoFile.EliminaLocale

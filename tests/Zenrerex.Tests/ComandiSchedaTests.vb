@@ -370,21 +370,37 @@ Public Class ComandiSchedaTests
         Chiudi()
     End Sub
 
-    ''' <summary>DA-1: the floating card asks to save before it closes with changes, then reopens at the size it was left at.</summary>
+    ''' <summary>DA-1: the floating card asks to save before it closes with changes, then reopens at the size it was left at; the list shows the saved record, with its file's name (FM-10).</summary>
     <Fact>
     Public Sub SchedaMobile_ChiedeDiSalvareERiapreAllaSuaDimensione()
-        Dim D = Scheda()
+        Dim D = Scheda(Sub(J) CType(J("fields"), JArray).Add(New JObject From {{"gguid", "f9"}, {"ind", 90}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "contacts"}, {"fieldname", "attachment"}, {"fieldlabel", "Attachment"}, {"fieldtype", CInt(CDati.TipoCampo.File)}, {"displayable", -1}, {"editable", -1}, {"eliminable", -1}, {"param", "{}"}}))
         Dim GGUID As String = D.ElencoCampi("gguid")(False)
         Dim F As FDettaglioA = CType(CType(D, Control).FindForm, FDettaglioA)
         F.Size = New Size(640, 420)
         D.ElencoCampi("name").Controllo(False) = "Anna Rossi"
+        ' The file field's button picks a file in its dialog.
+        File.WriteAllText(Path.Combine(Cartella, "att1.txt"), "first")
+        Dim Attesa As New Timer With {.Interval = 100}
+        AddHandler Attesa.Tick, Sub()
+                                    Dim Dialogo As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(X) X.Visible AndAlso X.Text = "Open")
+                                    If IsNothing(Dialogo) Then Exit Sub
+                                    Attesa.Stop()
+                                    Dialogo.Controls.OfType(Of ComboBox).First(Function(X) X.DropDownStyle = ComboBoxStyle.DropDown).Text = Path.Combine(Cartella, "att1.txt")
+                                    CType(Dialogo.AcceptButton, Button).PerformClick()
+                                End Sub
+        Attesa.Start()
+        Dim Bottone = CType(D.ElencoCampi("attachment").Controllo, CFile).TextEdit1
+        GetType(DevExpress.XtraEditors.ButtonEdit).GetMethod("PremiBottone", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Bottone, {Bottone.Properties.Buttons(0)})
         F.Close()
         Assert.Equal({"SALVAECHIUDI", "CHIUDI"}, Comandi())
         Premi("SALVAECHIUDI")
         Assert.DoesNotContain(F, MMain.FormAttivi)
         Assert.Equal("Anna Rossi", MMain.NT.Sistema.Tabella("SELECT name FROM contacts").Rows(0)(0))
+        Dim Colonna = Elenco.Tabella.VistaGriglia.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn).Single(Function(C) C.Caption = "Attachment")
+        Assert.Equal("att1.txt", Elenco.Tabella.TabellaDati.Rows(0)(Colonna.FieldName))
         Dim Di = MMain.FM.AggiungiDettaglio(Nothing, GGUID, MMain.FM.Moduli.Single(Function(M) M.NomeTabella = "contacts"), Nothing, Nothing, Errore)
         Assert.Equal(New Size(640, 420), CType(Di, Control).FindForm.Size)
+        Assert.Equal("att1.txt", CType(Di.ElencoCampi("attachment").Controllo, CFile).TextEdit1.Text)
         Chiudi()
     End Sub
 

@@ -536,12 +536,12 @@ Friend Class CDati
         Return Dettaglio.NomeTabella
     End Function
 
+    ''' <summary>The title of a record: the table's title template (param TITLE) or the table's name.</summary>
     Public Function CreaTitolo(Sistema As CSistema, NomeTabella As String, Riga As DataRow) As String
         Dim TDB As CTabellaDB = CreaCTabellaDB(Sistema, NomeTabella)
         If Not IsNothing(TDB) AndAlso TDB.Parametri.ContainsKey("TITLE") AndAlso CStr(TDB.Parametri("TITLE")) <> "" Then
             Return CreaAbbinamenti(Sistema, Riga, CStr(TDB.Parametri("TITLE")), True)
         End If
-        If Not IsNothing(TDB) Then Return MMain.NT.TRD(TDB.Etichetta)
         Return NomeTabella
     End Function
 

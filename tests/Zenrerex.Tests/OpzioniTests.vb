@@ -274,15 +274,15 @@ Public Class OpzioniTests
         Attesa.Start()
     End Sub
 
-    ''' <summary>A customer whose photo field holds an image, as a card stores it: the bytes in lo_file, the reference in the field.</summary>
-    Private Sub ClienteConFoto()
+    ''' <summary>A customer whose photo field holds an image, as a card stores it: the bytes in lo_file, the reference the field control makes (CFile.Allega) in the field.</summary>
+    Private Function ClienteConFoto(Optional Nome As String = "Anna", Optional NomeFile As String = "scan.png", Optional Larghezza As Integer = 400) As DataRow
         Dim Campo As New CDati.CCampo(CDati.TipoCampo.Immagine, "foto", "Photo", 100) With {.NomeTabella = "clienti"}
         Assert.True(MMain.DB.SalvaCampo(Campo, MMain.NT.Sistema, Errore, True, False, False), Errore.MessaggioErrore)
-        Assert.True(MMain.DB.InserisciFile(MMain.NT.Sistema, "clienti", "f1", "scan.png", New Bitmap(400, 200), CDati.CTEMPFile.TipoFile.Immagine, MMain.NT.NTID, Errore), Errore.MessaggioErrore)
         Dim Riga As DataRow = MMain.DB.AggiungiRigaVuota(MMain.NT.Sistema, MMain.NT.Sistema.Tabella("SELECT * FROM clienti WHERE 1=0"), Errore)
-        Riga("foto") = "{""gguidfile"":""f1"",""nomefile"":""scan.png""}"
-        SalvaCliente(MMain.NT.Sistema, Riga, "Anna", Errore)
-    End Sub
+        Riga("foto") = CFile.Allega(New CImmagine, {}, NomeFile, CDati.CTEMPFile.TipoFile.Immagine)
+        Assert.True(MMain.DB.InserisciFile(MMain.NT.Sistema, "clienti", Newtonsoft.Json.Linq.JObject.Parse(Riga("foto"))("gguidfile"), NomeFile, New Bitmap(Larghezza, 200), CDati.CTEMPFile.TipoFile.Immagine, MMain.NT.NTID, Errore), Errore.MessaggioErrore)
+        Return SalvaCliente(MMain.NT.Sistema, Riga, Nome, Errore)
+    End Function
 
     ''' <summary>ED-7: the users table's export button is within reach of a 620-pixel panel and writes the file chosen.</summary>
     <Fact>
@@ -342,10 +342,10 @@ Public Class OpzioniTests
         MMain.NT.Sistema.CN.Close()
     End Sub
 
-    ''' <summary>ED-23: exporting all files writes each record's image into an empty folder, under its table and record.</summary>
+    ''' <summary>ED-23: exporting all files writes each record's image into an empty folder, under its table and record (its gguid, the table having no title).</summary>
     <Fact>
     Public Sub Impostazioni_EsportaTuttiIFile_ScriveLImmagineDelRecord()
-        ClienteConFoto()
+        Dim Clienti As DataRow() = {ClienteConFoto(), ClienteConFoto("Bruno", "logo.png", 300)}
         MMain.FM = New FMain
         MMain.FM.ApriOpzioni()
         Dim P As CEditorSettaggi = MMain.FM.PaginaOpzioni.CEditorSettaggi1
@@ -357,10 +357,11 @@ Public Class OpzioniTests
                                     End Sub)
         GetType(CEditorSettaggi).GetMethod("RepositoryItemHyperLinkEdit2_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(P, {P.row35, EventArgs.Empty})
         Assert.Equal(MMain.NT.TR("ENDEXPORTFILE"), MMain.FM.NavButton2.Caption)
-        Dim Scritto As String = Directory.GetFiles(Uscita, "*", SearchOption.AllDirectories).Single
-        Assert.Equal("foto_scan.png", Path.GetFileName(Scritto))
-        Assert.StartsWith(Path.Combine(Uscita, "clienti"), Scritto)
-        Assert.Equal(MMain.DB.RecuperaFile(MMain.NT.Sistema, "clienti", "f1"), File.ReadAllBytes(Scritto))
+        Assert.Equal(2, Directory.GetFiles(Uscita, "*", SearchOption.AllDirectories).Length)
+        For I = 0 To 1
+            Dim Scritto As String = Path.Combine(Uscita, "clienti", MMain.NT.RimpiazzaCaratteriVietati(Clienti(I)("gguid")), {"foto_scan.png", "foto_logo.png"}(I))
+            Assert.Equal(MMain.DB.RecuperaFile(MMain.NT.Sistema, "clienti", Newtonsoft.Json.Linq.JObject.Parse(Clienti(I)("foto"))("gguidfile")), File.ReadAllBytes(Scritto))
+        Next
         MMain.FM.Dispose()
         MMain.FM = Nothing
         MMain.NT.Sistema.CN.Close()

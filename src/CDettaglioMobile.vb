@@ -543,10 +543,8 @@ Partial Friend Class CDettaglioMobile
         Return CStr(Utente) = MMain.NT.Sistema.IDUtente.ToString Or CStr(Utente) = MMain.NT.Sistema.NomeUtente
     End Function
 
-    ''' <summary>Shows an error in the card's top line and, once, on the main window, which hands its messages on to the current card.</summary>
+    ''' <summary>Shows an error of the card on the main window's bar, which hands its messages on to the current card: that call ends here.</summary>
     Public Sub VisualizzaErrore(Messaggio As String) Implements IDettaglio.VisualizzaErrore
-        Label1.ForeColor = Color.IndianRed
-        Label1.Text = Messaggio
         If Mostrando Then Exit Sub
         Mostrando = True
         MMain.FM.VisualizzaErrore(Messaggio)
@@ -555,10 +553,8 @@ Partial Friend Class CDettaglioMobile
 
     Private Mostrando As Boolean
 
-    ''' <summary>Shows a confirmation as an error is shown.</summary>
+    ''' <summary>Shows a confirmation of the card as an error is shown.</summary>
     Public Sub VisualizzaConferma(Messaggio As String) Implements IDettaglio.VisualizzaConferma
-        Label1.ForeColor = Color.ForestGreen
-        Label1.Text = Messaggio
         If Mostrando Then Exit Sub
         Mostrando = True
         MMain.FM.VisualizzaConferma(Messaggio)

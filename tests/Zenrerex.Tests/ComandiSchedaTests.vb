@@ -193,13 +193,13 @@ Public Class ComandiSchedaTests
     <Fact>
     Public Sub ArchivioERipristino_SeIlDatabaseRifiuta_MostranoLErrore()
         Dim D = Scheda()
+        ' The card is the current one, as its window makes it when activated.
         MMain.DettaglioAttuale = D
         MMain.NT.Sistema.CN.Close()
         Dim Voce As New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {D, "ARCHIVIO", "1"}}
         MMain.NT.PremoBottonePOPDettaglio(Voce, New DevExpress.XtraBars.ItemClickEventArgs(Voce))
         Assert.False(D.MODATT)
         Assert.NotEqual(MMain.NT.TR("CARDARCHIVED"), MMain.FM.NavButton2.Caption)
-        Assert.Equal(MMain.FM.NavButton2.Caption, CType(D, CDettaglioMobile).Label1.Text)
         Voce.Tag = New Object() {D, "RIPRISTINA"}
         MMain.NT.PremoBottonePOPDettaglio(Voce, New DevExpress.XtraBars.ItemClickEventArgs(Voce))
         Assert.NotEqual(MMain.NT.TR("RESTOREDCARD"), MMain.FM.NavButton2.Caption)

@@ -387,8 +387,12 @@ Namespace DevExpress.XtraEditors
                                            ' Mono's message loop keeps sending keys to a drop-down closed in code (Application.KeyboardCapture).
                                            Dim cattura = GetType(Application).GetProperty("KeyboardCapture", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
                                            If cattura IsNot Nothing AndAlso cattura.GetValue(Nothing) Is tendina Then cattura.SetValue(Nothing, Nothing)
+                                           ' The focus comes back to the editor's box before the list goes: a focus left on no window lets no click in the card take it.
+                                           Casella.Focus()
                                            tendina.Dispose()
                                        End Sub
+            ' Keys but Escape go to the list, not to the drop-down's own item navigation.
+            AddHandler tendina.PreviewKeyDown, Sub(s, e) e.IsInputKey = e.KeyCode <> Keys.Escape
             tendina.Show(Me, New Point(0, Height))
             contenuto.Focus()
             Return tendina

@@ -101,15 +101,18 @@ Public Class ControlliTests
         Multi.TextEdit1.Text = "A, C"
         Assert.Equal("A, C", Scheda.ElencoCampi("tags")(False))
 
-        ' LV-9: the allocator's button drops down the allocators; the one clicked is stored by its name, not by its translation.
+        ' LV-9: the allocator's button drops down the allocators; the drop-down leaves the arrow keys to the list; the one
+        ' clicked is stored by its name, not by its translation, and the field keeps the focus, so it takes keys again.
         Dim Rip As CRipartitore = Scheda.ElencoCampi("rip").Controllo
         Premi(Rip.TextEdit1, 0)
         Dim Tendina As ToolStripDropDown = GetType(Application).GetProperty("KeyboardCapture", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
         Dim Lista As ListBox = CType(Tendina.Items(0), ToolStripControlHost).Control
         Assert.Equal({"Half and half"}, Lista.Items.Cast(Of String))
+        Assert.Equal(PreProcessControlState.MessageNeeded, Tendina.PreProcessControlMessage(Message.Create(Lista.Handle, &H100, New IntPtr(Keys.Down), IntPtr.Zero)))
         Lista.SelectedIndex = 0
         GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Lista, {New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)})
         Assert.Equal("half", Scheda.ElencoCampi("rip")(False))
+        Assert.True(Rip.TextEdit1.ContainsFocus)
 
         Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
         Dim R As DataRow = MMain.NT.Sistema.Tabella("SELECT * FROM contacts WHERE name='Anna'").Rows(0)

@@ -275,6 +275,12 @@ Partial Friend Class CTesto
         If IsNothing(Box) Then Exit Sub
         Dim Ospite As New ToolStripControlHost(Box) With {.AutoSize = False, .Size = Box.Size}
         Contenitore.Items.Add(Ospite)
+        ' Closed in code, the drop-down keeps Mono's keys (Application.KeyboardCapture) and leaves the focus on no window: both come back to the field.
+        AddHandler Contenitore.Closed, Sub()
+                                           Dim Cattura = GetType(Application).GetProperty("KeyboardCapture", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+                                           If Cattura IsNot Nothing AndAlso Cattura.GetValue(Nothing) Is Contenitore Then Cattura.SetValue(Nothing, Nothing)
+                                           TextEdit1.Focus()
+                                       End Sub
         Contenitore.Show(TextEdit1.PointToScreen(New Point(0, TextEdit1.Height)))
         ' Shown, the box has its scaled size: the drop-down takes it.
         Ospite.Size = Box.Size

@@ -173,7 +173,7 @@ Public Class BoxTests
         Chiudi(S)
     End Sub
 
-    ''' <summary>BM-1, sub-table picker: a card's tree field writes the node its tree box gives; its sub-table field's button opens the linked rows, a click on one writes it.</summary>
+    ''' <summary>BM-1, sub-table picker: a card's tree field writes the node its tree box gives; its sub-table field's button opens the linked rows, a click on one writes it and gives the keys back to the field.</summary>
     <Fact>
     Public Sub SchedaAlberoESottoTabella_IPickerScrivonoNellaScheda()
         Dim S As CSistema = Sistema()
@@ -191,6 +191,8 @@ Public Class BoxTests
         Application.DoEvents()
         CliccaRiga(D.SottoTabelleLocali("customer").Griglia, 1)
         Assert.Equal("Verdi", Cliente.TextEdit1.Text)
+        Assert.True(Cliente.TextEdit1.ContainsFocus)
+        Assert.Null(GetType(Application).GetProperty("KeyboardCapture", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing))
         Assert.True(D.Salva(Errore), Errore.MessaggioErrore)
         Dim R As DataRow = S.Tabella("SELECT * FROM places WHERE name='Depot'").Rows(0)
         Assert.Equal({"Turin", "turin", "Verdi", "c2"}, {R("area"), R("gguid_area"), R("customer"), R("gguid_customer")})

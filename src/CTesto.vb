@@ -276,10 +276,12 @@ Partial Friend Class CTesto
         Dim Ospite As New ToolStripControlHost(Box) With {.AutoSize = False, .Size = Box.Size}
         Contenitore.Items.Add(Ospite)
         ' Closed in code, the drop-down keeps Mono's keys (Application.KeyboardCapture) and leaves the focus on no window: both come back to the field.
+        ' The box, kept by the card for the next opening, leaves this drop-down, whose host would still place it.
         AddHandler Contenitore.Closed, Sub()
                                            Dim Cattura = GetType(Application).GetProperty("KeyboardCapture", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
                                            If Cattura IsNot Nothing AndAlso Cattura.GetValue(Nothing) Is Contenitore Then Cattura.SetValue(Nothing, Nothing)
                                            TextEdit1.Focus()
+                                           Contenitore.Items.Remove(Ospite)
                                        End Sub
         Contenitore.Show(TextEdit1.PointToScreen(New Point(0, TextEdit1.Height)))
         ' Shown, the box has its scaled size: the drop-down takes it.

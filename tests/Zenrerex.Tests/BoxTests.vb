@@ -187,12 +187,17 @@ Public Class BoxTests
         Premi(A.SimpleButton4)
         Assert.Equal("Turin", Area.TextEdit1.Text)
         Dim Cliente As CTesto = D.ElencoCampi("customer").Controllo
-        GetType(DevExpress.XtraEditors.ButtonEdit).GetMethod("PremiBottone", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Cliente.TextEdit1, {Cliente.TextEdit1.Properties.Buttons(0)})
-        Application.DoEvents()
-        CliccaRiga(D.SottoTabelleLocali("customer").Griglia, 1)
-        Assert.Equal("Verdi", Cliente.TextEdit1.Text)
-        Assert.True(Cliente.TextEdit1.ContainsFocus)
-        Assert.Null(GetType(Application).GetProperty("KeyboardCapture", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing))
+        Dim Dove As Point
+        ' Opened a second time, the picker shows its box where it did the first time.
+        For Each Volta In {1, 2}
+            GetType(DevExpress.XtraEditors.ButtonEdit).GetMethod("PremiBottone", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Cliente.TextEdit1, {Cliente.TextEdit1.Properties.Buttons(0)})
+            Application.DoEvents()
+            If Volta = 1 Then Dove = D.SottoTabelleLocali("customer").Location Else Assert.Equal(Dove, D.SottoTabelleLocali("customer").Location)
+            CliccaRiga(D.SottoTabelleLocali("customer").Griglia, 1)
+            Assert.Equal("Verdi", Cliente.TextEdit1.Text)
+            Assert.True(Cliente.TextEdit1.ContainsFocus)
+            Assert.Null(GetType(Application).GetProperty("KeyboardCapture", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing))
+        Next
         Assert.True(D.Salva(Errore), Errore.MessaggioErrore)
         Dim R As DataRow = S.Tabella("SELECT * FROM places WHERE name='Depot'").Rows(0)
         Assert.Equal({"Turin", "turin", "Verdi", "c2"}, {R("area"), R("gguid_area"), R("customer"), R("gguid_customer")})

@@ -25,8 +25,8 @@ Partial Friend Class FMain
                 Case "SINCRONIZZA"
                     If Not SincronizzaMAIN(Errore) Then VisualizzaErrore(Errore.MessaggioErrore) Else VisualizzaConferma(NT.TR("SYNCCOMPLETE")) : AggiornaTitoloForm()
                 Case "FORZASINC3G", "FORZASINC7G"
-                    ' The sync starts again from 3 or 7 days ago.
-                    Dim Da As Date = Now.AddDays(IIf(CStr(Tag(0)) = "FORZASINC3G", -3, -7))
+                    ' The sync starts again from 3 or 7 days ago, in the stamps' UTC (NT.ORA).
+                    Dim Da As Date = NT.ORA.AddDays(IIf(CStr(Tag(0)) = "FORZASINC3G", -3, -7))
                     Dim TidDa As Double = NT.TidToNum(Da)
                     If NT.Sistema.TID > TidDa Then NT.Sistema.TID = TidDa
                     If Not SincronizzaMAIN(Errore) Then VisualizzaErrore(Errore.MessaggioErrore) Else VisualizzaConferma(NT.TR("SYNCCOMPLETE")) : AggiornaTitoloForm()

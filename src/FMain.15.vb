@@ -23,13 +23,13 @@ Partial Friend Class FMain
             Dim Tag As Object() = e.Item.Tag
             Select Case CStr(Tag(0))
                 Case "SINCRONIZZA"
-                    If Not SincronizzaMAIN(Errore) Then VisualizzaErrore(Errore.MessaggioErrore) Else VisualizzaConferma(NT.TR("SYNCCOMPLETE")) : AggiornaTitoloForm()
+                    If Not SincronizzaMAIN(Errore, NavButton2, TileNavPane1) Then VisualizzaErrore(Errore.MessaggioErrore) Else VisualizzaConferma(NT.TR("SYNCCOMPLETE")) : AggiornaTitoloForm()
                 Case "FORZASINC3G", "FORZASINC7G"
                     ' The sync starts again from 3 or 7 days ago, in the stamps' UTC (NT.ORA).
                     Dim Da As Date = NT.ORA.AddDays(IIf(CStr(Tag(0)) = "FORZASINC3G", -3, -7))
                     Dim TidDa As Double = NT.TidToNum(Da)
                     If NT.Sistema.TID > TidDa Then NT.Sistema.TID = TidDa
-                    If Not SincronizzaMAIN(Errore) Then VisualizzaErrore(Errore.MessaggioErrore) Else VisualizzaConferma(NT.TR("SYNCCOMPLETE")) : AggiornaTitoloForm()
+                    If Not SincronizzaMAIN(Errore, NavButton2, TileNavPane1) Then VisualizzaErrore(Errore.MessaggioErrore) Else VisualizzaConferma(NT.TR("SYNCCOMPLETE")) : AggiornaTitoloForm()
                 Case "AUMENTACLOUD"
                     UpgradeCloud()
                 Case "SPAZIOCLOUD"

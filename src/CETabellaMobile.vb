@@ -73,9 +73,11 @@ Partial Friend Class CETabellaMobile
             If IsNothing(TabellaDB) Then Return True
             VistaGriglia.CloseEditor()
             For Each Colonna As DevExpress.XtraGrid.Columns.GridColumn In VistaGriglia.Columns
-                If Not TabellaDB.Campi.ContainsKey(CType(Colonna.Tag, CDati.CCampo).NomeCampo) Then Continue For
+                ' A column is known by its field (Tag): a file column shows file_<field>.
+                Dim NomeCampo As String = CType(Colonna.Tag, CDati.CCampo).NomeCampo
+                If Not TabellaDB.Campi.ContainsKey(NomeCampo) Then Continue For
                 If Colonna.VisibleIndex < 0 Then Continue For
-                Dim Campo As CDati.CCampo = TabellaDB.Campi(CType(Colonna.Tag, CDati.CCampo).NomeCampo)
+                Dim Campo As CDati.CCampo = TabellaDB.Campi(NomeCampo)
                 Dim Indice As Integer = (Colonna.VisibleIndex + 1) * 10
                 If Campo.Indice <> Indice Then
                     Campo.Indice = Indice

@@ -11,16 +11,23 @@ Public Class FMainTests
         Servizio = S
     End Sub
 
-    ''' <summary>A local system of the account anna@mail.example, open in a shown main window.</summary>
-    Private Function FinestraConSistema() As CSistema
-        Dim Errore As New CPocketSell.CErrore
+    ''' <summary>A new program, in English, with its account store in Cartella.</summary>
+    Private Sub NuovoProgramma()
         MMain.NT = New CPocketSell
         MMain.NT.Lingua = "en"
         MMain.Errore = New CPocketSell.CErrore
         MMain.LUA = New CLUA
         MMain.CE = New CEspressioni
         Programma(Cartella)
-        Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "anna@mail.example", .PasswordAccount = "Strong-Pass-123"}
+    End Sub
+
+    ''' <summary>A local system of the account (by default a new program's anna@mail.example), open in a shown main window.</summary>
+    Private Function FinestraConSistema(Optional Account As CPocketSell.CSettaggi = Nothing) As CSistema
+        Dim Errore As New CPocketSell.CErrore
+        If Account Is Nothing Then
+            NuovoProgramma()
+            Account = New CPocketSell.CSettaggi With {.NomeAccount = "anna@mail.example", .PasswordAccount = "Strong-Pass-123"}
+        End If
         MMain.NT.AccountMCP = New Dictionary(Of String, CPocketSell.CSettaggi) From {{Account.NomeAccount, Account}}
         MMain.NT.AccountAttuale = Account.NomeAccount
         Dim S As CSistema = SistemaConClienti(Account, "Strong-Pass-123", Errore)
@@ -99,22 +106,12 @@ Public Class FMainTests
     <Fact>
     Public Sub GeneraCloudZero_IlNuovoDatabaseEntraNellAccount()
         Dim Errore As New CPocketSell.CErrore
-        MMain.NT = New CPocketSell
-        MMain.NT.Lingua = "en"
-        MMain.Errore = New CPocketSell.CErrore
-        MMain.LUA = New CLUA
-        MMain.CE = New CEspressioni
-        Programma(Cartella)
+        NuovoProgramma()
         MMain.ControllaMail = False
         Dim Account As CPocketSell.CSettaggi = New CSincro().CreaAccountPocketSell("fm13@mail.example", "Strong-Pass-123", "", New Dictionary(Of String, Object), Errore)
         MMain.ControllaMail = True
         Assert.True(Account IsNot Nothing, Errore.MessaggioErrore)
-        MMain.NT.AccountMCP = New Dictionary(Of String, CPocketSell.CSettaggi) From {{Account.NomeAccount, Account}}
-        MMain.NT.AccountAttuale = Account.NomeAccount
-        Dim S As CSistema = SistemaConClienti(Account, "Strong-Pass-123", Errore)
-        Account.Sistemi.Add(S)
-        MMain.FM = New FMain
-        MMain.FM.Show()
+        Dim S As CSistema = FinestraConSistema(Account)
         QuandoSiApre(Of FMessaggio)(Sub(F) F.Close())
         Assert.True(MMain.FM.GeneraCloudZero(S, False, "BASICEN", "Second", Errore), Errore.MessaggioErrore)
         Assert.True(Account.Sistemi.Single(Function(X) X.Etichetta = "Second").Cloud)
@@ -130,11 +127,7 @@ Public Class FMainTests
     <Fact>
     Public Sub SpazioGratis_IRecordControIlLimite()
         Dim Errore As New CPocketSell.CErrore
-        MMain.NT = New CPocketSell
-        MMain.NT.Lingua = "en"
-        MMain.Errore = New CPocketSell.CErrore
-        MMain.LUA = New CLUA
-        Programma(Cartella)
+        NuovoProgramma()
         MMain.ControllaMail = False
         Dim Account As CPocketSell.CSettaggi = New CSincro().CreaAccountPocketSell("spazio@mail.example", "Strong-Pass-123", "", New Dictionary(Of String, Object), Errore)
         MMain.ControllaMail = True
@@ -147,7 +140,7 @@ Public Class FMainTests
                                         Messaggio = F.Label1.Text
                                         F.Close()
                                     End Sub)
-        MMain.FM.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"SPAZIOGRATIS"}}))
+        Premi("SPAZIOGRATIS")
         MMain.FM.Dispose()
         MMain.FM = Nothing
         Assert.Contains("clienti: 1 / 100", Messaggio)

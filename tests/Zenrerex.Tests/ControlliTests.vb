@@ -81,7 +81,8 @@ Public Class ControlliTests
         ' LV-1: the calendar drop-down writes the chosen day; typed text is read by the mask.
         Dim Data As CDataV = Scheda.ElencoCampi("birthday").Controllo
         Premi(Data.TextEdit1, 0)
-        Dim Box As New CBoxData With {.ControlloPadre = Data}
+        Dim Calendario As ToolStripDropDown = GetType(Application).GetProperty("KeyboardCapture", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        Dim Box As CBoxData = CType(Calendario.Items(0), ToolStripControlHost).Control
         Box.CalendarControl1.EditValue = New Date(1990, 3, 4)
         Box.SimpleButton1.PerformClick()
         Assert.Equal(New Date(1990, 3, 4), Scheda.ElencoCampi("birthday")(False))

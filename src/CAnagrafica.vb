@@ -36,7 +36,7 @@ Partial Friend Class CAnagrafica
             If Primo Then
                 ' The columns come from the table's fields; only Tabella modules edit in the grid.
                 CTabella1.TabellaDB = value.Modulo.TabellaDB
-                If Not MMain.DB.GeneraGrigliaDati(MMain.NT.Sistema, value.Modulo.NomeTabella, CTabella1.VistaGriglia, value.Modulo.TipoModulo = CDati.TipoModulo.Tabella, MMain.Errore) Then
+                If Not MMain.DB.GeneraGrigliaDati(MMain.NT.Sistema, value.Modulo.NomeTabella, CTabella1.VistaGriglia, value.Modulo.TipoModulo = CDati.TipoModulo.Tabella, MMain.Errore, CTabella1) Then
                     MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
                     Exit Property
                 End If
@@ -329,12 +329,12 @@ Partial Friend Class CAnagrafica
         AddHandler CTabella1.VistaGriglia.CellValueChanged, AddressOf VistaGriglia_CellValueChanged
     End Sub
 
-    ''' <summary>A Tabella module's cell edited in the grid is written to its record at once and queued for sync.</summary>
+    ''' <summary>A Tabella module's cell edited in the grid (with a link's gguid_ column) is written to its record at once and queued for sync.</summary>
     Private Sub VistaGriglia_CellValueChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs)
         Dim Riga As DataRow = CTabella1.VistaGriglia.GetDataRow(e.RowHandle)
         If Not Editabile OrElse IsNothing(Riga) OrElse IsNothing(e.Column) OrElse Not _VoceMenu.Modulo.TabellaDB.Campi.ContainsKey(e.Column.FieldName) Then Exit Sub
         Riga("tid") = MMain.NT.NTID()
-        If Not MMain.DB.SalvaDatiRiga(_VoceMenu.Modulo.NomeTabella, Riga, MMain.NT.Sistema, MMain.Errore, New List(Of String) From {e.Column.FieldName, "tid"}, True) Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+        If Not MMain.DB.SalvaDatiRiga(_VoceMenu.Modulo.NomeTabella, Riga, MMain.NT.Sistema, MMain.Errore, New List(Of String) From {e.Column.FieldName, "gguid_" & e.Column.FieldName, "tid"}, True) Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
     End Sub
 
     Private Sub CTabella1_EventoBottonePremuto(sender As Object, e As DevExpress.XtraBars.Docking2010.ButtonEventArgs, Verbo As String) Handles CTabella1.EventoBottonePremuto

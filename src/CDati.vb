@@ -1491,6 +1491,9 @@ Friend Class CDati
                 Case TipoCampo.File
                     ' A file cell shows the file's name, which the table keeps in file_<field>.
                     Col.FieldName = "file_" & Campo.NomeCampo
+                Case TipoCampo.Immagine, TipoCampo.Firma
+                    ' An image or signature cell shows the thumbnail the table keeps in thumb_<field>.
+                    Col.FieldName = "thumb_" & Campo.NomeCampo
             End Select
             VistaGriglia.Columns.Add(Col)
             Col.Visible = Not Nascosta
@@ -1502,8 +1505,8 @@ Friend Class CDati
         End Try
     End Function
 
-    ''' <summary>The grid view gets a column for every field of the table the user may see, in field order.</summary>
-    Public Function GeneraGrigliaDati(Sistema As CSistema, NomeTabella As String, VistaGriglia As DevExpress.XtraGrid.Views.Grid.GridView, Editabile As Boolean, ByRef errore As CPocketSell.CErrore) As Boolean
+    ''' <summary>The grid view gets a column for every field of the table the user may see, in field order; Tabella, when given, opens the link cells' pickers.</summary>
+    Public Function GeneraGrigliaDati(Sistema As CSistema, NomeTabella As String, VistaGriglia As DevExpress.XtraGrid.Views.Grid.GridView, Editabile As Boolean, ByRef errore As CPocketSell.CErrore, Optional Tabella As CTabella = Nothing) As Boolean
         errore.Reset()
         Dim TDB As CTabellaDB = CreaCTabellaDB(Sistema, NomeTabella)
         If IsNothing(TDB) Then
@@ -1519,7 +1522,7 @@ Friend Class CDati
                 Case TipoCampo.Separatore, TipoCampo.Pulsante, TipoCampo.Html, TipoCampo.TabellaAggiuntiva
                     Continue For
             End Select
-            If IsNothing(AggiungiColonnaGriglia(Sistema, VistaGriglia, Nothing, C, Editabile And MMain.NT.NPER(C.Editabile, Sistema), errore)) Then Return False
+            If IsNothing(AggiungiColonnaGriglia(Sistema, VistaGriglia, Tabella, C, Editabile And MMain.NT.NPER(C.Editabile, Sistema), errore)) Then Return False
         Next
         Return True
     End Function

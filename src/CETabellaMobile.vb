@@ -73,7 +73,7 @@ Partial Friend Class CETabellaMobile
             If IsNothing(TabellaDB) Then Return True
             VistaGriglia.CloseEditor()
             For Each Colonna As DevExpress.XtraGrid.Columns.GridColumn In VistaGriglia.Columns
-                ' A column is known by its field (Tag): a file column shows file_<field>.
+                ' A column is known by its field (Tag): a file or image column shows file_<field> or thumb_<field>.
                 Dim NomeCampo As String = CType(Colonna.Tag, CDati.CCampo).NomeCampo
                 If Not TabellaDB.Campi.ContainsKey(NomeCampo) Then Continue For
                 If Colonna.VisibleIndex < 0 Then Continue For

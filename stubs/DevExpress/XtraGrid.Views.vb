@@ -146,6 +146,13 @@ Namespace DevExpress.XtraGrid.Views.Grid
                                                 If Not mCostruendo Then ControllaFocus()
                                             End Sub
             AddHandler g.DataError, Sub(s, e) e.ThrowException = False
+            AddHandler g.CellFormatting, Sub(s, e)
+                                             ' An empty picture cell shows nothing (Mono's image cell would convert DBNull and fail, or draw its error mark).
+                                             If TypeOf g.Columns(e.ColumnIndex) Is DataGridViewImageColumn AndAlso IsDBNull(e.Value) Then
+                                                 e.Value = ImmagineVuota
+                                                 e.FormattingApplied = True
+                                             End If
+                                         End Sub
             AddHandler g.ColumnWidthChanged, Sub(s, e)
                                                  If e.Column.Index < f.Columns.Count Then f.Columns(e.Column.Index).Width = e.Column.Width
                                                  Dim c = TryCast(e.Column.Tag, GridColumn)
@@ -182,6 +189,8 @@ Namespace DevExpress.XtraGrid.Views.Grid
             ApplicaOpzioni()
             CaricaDati()
         End Sub
+
+        Private Shared ReadOnly ImmagineVuota As New Bitmap(1, 1)
 
         ''' <summary>Mouse arguments in grid control coordinates.</summary>
         Private Function Sposta(sorgente As Control, e As MouseEventArgs) As DXMouseEventArgs
@@ -253,6 +262,9 @@ Namespace DevExpress.XtraGrid.Views.Grid
                             cc.FalseValue = ValoreCasella(chk.ValueUnchecked, dc)
                         End If
                         gc = cc
+                    ElseIf c.ColumnEdit Is Nothing AndAlso dc IsNot Nothing AndAlso dc.DataType Is GetType(Byte()) Then
+                        ' A column of picture bytes (a thumbnail) shows the picture, as the grid does for binary data.
+                        gc = New DataGridViewImageColumn With {.ImageLayout = DataGridViewImageCellLayout.Zoom}
                     Else
                         gc = New DataGridViewTextBoxColumn
                     End If
@@ -644,7 +656,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             Return v.ToString
         End Function
 
-        Friend Sub SetRowCellValue(rowHandle As Integer, column As GridColumn, value As Object)
+        Public Sub SetRowCellValue(rowHandle As Integer, column As GridColumn, value As Object)
             Dim r = GetDataRow(rowHandle)
             If r Is Nothing OrElse column Is Nothing OrElse Not r.Table.Columns.Contains(column.FieldName) Then Return
             r(column.FieldName) = If(value, DBNull.Value)

@@ -22,7 +22,8 @@ Namespace Global.System.Data.OleDb
         ''' Jet SQL into SQLite's, outside quotes and [names]: "?" and "@name" markers become positional "?",
         ''' "&amp;" concatenation "||", #date# literals ISO text, LEFT( and RIGHT( (keywords in SQLite) the
         ''' registered JETLEFT/JETRIGHT, a LIKE pattern's [x] an escaped x; in CREATE and ALTER, MEMO becomes
-        ''' TEXT (MEMO's numeric affinity would turn "007" into 7) and T-SQL's (MAX) is dropped.
+        ''' TEXT (MEMO's numeric affinity would turn "007" into 7), LONGBINARY BLOB (read back as bytes, as Jet gives
+        ''' an OLE object column) and T-SQL's (MAX) is dropped.
         ''' </summary>
         Friend Function Traduci(SQL As String) As String
             Dim Esito As New StringBuilder
@@ -83,6 +84,8 @@ Namespace Global.System.Data.OleDb
                         Esito.Append("JET" & UltimaParola)
                     ElseIf Definizione AndAlso UltimaParola = "MEMO" Then
                         Esito.Append("TEXT")
+                    ElseIf Definizione AndAlso UltimaParola = "LONGBINARY" Then
+                        Esito.Append("BLOB")
                     ElseIf Definizione AndAlso Seguito.StartsWith("(MAX)", StringComparison.OrdinalIgnoreCase) Then
                         Esito.Append(Parola)
                         i = SQL.IndexOf("(", i) + 5

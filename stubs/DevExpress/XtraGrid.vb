@@ -17,7 +17,7 @@ Namespace DevExpress.XtraGrid
         Friend Const InvalidRowHandle As Integer = Integer.MinValue
 
         Friend ReadOnly Filtro As New DataGridView
-        Friend ReadOnly Tabella As New DataGridView
+        Friend ReadOnly Tabella As New GrigliaRighe
         Private mVista As BaseView
         Private mDati As Object
 
@@ -236,6 +236,19 @@ Namespace DevExpress.XtraGrid
     End Class
 
     ''' <summary>The views of a grid control.</summary>
+    ''' <summary>The grid of the rows: a right click on a selected row keeps the selection, as the grid does (Mono's would select that row alone).</summary>
+    Friend Class GrigliaRighe
+        Inherits DataGridView
+
+        Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+            Dim Riga As Integer = HitTest(e.X, e.Y).RowIndex
+            Dim Selezione As List(Of DataGridViewRow) = Nothing
+            If e.Button = MouseButtons.Right AndAlso Riga >= 0 AndAlso Rows(Riga).Selected Then Selezione = SelectedRows.Cast(Of DataGridViewRow).ToList
+            MyBase.OnMouseDown(e)
+            If Selezione IsNot Nothing Then Selezione.ForEach(Sub(R) R.Selected = True)
+        End Sub
+    End Class
+
     Public Class ViewCollection
         Inherits System.Collections.ObjectModel.Collection(Of BaseView)
         Public Sub AddRange(viste() As BaseView)

@@ -291,6 +291,29 @@ Public Class ComandiSchedaTests
         MMain.NT.ClickDestroRigaDettaglioTabella(Tabella, Dati.Rows(1), False, Nothing)
         Premi("INCOLLARIGHETABELLA")
         Assert.Equal({"10", "7", "7"}, Dati.Rows.Cast(Of DataRow).Select(Function(R) R("price")).ToArray)
+
+        ' PS-9: a right click on a row of the selection keeps the selection: two rows are copied and pasted, then deleted.
+        Dim Griglia As DataGridView = Tabella.VistaGriglia.GridControl.Controls.OfType(Of DataGridView).First(Function(V) V.Dock = DockStyle.Fill)
+        Dim ClickDestro = Sub(Riga As Integer)
+                              Dim R As Rectangle = Griglia.GetCellDisplayRectangle(Griglia.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index, Riga, False)
+                              GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Griglia, {New MouseEventArgs(MouseButtons.Right, 1, R.X + R.Width \ 2, R.Y + R.Height \ 2, 0)})
+                              Application.DoEvents()
+                          End Sub
+        Griglia.Rows(0).Selected = True
+        Griglia.Rows(1).Selected = True
+        ClickDestro(1)
+        Premi("COPIARIGHETABELLA")
+        Griglia.ClearSelection()
+        Tabella.VistaGriglia.FocusedRowHandle = 2
+        ClickDestro(2)
+        Premi("INCOLLARIGHETABELLA")
+        Assert.Equal({"10", "7", "7", "10", "7"}, Dati.Rows.Cast(Of DataRow).Select(Function(R) R("price")).ToArray)
+        Griglia.ClearSelection()
+        Griglia.Rows(3).Selected = True
+        Griglia.Rows(4).Selected = True
+        ClickDestro(4)
+        Premi("ELIMINARIGHEDETTAGLIO")
+        Assert.Equal({"10", "7", "7"}, Dati.Rows.Cast(Of DataRow).Select(Function(R) R("price")).ToArray)
         Chiudi()
     End Sub
 

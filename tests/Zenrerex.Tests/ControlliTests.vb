@@ -33,6 +33,9 @@ Public Class ControlliTests
         Dim Argomento As JObject = Campo("topic", CDati.TipoCampo.Testo, "{""STYLE"":{""TF"":0}}")
         Argomento("tablename") = "calls"
         CType(J("fields"), JArray).Add(Argomento)
+        Dim Chiamante As JObject = Campo("caller", CDati.TipoCampo.SottoTabella, "{""ntab"":""contacts"",""ABBI"":[{""FROM"":""[name]""}],""STYLE"":{""TF"":0}}")
+        Chiamante("tablename") = "calls"
+        CType(J("fields"), JArray).Add(Chiamante)
         Dim Riga = Function(Tab As String, G As String, Valori As JObject) New JObject From {{"tablename", Tab}, {"gguid", G}, {"command", "insert"}, {"cvalues", Valori}}
         CType(J("sync_box"), JArray).Add(Riga("so_lists", "L1", New JObject From {{"eli", 0}, {"listname", "Status"}, {"param", "{""values"":[{""v"":""N""},{""v"":""C""}]}"}}))
         CType(J("sync_box"), JArray).Add(Riga("so_lists", "L2", New JObject From {{"eli", 0}, {"listname", "Tags"}, {"param", "{""values"":[{""v"":""A""},{""v"":""B""},{""v"":""C""}]}"}}))
@@ -200,6 +203,17 @@ Public Class ControlliTests
         Griglia.Rows(0).Cells(Griglia.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.DataPropertyName = "topic").Index).Value = "Order"
         Application.DoEvents()
         Assert.Equal("Order", MMain.NT.Sistema.Tabella("SELECT topic FROM calls WHERE gguid='c1'").Rows(0)(0))
+        ' FM-4: a link cell's button opens the picker of the linked table; the row picked is written to the record, with its gguid_.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("INSERT INTO contacts (gguid, tid, eli, arc, ind, name) VALUES ('p1', 1, 0, 0, 1, 'Anna')", Errore, "T1"), Errore.MessaggioErrore)
+        Pagina.Tabella.VistaGriglia.FocusedRowHandle = 0
+        Dim Pulsante = CType(Pagina.Tabella.VistaGriglia.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn).Single(Function(C) C.FieldName = "caller").ColumnEdit, DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit)
+        Pulsante.RaiseButtonPressed(Griglia, New DevExpress.XtraEditors.Controls.ButtonPressedEventArgs(Pulsante.Buttons(0)))
+        Dim Tendina As ToolStripDropDown = GetType(Application).GetProperty("KeyboardCapture", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        Dim Scelta As DataGridView = CType(Tendina.Items(0), ToolStripControlHost).Control.Controls.OfType(Of DevExpress.XtraGrid.GridControl).First.Controls.OfType(Of DataGridView).First(Function(V) V.Dock = DockStyle.Fill)
+        Dim R As Rectangle = Scelta.GetCellDisplayRectangle(Scelta.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index, 0, False)
+        GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Scelta, {New MouseEventArgs(MouseButtons.Left, 1, R.X + R.Width \ 2, R.Y + R.Height \ 2, 0)})
+        Application.DoEvents()
+        Assert.Equal({"Anna", "p1"}, MMain.NT.Sistema.Tabella("SELECT caller, gguid_caller FROM calls WHERE gguid='c1'").Rows(0).ItemArray)
         Chiudi()
     End Sub
 

@@ -1084,6 +1084,16 @@ Friend Class CDati
             ' A stored record keeps the columns its card does not carry (creation, derivation).
             Dim Colonne As List(Of String) = Nothing
             If Not IsNothing(Esiste) AndAlso Esiste.Rows.Count > 0 Then Colonne = Schema.Columns.Cast(Of DataColumn).Select(Function(C) C.ColumnName).Where(Function(N) Dettaglio.ElencoCampi.ContainsKey(N) OrElse N = "tid" OrElse N = "ut").ToList
+            ' A picture picked or drawn since the load goes with its thumbnail into thumb_<field>, which the lists show.
+            For Each Campo As CCampoControllo In Dettaglio.ElencoCampi.Values
+                Dim Nuovo As CTEMPFile = Dettaglio.ElencoTEMPFile.Find(Function(T) T.Tipo = CTEMPFile.TipoFile.Immagine AndAlso Convert.ToString(Campo(False)).Contains(T.GGUIDRif))
+                If IsNothing(Nuovo) OrElse (Campo.TipoCampo <> TipoCampo.Immagine And Campo.TipoCampo <> TipoCampo.Firma) OrElse Not Schema.Columns.Contains("thumb_" & Campo.NomeCampo) Then Continue For
+                Using Miniatura As Bitmap = MMain.NT.ScalaImmagine(Nuovo.Dati, MMain.NT.Sistema.DimensioneThumb, MMain.NT.Sistema.DimensioneThumb, False), Flusso As New IO.MemoryStream
+                    Miniatura.Save(Flusso, MMain.NT.TipoImmagine(Miniatura))
+                    Riga("thumb_" & Campo.NomeCampo) = Flusso.ToArray
+                End Using
+                If Not IsNothing(Colonne) Then Colonne.Add("thumb_" & Campo.NomeCampo)
+            Next
             If Not SalvaDatiRiga(Dettaglio.NomeTabella, Riga, Sistema, errore, Colonne, Sincronizza) Then Return False
 
             For Each T As CTabella In Dettaglio.TabelleAggiuntive.Values

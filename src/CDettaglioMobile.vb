@@ -159,13 +159,13 @@ Partial Friend Class CDettaglioMobile
             End If
         Next
 
-        ' Every other column of the table (gguid_, file_, dat_, thumb_ ... companions and the base
+        ' Every other column of the table (gguid_, file_, dat_ ... companions and the base
         ' columns) is a field too, without a control, so it is read and saved with the record.
         Dim Colonne As DataTable = SistemaCarica.Tabella("SELECT * FROM " & _NomeTabella & " WHERE 1=0")
         If Not IsNothing(Colonne) Then
             For Each Colonna As DataColumn In Colonne.Columns
-                ' The creation and derivation columns stay off the card: the lists fill them for a new row themselves (FMain.AggiornaAnagrafiche).
-                If Not ElencoCampi.ContainsKey(Colonna.ColumnName) AndAlso Not {"utc", "tidc", "tap", "dsp", "dsc", "dsq1", "dsq2"}.Contains(Colonna.ColumnName) Then
+                ' The creation and derivation columns stay off the card: the lists fill them for a new row themselves (FMain.AggiornaAnagrafiche); so do the thumbnails (thumb_), written from the pictures (CDati.SalvaDettaglio).
+                If Not ElencoCampi.ContainsKey(Colonna.ColumnName) AndAlso Not {"utc", "tidc", "tap", "dsp", "dsc", "dsq1", "dsq2"}.Contains(Colonna.ColumnName) AndAlso Not Colonna.ColumnName.StartsWith("thumb_") Then
                     ElencoCampi.Add(Colonna.ColumnName, New CDati.CCampoControllo With {.NomeCampo = Colonna.ColumnName, .NomeTabella = _NomeTabella, .Indice = -10})
                 End If
             Next

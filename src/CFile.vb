@@ -262,13 +262,6 @@ Partial Friend Class CFile
             Controllo.Dettaglio.ElencoTEMPFile.RemoveAll(Function(f) f.GGUIDRif = Chiave)
             Controllo.Dettaglio.ElencoTEMPFile.Add(New CDati.CTEMPFile With {.NomeTabella = Controllo.Campo.NomeTabella, .GGUIDRif = Chiave, .NomeFile = NomeFile, .Tipo = Tipo, .Dati = Dati})
         End If
-        ' An image keeps its thumbnail in thumb_<field>, scaled as the lists show it (FMain.AggiornaAnagrafiche).
-        If Tipo = CDati.CTEMPFile.TipoFile.Immagine AndAlso Controllo.ElencoCampi.ContainsKey("thumb_" & Controllo.Campo.NomeCampo) Then
-            Using Miniatura As Bitmap = MMain.NT.ScalaImmagine(Dati, MMain.NT.Sistema.DimensioneThumb, MMain.NT.Sistema.DimensioneThumb, False), Flusso As New IO.MemoryStream
-                Miniatura.Save(Flusso, MMain.NT.TipoImmagine(Miniatura))
-                Controllo.ElencoCampi("thumb_" & Controllo.Campo.NomeCampo)(False) = Flusso.ToArray
-            End Using
-        End If
         Return Newtonsoft.Json.JsonConvert.SerializeObject(New Dictionary(Of String, Object) From {{"gguidfile", Chiave}, {"nomefile", NomeFile}})
     End Function
 

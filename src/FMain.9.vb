@@ -364,8 +364,8 @@ Partial Class FMain
                                                                         If Not IsDBNull(Dettaglio.ElencoCampi(el).ValoreRecord(False)) Then
                                                                             ' A non-null value is written only if the cell still
                                                                             ' reads as empty through CheckStringDBNull, so a
-                                                                            ' cell that already holds a value (text or a thumbnail built above) keeps it.
-                                                                            If NT.CheckStringDBNull(rigatab(Dettaglio.ElencoCampi(el).NomeCampo)).ToString = "" Then
+                                                                            ' cell that already holds a value keeps it.
+                                                                            If NT.CheckStringDBNull(rigatab(Dettaglio.ElencoCampi(el).NomeCampo)) = "" Then
                                                                                 rigatab(Dettaglio.ElencoCampi(el).NomeCampo) = Dettaglio.ElencoCampi(el).ValoreRecord(False)
                                                                             End If
                                                                         Else

@@ -404,25 +404,32 @@ Public Class ComandiSchedaTests
         Chiudi()
     End Sub
 
-    ''' <summary>DA-1: the floating card asks to save before it closes with changes, then reopens at the size it was left at; the list shows the saved record, with its file's name (FM-10).</summary>
+    ''' <summary>DA-1: the floating card asks to save before it closes with changes, then reopens at the size it was left at; the list shows the saved record, with its file's name and its picture (FM-10).</summary>
     <Fact>
     Public Sub SchedaMobile_ChiedeDiSalvareERiapreAllaSuaDimensione()
-        Dim D = Scheda(Sub(J) CType(J("fields"), JArray).Add(New JObject From {{"gguid", "f9"}, {"ind", 90}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "contacts"}, {"fieldname", "attachment"}, {"fieldlabel", "Attachment"}, {"fieldtype", CInt(CDati.TipoCampo.File)}, {"displayable", -1}, {"editable", -1}, {"eliminable", -1}, {"param", "{}"}}))
+        Dim Campo = Function(Nome As String, Etichetta As String, Tipo As CDati.TipoCampo) New JObject From {{"gguid", "f-" & Nome}, {"ind", 90 + Tipo}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "contacts"}, {"fieldname", Nome}, {"fieldlabel", Etichetta}, {"fieldtype", CInt(Tipo)}, {"displayable", -1}, {"editable", -1}, {"eliminable", -1}, {"param", "{}"}}
+        Dim D = Scheda(Sub(J)
+                           CType(J("fields"), JArray).Add(Campo("attachment", "Attachment", CDati.TipoCampo.File))
+                           CType(J("fields"), JArray).Add(Campo("photo", "Photo", CDati.TipoCampo.Immagine))
+                       End Sub)
         Dim GGUID As String = D.ElencoCampi("gguid")(False)
         Dim F As FDettaglioA = CType(CType(D, Control).FindForm, FDettaglioA)
         F.Size = New Size(640, 420)
         D.ElencoCampi("name").Controllo(False) = "Anna Rossi"
         ' The file field's button picks a file in its dialog.
         File.WriteAllText(Path.Combine(Cartella, "att1.txt"), "first")
-        Dim Attesa As New Timer With {.Interval = 100}
-        AddHandler Attesa.Tick, Sub()
-                                    Dim Dialogo As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(X) X.Visible AndAlso X.Text = "Open")
-                                    If IsNothing(Dialogo) Then Exit Sub
-                                    Attesa.Stop()
-                                    Dialogo.Controls.OfType(Of ComboBox).First(Function(X) X.DropDownStyle = ComboBoxStyle.DropDown).Text = Path.Combine(Cartella, "att1.txt")
-                                    CType(Dialogo.AcceptButton, Button).PerformClick()
-                                End Sub
-        Attesa.Start()
+        Dim Scegli = Sub(NomeFile As String)
+                         Dim Attesa As New Timer With {.Interval = 100}
+                         AddHandler Attesa.Tick, Sub()
+                                                     Dim Dialogo As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(X) X.Visible AndAlso X.Text = "Open")
+                                                     If IsNothing(Dialogo) Then Exit Sub
+                                                     Attesa.Stop()
+                                                     Dialogo.Controls.OfType(Of ComboBox).First(Function(X) X.DropDownStyle = ComboBoxStyle.DropDown).Text = Path.Combine(Cartella, NomeFile)
+                                                     CType(Dialogo.AcceptButton, Button).PerformClick()
+                                                 End Sub
+                         Attesa.Start()
+                     End Sub
+        Scegli("att1.txt")
         Dim Bottone = CType(D.ElencoCampi("attachment").Controllo, CFile).TextEdit1
         GetType(DevExpress.XtraEditors.ButtonEdit).GetMethod("PremiBottone", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Bottone, {Bottone.Properties.Buttons(0)})
         F.Close()
@@ -435,6 +442,22 @@ Public Class ComandiSchedaTests
         Dim Di = MMain.FM.AggiungiDettaglio(Nothing, GGUID, MMain.FM.Moduli.Single(Function(M) M.NomeTabella = "contacts"), Nothing, Nothing, Errore)
         Assert.Equal(New Size(640, 420), CType(Di, Control).FindForm.Size)
         Assert.Equal("att1.txt", CType(Di.ElencoCampi("attachment").Controllo, CFile).TextEdit1.Text)
+        ' A new card's picture, picked with a double click, is stored as a thumbnail, which the list's picture column shows.
+        Dim Dn = MMain.FM.AggiungiDettaglio(Nothing, "", MMain.FM.Moduli.Single(Function(M) M.NomeTabella = "contacts"), Nothing, Nothing, Errore)
+        Dn.ElencoCampi("name").Controllo(False) = "Luca Verdi"
+        Using Rosso As New Bitmap(40, 30)
+            Graphics.FromImage(Rosso).Clear(Color.Red)
+            Rosso.Save(Path.Combine(Cartella, "red.png"), Imaging.ImageFormat.Png)
+        End Using
+        Scegli("red.png")
+        GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(CType(Dn.ElencoCampi("photo").Controllo, CImmagine).TextEdit1, {EventArgs.Empty})
+        Assert.True(Dn.Salva(Errore), Errore.MessaggioErrore)
+        Assert.IsType(Of Byte())(MMain.NT.Sistema.Tabella("SELECT thumb_photo FROM contacts WHERE gguid=?", Dn.ElencoCampi("gguid")(False)).Rows(0)(0))
+        Dim Foto = Elenco.Tabella.VistaGriglia.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn).Single(Function(C) C.Caption = "Photo")
+        Assert.Equal(GetType(Byte()), Elenco.Tabella.TabellaDati.Columns(Foto.FieldName).DataType)
+        Using Miniatura As Image = Image.FromStream(New MemoryStream(CType(Elenco.Tabella.TabellaDati.Select("gguid='" & Dn.ElencoCampi("gguid")(False) & "'")(0)(Foto.FieldName), Byte())))
+            Assert.Equal(Color.Red.ToArgb, CType(Miniatura, Bitmap).GetPixel(5, 5).ToArgb)
+        End Using
         Chiudi()
     End Sub
 

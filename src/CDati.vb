@@ -1086,8 +1086,9 @@ Friend Class CDati
             If Not IsNothing(Esiste) AndAlso Esiste.Rows.Count > 0 Then Colonne = Schema.Columns.Cast(Of DataColumn).Select(Function(C) C.ColumnName).Where(Function(N) Dettaglio.ElencoCampi.ContainsKey(N) OrElse N = "tid" OrElse N = "ut").ToList
             ' A picture picked or drawn since the load goes with its thumbnail into thumb_<field>, which the lists show.
             For Each Campo As CCampoControllo In Dettaglio.ElencoCampi.Values
+                If (Campo.TipoCampo <> TipoCampo.Immagine And Campo.TipoCampo <> TipoCampo.Firma) OrElse Not Schema.Columns.Contains("thumb_" & Campo.NomeCampo) Then Continue For
                 Dim Nuovo As CTEMPFile = Dettaglio.ElencoTEMPFile.Find(Function(T) T.Tipo = CTEMPFile.TipoFile.Immagine AndAlso Convert.ToString(Campo(False)).Contains(T.GGUIDRif))
-                If IsNothing(Nuovo) OrElse (Campo.TipoCampo <> TipoCampo.Immagine And Campo.TipoCampo <> TipoCampo.Firma) OrElse Not Schema.Columns.Contains("thumb_" & Campo.NomeCampo) Then Continue For
+                If IsNothing(Nuovo) Then Continue For
                 Using Miniatura As Bitmap = MMain.NT.ScalaImmagine(Nuovo.Dati, MMain.NT.Sistema.DimensioneThumb, MMain.NT.Sistema.DimensioneThumb, False), Flusso As New IO.MemoryStream
                     Miniatura.Save(Flusso, MMain.NT.TipoImmagine(Miniatura))
                     Riga("thumb_" & Campo.NomeCampo) = Flusso.ToArray

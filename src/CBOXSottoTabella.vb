@@ -63,9 +63,7 @@ Partial Friend Class CBOXSottoTabella
             RigaAttuale(NomeCampo) = Valore
             If RigaAttuale.Table.Columns.Contains("NN") Then RigaAttuale("NN") = True
             TabellaPadre.VistaGriglia.EndDataUpdate()
-            ' A cell the grid shows takes the value as an edit does (CellValueChanged), so a list page stores it.
-            Dim Colonna As DevExpress.XtraGrid.Columns.GridColumn = TabellaPadre.VistaGriglia.Columns.FirstOrDefault(Function(C) C.FieldName = NomeCampo)
-            If Not IsNothing(Colonna) AndAlso TabellaPadre.VistaGriglia.GetDataRow(TabellaPadre.VistaGriglia.FocusedRowHandle) Is RigaAttuale Then TabellaPadre.VistaGriglia.SetRowCellValue(TabellaPadre.VistaGriglia.FocusedRowHandle, Colonna, Valore)
+            TabellaPadre.ValoreScelto(RigaAttuale, NomeCampo)
         End If
     End Sub
 

@@ -178,6 +178,7 @@ Friend Class CBoxAlbero
             _RigaAttuale(_Campo.NomeCampo) = ""
             _RigaAttuale("gguid_" & _Campo.NomeCampo) = ""
             _TabellaPadre.VistaGriglia.EndDataUpdate()
+            _TabellaPadre.ValoreScelto(_RigaAttuale, _Campo.NomeCampo)
         End If
         Contenitore.Close()
     End Sub
@@ -202,6 +203,7 @@ Friend Class CBoxAlbero
             _RigaAttuale(_Campo.NomeCampo) = NodoAttuale.GetValue(0).valore
             _RigaAttuale("gguid_" & _Campo.NomeCampo) = NodoAttuale.Tag(0)
             _TabellaPadre.VistaGriglia.EndDataUpdate()
+            _TabellaPadre.ValoreScelto(_RigaAttuale, _Campo.NomeCampo)
         End If
         Contenitore.Close()
     End Sub

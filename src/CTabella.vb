@@ -357,6 +357,12 @@ Partial Friend Class CTabella
         Ospite.Size = Box.Size
     End Sub
 
+    ''' <summary>A value a picker wrote into the focused row reaches a cell the grid shows as an edit does (CellValueChanged), so a list page stores it.</summary>
+    Public Sub ValoreScelto(Riga As DataRow, NomeCampo As String)
+        Dim Colonna As DevExpress.XtraGrid.Columns.GridColumn = VistaGriglia.Columns.FirstOrDefault(Function(C) C.FieldName = NomeCampo)
+        If Not IsNothing(Colonna) AndAlso VistaGriglia.GetDataRow(VistaGriglia.FocusedRowHandle) Is Riga Then VistaGriglia.SetRowCellValue(VistaGriglia.FocusedRowHandle, Colonna, Riga(NomeCampo))
+    End Sub
+
     ''' <summary>
     ''' Adds a new row at the end with a new gguid (on a card; elsewhere none), the next "ind", NN True, and returns it.
     ''' DaCodice False (the Add button) also focuses it.

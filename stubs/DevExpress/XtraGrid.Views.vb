@@ -524,7 +524,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Private Sub ValoreDaEditor(riga As Integer, col As Integer, valore As Object)
             Dim c = Colonna(col)
             If c Is Nothing OrElse riga >= RowCount Then Return
-            If Object.Equals(GetRowCellValue(riga, c), valore) Then Return
+            If Object.Equals(GetRowCellValue(riga, c), If(valore, DBNull.Value)) Then Return
             SetRowCellValue(riga, c, valore)
         End Sub
 

@@ -236,16 +236,30 @@ Namespace DevExpress.XtraGrid
     End Class
 
     ''' <summary>The views of a grid control.</summary>
-    ''' <summary>The grid of the rows: a right click on a selected row keeps the selection, as the grid does (Mono's would select that row alone).</summary>
+    ''' <summary>
+    ''' The grid of the rows, as the grid behaves where Mono's differs: a right click on a selected row keeps the selection
+    ''' (Mono's selects that row alone), a Ctrl+click on a cell adds or removes its row (Mono's bound grid selects the row on the
+    ''' move of its position, then takes it away again), a click on a row's header focuses that row (Mono's leaves the focus).
+    ''' </summary>
     Friend Class GrigliaRighe
         Inherits DataGridView
 
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
-            Dim Riga As Integer = HitTest(e.X, e.Y).RowIndex
+            Dim Colpo As HitTestInfo = HitTest(e.X, e.Y)
+            Dim Riga As Integer = Colpo.RowIndex
             Dim Selezione As List(Of DataGridViewRow) = Nothing
-            If e.Button = MouseButtons.Right AndAlso Riga >= 0 AndAlso Rows(Riga).Selected Then Selezione = SelectedRows.Cast(Of DataGridViewRow).ToList
+            Dim Aggiunta As Boolean = e.Button = MouseButtons.Left AndAlso ModifierKeys = Keys.Control AndAlso Colpo.Type = DataGridViewHitTestType.Cell AndAlso Riga >= 0
+            If Aggiunta OrElse (e.Button = MouseButtons.Right AndAlso Riga >= 0 AndAlso Rows(Riga).Selected) Then Selezione = SelectedRows.Cast(Of DataGridViewRow).ToList
+            Dim Scelta As Boolean = Riga >= 0 AndAlso Not Rows(Riga).Selected
             MyBase.OnMouseDown(e)
+            If e.Button = MouseButtons.Left AndAlso Colpo.Type = DataGridViewHitTestType.RowHeader AndAlso Riga >= 0 AndAlso (CurrentCell Is Nothing OrElse CurrentCell.RowIndex <> Riga) Then
+                Selezione = SelectedRows.Cast(Of DataGridViewRow).ToList
+                Dim Colonna As DataGridViewColumn = If(CurrentCell IsNot Nothing, Columns(CurrentCell.ColumnIndex), Columns.GetFirstColumn(DataGridViewElementStates.Visible))
+                If Colonna IsNot Nothing Then CurrentCell = Rows(Riga).Cells(Colonna.Index)
+                ClearSelection()
+            End If
             If Selezione IsNot Nothing Then Selezione.ForEach(Sub(R) R.Selected = True)
+            If Aggiunta Then Rows(Riga).Selected = Scelta
         End Sub
     End Class
 

@@ -294,11 +294,12 @@ Public Class ComandiSchedaTests
 
         ' PS-9: a right click on a row of the selection keeps the selection: two rows are copied and pasted, then deleted.
         Dim Griglia As DataGridView = Tabella.VistaGriglia.GridControl.Controls.OfType(Of DataGridView).First(Function(V) V.Dock = DockStyle.Fill)
-        Dim ClickDestro = Sub(Riga As Integer)
-                              Dim R As Rectangle = Griglia.GetCellDisplayRectangle(Griglia.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index, Riga, False)
-                              GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Griglia, {New MouseEventArgs(MouseButtons.Right, 1, R.X + R.Width \ 2, R.Y + R.Height \ 2, 0)})
-                              Application.DoEvents()
-                          End Sub
+        Dim Clic = Sub(Riga As Integer, Tasto As MouseButtons)
+                       Dim R As Rectangle = Griglia.GetCellDisplayRectangle(Griglia.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index, Riga, False)
+                       GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Griglia, {New MouseEventArgs(Tasto, 1, R.X + R.Width \ 2, R.Y + R.Height \ 2, 0)})
+                       Application.DoEvents()
+                   End Sub
+        Dim ClickDestro = Sub(Riga As Integer) Clic(Riga, MouseButtons.Right)
         Griglia.Rows(0).Selected = True
         Griglia.Rows(1).Selected = True
         ClickDestro(1)
@@ -308,10 +309,15 @@ Public Class ComandiSchedaTests
         ClickDestro(2)
         Premi("INCOLLARIGHETABELLA")
         Assert.Equal({"10", "7", "7", "10", "7"}, Dati.Rows.Cast(Of DataRow).Select(Function(R) R("price")).ToArray)
-        Griglia.ClearSelection()
-        Griglia.Rows(3).Selected = True
-        Griglia.Rows(4).Selected = True
-        ClickDestro(4)
+        ' A click on a cell, then Ctrl+click on another row's cell (Ctrl held in Mono's key state), selects both rows.
+        Dim Driver As Object = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetField("driver", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
+        Dim Tastiera As Object = Driver.GetType.GetField("Keyboard", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
+        Dim StatoTasti As Byte() = Tastiera.GetType.GetField("key_state_table", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Tastiera)
+        Clic(1, MouseButtons.Left)
+        StatoTasti(Keys.ControlKey) = &H80
+        Clic(3, MouseButtons.Left)
+        StatoTasti(Keys.ControlKey) = 0
+        ClickDestro(3)
         Premi("ELIMINARIGHEDETTAGLIO")
         Assert.Equal({"10", "7", "7"}, Dati.Rows.Cast(Of DataRow).Select(Function(R) R("price")).ToArray)
         Chiudi()

@@ -14,6 +14,8 @@ Public Class ControlliTests
         MMain.Errore = New CPocketSell.CErrore
         MMain.LUA = New CLUA
         MMain.CE = New CEspressioni
+        ' Cards left by other tests' windows are not this program's.
+        MMain.FormAttivi.Clear()
         Installazione.Programma(Cartella)
         Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "mario@mail.example", .PasswordAccount = "Strong-Pass-123"}
         Dim J As JObject = JObject.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "template", "BASICEN.json")))
@@ -36,9 +38,14 @@ Public Class ControlliTests
         Dim Chiamante As JObject = Campo("caller", CDati.TipoCampo.SottoTabella, "{""ntab"":""contacts"",""ABBI"":[{""FROM"":""[name]""}],""STYLE"":{""TF"":0}}")
         Chiamante("tablename") = "calls"
         CType(J("fields"), JArray).Add(Chiamante)
+        Dim Genere As JObject = Campo("kind", CDati.TipoCampo.Albero, "{""TREE"":""k0"",""STYLE"":{""TF"":0}}")
+        Genere("tablename") = "calls"
+        CType(J("fields"), JArray).Add(Genere)
         Dim Riga = Function(Tab As String, G As String, Valori As JObject) New JObject From {{"tablename", Tab}, {"gguid", G}, {"command", "insert"}, {"cvalues", Valori}}
         CType(J("sync_box"), JArray).Add(Riga("so_lists", "L1", New JObject From {{"eli", 0}, {"listname", "Status"}, {"param", "{""values"":[{""v"":""N""},{""v"":""C""}]}"}}))
         CType(J("sync_box"), JArray).Add(Riga("so_lists", "L2", New JObject From {{"eli", 0}, {"listname", "Tags"}, {"param", "{""values"":[{""v"":""A""},{""v"":""B""},{""v"":""C""}]}"}}))
+        CType(J("sync_box"), JArray).Add(Riga("so_trees", "k0", New JObject From {{"eli", 0}, {"nodename", "Kinds"}, {"gguidp", ""}, {"ind", 1}}))
+        CType(J("sync_box"), JArray).Add(Riga("so_trees", "k1", New JObject From {{"eli", 0}, {"nodename", "Repair"}, {"gguidp", "k0"}, {"ind", 2}}))
         CType(J("sync_box"), JArray).Add(Riga("so_allocators", "R1", New JObject From {{"eli", 0}, {"allocatorname", "half"}, {"param", "[{""P"":50,""G"":30,""F"":0},{""P"":50,""G"":60,""F"":0}]"}}))
         Dim Viste As String = "{""VIEWS"":[{""gguid"":""v1"",""title"":""Names"",""default"":true,""tables"":[""contacts""],""fields"":[""name""]}]}"
         CType(J("sync_box"), JArray).Add(Riga("so_forms", "M2", New JObject From {{"ind", 2}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "contacts"}, {"formtype", CInt(CDati.TipoModulo.Vista)}, {"formlabel", "Views"}, {"formgroup", ""}, {"formicon", "0"}, {"displayable", -1}, {"clienttype", 3}, {"barbutton", 0}, {"param", Viste}}))
@@ -196,7 +203,7 @@ Public Class ControlliTests
     Public Sub PaginaTabella_UnaCellaCambiataSiSalva()
         Programma()
         ' FM-4: a Tabella module's list is edited in its grid; a changed cell is written to its record.
-        Assert.True(MMain.NT.Sistema.EseguiSQL("INSERT INTO calls (gguid, tid, eli, arc, topic) VALUES ('c1', 1, 0, 0, 'Offer')", Errore, "T1"), Errore.MessaggioErrore)
+        Assert.True(MMain.NT.Sistema.EseguiSQL("INSERT INTO calls (gguid, tid, eli, arc, ind, topic) VALUES ('c1', 1, 0, 0, 1, 'Offer'), ('c2', 1, 0, 0, 2, 'Visit')", Errore, "T1"), Errore.MessaggioErrore)
         MMain.FM.SelezioneVoceMenu(MMain.FM.VociMenu.First(Function(V) Not IsNothing(V.Modulo) AndAlso V.Modulo.TipoModulo = CDati.TipoModulo.Tabella))
         Dim Pagina As CAnagrafica = MMain.FM.ContenitoreTAB.TabPages.Cast(Of DevExpress.XtraTab.XtraTabPage).Select(Function(P) P.Controls(0)).OfType(Of CAnagrafica).First(Function(A) A.TipoModulo = CDati.TipoModulo.Tabella)
         Dim Griglia As DataGridView = Pagina.Tabella.VistaGriglia.GridControl.Controls.OfType(Of DataGridView).First
@@ -214,6 +221,28 @@ Public Class ControlliTests
         GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Scelta, {New MouseEventArgs(MouseButtons.Left, 1, R.X + R.Width \ 2, R.Y + R.Height \ 2, 0)})
         Application.DoEvents()
         Assert.Equal({"Anna", "p1"}, MMain.NT.Sistema.Tabella("SELECT caller, gguid_caller FROM calls WHERE gguid='c1'").Rows(0).ItemArray)
+        ' An empty cell clicked into and left unchanged is not saved again.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE calls SET tid=1 WHERE gguid='c1'", Errore, "T1"), Errore.MessaggioErrore)
+        GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Griglia, {New DataGridViewCellEventArgs(Griglia.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.DataPropertyName = "kind").Index, 0)})
+        Pagina.Tabella.VistaGriglia.CloseEditor()
+        Application.DoEvents()
+        Assert.Equal(1, CInt(MMain.NT.Sistema.Tabella("SELECT tid FROM calls WHERE gguid='c1'").Rows(0)(0)))
+        ' A tree cell's button opens the tree: OK writes the node to the record with its gguid_, Reset clears both.
+        Dim Albero = CType(Pagina.Tabella.VistaGriglia.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn).Single(Function(C) C.FieldName = "kind").ColumnEdit, DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit)
+        For Each Atteso In {"Repair", ""}
+            Albero.RaiseButtonPressed(Griglia, New DevExpress.XtraEditors.Controls.ButtonPressedEventArgs(Albero.Buttons(0)))
+            Dim Scatola As CBoxAlbero = CType(CType(GetType(Application).GetProperty("KeyboardCapture", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), ToolStripDropDown).Items(0), ToolStripControlHost).Control
+            Scatola.SelezionaGGUID("k1")
+            GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(If(Atteso = "", Scatola.SimpleButton1, Scatola.SimpleButton4), {EventArgs.Empty})
+            Application.DoEvents()
+            Assert.Equal({Atteso, If(Atteso = "", "", "k1")}, MMain.NT.Sistema.Tabella("SELECT kind, gguid_kind FROM calls WHERE gguid='c1'").Rows(0).ItemArray)
+        Next
+        ' FM-5: a double click on another row's header opens that row's card.
+        Dim Testata As Rectangle = Griglia.GetCellDisplayRectangle(-1, 1, False)
+        For Each Evento In {"OnMouseDown", "OnMouseDoubleClick"}
+            GetType(Control).GetMethod(Evento, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Griglia, {New MouseEventArgs(MouseButtons.Left, 1, Testata.X + 4, Testata.Y + Testata.Height \ 2, 0)})
+        Next
+        Assert.Contains(Application.OpenForms.OfType(Of FDettaglioA), Function(F) F.Controls.OfType(Of IDettaglio).Any(Function(D) D.GGUID = "c2"))
         Chiudi()
     End Sub
 

@@ -242,7 +242,9 @@ Public Class ControlliTests
         For Each Evento In {"OnMouseDown", "OnMouseDoubleClick"}
             GetType(Control).GetMethod(Evento, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Griglia, {New MouseEventArgs(MouseButtons.Left, 1, Testata.X + 4, Testata.Y + Testata.Height \ 2, 0)})
         Next
-        Assert.Contains(Application.OpenForms.OfType(Of FDettaglioA), Function(F) F.Controls.OfType(Of IDettaglio).Any(Function(D) D.GGUID = "c2"))
+        Dim Aperta As FDettaglioA = Application.OpenForms.OfType(Of FDettaglioA).SingleOrDefault(Function(F) F.Controls.OfType(Of IDettaglio).Any(Function(D) D.GGUID = "c2"))
+        Assert.NotNull(Aperta)
+        Aperta.Close()
         Chiudi()
     End Sub
 

@@ -235,7 +235,6 @@ Namespace DevExpress.XtraGrid
         End Function
     End Class
 
-    ''' <summary>The views of a grid control.</summary>
     ''' <summary>
     ''' The grid of the rows, as the grid behaves where Mono's differs: a right click on a selected row keeps the selection
     ''' (Mono's selects that row alone), a Ctrl+click on a cell adds or removes its row (Mono's bound grid selects the row on the
@@ -263,6 +262,7 @@ Namespace DevExpress.XtraGrid
         End Sub
     End Class
 
+    ''' <summary>The views of a grid control.</summary>
     Public Class ViewCollection
         Inherits System.Collections.ObjectModel.Collection(Of BaseView)
         Public Sub AddRange(viste() As BaseView)

@@ -11,13 +11,8 @@ Public Class BoxTests
     Private Const Stile As String = "{""STYLE"":{""L"":300,""CDS"":-1,""CDT"":-16777216,""CTE"":-12490271,""TF"":0}"
 
     Public Sub New(S As ServerAvviato)
-        MMain.NT = New CPocketSell
-        MMain.NT.Lingua = "en"
-        MMain.Errore = New CPocketSell.CErrore
-        MMain.LUA = New CLUA
-        MMain.CE = New CEspressioni
         MMain.FM = Nothing
-        Programma(Cartella)
+        NuovoProgramma(Cartella)
     End Sub
 
     Private Shared Function Riga(Tabella As String, Gguid As String, Valori As JObject) As JObject

@@ -9,14 +9,7 @@ Public Class ComandiSchedaTests
 
     ''' <summary>The basic template installed as the wizard does, the main window open on it, and a saved card of contacts.</summary>
     Private Function Scheda(Optional Modifica As Action(Of JObject) = Nothing) As IDettaglio
-        MMain.NT = New CPocketSell
-        MMain.NT.Lingua = "en"
-        MMain.Errore = New CPocketSell.CErrore
-        MMain.LUA = New CLUA
-        MMain.CE = New CEspressioni
-        ' A program that starts has no card windows open (other tests' cards may still be listed).
-        MMain.FormAttivi.Clear()
-        Installazione.Programma(Cartella)
+        NuovoProgramma(Cartella)
         Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "mario@mail.example", .PasswordAccount = "Strong-Pass-123"}
         Dim J As JObject = JObject.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "template", "BASICEN.json")))
         If Not IsNothing(Modifica) Then Modifica(J)

@@ -9,14 +9,7 @@ Public Class ControlliTests
 
     ''' <summary>The basic template with a single-choice, a multi-choice and an allocator field, their stored lists and an allocator, installed as the wizard does, and the main window open on it.</summary>
     Private Function Programma() As CDati.CModulo
-        MMain.NT = New CPocketSell
-        MMain.NT.Lingua = "en"
-        MMain.Errore = New CPocketSell.CErrore
-        MMain.LUA = New CLUA
-        MMain.CE = New CEspressioni
-        ' Cards left by other tests' windows are not this program's.
-        MMain.FormAttivi.Clear()
-        Installazione.Programma(Cartella)
+        NuovoProgramma(Cartella)
         Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "mario@mail.example", .PasswordAccount = "Strong-Pass-123"}
         Dim J As JObject = JObject.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "template", "BASICEN.json")))
         Dim Campo = Function(Nome As String, Tipo As Integer, Param As String) New JObject From {{"gguid", "f-" & Nome}, {"ind", 100 + Tipo}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "contacts"}, {"fieldname", Nome}, {"fieldlabel", Nome}, {"fieldtype", Tipo}, {"displayable", -1}, {"editable", -1}, {"eliminable", -1}, {"param", Param}}

@@ -11,21 +11,11 @@ Public Class FMainTests
         Servizio = S
     End Sub
 
-    ''' <summary>A new program, in English, with its account store in Cartella.</summary>
-    Private Sub NuovoProgramma()
-        MMain.NT = New CPocketSell
-        MMain.NT.Lingua = "en"
-        MMain.Errore = New CPocketSell.CErrore
-        MMain.LUA = New CLUA
-        MMain.CE = New CEspressioni
-        Programma(Cartella)
-    End Sub
-
     ''' <summary>A local system of the account (by default a new program's anna@mail.example), open in a shown main window.</summary>
     Private Function FinestraConSistema(Optional Account As CPocketSell.CSettaggi = Nothing) As CSistema
         Dim Errore As New CPocketSell.CErrore
         If Account Is Nothing Then
-            NuovoProgramma()
+            NuovoProgramma(Cartella)
             Account = New CPocketSell.CSettaggi With {.NomeAccount = "anna@mail.example", .PasswordAccount = "Strong-Pass-123"}
         End If
         MMain.NT.AccountMCP = New Dictionary(Of String, CPocketSell.CSettaggi) From {{Account.NomeAccount, Account}}
@@ -106,7 +96,7 @@ Public Class FMainTests
     <Fact>
     Public Sub GeneraCloudZero_IlNuovoDatabaseEntraNellAccount()
         Dim Errore As New CPocketSell.CErrore
-        NuovoProgramma()
+        NuovoProgramma(Cartella)
         MMain.ControllaMail = False
         Dim Account As CPocketSell.CSettaggi = New CSincro().CreaAccountPocketSell("fm13@mail.example", "Strong-Pass-123", "", New Dictionary(Of String, Object), Errore)
         MMain.ControllaMail = True
@@ -127,7 +117,7 @@ Public Class FMainTests
     <Fact>
     Public Sub SpazioGratis_IRecordControIlLimite()
         Dim Errore As New CPocketSell.CErrore
-        NuovoProgramma()
+        NuovoProgramma(Cartella)
         MMain.ControllaMail = False
         Dim Account As CPocketSell.CSettaggi = New CSincro().CreaAccountPocketSell("spazio@mail.example", "Strong-Pass-123", "", New Dictionary(Of String, Object), Errore)
         MMain.ControllaMail = True

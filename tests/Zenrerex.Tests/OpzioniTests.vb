@@ -8,12 +8,7 @@ Public Class OpzioniTests
     Private Const Password As String = "Strong-Pass-123"
 
     Public Sub New()
-        MMain.NT = New CPocketSell
-        MMain.NT.Lingua = "en"
-        MMain.Errore = New CPocketSell.CErrore
-        MMain.LUA = New CLUA
-        MMain.CE = New CEspressioni
-        Programma(Cartella)
+        NuovoProgramma(Cartella)
         Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "anna@mail.example", .PasswordAccount = Password}
         SistemaConClienti(Account, Password, Errore)
     End Sub

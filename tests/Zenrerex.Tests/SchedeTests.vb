@@ -8,12 +8,7 @@ Public Class SchedeTests
 
     <Fact>
     Public Sub NuovaScheda_SalvataEntraNellElenco_NelCestinoNeEsce()
-        MMain.NT = New CPocketSell
-        MMain.NT.Lingua = "en"
-        MMain.Errore = New CPocketSell.CErrore
-        MMain.LUA = New CLUA
-        MMain.CE = New CEspressioni
-        Programma(Cartella)
+        NuovoProgramma(Cartella)
         Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "mario@mail.example", .PasswordAccount = "Strong-Pass-123"}
         ' The template package as the replacement server serves it.
         Dim Pacchetto As String = Path.Combine(Cartella, "BASICEN.zenrerex")
@@ -56,12 +51,7 @@ Public Class SchedeTests
 
     <Fact>
     Public Sub SchedaSchema_OgniCellaImpilaIlSuoCampoConIMarginiDelBordo()
-        MMain.NT = New CPocketSell
-        MMain.NT.Lingua = "en"
-        MMain.Errore = New CPocketSell.CErrore
-        MMain.LUA = New CLUA
-        MMain.CE = New CEspressioni
-        Programma(Cartella)
+        NuovoProgramma(Cartella)
         SistemaConClienti(New CPocketSell.CSettaggi With {.NomeAccount = "sara@mail.example", .PasswordAccount = "Strong-Pass-123"}, "Strong-Pass-123", Errore)
         ' The fields take their table's permissions, as the field window gives them.
         Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE so_fields SET displayable=-1, editable=-1", Errore, "", False), Errore.MessaggioErrore)
@@ -83,12 +73,7 @@ Public Class SchedeTests
 
     <Fact>
     Public Sub GuidaAI_IlLinkDiUnRecordNellaChatApreLaSuaScheda()
-        MMain.NT = New CPocketSell
-        MMain.NT.Lingua = "en"
-        MMain.Errore = New CPocketSell.CErrore
-        MMain.LUA = New CLUA
-        MMain.CE = New CEspressioni
-        Programma(Cartella)
+        NuovoProgramma(Cartella)
         Dim Account As New CPocketSell.CSettaggi With {.NomeAccount = "luca@mail.example", .PasswordAccount = "Strong-Pass-123", .TokenAccount = "t"}
         SistemaConClienti(Account, "Strong-Pass-123", Errore)
         MMain.NT.AccountMCP(Account.NomeAccount) = Account

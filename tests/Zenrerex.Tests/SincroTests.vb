@@ -21,6 +21,17 @@ Friend Module Installazione
         MMain.DB = New CDati
     End Sub
 
+    ''' <summary>A new program, in English, installed in Cartella; a program that starts has no card windows open (other tests' cards may still be listed).</summary>
+    Sub NuovoProgramma(Cartella As String)
+        MMain.NT = New CPocketSell
+        MMain.NT.Lingua = "en"
+        MMain.Errore = New CPocketSell.CErrore
+        MMain.LUA = New CLUA
+        MMain.CE = New CEspressioni
+        MMain.FormAttivi.Clear()
+        Programma(Cartella)
+    End Sub
+
     ''' <summary>A new local system (FStart.CreaSistemaLocale) with the table clienti (nome, prezzo in a currency), opened by its user.</summary>
     Function SistemaConClienti(Account As CPocketSell.CSettaggi, Password As String, ByRef Errore As CPocketSell.CErrore) As CSistema
         Dim F As New FStart

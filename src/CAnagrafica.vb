@@ -329,12 +329,13 @@ Partial Friend Class CAnagrafica
         AddHandler CTabella1.VistaGriglia.CellValueChanged, AddressOf VistaGriglia_CellValueChanged
     End Sub
 
-    ''' <summary>A Tabella module's cell edited in the grid (with a link's gguid_ column) is written to its record at once and queued for sync.</summary>
+    ''' <summary>A Tabella module's cell edited in the grid (with a link's gguid_ column) is written to its record at once and queued for sync; the totals follow.</summary>
     Private Sub VistaGriglia_CellValueChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs)
         Dim Riga As DataRow = CTabella1.VistaGriglia.GetDataRow(e.RowHandle)
         If Not Editabile OrElse IsNothing(Riga) OrElse IsNothing(e.Column) OrElse Not _VoceMenu.Modulo.TabellaDB.Campi.ContainsKey(e.Column.FieldName) Then Exit Sub
         Riga("tid") = MMain.NT.NTID()
         If Not MMain.DB.SalvaDatiRiga(_VoceMenu.Modulo.NomeTabella, Riga, MMain.NT.Sistema, MMain.Errore, New List(Of String) From {e.Column.FieldName, "gguid_" & e.Column.FieldName, "tid"}, True) Then MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+        CalcolaTotali()
     End Sub
 
     Private Sub CTabella1_EventoBottonePremuto(sender As Object, e As DevExpress.XtraBars.Docking2010.ButtonEventArgs, Verbo As String) Handles CTabella1.EventoBottonePremuto

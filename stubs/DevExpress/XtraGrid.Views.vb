@@ -81,6 +81,9 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Private mRigaFocus As Integer = GridControl.InvalidRowHandle
         Private mCollegata As DataGridView
         Private mEditor As EditorInCella
+        ''' <summary>The cell the inner grid edits and its value when that began: Mono's grid reports a text left as it was as changed.</summary>
+        Private mCellaModificata As DataGridViewCell
+        Private mValoreIniziale As Object
         Private mCostruendo As Boolean
         Private mRowHeight As Integer = -1
 
@@ -509,6 +512,9 @@ Namespace DevExpress.XtraGrid.Views.Grid
             If c IsNot Nothing AndAlso c.ColumnEdit IsNot Nothing AndAlso Not TypeOf c.ColumnEdit Is RepositoryItemCheckEdit Then
                 e.Cancel = True
                 mEditor.Apri(c.ColumnEdit, e.RowIndex, e.ColumnIndex, GetRowCellValue(e.RowIndex, c))
+            Else
+                mCellaModificata = Griglia(e.ColumnIndex, e.RowIndex)
+                mValoreIniziale = mCellaModificata.Value
             End If
         End Sub
 
@@ -532,6 +538,10 @@ Namespace DevExpress.XtraGrid.Views.Grid
             If mCostruendo OrElse e.RowIndex < 0 Then Return
             Dim c = Colonna(e.ColumnIndex)
             If c Is Nothing Then Return
+            If mCellaModificata IsNot Nothing AndAlso mCellaModificata.RowIndex = e.RowIndex AndAlso mCellaModificata.ColumnIndex = e.ColumnIndex Then
+                mCellaModificata = Nothing
+                If Object.Equals(Griglia(e.ColumnIndex, e.RowIndex).Value, mValoreIniziale) Then Return
+            End If
             Dim dr = GetDataRow(e.RowIndex)
             If Griglia.IsHandleCreated Then
                 Griglia.BeginInvoke(New MethodInvoker(Sub() DopoCambio(dr, c)))

@@ -243,6 +243,17 @@ Namespace DevExpress.XtraGrid
     Friend Class GrigliaRighe
         Inherits DataGridView
 
+        ''' <summary>The view's cell editor: Enter and Escape in it are its own (Mono's grid takes them first as dialog keys).</summary>
+        Friend Editor As EditorInCella
+
+        Protected Overrides Function ProcessDialogKey(keyData As Keys) As Boolean
+            If Editor IsNot Nothing AndAlso Editor.Aperto AndAlso Editor.Attivo.ContainsFocus AndAlso (keyData = Keys.Enter OrElse keyData = Keys.Escape) Then
+                Editor.Tasto(Editor.Attivo, New KeyEventArgs(keyData))
+                Return True
+            End If
+            Return MyBase.ProcessDialogKey(keyData)
+        End Function
+
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
             Dim Colpo As HitTestInfo = HitTest(e.X, e.Y)
             Dim Riga As Integer = Colpo.RowIndex
@@ -320,6 +331,7 @@ Namespace DevExpress.XtraGrid
         Friend Sub New(griglia As DataGridView, conferma As Action(Of Integer, Integer, Object))
             Me.Griglia = griglia
             Me.Conferma = conferma
+            If TypeOf griglia Is GrigliaRighe Then DirectCast(griglia, GrigliaRighe).Editor = Me
             AddHandler griglia.Scroll, Sub(s, e) Chiudi(True)
             AddHandler griglia.ColumnWidthChanged, Sub(s, e) Chiudi(True)
         End Sub
@@ -351,7 +363,7 @@ Namespace DevExpress.XtraGrid
             ed.Focus()
         End Sub
 
-        Private Sub Tasto(sender As Object, e As KeyEventArgs)
+        Friend Sub Tasto(sender As Object, e As KeyEventArgs)
             If e.KeyCode = Keys.Enter Then
                 Chiudi(True)
                 Griglia.Focus()

@@ -34,6 +34,9 @@ Public Class ControlliTests
         Dim Genere As JObject = Campo("kind", CDati.TipoCampo.Albero, "{""TREE"":""k0"",""STYLE"":{""TF"":0}}")
         Genere("tablename") = "calls"
         CType(J("fields"), JArray).Add(Genere)
+        Dim Minuti As JObject = Campo("minutes", CDati.TipoCampo.NumeroVirgola, "{""STYLE"":{""TF"":0}}")
+        Minuti("tablename") = "calls"
+        CType(J("fields"), JArray).Add(Minuti)
         Dim Riga = Function(Tab As String, G As String, Valori As JObject) New JObject From {{"tablename", Tab}, {"gguid", G}, {"command", "insert"}, {"cvalues", Valori}}
         CType(J("sync_box"), JArray).Add(Riga("so_lists", "L1", New JObject From {{"eli", 0}, {"listname", "Status"}, {"param", "{""values"":[{""v"":""N""},{""v"":""C""}]}"}}))
         CType(J("sync_box"), JArray).Add(Riga("so_lists", "L2", New JObject From {{"eli", 0}, {"listname", "Tags"}, {"param", "{""values"":[{""v"":""A""},{""v"":""B""},{""v"":""C""}]}"}}))
@@ -196,7 +199,7 @@ Public Class ControlliTests
     Public Sub PaginaTabella_UnaCellaCambiataSiSalva()
         Programma()
         ' FM-4: a Tabella module's list is edited in its grid; a changed cell is written to its record.
-        Assert.True(MMain.NT.Sistema.EseguiSQL("INSERT INTO calls (gguid, tid, eli, arc, ind, topic) VALUES ('c1', 1, 0, 0, 1, 'Offer'), ('c2', 1, 0, 0, 2, 'Visit')", Errore, "T1"), Errore.MessaggioErrore)
+        Assert.True(MMain.NT.Sistema.EseguiSQL("INSERT INTO calls (gguid, tid, eli, arc, ind, topic, minutes) VALUES ('c1', 1, 0, 0, 1, 'Offer', 10), ('c2', 1, 0, 0, 2, 'Visit', 20)", Errore, "T1"), Errore.MessaggioErrore)
         MMain.FM.SelezioneVoceMenu(MMain.FM.VociMenu.First(Function(V) Not IsNothing(V.Modulo) AndAlso V.Modulo.TipoModulo = CDati.TipoModulo.Tabella))
         Dim Pagina As CAnagrafica = MMain.FM.ContenitoreTAB.TabPages.Cast(Of DevExpress.XtraTab.XtraTabPage).Select(Function(P) P.Controls(0)).OfType(Of CAnagrafica).First(Function(A) A.TipoModulo = CDati.TipoModulo.Tabella)
         Dim Griglia As DataGridView = Pagina.Tabella.VistaGriglia.GridControl.Controls.OfType(Of DataGridView).First
@@ -214,12 +217,24 @@ Public Class ControlliTests
         GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Scelta, {New MouseEventArgs(MouseButtons.Left, 1, R.X + R.Width \ 2, R.Y + R.Height \ 2, 0)})
         Application.DoEvents()
         Assert.Equal({"Anna", "p1"}, MMain.NT.Sistema.Tabella("SELECT caller, gguid_caller FROM calls WHERE gguid='c1'").Rows(0).ItemArray)
-        ' An empty cell clicked into and left unchanged is not saved again.
+        ' A cell clicked into and left unchanged, empty in its own editor or filled in the grid's, is not saved again.
         Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE calls SET tid=1 WHERE gguid='c1'", Errore, "T1"), Errore.MessaggioErrore)
-        GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Griglia, {New DataGridViewCellEventArgs(Griglia.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.DataPropertyName = "kind").Index, 0)})
-        Pagina.Tabella.VistaGriglia.CloseEditor()
+        Dim ClicCella = Sub(Campo As String) GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Griglia, {New DataGridViewCellEventArgs(Griglia.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.DataPropertyName = Campo).Index, 0)})
+        For Each Campo In {"kind", "topic"}
+            ClicCella(Campo)
+            Pagina.Tabella.VistaGriglia.CloseEditor()
+            Application.DoEvents()
+        Next
+        Assert.Equal(1.0, CDbl(MMain.NT.Sistema.Tabella("SELECT tid FROM calls WHERE gguid='c1'").Rows(0)(0)))
+        ' Enter in a cell's editor stores its value, and the totals under the list follow.
+        Assert.Equal("minutes: 30.00", Pagina.LabelTotali.Text)
+        ClicCella("minutes")
+        Dim Editor As DevExpress.XtraEditors.BaseEdit = Griglia.Controls.OfType(Of DevExpress.XtraEditors.BaseEdit).Single
+        Editor.EditValue = 15
+        Editor.Controls.OfType(Of TextBox).Single.PreProcessMessage(Message.Create(Editor.Handle, &H100, New IntPtr(Keys.Enter), IntPtr.Zero))
         Application.DoEvents()
-        Assert.Equal(1, CInt(MMain.NT.Sistema.Tabella("SELECT tid FROM calls WHERE gguid='c1'").Rows(0)(0)))
+        Assert.Equal(15.0, MMain.NT.Sistema.Tabella("SELECT minutes FROM calls WHERE gguid='c1'").Rows(0)(0))
+        Assert.Equal("minutes: 35.00", Pagina.LabelTotali.Text)
         ' A tree cell's button opens the tree: OK writes the node to the record with its gguid_, Reset clears both.
         Dim Albero = CType(Pagina.Tabella.VistaGriglia.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn).Single(Function(C) C.FieldName = "kind").ColumnEdit, DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit)
         For Each Atteso In {"Repair", ""}

@@ -149,13 +149,6 @@ Namespace DevExpress.XtraGrid.Views.Grid
                                                 If Not mCostruendo Then ControllaFocus()
                                             End Sub
             AddHandler g.DataError, Sub(s, e) e.ThrowException = False
-            AddHandler g.CellFormatting, Sub(s, e)
-                                             ' An empty picture cell shows nothing (Mono's image cell would convert DBNull and fail, or draw its error mark).
-                                             If TypeOf g.Columns(e.ColumnIndex) Is DataGridViewImageColumn AndAlso IsDBNull(e.Value) Then
-                                                 e.Value = ImmagineVuota
-                                                 e.FormattingApplied = True
-                                             End If
-                                         End Sub
             AddHandler g.ColumnWidthChanged, Sub(s, e)
                                                  If e.Column.Index < f.Columns.Count Then f.Columns(e.Column.Index).Width = e.Column.Width
                                                  Dim c = TryCast(e.Column.Tag, GridColumn)
@@ -461,6 +454,10 @@ Namespace DevExpress.XtraGrid.Views.Grid
             If c Is Nothing Then Return
             If c.ColumnEdit IsNot Nothing AndAlso Not TypeOf c.ColumnEdit Is RepositoryItemCheckEdit Then
                 e.Value = c.ColumnEdit.GetDisplayText(e.Value)
+                e.FormattingApplied = True
+            ElseIf IsDBNull(e.Value) AndAlso TypeOf Griglia.Columns(e.ColumnIndex) Is DataGridViewImageColumn Then
+                ' An empty picture cell shows nothing (Mono's image cell would convert DBNull and fail, or draw its error mark).
+                e.Value = ImmagineVuota
                 e.FormattingApplied = True
             End If
             Stile(e.RowIndex, c, e.CellStyle)

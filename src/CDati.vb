@@ -801,7 +801,7 @@ Friend Class CDati
 
 #Region "Users and categories"
 
-    ''' <summary>Reads so_categories into Sistema.CategorieUtenti.</summary>
+    ''' <summary>Reads the named rows of so_categories into Sistema.CategorieUtenti.</summary>
     Public Function CaricaCategorieUtenti(Sistema As CSistema, ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
@@ -809,6 +809,7 @@ Friend Class CDati
             If IsNothing(T) Then Throw New Exception("so_categories")
             Sistema.CategorieUtenti.Clear()
             For Each R As DataRow In T.Rows
+                If Trim(CStr(ControllaNull(T.Columns("categoryname"), R("categoryname")))) = "" Then Continue For
                 Sistema.CategorieUtenti.Add(New DatCategoriaBitWise With {
                     .NomeCategoria = CStr(ControllaNull(T.Columns("categoryname"), R("categoryname"))),
                     .Indicebitwise = 2 ^ CInt(ControllaNull(T.Columns("bitwiseindex"), R("bitwiseindex")))})
@@ -842,7 +843,7 @@ Friend Class CDati
         For Each C As DatCategoriaBitWise In Sistema.CategorieUtenti
             If (CLng(Maschera) And CLng(C.Indicebitwise)) <> 0 Then Nomi.Add(C.NomeCategoria)
         Next
-        Return Join(Nomi.ToArray, ",")
+        Return String.Join(",", Nomi)
     End Function
 
 #End Region
@@ -1447,13 +1448,18 @@ Friend Class CDati
             Dim T As DataTable = Sistema.Tabella("SELECT COUNT(*) AS nr FROM so_categories")
             If IsNothing(T) Then Throw New Exception("so_categories")
             If CInt(T.Rows(0)("nr")) > 0 Then Return True
-            Using Cmd As New OleDbCommand("INSERT INTO so_categories (gguid,ind,tid,eli,arc,ut,categoryname,bitwiseindex) VALUES (?,1,?,0,0,?,?,1)", Sistema.CN)
-                Cmd.Parameters.AddWithValue("@g", GGUIDCORTO())
-                Cmd.Parameters.AddWithValue("@t", MMain.NT.NTID())
-                Cmd.Parameters.AddWithValue("@u", Sistema.NomeUtente)
-                Cmd.Parameters.AddWithValue("@n", MMain.NT.TR("ADMINB"))
-                Cmd.ExecuteNonQuery()
-            End Using
+            ' Admin at 1; then the unnamed rows the User categories panel names, 9 to 30 (the highest bit a mask keeps as an Integer).
+            For Each Indice As Integer In {1}.Concat(Enumerable.Range(9, 22))
+                Using Cmd As New OleDbCommand("INSERT INTO so_categories (gguid,ind,tid,eli,arc,ut,categoryname,bitwiseindex) VALUES (?,?,?,0,0,?,?,?)", Sistema.CN)
+                    Cmd.Parameters.AddWithValue("@g", GGUIDCORTO())
+                    Cmd.Parameters.AddWithValue("@i", Indice)
+                    Cmd.Parameters.AddWithValue("@t", MMain.NT.NTID())
+                    Cmd.Parameters.AddWithValue("@u", Sistema.NomeUtente)
+                    Cmd.Parameters.AddWithValue("@n", If(Indice = 1, MMain.NT.TR("ADMINB"), ""))
+                    Cmd.Parameters.AddWithValue("@b", Indice)
+                    Cmd.ExecuteNonQuery()
+                End Using
+            Next
             Sistema.CategorieUtenti.Clear()
         Catch ex As Exception
             errore.CodiceErrore = "EDB26"
@@ -1499,6 +1505,15 @@ Friend Class CDati
                     Dim Scelta As New DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit With {.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor}
                     If Not IsNothing(Tabella) Then AddHandler Scelta.ButtonPressed, Sub(S, E) Tabella.ApriSceltaCampo(Campo, CType(S, Control))
                     Col.ColumnEdit = Scelta
+                Case TipoCampo.CategorieUtenti
+                    ' A categories cell drops down the named categories with check boxes; the users panel refills it by its tag.
+                    Dim Categorie As New DevExpress.XtraEditors.Repository.RepositoryItemCheckedComboBoxEdit With {.Tag = "##categorieutenti##"}
+                    If Sistema.CategorieUtenti.Count = 0 Then CaricaCategorieUtenti(Sistema, New CPocketSell.CErrore)
+                    For Each C As DatCategoriaBitWise In Sistema.CategorieUtenti
+                        Categorie.Items.Add(C.NomeCategoria)
+                    Next
+                    VistaGriglia.GridControl.RepositoryItems.Add(Categorie)
+                    Col.ColumnEdit = Categorie
                 Case TipoCampo.File
                     ' A file cell shows the file's name, which the table keeps in file_<field>.
                     Col.FieldName = "file_" & Campo.NomeCampo

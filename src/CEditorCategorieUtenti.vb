@@ -115,6 +115,10 @@ Class CEditorCategorieUtenti
             If MMain.DB.CaricaCategorieUtenti(MMain.NT.Sistema, errore) = False Then
                 Return False
             End If
+            ' The users panel's category cells offer the names just saved.
+            If IsNothing(MMain.FM?.PaginaOpzioni) = False AndAlso MMain.FM.PaginaOpzioni.CEditorUtenti1.AggiornaCategorieUtenti(errore) = False Then
+                Return False
+            End If
 
             ' Cleared only after every save and the reload succeed.
             _MODATT = False

@@ -482,7 +482,13 @@ Partial Friend Class CTabella
         If Riga.Table.Columns.Contains("NN") Then Riga("NN") = True
         MODATT = True
         Dim Campo As CDati.CCampoControllo = Nothing
-        If Not IsNothing(e.Column) AndAlso ElencoCampi.ContainsKey(e.Column.FieldName) Then Campo = ElencoCampi(e.Column.FieldName)
+        If Not IsNothing(e.Column) AndAlso ElencoCampi.ContainsKey(e.Column.FieldName) Then
+            Campo = ElencoCampi(e.Column.FieldName)
+        ElseIf TypeOf e.Column?.Tag Is CDati.CCampo Then
+            ' A column built in code (AggiungiColonnaGriglia) hands on its own field, with the value written to the cell.
+            Dim Colonna As CDati.CCampo = e.Column.Tag
+            Campo = New CDati.CCampoControllo With {.NomeCampo = Colonna.NomeCampo, .NomeTabella = Colonna.NomeTabella, .TipoCampo = Colonna.TipoCampo, .ValoreCampoOLD = Riga(e.Column.FieldName)}
+        End If
         RaiseEvent CambioValoriTabella(Me, Campo, Riga, True)
     End Sub
 

@@ -241,18 +241,7 @@ Namespace DevExpress.XtraGrid
     ''' move of its position, then takes it away again), a click on a row's header focuses that row (Mono's leaves the focus).
     ''' </summary>
     Friend Class GrigliaRighe
-        Inherits DataGridView
-
-        ''' <summary>The view's cell editor: Enter and Escape in it are its own (Mono's grid takes them first as dialog keys).</summary>
-        Friend Editor As EditorInCella
-
-        Protected Overrides Function ProcessDialogKey(keyData As Keys) As Boolean
-            If Editor IsNot Nothing AndAlso Editor.Aperto AndAlso Editor.Attivo.ContainsFocus AndAlso (keyData = Keys.Enter OrElse keyData = Keys.Escape) Then
-                Editor.Tasto(Editor.Attivo, New KeyEventArgs(keyData))
-                Return True
-            End If
-            Return MyBase.ProcessDialogKey(keyData)
-        End Function
+        Inherits GrigliaConEditor
 
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
             Dim Colpo As HitTestInfo = HitTest(e.X, e.Y)
@@ -271,6 +260,27 @@ Namespace DevExpress.XtraGrid
             If Selezione IsNot Nothing Then Selezione.ForEach(Sub(R) R.Selected = True)
             If Aggiunta Then Rows(Riga).Selected = Scelta
         End Sub
+    End Class
+
+    ''' <summary>A grid that hosts an EditorInCella (the rows grid, the vertical grid).</summary>
+    Friend Class GrigliaConEditor
+        Inherits DataGridView
+
+        ''' <summary>The grid's cell editor: Enter and Escape in it are its own (Mono's grid takes them first as dialog keys).</summary>
+        Friend Editor As EditorInCella
+
+        Protected Overrides Function ProcessDialogKey(keyData As Keys) As Boolean
+            If Editor IsNot Nothing AndAlso Editor.Aperto AndAlso Editor.Attivo.ContainsFocus AndAlso (keyData = Keys.Enter OrElse keyData = Keys.Escape) Then
+                Editor.Tasto(Editor.Attivo, New KeyEventArgs(keyData))
+                Return True
+            End If
+            ' Enter in a cell's own text box ends the edit on its row (Mono's grid moves to the next row first).
+            If keyData = Keys.Enter AndAlso IsCurrentCellInEditMode Then
+                EndEdit()
+                Return True
+            End If
+            Return MyBase.ProcessDialogKey(keyData)
+        End Function
     End Class
 
     ''' <summary>The views of a grid control.</summary>
@@ -331,7 +341,7 @@ Namespace DevExpress.XtraGrid
         Friend Sub New(griglia As DataGridView, conferma As Action(Of Integer, Integer, Object))
             Me.Griglia = griglia
             Me.Conferma = conferma
-            If TypeOf griglia Is GrigliaRighe Then DirectCast(griglia, GrigliaRighe).Editor = Me
+            If TypeOf griglia Is GrigliaConEditor Then DirectCast(griglia, GrigliaConEditor).Editor = Me
             AddHandler griglia.Scroll, Sub(s, e) Chiudi(True)
             AddHandler griglia.ColumnWidthChanged, Sub(s, e) Chiudi(True)
         End Sub

@@ -11,7 +11,7 @@ Namespace DevExpress.XtraVerticalGrid
         Inherits UserControl
         Implements ISupportInitialize
 
-        Friend ReadOnly Griglia As New DataGridView
+        Friend ReadOnly Griglia As New DevExpress.XtraGrid.GrigliaConEditor
         Private ReadOnly Editor As DevExpress.XtraGrid.EditorInCella
         Private ReadOnly Righe As New List(Of BaseRow)
         Private mAggiornamento As Integer

@@ -61,11 +61,28 @@ Public Class OpzioniTests
         P.row32.Properties.Value = "it"
         ' The backup type chosen in the same save (ED-16), as the list shows it in the language of before.
         P.row24.Properties.Value = MMain.NT.TR("CLOSEPRBACKUP")
+        ' The thumbnail size typed in its row's editor: Enter keeps it and the row, Escape drops what is typed after.
+        Dim F As New Form
+        F.Controls.Add(P)
+        F.Show()
+        Dim Griglia As DataGridView = P.VGridControl2.Controls.OfType(Of DataGridView).Single
+        Dim Riga As Integer = Griglia.Rows.Cast(Of DataGridViewRow).First(Function(R) CStr(R.Cells(0).Value) = P.row48.Properties.Caption).Index
+        For Each Tasto In {Keys.Enter, Keys.Escape}
+            GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Griglia, {New DataGridViewCellEventArgs(1, Riga)})
+            Dim Editor As DevExpress.XtraEditors.BaseEdit = Griglia.Controls.OfType(Of DevExpress.XtraEditors.BaseEdit).Single
+            Editor.EditValue = If(Tasto = Keys.Enter, 200, 180)
+            Editor.Controls.OfType(Of TextBox).Single.PreProcessMessage(Message.Create(Editor.Handle, &H100, New IntPtr(Tasto), IntPtr.Zero))
+            Assert.Empty(Griglia.Controls.OfType(Of DevExpress.XtraEditors.BaseEdit))
+            Assert.Equal(200, CInt(P.row48.Properties.Value))
+            Assert.Equal(Riga, Griglia.CurrentCell.RowIndex)
+        Next
         ' Leaving the options page asks to save the panel only when it reports a change.
         Assert.True(P.MODATT)
         Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
         Assert.False(P.MODATT)
         Assert.Equal(CInt(CSistema.TipoBackupSistema.CloseProgramBackup), MMain.NT.Sistema.TipoBackup)
+        Assert.Equal(200, MMain.NT.Sistema.DimensioneThumb)
+        F.Close()
 
         ' The next start reads the account store again (MMain.Main).
         MMain.NT.Lingua = "en"
@@ -181,23 +198,49 @@ Public Class OpzioniTests
 
     <Fact>
     Public Sub CategorieUtenti_UnaCategoriaRinominataSiSalva()
-        ' The categories past the eight reserved ones, as the database holds them.
-        Assert.True(MMain.NT.Sistema.EseguiSQL("INSERT INTO so_categories (gguid,ind,tid,eli,arc,categoryname,bitwiseindex) VALUES ('c9',9,1,0,0,'category 9',9)", Errore, "", False), Errore.MessaggioErrore)
-        Dim P As New CEditorCategorieUtenti With {.Dock = DockStyle.Fill}
-        Dim F As New Form
-        F.Controls.Add(P)
+        ' A user with no category yet; the table is visible to "stock" (bit 10) only, its fields to everyone.
+        Assert.True(MMain.NT.Sistema.EseguiSQL("INSERT INTO so_localusers (gguid,ind,tid,eli,arc,id,username,usermail,categories,admin,optionsbase,optionsadmin,color,usercloud,[param]) VALUES ('u2',2,1,0,0,2,'luca','',0,0,0,0,0,0,'{}')", Errore, "", False), Errore.MessaggioErrore)
+        Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE so_tables SET displayable=1024, editable=0, eliminable=0, syncyes=0, syncsel=0", Errore, "", False), Errore.MessaggioErrore)
+        Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE so_fields SET displayable=-1, editable=-1, eliminable=-1", Errore, "", False), Errore.MessaggioErrore)
+        MMain.FM = New FMain
+        MMain.FM.ApriOpzioni()
+        ' The options page on screen.
+        Dim F As New Form With {.Size = New Size(1200, 800)}
+        F.Controls.Add(MMain.FM.PaginaOpzioni)
         F.Show()
-        Assert.True(P.CaricaCategorieUtenti(Errore), Errore.MessaggioErrore)
+        MMain.FM.PaginaOpzioni.ContenitoreTAB.SelectedTabPage = MMain.FM.PaginaOpzioni.XtraTabPage6
+        Dim P As CEditorCategorieUtenti = MMain.FM.PaginaOpzioni.CEditorCategorieUtenti1
+        ' A new database holds the unnamed categories past the eight reserved ones, 9 to 30; each name typed ends with Enter.
         Dim DG = P.Griglia.Controls.OfType(Of DataGridView).First
-        Assert.Equal(1, DG.Rows.Count)
-        DG.CurrentCell = DG.Rows(0).Cells(DG.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index)
-        DG.CurrentCell.Value = "Staff"
-        Application.DoEvents()
+        Assert.Equal(22, DG.Rows.Count)
+        For Each Nome In {"sales", "stock"}
+            DG.CurrentCell = DG.Rows(If(Nome = "sales", 0, 1)).Cells(DG.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index)
+            DG.BeginEdit(True)
+            DG.EditingControl.Text = Nome
+            DG.EditingControl.PreProcessMessage(Message.Create(DG.EditingControl.Handle, &H100, New IntPtr(Keys.Enter), IntPtr.Zero))
+            Application.DoEvents()
+        Next
         Assert.True(P.MODATT)
         Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
-        Assert.Equal("Staff", MMain.NT.Sistema.Tabella("SELECT categoryname FROM so_categories WHERE bitwiseindex=9").Rows(0)(0))
+        Assert.Equal({"sales", "stock"}, MMain.NT.Sistema.Tabella("SELECT categoryname FROM so_categories WHERE bitwiseindex IN (9,10) ORDER BY bitwiseindex").Rows.Cast(Of DataRow).Select(Function(R) R(0)).ToArray)
         Assert.False(P.MODATT)
+
+        ' The user's Category cell offers the named categories; the ticked ones are stored as the mask, and the permission tree follows.
+        Dim U As CEditorUtenti = MMain.FM.PaginaOpzioni.CEditorUtenti1
+        Dim Colonna = U.CTabella1.VistaGriglia.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn).Single(Function(C) C.FieldName = "tcategorie")
+        Assert.Equal({"admin", "sales", "stock"}, CType(Colonna.ColumnEdit, DevExpress.XtraEditors.Repository.RepositoryItemCheckedComboBoxEdit).Items.Cast(Of Object).Select(Function(V) V.ToString).ToArray)
+        Dim UG = U.CTabella1.Griglia.Controls.OfType(Of DataGridView).First
+        U.CTabella1.VistaGriglia.FocusedRowHandle = U.CTabella1.TabellaDati.Rows.IndexOf(U.CTabella1.TabellaDati.Select("username='luca'")(0))
+        Assert.Equal(UCase(MMain.NT.TR("NO")), U.Albero.Nodes(0).GetValue(1))
+        GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(UG, {New DataGridViewCellEventArgs(UG.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.DataPropertyName = "tcategorie").Index, UG.CurrentCell.RowIndex)})
+        UG.Controls.OfType(Of DevExpress.XtraEditors.CheckedComboBoxEdit).Single.EditValue = "sales, stock"
+        U.CTabella1.VistaGriglia.CloseEditor()
+        Assert.Equal(UCase(MMain.NT.TR("YES")), U.Albero.Nodes(0).GetValue(1))
+        Assert.True(U.Salva(Errore), Errore.MessaggioErrore)
+        Assert.Equal(1536.0, CDbl(MMain.NT.Sistema.Tabella("SELECT categories FROM so_localusers WHERE username='luca'").Rows(0)(0)))
         F.Close()
+        MMain.FM.Dispose()
+        MMain.FM = Nothing
         MMain.NT.Sistema.CN.Close()
     End Sub
 

@@ -486,8 +486,8 @@ Partial Friend Class CTabella
             Campo = ElencoCampi(e.Column.FieldName)
         ElseIf TypeOf e.Column?.Tag Is CDati.CCampo Then
             ' A column built in code (AggiungiColonnaGriglia) hands on its own field, with the value written to the cell.
-            Dim Colonna As CDati.CCampo = e.Column.Tag
-            Campo = New CDati.CCampoControllo With {.NomeCampo = Colonna.NomeCampo, .NomeTabella = Colonna.NomeTabella, .TipoCampo = Colonna.TipoCampo, .ValoreCampoOLD = Riga(e.Column.FieldName)}
+            Dim CampoColonna As CDati.CCampo = e.Column.Tag
+            Campo = New CDati.CCampoControllo With {.NomeCampo = CampoColonna.NomeCampo, .NomeTabella = CampoColonna.NomeTabella, .TipoCampo = CampoColonna.TipoCampo, .ValoreCampoOLD = Riga(e.Column.FieldName)}
         End If
         RaiseEvent CambioValoriTabella(Me, Campo, Riga, True)
     End Sub

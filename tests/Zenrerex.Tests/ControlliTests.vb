@@ -219,19 +219,19 @@ Public Class ControlliTests
         Assert.Equal({"Anna", "p1"}, MMain.NT.Sistema.Tabella("SELECT caller, gguid_caller FROM calls WHERE gguid='c1'").Rows(0).ItemArray)
         ' A cell clicked into and left unchanged, empty in its own editor or filled in the grid's, is not saved again.
         Assert.True(MMain.NT.Sistema.EseguiSQL("UPDATE calls SET tid=1 WHERE gguid='c1'", Errore, "T1"), Errore.MessaggioErrore)
-        Dim ClicCella = Sub(Campo As String) GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Griglia, {New DataGridViewCellEventArgs(Griglia.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.DataPropertyName = Campo).Index, 0)})
+        Dim Colonna = Function(Campo As String) Griglia.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.DataPropertyName = Campo).Index
         For Each Campo In {"kind", "topic"}
-            ClicCella(Campo)
+            ClicCella(Griglia, Colonna(Campo), 0)
             Pagina.Tabella.VistaGriglia.CloseEditor()
             Application.DoEvents()
         Next
         Assert.Equal(1.0, CDbl(MMain.NT.Sistema.Tabella("SELECT tid FROM calls WHERE gguid='c1'").Rows(0)(0)))
         ' Enter in a cell's editor stores its value, and the totals under the list follow.
         Assert.Equal("minutes: 30.00", Pagina.LabelTotali.Text)
-        ClicCella("minutes")
+        ClicCella(Griglia, Colonna("minutes"), 0)
         Dim Editor As DevExpress.XtraEditors.BaseEdit = Griglia.Controls.OfType(Of DevExpress.XtraEditors.BaseEdit).Single
         Editor.EditValue = 15
-        Editor.Controls.OfType(Of TextBox).Single.PreProcessMessage(Message.Create(Editor.Handle, &H100, New IntPtr(Keys.Enter), IntPtr.Zero))
+        PremiTasto(Editor.Controls.OfType(Of TextBox).Single, Keys.Enter)
         Application.DoEvents()
         Assert.Equal(15.0, MMain.NT.Sistema.Tabella("SELECT minutes FROM calls WHERE gguid='c1'").Rows(0)(0))
         Assert.Equal("minutes: 35.00", Pagina.LabelTotali.Text)

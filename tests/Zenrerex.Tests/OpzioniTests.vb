@@ -68,10 +68,10 @@ Public Class OpzioniTests
         Dim Griglia As DataGridView = P.VGridControl2.Controls.OfType(Of DataGridView).Single
         Dim Riga As Integer = Griglia.Rows.Cast(Of DataGridViewRow).First(Function(R) CStr(R.Cells(0).Value) = P.row48.Properties.Caption).Index
         For Each Tasto In {Keys.Enter, Keys.Escape}
-            GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Griglia, {New DataGridViewCellEventArgs(1, Riga)})
+            ClicCella(Griglia, 1, Riga)
             Dim Editor As DevExpress.XtraEditors.BaseEdit = Griglia.Controls.OfType(Of DevExpress.XtraEditors.BaseEdit).Single
             Editor.EditValue = If(Tasto = Keys.Enter, 200, 180)
-            Editor.Controls.OfType(Of TextBox).Single.PreProcessMessage(Message.Create(Editor.Handle, &H100, New IntPtr(Tasto), IntPtr.Zero))
+            PremiTasto(Editor.Controls.OfType(Of TextBox).Single, Tasto)
             Assert.Empty(Griglia.Controls.OfType(Of DevExpress.XtraEditors.BaseEdit))
             Assert.Equal(200, CInt(P.row48.Properties.Value))
             Assert.Equal(Riga, Griglia.CurrentCell.RowIndex)
@@ -217,7 +217,7 @@ Public Class OpzioniTests
             DG.CurrentCell = DG.Rows(If(Nome = "sales", 0, 1)).Cells(DG.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index)
             DG.BeginEdit(True)
             DG.EditingControl.Text = Nome
-            DG.EditingControl.PreProcessMessage(Message.Create(DG.EditingControl.Handle, &H100, New IntPtr(Keys.Enter), IntPtr.Zero))
+            PremiTasto(DG.EditingControl, Keys.Enter)
             Application.DoEvents()
         Next
         Assert.True(P.MODATT)
@@ -232,7 +232,7 @@ Public Class OpzioniTests
         Dim UG = U.CTabella1.Griglia.Controls.OfType(Of DataGridView).First
         U.CTabella1.VistaGriglia.FocusedRowHandle = U.CTabella1.TabellaDati.Rows.IndexOf(U.CTabella1.TabellaDati.Select("username='luca'")(0))
         Assert.Equal(UCase(MMain.NT.TR("NO")), U.Albero.Nodes(0).GetValue(1))
-        GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(UG, {New DataGridViewCellEventArgs(UG.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.DataPropertyName = "tcategorie").Index, UG.CurrentCell.RowIndex)})
+        ClicCella(UG, UG.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.DataPropertyName = "tcategorie").Index, UG.CurrentCell.RowIndex)
         UG.Controls.OfType(Of DevExpress.XtraEditors.CheckedComboBoxEdit).Single.EditValue = "sales, stock"
         U.CTabella1.VistaGriglia.CloseEditor()
         Assert.Equal(UCase(MMain.NT.TR("YES")), U.Albero.Nodes(0).GetValue(1))

@@ -32,6 +32,16 @@ Friend Module Installazione
         Programma(Cartella)
     End Sub
 
+    ''' <summary>A click on a cell of a grid, as the grid raises it.</summary>
+    Sub ClicCella(Griglia As DataGridView, Colonna As Integer, Riga As Integer)
+        GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Griglia, {New DataGridViewCellEventArgs(Colonna, Riga)})
+    End Sub
+
+    ''' <summary>A key pressed in a control, on the path a key takes before its KeyDown.</summary>
+    Sub PremiTasto(Controllo As Control, Tasto As Keys)
+        Controllo.PreProcessMessage(Message.Create(Controllo.Handle, &H100, New IntPtr(Tasto), IntPtr.Zero))
+    End Sub
+
     ''' <summary>A new local system (FStart.CreaSistemaLocale) with the table clienti (nome, prezzo in a currency), opened by its user.</summary>
     Function SistemaConClienti(Account As CPocketSell.CSettaggi, Password As String, ByRef Errore As CPocketSell.CErrore) As CSistema
         Dim F As New FStart

@@ -1448,14 +1448,14 @@ Friend Class CDati
             Dim T As DataTable = Sistema.Tabella("SELECT COUNT(*) AS nr FROM so_categories")
             If IsNothing(T) Then Throw New Exception("so_categories")
             If CInt(T.Rows(0)("nr")) > 0 Then Return True
-            ' Admin at 1; then the unnamed rows the User categories panel names, 9 to 30 (the highest bit a mask keeps as an Integer).
-            For Each Indice As Integer In {1}.Concat(Enumerable.Range(9, 22))
+            ' Admin at 0 (mask 1); then the unnamed rows the User categories panel names, 9 to 30 (the highest bit a mask keeps as an Integer).
+            For Each Indice As Integer In {0}.Concat(Enumerable.Range(9, 22))
                 Using Cmd As New OleDbCommand("INSERT INTO so_categories (gguid,ind,tid,eli,arc,ut,categoryname,bitwiseindex) VALUES (?,?,?,0,0,?,?,?)", Sistema.CN)
                     Cmd.Parameters.AddWithValue("@g", GGUIDCORTO())
                     Cmd.Parameters.AddWithValue("@i", Indice)
                     Cmd.Parameters.AddWithValue("@t", MMain.NT.NTID())
                     Cmd.Parameters.AddWithValue("@u", Sistema.NomeUtente)
-                    Cmd.Parameters.AddWithValue("@n", If(Indice = 1, MMain.NT.TR("ADMINB"), ""))
+                    Cmd.Parameters.AddWithValue("@n", If(Indice = 0, MMain.NT.TR("ADMINB"), ""))
                     Cmd.Parameters.AddWithValue("@b", Indice)
                     Cmd.ExecuteNonQuery()
                 End Using

@@ -249,6 +249,13 @@ Namespace DevExpress.XtraEditors
             End Select
         End Sub
 
+        ''' <summary>A key typed from outside the text box, over its selected text, as the box takes it.</summary>
+        Friend Sub Digita(tasto As Char)
+            Dim e As New KeyPressEventArgs(tasto)
+            FiltraTasti(Casella, e)
+            If Not e.Handled AndAlso Not Casella.ReadOnly Then Casella.SelectedText = tasto
+        End Sub
+
         <Browsable(True)>
         Public Overrides Property Text As String
             Get

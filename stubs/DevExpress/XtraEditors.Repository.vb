@@ -280,6 +280,7 @@ Namespace DevExpress.XtraEditors.Repository
             If Object.Equals(valore, ValueChecked) Then Return True
             If ValueChecked IsNot Nothing AndAlso valore.ToString = ValueChecked.ToString Then Return True
             If TypeOf valore Is Boolean AndAlso TypeOf ValueChecked IsNot Boolean Then Return CBool(valore) AndAlso Not Object.Equals(valore, ValueUnchecked)
+            If TypeOf ValueChecked Is Boolean AndAlso IsNumeric(valore) Then Return (CDbl(valore) <> 0) = CBool(ValueChecked)
             Return False
         End Function
 

@@ -145,6 +145,10 @@ Namespace DevExpress.XtraGrid.Views.Grid
             AddHandler g.CurrentCellDirtyStateChanged, Sub(s, e)
                                                            If TypeOf g.CurrentCell Is DataGridViewCheckBoxCell AndAlso g.IsCurrentCellDirty Then g.CommitEdit(DataGridViewDataErrorContexts.Commit)
                                                        End Sub
+            ' Mono's check cell toggles (click or Space) without marking the cell dirty: the toggle is stored at once.
+            AddHandler g.CellContentClick, Sub(s, e)
+                                               If TypeOf g.CurrentCell Is DataGridViewCheckBoxCell AndAlso g.IsCurrentCellInEditMode Then g.EndEdit()
+                                           End Sub
             AddHandler g.CurrentCellChanged, Sub(s, e)
                                                 If Not mCostruendo Then ControllaFocus()
                                             End Sub
@@ -512,6 +516,12 @@ Namespace DevExpress.XtraGrid.Views.Grid
             Else
                 mCellaModificata = Griglia(e.ColumnIndex, e.RowIndex)
                 mValoreIniziale = mCellaModificata.Value
+                ' Mono's check cell toggles only a Boolean value: a check over a number starts from its own state.
+                Dim casella = TryCast(mCellaModificata, DataGridViewCheckBoxCell)
+                If casella IsNot Nothing AndAlso TypeOf c?.ColumnEdit Is RepositoryItemCheckEdit AndAlso Not TypeOf mValoreIniziale Is Boolean Then
+                    casella.EditingCellFormattedValue = DirectCast(c.ColumnEdit, RepositoryItemCheckEdit).IsChecked(mValoreIniziale)
+                    casella.EditingCellValueChanged = True
+                End If
             End If
         End Sub
 

@@ -281,6 +281,16 @@ Namespace DevExpress.XtraGrid
             End If
             Return MyBase.ProcessDialogKey(keyData)
         End Function
+
+        ''' <summary>The key that opened the cell editor goes into it (Mono's grid hands it to itself).</summary>
+        Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
+            Dim testo = If(Editor IsNot Nothing AndAlso Editor.Aperto, TryCast(Editor.Attivo, DevExpress.XtraEditors.TextEdit), Nothing)
+            If testo IsNot Nothing AndAlso Not Char.IsControl(e.KeyChar) Then
+                testo.Digita(e.KeyChar)
+                e.Handled = True
+            End If
+            MyBase.OnKeyPress(e)
+        End Sub
     End Class
 
     ''' <summary>The views of a grid control.</summary>

@@ -61,16 +61,22 @@ Public Class OpzioniTests
         P.row32.Properties.Value = "it"
         ' The backup type chosen in the same save (ED-16), as the list shows it in the language of before.
         P.row24.Properties.Value = MMain.NT.TR("CLOSEPRBACKUP")
-        ' The thumbnail size typed in its row's editor: Enter keeps it and the row, Escape drops what is typed after.
+        ' The thumbnail size typed in its row's editor: Enter keeps it and the row; a key typed on the row opens the editor
+        ' with that key over the value, and Escape drops it.
         Dim F As New Form
         F.Controls.Add(P)
         F.Show()
         Dim Griglia As DataGridView = P.VGridControl2.Controls.OfType(Of DataGridView).Single
         Dim Riga As Integer = Griglia.Rows.Cast(Of DataGridViewRow).First(Function(R) CStr(R.Cells(0).Value) = P.row48.Properties.Caption).Index
         For Each Tasto In {Keys.Enter, Keys.Escape}
-            ClicCella(Griglia, 1, Riga)
+            If Tasto = Keys.Enter Then
+                ClicCella(Griglia, 1, Riga)
+                Griglia.Controls.OfType(Of DevExpress.XtraEditors.BaseEdit).Single.EditValue = 200
+            Else
+                GetType(Control).GetMethod("ProcessKeyEventArgs", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Griglia, {Message.Create(Griglia.Handle, &H102, New IntPtr(AscW("1"c)), IntPtr.Zero)})
+            End If
             Dim Editor As DevExpress.XtraEditors.BaseEdit = Griglia.Controls.OfType(Of DevExpress.XtraEditors.BaseEdit).Single
-            Editor.EditValue = If(Tasto = Keys.Enter, 200, 180)
+            Assert.Equal(If(Tasto = Keys.Enter, "200", "1"), Editor.Text)
             PremiTasto(Editor.Controls.OfType(Of TextBox).Single, Tasto)
             Assert.Empty(Griglia.Controls.OfType(Of DevExpress.XtraEditors.BaseEdit))
             Assert.Equal(200, CInt(P.row48.Properties.Value))
@@ -138,14 +144,17 @@ Public Class OpzioniTests
         Assert.Equal({"nome", "prezzo"}, Editor.ElencoCampi.Keys.OrderBy(Function(K) K).ToArray)
         Assert.Same(Editor.CeSchemaMobile1, Editor.ElencoCampi("nome").Schema)
 
-        ' A field created from the editor's menu is stored and placed in the main section.
+        ' A field created from the editor's menu is stored and placed in the main section; its text styles show by name.
+        Dim Stili As String() = Nothing
         QuandoSiApre(Of FCampo)(Sub(F)
+                                    Stili = F.ComboStile.Items.Cast(Of Object).Select(Function(V) V.ToString).ToArray
                                     F.rowNome.Properties.Value = "citta"
                                     F.rowEtichetta.Properties.Value = "City"
                                     F.SimpleButton1.PerformClick()
                                 End Sub)
         Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"CREACAMPO_PPRINCIPALE", Nothing}}))
         Assert.Equal(1, MMain.NT.Sistema.Tabella("SELECT * FROM so_fields WHERE fieldname='citta'").Rows.Count)
+        Assert.Equal({"Regular", "Bold", "Italic"}, Stili)
         Assert.Same(Editor.CeSchemaMobile1, Editor.ElencoCampi("citta").Schema)
         ' Inserted after "prezzo" from that field's menu, it shows below it at once.
         QuandoSiApre(Of FSceltaSuTabella)(Sub(F)
@@ -169,6 +178,28 @@ Public Class OpzioniTests
         Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"RIORDINATAB", Nothing}}))
         Assert.Equal({"B", "A"}, Editor.ContenitoreTAB.TabPages.Cast(Of TabPage).Skip(1).Select(Function(T) T.Text).ToArray)
 
+        ' A new layout's permission is 1, the admin category's bit: its box shows ticked, and each click on it toggles it.
+        Dim Spunte As New List(Of Boolean)
+        QuandoSiApre(Of FSceltaSuTabella)(Sub(F)
+                                              Dim Righe = F.CTabella1.Griglia.Controls.OfType(Of DataGridView).First
+                                              Dim Cella = Righe.GetCellDisplayRectangle(Righe.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.DataPropertyName = "sel").Index, 0, False)
+                                              Dim Centro As New Point(Cella.X + Cella.Width \ 2, Cella.Y + Cella.Height \ 2)
+                                              For Each Volta In {0, 1, 2}
+                                                  If Volta > 0 Then
+                                                      For Each Metodo In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
+                                                          GetType(DataGridView).GetMethod(Metodo, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Righe, {New MouseEventArgs(MouseButtons.Left, 1, Centro.X, Centro.Y, 0)})
+                                                      Next
+                                                  End If
+                                                  ' Ticked: the check mark darkens the middle of the box.
+                                                  Using Immagine As New Bitmap(Righe.Width, Righe.Height)
+                                                      Righe.DrawToBitmap(Immagine, New Rectangle(Point.Empty, Immagine.Size))
+                                                      Spunte.Add(Enumerable.Range(0, 49).Any(Function(I) Immagine.GetPixel(Centro.X - 3 + I Mod 7, Centro.Y - 3 + I \ 7).GetBrightness < 0.3))
+                                                  End Using
+                                              Next
+                                              F.SimpleButtonOK.PerformClick()
+                                          End Sub)
+        Editor.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {"PERMESSI"}}))
+        Assert.Equal({True, False, True}, Spunte)
         QuandoSiApre(Of FInputBox)(Sub(F)
                                        F.TextBox1.Text = "Phone"
                                        F.Button2.PerformClick()
@@ -178,6 +209,7 @@ Public Class OpzioniTests
         Dim Schema As DataRow = MMain.NT.Sistema.Tabella("SELECT * FROM so_schemesmo").Rows(0)
         Assert.Equal("clienti", Schema("tablename"))
         Assert.Contains("""NC"":""prezzo""", CStr(Schema("schemetable")))
+        Assert.Equal(1.0, CDbl(Schema("displayable")))
 
         Assert.False(Editor.MODATT)
         ' Closed and opened again, the editor shows the saved scheme.
@@ -224,6 +256,12 @@ Public Class OpzioniTests
         Assert.True(P.Salva(Errore), Errore.MessaggioErrore)
         Assert.Equal({"sales", "stock"}, MMain.NT.Sistema.Tabella("SELECT categoryname FROM so_categories WHERE bitwiseindex IN (9,10) ORDER BY bitwiseindex").Rows.Cast(Of DataRow).Select(Function(R) R(0)).ToArray)
         Assert.False(P.MODATT)
+        ' A second "sales" is refused, with the panel's message.
+        Dim Categorie As DataTable = P.Griglia.DataSource
+        Categorie.Rows(2)("categoryname") = "sales"
+        Assert.False(P.Salva(Errore))
+        Assert.Equal("Two user categories cannot have the same name.", Errore.MessaggioErrore)
+        Categorie.Rows(2)("categoryname") = ""
 
         ' The user's Category cell offers the named categories; the ticked ones are stored as the mask, and the permission tree follows.
         Dim U As CEditorUtenti = MMain.FM.PaginaOpzioni.CEditorUtenti1

@@ -142,10 +142,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             AddHandler g.CellBeginEdit, AddressOf InizioModifica
             AddHandler g.CellClick, AddressOf ClickCella
             AddHandler g.CellValueChanged, AddressOf CambioCella
-            AddHandler g.CurrentCellDirtyStateChanged, Sub(s, e)
-                                                           If TypeOf g.CurrentCell Is DataGridViewCheckBoxCell AndAlso g.IsCurrentCellDirty Then g.CommitEdit(DataGridViewDataErrorContexts.Commit)
-                                                       End Sub
-            ' Mono's check cell toggles (click or Space) without marking the cell dirty: the toggle is stored at once.
+            ' A check cell's toggle (click or Space) is stored at once (Mono's check cell does not mark the cell dirty).
             AddHandler g.CellContentClick, Sub(s, e)
                                                If TypeOf g.CurrentCell Is DataGridViewCheckBoxCell AndAlso g.IsCurrentCellInEditMode Then g.EndEdit()
                                            End Sub

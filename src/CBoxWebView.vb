@@ -317,6 +317,8 @@ Friend Class CBoxWebView
                 WebView21.Dispose()
                 WebView21 = Nothing
                 webViewInizializzata = False
+                ' Initialization requests are dropped while the rebuild attaches its own handlers.
+                inizializzazioneWebInCorso = True
             End If
 
             ' 3. Ripristina WebView2
@@ -351,7 +353,7 @@ Friend Class CBoxWebView
             webViewInizializzata = True
 
             ' Ripristina sorgente
-            If String.IsNullOrWhiteSpace(urlCorrente) = False Then
+            If String.IsNullOrWhiteSpace(urlCorrente) = False AndAlso urlCorrente <> "about:blank" Then
                 ' A page shown from an address is reloaded from it; otherwise the content is
                 ' rebuilt from the fields.
                 WebView21.Source = New Uri(urlCorrente)
@@ -364,6 +366,7 @@ Friend Class CBoxWebView
         Finally
             ' Cleared in Finally so a later failure can start a new rebuild.
             ricreazioneWebInCorso = False
+            inizializzazioneWebInCorso = False
         End Try
     End Sub
 
@@ -636,7 +639,11 @@ Friend Class CBoxWebView
                                     Dim nuovBitmap As Bitmap = Nothing
                                     nuovBitmap = MMain.DB.RecuperaEScaricaImmagine(MMain.NT.Sistema, jsonx(2)("NT").ToString, jsonx(2)("NC").ToString, jsonx(2)("gguid").ToString, jsonxx, "")
                                     If IsNothing(nuovBitmap) = False Then
-                                        nuovBitmap.Save(MMain.NT.PercorsoProgramma & "webview\" & MMain.NT.Sistema.NomeSistema & "\" & jsonxx("gguidfile") & ".png")
+                                        Try
+                                            nuovBitmap.Save(MMain.NT.PercorsoProgramma & "webview\" & MMain.NT.Sistema.NomeSistema & "\" & jsonxx("gguidfile") & ".png")
+                                        Finally
+                                            nuovBitmap.Dispose()
+                                        End Try
                                     End If
                                 End If
                                 If System.IO.File.Exists(MMain.NT.PercorsoProgramma & "webview\" & MMain.NT.Sistema.NomeSistema & "\" & jsonxx("gguidfile") & ".png") Then

@@ -50,7 +50,7 @@ Class CCella
                 End If
             Else
                 ' Without a parent tab the cell counts as the last row.
-                MBottom = GapControlloH * 2
+                If Controllo.Equals(Controlli(Controlli.Count - 1)) Then MBottom = GapControlloH * 2
             End If
             If Controllo.Cella.IndiceColonna = 0 Then
                 MLeft = GapControlloW * 2

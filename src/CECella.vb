@@ -83,14 +83,13 @@ Friend Class CECella
                     GapH = GapControlloH * 2
                 End If
 
-                ' Without a parent tab, every control gets the doubled bottom gap, not just the
-                ' last.
                 If Not IsNothing(obj.Cella.Riga.TABPadre) Then
                     If (obj.Cella.Riga.IndiceRiga = obj.Cella.Riga.TABPadre.Righe.Count - 1) And (obj.Equals(Me.Controlli.Item(Me.Controlli.Count - 1))) Then
                         GapI = GapControlloH * 2
                     End If
                 Else
-                    GapI = GapControlloH * 2
+                    ' Without a parent tab the cell counts as the last row.
+                    If obj.Equals(Me.Controlli.Item(Me.Controlli.Count - 1)) Then GapI = GapControlloH * 2
                 End If
 
                 If obj.Cella.IndiceColonna = 0 Then

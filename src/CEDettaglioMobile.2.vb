@@ -202,7 +202,7 @@ Partial Friend Class CEDettaglioMobile
                 'Aggiorniamo, se necessario l'indice del pannello del campo
                 If _Campo.Pannello <> "-2" And _Campo.Pannello <> "-4" Then
                     ' Index 1 is folded into 0, so both end up in the same section. New sections
-                    ' are always created with IndicePannello 0.
+                    ' are created with the field's IndicePannello.
                     If _Campo.IndicePannello = 1 Then _Campo.IndicePannello = 0
                 End If
 
@@ -222,7 +222,7 @@ Partial Friend Class CEDettaglioMobile
                     SezioniOrdinabili.Add(_Pannello)
                     _Pannello.IndicePartenza = IndiceSezioni
                     IndiceSezioni += 1000
-                    _Pannello.IndicePannello = 0
+                    _Pannello.IndicePannello = _Campo.IndicePannello
                     _Pannello.Pannello = _Campo.Pannello
                     _Pannello.Dettaglio = Me
                     _Pannello.ElencoCampiTotali = ElencoCampi

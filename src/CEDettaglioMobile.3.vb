@@ -239,7 +239,10 @@ Partial Friend Class CEDettaglioMobile
         ' After a successful save the table list is emptied and the base tables reloaded, so other
         ' screens see the stored definitions.
         NT.Sistema.ElencoTabelle.Clear()
-        DB.CaricaTabelleBase(NT.Sistema, MMain.Errore)
+        If DB.CaricaTabelleBase(NT.Sistema, MMain.Errore) = False Then
+            FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+            Return
+        End If
         FM.VisualizzaConferma(NT.TR("SAVECOMPLETE"))
     End Sub
 

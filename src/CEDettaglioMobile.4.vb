@@ -190,7 +190,7 @@ Partial Class CEDettaglioMobile
     ''' </summary>
     Public Function CreaCampo(ByRef errore As CPocketSell.CErrore) As String
         Try
-            Dim newcampo As New FCampo
+            Using newcampo As New FCampo
             newcampo.NomeTabella = _NomeTabella
             newcampo.row.Properties.ReadOnly = True
             newcampo.Text = NT.TR("NEWFIELD")
@@ -246,6 +246,7 @@ Partial Class CEDettaglioMobile
                 _TabellaDB.ListaCampi.Add(CAMPO.Campo.NomeCampo)
             End If
             Return CAMPO.Campo.NomeCampo
+            End Using
         Catch ex As Exception
             FM.VisualizzaErrore(ex.Message)
             Return Nothing

@@ -86,7 +86,7 @@ Partial Class CEDettaglioMobile
 
                 _TabellaDB = value
 
-                If GGUIDSchemaMobile <> "" Then
+                If GGUIDSchemaMobile <> "" AndAlso Not IsNothing(value) Then
 
                     ' Single quotes in the GUID are doubled so the value stays inside the SQL
                     ' string literal.
@@ -120,12 +120,19 @@ Partial Class CEDettaglioMobile
 
                 End If
 
-                ' Only Tabelle is emptied here, while the sections, the fields and
-                ' TabelleAggiuntive keep their contents.
+                ' Tabelle, both section lists, the fields and TabelleAggiuntive are emptied here,
+                ' and the tables' controls are removed from the layout.
+                For Each TabellaVecchia As CETabellaMobile In Tabelle.Values
+                    Me.TableLayoutPanel2.Controls.Remove(TabellaVecchia)
+                Next
                 Tabelle.Clear()
+                TabelleAggiuntive.Clear()
+                Sezioni.Clear()
+                SezioniOrdinabili.Clear()
+                _ElencoCampi.Clear()
 
                 If NomeSchemaMobile = "" Then
-                    Me.Label1.Text = MMain.NT.TR("MOBILESCHEMA") & " " & _TabellaDB.NomeTabella
+                    Me.Label1.Text = MMain.NT.TR("MOBILESCHEMA") & " " & If(IsNothing(_TabellaDB), "", _TabellaDB.NomeTabella)
                 Else
                     Me.Label1.Text = NomeSchemaMobile
                 End If
@@ -218,8 +225,7 @@ Partial Class CEDettaglioMobile
                         Campo.LabelControl2.Font = New Font(MMain.FontCampoMobile.Name, MMain.FontCampoMobile.Size, FontStyle.Italic)
                     End If
 
-                    ' If a field name is already present, the existing entry is kept, so loading
-                    ' again never replaces it.
+                    ' If a field name is already present, the existing entry is kept.
                     If Not _ElencoCampi.ContainsKey(Campo.Campo.NomeCampo) Then
                         _ElencoCampi.Add(Campo.Campo.NomeCampo, Campo)
                     End If

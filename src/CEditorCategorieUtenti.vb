@@ -74,7 +74,7 @@ Class CEditorCategorieUtenti
             For Each ruser As DataRow In dt.Rows
                 If ruser.RowState <> DataRowState.Deleted = True Then
                     For Each r As DataRow In dt.Rows
-                        If ruser.Equals(r) = False Then
+                        If ruser.Equals(r) = False AndAlso r.RowState <> DataRowState.Deleted Then
                             ' Names are compared after trimming, so " Staff" and "Staff " count as
                             ' duplicates, and blank names are never reported; the first clash
                             ' stops the whole save.

@@ -137,24 +137,24 @@ Friend Class CEditorCostanti
 
                 Dim Colonna As DevExpress.XtraGrid.Columns.GridColumn
                 Colonna = MMain.DB.AggiungiColonnaGriglia(MMain.NT.Sistema, CTabella2.VistaGriglia, CTabella2, New CDati.CCampo(CDati.TipoCampo.Testo, "constantkey", MMain.NT.TR("KEY"), 150, MMain.NT.ColoreTestoColonna, MMain.NT.ColoreSfondoColonna), True, errore, False)
-                Colonna.ToolTip = ""
                 If IsNothing(Colonna) Then
                     Return False
                 End If
+                Colonna.ToolTip = ""
                 Colonna.OptionsColumn.FixedWidth = True
 
                 Colonna = MMain.DB.AggiungiColonnaGriglia(MMain.NT.Sistema, CTabella2.VistaGriglia, CTabella2, New CDati.CCampo(CDati.TipoCampo.Testo, "constantvalue", MMain.NT.TR("VALUE"), 150, MMain.NT.ColoreTestoColonna, MMain.NT.ColoreSfondoColonna), True, errore, False)
-                Colonna.ToolTip = ""
                 If IsNothing(Colonna) Then
                     Return False
                 End If
+                Colonna.ToolTip = ""
                 Colonna.OptionsColumn.FixedWidth = True
 
                 Colonna = MMain.DB.AggiungiColonnaGriglia(MMain.NT.Sistema, CTabella2.VistaGriglia, CTabella2, New CDati.CCampo(CDati.TipoCampo.Testo, "constantdescription", MMain.NT.TR("DESCRIPTION"), 150, MMain.NT.ColoreTestoColonna, MMain.NT.ColoreSfondoColonna), True, errore, False)
-                Colonna.ToolTip = ""
                 If IsNothing(Colonna) Then
                     Return False
                 End If
+                Colonna.ToolTip = ""
             End If
             Dim Tabella As DataTable
             ' Only rows with eli=0 are loaded, ordered by ind.

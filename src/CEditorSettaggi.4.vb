@@ -324,13 +324,13 @@ Partial Friend Class CEditorSettaggi
                     ' still advances.
                     If Not IsNothing(DatiDaVedere) Then
                         If DatiDaVedere.Length > 0 Then
-                            Dim MS As New IO.MemoryStream(DatiDaVedere)
-                            Dim I As System.Drawing.Image = System.Drawing.Image.FromStream(MS)
+                            Using MS As New IO.MemoryStream(DatiDaVedere)
+                            Using I As System.Drawing.Image = System.Drawing.Image.FromStream(MS)
 
-                            Dim Immagine As System.Drawing.Image = New System.Drawing.Bitmap(MS)
+                            Using Immagine As System.Drawing.Image = New System.Drawing.Bitmap(MS)
 
                             ' The image is scaled to fit a DimensioneThumb × DimensioneThumb box.
-                            Dim NuovaImm As System.Drawing.Image = NT.ScalaImmagine(Immagine, NT.Sistema.DimensioneThumb, NT.Sistema.DimensioneThumb, False)
+                            Using NuovaImm As System.Drawing.Image = NT.ScalaImmagine(Immagine, NT.Sistema.DimensioneThumb, NT.Sistema.DimensioneThumb, False)
 
                             ' The thumbnail goes into the sibling column thumb_<field>, e.g. field
                             ' "foto" writes thumb_foto. The record gguid has its quotes doubled
@@ -343,13 +343,18 @@ Partial Friend Class CEditorSettaggi
                                 sql = Replace(sql, "@immagine", "?")
                             End If
 
-                            Dim Comando As New OleDbCommand(sql, NT.Sistema.CN)
+                            Using Comando As New OleDbCommand(sql, NT.Sistema.CN)
 
                             Dim imm() As Byte = NT.BufferImmagine(NuovaImm)
                             Dim paramFoto As New OleDbParameter("@immagine", SqlDbType.Image)
                             paramFoto.Value = imm
                             Comando.Parameters.Add(paramFoto)
                             Comando.ExecuteNonQuery()
+                            End Using
+                            End Using
+                            End Using
+                            End Using
+                            End Using
 
 
                         End If

@@ -162,12 +162,13 @@ Partial Class CEditorSettaggi
         Try
 
             If VGridControl3.FocusedRow.Equals(row53) Then
-                Dim ff As New FWeb
-                ff.ShowDialog()
-                ff.Focus()
+                Using ff As New FWeb
+                    ff.ShowDialog()
+                    ff.Focus()
+                End Using
             Else
 
-                Dim f As New FSceltaSuVGriglia
+                Using f As New FSceltaSuVGriglia
                 f.Text = NT.TR("CURRENCY")
 
                 Dim dd As Dictionary(Of String, Object()) = MMain.DB.ElencoTipoValute()
@@ -222,8 +223,12 @@ Partial Class CEditorSettaggi
                     DB.SalvainSyncBOX(NT.Sistema, "so_fields", r("gguid"), 0)
                 Next
                 ' Base tables are reloaded before the menu and the field editor are rebuilt, so
-                ' both read the new param values. The result of this call is not checked.
-                DB.CaricaTabelleBase(NT.Sistema, Errore)
+                ' both read the new param values. If the reload fails, the error is shown and
+                ' nothing is rebuilt.
+                If DB.CaricaTabelleBase(NT.Sistema, Errore) = False Then
+                    FM.VisualizzaErrore(Errore.MessaggioErrore)
+                    Exit Sub
+                End If
                 If FM.GeneraMenu(False, Errore) = False Then
                     FM.VisualizzaErrore(Errore.MessaggioErrore)
                     Exit Sub
@@ -235,6 +240,7 @@ Partial Class CEditorSettaggi
                 End If
                 FM.VisualizzaConferma(NT.TR("SAVECOMPLETE"))
                 Exit Sub
+                End Using
             End If
         Catch ex As Exception
             ' Any exception is reported under code E329A with its message. Updates made before the

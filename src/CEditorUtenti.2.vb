@@ -31,7 +31,7 @@ Partial Friend Class CEditorUtenti
                 Return False
             End If
 
-            Dim f As New FSceltaSuVGriglia
+            Using f As New FSceltaSuVGriglia
             f.Text = NT.TR("NEWUSERCLOUD")
 
             AddHandler f.ControllaValori, AddressOf ControllaNuovoUtenteCloud
@@ -76,12 +76,11 @@ Partial Friend Class CEditorUtenti
             Dim Jusergrant As JObject = risultato.Item("user_grant")
             Dim cambiapassword As Boolean = False
 
-            If Jusergrant.TryGetValue("password_temporary", Nothing) Then cambiapassword = CBool(Jusergrant("password_temporary"))
-
-
             If IsNothing(Jusergrant) Then
                 Return True
             End If
+
+            If Jusergrant.TryGetValue("password_temporary", Nothing) Then cambiapassword = CBool(Jusergrant("password_temporary"))
 
             ' The JSON is escaped once here, so it is concatenated straight into both INSERT
             ' statements below without escaping it again.
@@ -216,11 +215,13 @@ Partial Friend Class CEditorUtenti
 
             ' Shown last, with the account email and whether the service marked the password as
             ' temporary.
-            Dim f2 As New FStart
+            Using f2 As New FStart
             f2.EmailAccount = CStr(riga("usermail"))
             f2.PasswordTemporanea = cambiapassword
             f2.Storia = FStart.TipoStoria.AggiuntoUtenteCloud
             f2.ShowDialog()
+            End Using
+            End Using
 
         Catch ex As Exception
             errore.CodiceErrore = "E332"
@@ -239,7 +240,7 @@ Partial Friend Class CEditorUtenti
         errore.Reset()
 
         Try
-            Dim f As New FSceltaSuVGriglia
+            Using f As New FSceltaSuVGriglia
 
             f.Text = NT.TR("NEWLOCALUSER")
 
@@ -319,6 +320,7 @@ Partial Friend Class CEditorUtenti
             riga("id") = u
 
             CTabella1.VistaGriglia.EndDataUpdate()
+            End Using
 
 
         Catch ex As Exception

@@ -51,12 +51,13 @@ Partial Friend Class CEditorUtenti
 
                ' FStart receives the outputs of InviaInvito: the temporary-password flag and the
                ' invitation mail.
-               Dim f As New FStart
+               Using f As New FStart
                f.EmailAccount = Curr("username")
                f.PasswordTemporanea = PasswordTemporanea
                f.Mail_Invito = mail_invito
                f.Storia = FStart.TipoStoria.AggiuntoUtenteCloud
                f.ShowDialog()
+               End Using
                Cursor = Cursors.Default
 
             Case "PASSWORD"
@@ -67,7 +68,7 @@ Partial Friend Class CEditorUtenti
                   Exit Sub
                End If
 
-               Dim f As New FSceltaSuVGriglia
+               Using f As New FSceltaSuVGriglia
                f.Text = NT.TR("NEWPASSWORD") & " (" & Curr("username") & ")"
                AddHandler f.ControllaValori, AddressOf ControllaNuovaPassword
                f.AggiungiRiga(NT.TR("ACTUALPASSWORD"), "P3", FSceltaSuVGriglia.TipoRiga.Password, Nothing)
@@ -78,8 +79,11 @@ Partial Friend Class CEditorUtenti
                ' Closing with X or leaving P1 empty cancels without writing. The entries are
                ' checked by ControllaNuovaPassword, attached through ControllaValori.
                If f.ChiusoConX OrElse IsNothing(f.Valore("P1")) Then Exit Sub
-               ' These fields change in memory before the UPDATE runs, so they stay changed even
+               ' These fields change in memory before the UPDATE runs, so they are put back
                ' if the SQL fails.
+               Dim VecchioNN As Object = Curr("NN")
+               Dim VecchioHash As Object = Curr("password_hash")
+               Dim VecchioTid As Object = Curr("tid")
                Curr("NN") = True
                Curr("password_hash") = NT.ConvertiPassWordPHP(f.Valore("P1"))
                Curr("tid") = NT.NTID
@@ -90,10 +94,14 @@ Partial Friend Class CEditorUtenti
                Testo &= "ut='" & Replace(NT.Sistema.NomeUtente, "'", "''") & "',"
                Testo &= "password_hash='" & Curr("password_hash") & "' WHERE gguid='" & Replace(Curr("gguid").ToString, "'", "''") & "'"
                If NT.Sistema.EseguiSQL(Testo, Errore, "292", False) = False Then
+                  Curr("NN") = VecchioNN
+                  Curr("password_hash") = VecchioHash
+                  Curr("tid") = VecchioTid
                   FM.VisualizzaErrore(Errore.MessaggioErrore)
                   Exit Sub
                End If
                FM.VisualizzaConferma(NT.TR("CONFIRMPASSWORDMOD"))
+               End Using
 
             Case "AGGIUNGI"
 
@@ -243,9 +251,10 @@ Partial Friend Class CEditorUtenti
                   FM.VisualizzaErrore(Errore.MessaggioErrore)
                   ' After the error is shown, code E415 also opens FSpaziofinito for users.
                   If Errore.CodiceErrore = "E415" Then
-                     Dim f As New FSpaziofinito
+                     Using f As New FSpaziofinito
                      f.Tipo = FSpaziofinito.TipoFinito.Utenti
                      f.ShowDialog()
+                     End Using
                   End If
                   Exit Sub
                End If

@@ -51,64 +51,64 @@ Partial Friend Class CEditorUtenti
                 Dim c As GridColumn = Nothing
 
                 c = DB.AggiungiColonnaGriglia(NT.Sistema, CTabella1.VistaGriglia, CTabella1, New CDati.CCampo(CDati.TipoCampo.Testo, "username", NT.TR("USERNAME"), 250, NT.ColoreTestoColonna, NT.ColoreDisattivatoCampo), False, errore, False)
+                If IsNothing(c) Then Return False
                 c.OptionsColumn.FixedWidth = True
                 c.ToolTip = ""
-                If IsNothing(c) Then Return False
 
                 ' Category and permission columns are created only for admins. Because setup runs
                 ' once, a later change to OpzioniAdmin does not add or remove them.
                 If NT.Sistema.OpzioniAdmin Then
                     c = DB.AggiungiColonnaGriglia(NT.Sistema, CTabella1.VistaGriglia, CTabella1, New CDati.CCampo(CDati.TipoCampo.CategorieUtenti, "tcategorie", NT.TR("CATEGORY"), 100, NT.ColoreTestoColonna, NT.ColoreSfondoColonna), True, errore, False)
+                    If IsNothing(c) Then Return False
                     c.ToolTip = ""
                     c.OptionsColumn.FixedWidth = True
-                    If IsNothing(c) Then Return False
 
                     c = DB.AggiungiColonnaGriglia(NT.Sistema, CTabella1.VistaGriglia, CTabella1, New CDati.CCampo(CDati.TipoCampo.Check, "opzioni_base", NT.TR("OPTIONBASE"), 70, NT.ColoreTestoColonna, NT.ColoreSfondoColonna), True, errore, False)
+                    If IsNothing(c) Then Return False
                     c.OptionsColumn.FixedWidth = True
                     c.ToolTip = ""
-                    If IsNothing(c) Then Return False
 
                     c = DB.AggiungiColonnaGriglia(NT.Sistema, CTabella1.VistaGriglia, CTabella1, New CDati.CCampo(CDati.TipoCampo.Check, "opzioni_admin", NT.TR("OPTIONADMIN"), 70, NT.ColoreTestoColonna, NT.ColoreSfondoColonna), True, errore, False)
+                    If IsNothing(c) Then Return False
                     c.OptionsColumn.FixedWidth = True
                     ' The admin and easy flags are shown only when OpzioniTotali is set. The
                     ' columns still exist, so their values stay bound.
                     c.Visible = OpzioniTotali
                     c.ToolTip = ""
-                    If IsNothing(c) Then Return False
 
                     c = DB.AggiungiColonnaGriglia(NT.Sistema, CTabella1.VistaGriglia, CTabella1, New CDati.CCampo(CDati.TipoCampo.Check, "opzioni_easy", NT.TR("OPTIONEASY"), 100, NT.ColoreTestoColonna, NT.ColoreSfondoColonna), True, errore, False)
+                    If IsNothing(c) Then Return False
                     c.OptionsColumn.FixedWidth = True
                     c.Visible = OpzioniTotali
                     c.ToolTip = ""
-                    If IsNothing(c) Then Return False
                 End If
 
                 c = DB.AggiungiColonnaGriglia(NT.Sistema, CTabella1.VistaGriglia, CTabella1, New CDati.CCampo(CDati.TipoCampo.NumeroIntero, "id", "ID", 50, NT.ColoreTestoColonna, NT.ColoreSfondoColonna), False, errore, False)
+                If IsNothing(c) Then Return False
                 c.OptionsColumn.FixedWidth = True
                 c.ToolTip = ""
-                If IsNothing(c) Then Return False
 
                 c = DB.AggiungiColonnaGriglia(NT.Sistema, CTabella1.VistaGriglia, CTabella1, New CDati.CCampo(CDati.TipoCampo.Testo, "email_utente", NT.TR("MAIL"), 250, NT.ColoreTestoColonna, NT.ColoreSfondoColonna), True, errore, False)
-                c.ToolTip = ""
                 If IsNothing(c) Then Return False
+                c.ToolTip = ""
 
                 c = DB.AggiungiColonnaGriglia(NT.Sistema, CTabella1.VistaGriglia, CTabella1, New CDati.CCampo(CDati.TipoCampo.Testo, "nome_utente", NT.TR("PERSONNAME"), 250, NT.ColoreTestoColonna, NT.ColoreSfondoColonna), True, errore, False)
-                c.ToolTip = ""
                 If IsNothing(c) Then Return False
+                c.ToolTip = ""
 
                 c = DB.AggiungiColonnaGriglia(NT.Sistema, CTabella1.VistaGriglia, CTabella1, New CDati.CCampo(CDati.TipoCampo.Testo, "iniziali_utente", NT.TR("INITIALS"), 100, NT.ColoreTestoColonna, NT.ColoreSfondoColonna), True, errore, False)
-                c.ToolTip = ""
                 If IsNothing(c) Then Return False
+                c.ToolTip = ""
 
                 c = DB.AggiungiColonnaGriglia(NT.Sistema, CTabella1.VistaGriglia, CTabella1, New CDati.CCampo(CDati.TipoCampo.Colore, "colore", NT.TR("USERCOLOR"), 150, NT.ColoreTestoColonna, NT.ColoreSfondoColonna), True, errore, False)
+                If IsNothing(c) Then Return False
                 c.OptionsColumn.FixedWidth = True
                 c.ToolTip = ""
-                If IsNothing(c) Then Return False
 
                 c = DB.AggiungiColonnaGriglia(NT.Sistema, CTabella1.VistaGriglia, CTabella1, New CDati.CCampo(CDati.TipoCampo.Check, "usercloud", NT.TR("CLOUD"), 50, NT.ColoreTestoColonna, NT.ColoreDisattivatoCampo), False, errore, False)
+                If IsNothing(c) Then Return False
                 c.OptionsColumn.FixedWidth = True
                 c.ToolTip = ""
-                If IsNothing(c) Then Return False
 
                 ' The option flags are the integers 1/0 of the rows, not Booleans.
                 For Each cc As GridColumn In CTabella1.VistaGriglia.Columns

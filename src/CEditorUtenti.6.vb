@@ -152,6 +152,7 @@ Partial Friend Class CEditorUtenti
             Albero.EndUpdate()
 
         Catch ex As Exception
+            Albero.EndUpdate()
             MMain.FM.VisualizzaErrore("E900 - " & ex.Message)
         End Try
     End Sub
@@ -446,10 +447,11 @@ Partial Friend Class CEditorUtenti
 
             Cursor = Cursors.Default
         Catch ex As Exception
-            ' Errors are not reported here. The catch only releases the update lock and restores
-            ' the cursor, so the tree is not left frozen.
+            ' The catch releases the update lock and restores the cursor, so the tree is not left
+            ' frozen, then shows the error.
             Albero.EndUpdate()
             Cursor = Cursors.Default
+            MMain.FM.VisualizzaErrore(ex.Message)
         End Try
 
     End Sub
@@ -474,6 +476,8 @@ Partial Friend Class CEditorUtenti
         End If
     End Function
 
+    Private Shared ReadOnly FontNodoRadice As New Font("Arial", 10, FontStyle.Bold)
+
     Private Sub Albero_NodeCellStyle(sender As Object, e As GetCustomNodeCellStyleEventArgs) Handles Albero.NodeCellStyle
         Dim TestoStyle As Boolean = False
         Dim StringaColoreVisualizzazione As String = ""
@@ -482,7 +486,7 @@ Partial Friend Class CEditorUtenti
         ' keep the default appearance.
         If e.Column.Name = "TreeListColumn1" Then
             If IsNothing(e.Node.ParentNode) Then
-                e.Appearance.Font = New Font("Arial", 10, FontStyle.Bold)
+                e.Appearance.Font = FontNodoRadice
             Else
                 Exit Sub
             End If

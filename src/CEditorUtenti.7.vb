@@ -44,7 +44,7 @@ Partial Friend Class CEditorUtenti
             FormScelta.ShowDialog()
             ' Closing with X leaves the node and the database untouched, because nothing is
             ' written before this check.
-            If FormScelta.ChiusoConX Then Exit Sub
+            If FormScelta.ChiusoConX Then FormScelta.Dispose() : Exit Sub
 
 
             ' The dialog's category strings are turned back into numeric masks and stored on the
@@ -54,6 +54,7 @@ Partial Friend Class CEditorUtenti
             nNodo.Tag(4) = DB.GeneraBitWiseCategorieUtenti(NT.Sistema, CStr(FormScelta.Valore("P3")))
             nNodo.Tag(5) = DB.GeneraBitWiseCategorieUtenti(NT.Sistema, CStr(FormScelta.Valore("P4")))
             nNodo.Tag(6) = DB.GeneraBitWiseCategorieUtenti(NT.Sistema, CStr(FormScelta.Valore("P5")))
+            FormScelta.Dispose()
 
 
             Dim SQL As String
@@ -100,12 +101,13 @@ Partial Friend Class CEditorUtenti
 
 
             FormScelta.ShowDialog()
-            If FormScelta.ChiusoConX Then Exit Sub
+            If FormScelta.ChiusoConX Then FormScelta.Dispose() : Exit Sub
 
 
             nNodo.Tag(2) = DB.GeneraBitWiseCategorieUtenti(NT.Sistema, CStr(FormScelta.Valore("P1")))
             nNodo.Tag(3) = DB.GeneraBitWiseCategorieUtenti(NT.Sistema, CStr(FormScelta.Valore("P2")))
             nNodo.Tag(4) = DB.GeneraBitWiseCategorieUtenti(NT.Sistema, CStr(FormScelta.Valore("P3")))
+            FormScelta.Dispose()
 
 
             Dim SQL As String
@@ -237,8 +239,10 @@ ErroreSql:
         FormScelta.Valore("P1") = DB.GeneraStringaCategorieUtenti(NT.Sistema, Permesso)
 
         FormScelta.ShowDialog()
-        If FormScelta.ChiusoConX Then Return -1
-        Return DB.GeneraBitWiseCategorieUtenti(NT.Sistema, CStr(FormScelta.Valore("P1")))
+        If FormScelta.ChiusoConX Then FormScelta.Dispose() : Return -1
+        Dim Risultato As Double = DB.GeneraBitWiseCategorieUtenti(NT.Sistema, CStr(FormScelta.Valore("P1")))
+        FormScelta.Dispose()
+        Return Risultato
 
     End Function
 

@@ -421,12 +421,14 @@ Friend Class CElenco
                 Dim tmp As String = TextEdit1.Text
                 Dim ok As Boolean = False
                 TextEdit1.Properties.Items.Clear()
+                listavalori.Clear()
                 Dim vals As List(Of Dictionary(Of String, Object)) = DB.RecuperaElenco(_Campo.Parametri("glist"), NT.Sistema, Errore)
                 For Each item As Dictionary(Of String, Object) In vals
-                    ' ok becomes True only when a reloaded raw "v" equals the remembered text.
+                    ' ok becomes True only when the shown form of a reloaded "v" equals the remembered text.
                     ' Only then is the text restored at the end.
-                    If item("v").ToString = tmp Then ok = True
-                    TextEdit1.Properties.Items.Add(NT.TRD(item("v").ToString))
+                    If NT.TRD(item("v").ToString) = tmp Then ok = True
+                    listavalori.Add(New CDati.CValoriElenco With {.Valore = item("v").ToString, .Descrizione = NT.TRD(item("v").ToString)})
+                    TextEdit1.Properties.Items.Add(listavalori(listavalori.Count - 1))
                 Next
                 ' Open pages are refreshed only when their first control is a CAnagrafica whose
                 ' table uses this same list as GGUIDListaColori.
@@ -449,6 +451,7 @@ Friend Class CElenco
                 End If
                 If ok Then TextEdit1.Text = tmp
             End If
+            fedit.Dispose()
         End If
     End Sub
 

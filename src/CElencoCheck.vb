@@ -475,7 +475,7 @@ Friend Class CElencoCheck
         ' Index 1 is the list-editor button, and index 0 is the drop-down.
         If e.Button.Index = 1 Then
 
-            Dim editor As New FEditorElenco
+            Using editor As New FEditorElenco
 
             editor.Campo = _Campo
             editor.ShowDialog()
@@ -488,15 +488,17 @@ Friend Class CElencoCheck
                 trovato = False
 
                 TextEdit1.Properties.Items.Clear()
+                listavalori.Clear()
 
                 Dim elencovalori As List(Of Dictionary(Of String, Object))
                 elencovalori = DB.RecuperaElenco(_Campo.Parametri("glist"), NT.Sistema, Errore)
 
                 For Each dv As Dictionary(Of String, Object) In elencovalori
-                    ' The previous text is restored only if it matches one of the reloaded codes
-                    ' exactly. Otherwise the text set by clearing the items stays.
-                    If dv("v").ToString = ElementoSelezionato Then trovato = True
-                    TextEdit1.Properties.Items.Add(dv("v").ToString)
+                    ' The previous text is restored only if it matches one of the reloaded
+                    ' descriptions exactly. Otherwise the text set by clearing the items stays.
+                    listavalori.Add(New CDati.CValoriElenco With {.Valore = dv("v").ToString, .Descrizione = NT.TRD(dv("v").ToString)})
+                    If listavalori(listavalori.Count - 1).Descrizione = ElementoSelezionato Then trovato = True
+                    TextEdit1.Properties.Items.Add(listavalori(listavalori.Count - 1))
                 Next
 
                 If Not IsNothing(FM.PaginaOpzioni) Then
@@ -509,6 +511,7 @@ Friend Class CElencoCheck
                 If trovato Then TextEdit1.Text = ElementoSelezionato
 
             End If
+            End Using
 
         End If
 

@@ -105,6 +105,7 @@ Partial Friend Class CLRipartitore
 
             CampoArrivo = MMain.NT.NPAR(CampoArrivo)
             CTabella1.VistaGriglia.BeginDataUpdate()
+            Try
 
             With CTabella1.TabellaDati
                 For Each r As DataRow In .Rows
@@ -121,7 +122,9 @@ Partial Friend Class CLRipartitore
                 Next
             End With
 
-            CTabella1.VistaGriglia.EndDataUpdate()
+            Finally
+                CTabella1.VistaGriglia.EndDataUpdate()
+            End Try
         Catch ex As Exception
             MMain.Errore.CodiceErrore = "E321B"
             MMain.Errore.MessaggioErrore = ex.Message
@@ -187,6 +190,7 @@ Partial Friend Class CLRipartitore
             Dim DataD As Date = RigaDettaglio(CampoData)
             ' Non-numeric text gives 0, which produces no rows.
             Dim ValoreD As Single = Val(RigaDettaglio(CampoValore))
+            If Ribalta Then ValoreD = -ValoreD
             Dim Confermato As Boolean = RigaDettaglio(CampoConferma)
 
             Dim tab As JArray = MMain.DB.RecuperaRipartitore(MMain.NT.Sistema, PrimaNota, MMain.Errore)

@@ -54,12 +54,16 @@ Class COpenAIZenrerex
             ' Length is the UTF-8 byte count, not the character count, because accented characters
             ' take more than one byte.
             request.ContentLength = postBytes.Length
-            Dim stream As Stream = request.GetRequestStream()
-            stream.Write(postBytes, 0, postBytes.Length)
-            stream.Close()
+            Using stream As Stream = request.GetRequestStream()
+                stream.Write(postBytes, 0, postBytes.Length)
+            End Using
 
-            Dim response As System.Net.HttpWebResponse = request.GetResponse()
-            Dim Risultato As String = New StreamReader(response.GetResponseStream(), System.Text.Encoding.UTF8).ReadToEnd()
+            Dim Risultato As String
+            Using response As System.Net.HttpWebResponse = request.GetResponse()
+                Using reader As New StreamReader(response.GetResponseStream(), System.Text.Encoding.UTF8)
+                    Risultato = reader.ReadToEnd()
+                End Using
+            End Using
             Dim ris As JObject = JsonConvert.DeserializeObject(Of JObject)(Risultato)
             ' Add throws if the reply already has "startdate" or "seconds". That error, like
             ' network errors, HTTP error statuses and unparsable JSON, ends in the AI1 KO object.

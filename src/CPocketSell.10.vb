@@ -289,7 +289,7 @@ Partial Class CPocketSell
                 If SCRIPT.Execute(FM, NT, DB, Dettaglio, errore) = False Then
                     ' If a script fails, the user is asked whether to close anyway. Answering No
                     ' stops here with nothing torn down.
-                    If MsgBox(errore.MessaggioErrore & vbCrLf & NT.TR("CLOSE") & "?", vbQuestion + vbYesNo + vbCritical, NomeProgramma) = MsgBoxResult.No Then
+                    If MsgBox(errore.MessaggioErrore & vbCrLf & NT.TR("CLOSE") & "?", vbYesNo + vbCritical, NomeProgramma) = MsgBoxResult.No Then
                         Return False
                     End If
                 End If
@@ -301,7 +301,7 @@ Partial Class CPocketSell
                     ' runs.
                     CType(SCRIPT.Script.Globals("dataview"), CLUA.DataView).Dettaglio = Dettaglio
                     If LUA.Esegui(SCRIPT, errore, True) = False Then
-                        If MsgBox(errore.MessaggioErrore & vbCrLf & NT.TR("CLOSE") & "?", vbQuestion + vbYesNo + vbCritical, NomeProgramma) = MsgBoxResult.No Then
+                        If MsgBox(errore.MessaggioErrore & vbCrLf & NT.TR("CLOSE") & "?", vbYesNo + vbCritical, NomeProgramma) = MsgBoxResult.No Then
                             Return False
                         End If
                     End If

@@ -220,6 +220,7 @@ Partial Friend Class CPocketSell
                 Dim FSC As New FSceltaCommenti With {.Tabella = Tabella, .Commento = Tabella.Commenti(0)}
 
                 FSC.ShowDialog()
+                FSC.Dispose()
 
             Else
                 '
@@ -317,7 +318,10 @@ Partial Friend Class CPocketSell
                             ' With a detail, the link goes through InserisciValoriCampi before
                             ' being escaped and started. Without a detail, the link text is used
                             ' as is.
-                            MMain.CE.InserisciValoriCampi(Dettaglio, Nothing, Nothing, Collegamento, CEspressioni.TipoFunzione.Nessuna, MMain.Errore, False, False)
+                            If Not MMain.CE.InserisciValoriCampi(Dettaglio, Nothing, Nothing, Collegamento, CEspressioni.TipoFunzione.Nessuna, MMain.Errore, False, False) Then
+                                Dettaglio.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                                Continue For
+                            End If
                         End If
                         ' Process.Start on a URI string opens it with the shell's default handler.
                         Process.Start(Uri.EscapeUriString(Collegamento))
@@ -436,6 +440,7 @@ Partial Friend Class CPocketSell
                             [DO].TabellaDB = TabellaDB
                             [DO].Etichetta = TabellaDB.EtichettaNuovo
                             FO.ShowDialog()
+                            FO.Dispose()
                         End If
                     ' Type 0 is accepted and does nothing. Types not listed here are skipped
                     ' silently.

@@ -265,7 +265,6 @@ Partial Friend Class CPocketSell
 									'controllo visibilità o nome duplicato
 									If NT.NPER(SCH(2)) And TabellaGiaInclusa.Contains(SCH(1)) = False Then
 										Schema2.Add(SCH)
-										TabellaGiaInclusa.Add(SCH(1))
 									End If
 								Next
 

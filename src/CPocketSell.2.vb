@@ -29,7 +29,10 @@ Friend Partial Class CPocketSell
 
         For Each Controllo As Control In ControlliHelp
 
+            Dim FontControllo As Font = Controllo.Font
             Contenitore.Controls.Remove(Controllo)
+            Controllo.Dispose()
+            If FontControllo IsNot Contenitore.Font Then FontControllo.Dispose()
 
         Next
 
@@ -125,7 +128,7 @@ Friend Partial Class CPocketSell
             Contenitore.Controls.Add(LabelDescriptionHelp)
             ControlliHelp.Add(LabelDescriptionHelp)
 
-            topHelp = LabelTypeHelp.Top + LabelTypeHelp.Height
+            topHelp = Math.Max(LabelTypeHelp.Top + LabelTypeHelp.Height, LabelDescriptionHelp.Top + LabelDescriptionHelp.Height)
 
         End If
 
@@ -334,9 +337,13 @@ Friend Partial Class CPocketSell
 
     Public Function ScalaImmagine(ImmagineIniziale As Byte(), Altezza As Integer, Larghezza As Integer, Optional SfondoBianco As Boolean = False) As Bitmap
 
-        Dim img As Image = Image.FromStream(New MemoryStream(ImmagineIniziale))
+        Using ms As New MemoryStream(ImmagineIniziale)
+            Using img As Image = Image.FromStream(ms)
 
-        Return ScalaImmagine(img, Larghezza, Altezza, SfondoBianco)
+                Return ScalaImmagine(img, Larghezza, Altezza, SfondoBianco)
+
+            End Using
+        End Using
 
     End Function
 
@@ -344,7 +351,9 @@ Friend Partial Class CPocketSell
 
         Dim img As Bitmap = New Bitmap(ImmagineIniziale)
 
-        Return ScalaImmagine(img, Larghezza, Altezza, SfondoBianco)
+        Dim Risultato As Bitmap = ScalaImmagine(img, Larghezza, Altezza, SfondoBianco)
+        If Risultato IsNot img Then img.Dispose()
+        Return Risultato
 
     End Function
 
@@ -364,21 +373,13 @@ Friend Partial Class CPocketSell
 
             If TargetWidth = 0 And TargetHeight > 0 Then
 
-                If ImmagineIniziale.Width >= ImmagineIniziale.Height Then
-                    TargetWidth = TargetHeight * (ImmagineIniziale.Width / ImmagineIniziale.Height)
-                Else
-                    TargetWidth = TargetHeight * (ImmagineIniziale.Height / ImmagineIniziale.Width)
-                End If
+                TargetWidth = TargetHeight * (ImmagineIniziale.Width / ImmagineIniziale.Height)
 
             End If
 
             If TargetWidth > 0 And TargetHeight = 0 Then
 
-                If ImmagineIniziale.Width >= ImmagineIniziale.Height Then
-                    TargetHeight = TargetWidth * (ImmagineIniziale.Height / ImmagineIniziale.Width)
-                Else
-                    TargetHeight = TargetWidth * (ImmagineIniziale.Width / ImmagineIniziale.Height)
-                End If
+                TargetHeight = TargetWidth * (ImmagineIniziale.Height / ImmagineIniziale.Width)
 
             End If
 
@@ -612,7 +613,7 @@ Friend Partial Class CPocketSell
                                 ' The field holds JSON whose "gguidfile" names the stored file.
                                 ' Empty values are skipped, and any error for one row is swallowed
                                 ' so the remaining rows are still processed.
-                                If Riga_Analizzo(Contenuto(1)) <> "" Then
+                                If Riga_Analizzo(Contenuto(1)).ToString() <> "" Then
 
                                     Try
 
@@ -623,11 +624,14 @@ Friend Partial Class CPocketSell
                                         If Not IsNothing(ImgBuffer) Then
 
                                             ms = New IO.MemoryStream(ImgBuffer)
-                                            Image.FromStream(ms)
+                                            Image.FromStream(ms).Dispose()
                                             Immagine = New Bitmap(ms)
                                             ' The same DimensioneThumb is passed for both sides,
                                             ' so every thumbnail is bounded by a square.
-                                            Immagine = ScalaImmagine(Immagine, Sistema.DimensioneThumb, Sistema.DimensioneThumb, False)
+                                            Dim Scalata As Bitmap = ScalaImmagine(Immagine, Sistema.DimensioneThumb, Sistema.DimensioneThumb, False)
+                                            Immagine.Dispose()
+                                            ms.Dispose()
+                                            Immagine = Scalata
 
                                             Dim Comando As String = "UPDATE " & Contenuto(0) & " SET thumb_" & Contenuto(1) & "=@immagine WHERE gguid='" & Replace(Riga_Analizzo("gguid").ToString(), "'", "''") & "'"
                                             ' OleDb binds parameters by position, so for SQL
@@ -644,6 +648,8 @@ Friend Partial Class CPocketSell
                                             Image_par.Value = Bytes
                                             cmd.Parameters.Add(Image_par)
                                             cmd.ExecuteNonQuery()
+                                            cmd.Dispose()
+                                            Immagine.Dispose()
 
                                         End If
 

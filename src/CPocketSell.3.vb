@@ -94,7 +94,7 @@ Partial Friend Class CPocketSell
             End If
             If type_packet = 1 Then
 
-                Dim FNS As New FStart
+                Using FNS As New FStart
                 FNS.FileTemplate = PercorsoFile
                 FNS.Storia = FStart.TipoStoria.AggiungiTemplateDAFile
                 FNS.ShowDialog()
@@ -125,6 +125,7 @@ Partial Friend Class CPocketSell
                     FM.ApriDatabase(FNS.SSistema.NomeSistema, NT.AccountAttuale, controllonuovo)
                     Sistema = FNS.SSistema
                 End If
+                End Using
 
             ElseIf type_packet = 2 Then
                 If Not NT.ControllaSuperSeme(Pacchetto, errore) Then
@@ -311,6 +312,7 @@ Partial Friend Class CPocketSell
                 File.WriteAllText(PercorsoFile, json)
             ElseIf LCase(infofile.EstensioneFile) = EstensionePacchetto Then
                 Dim zip As New ZipFile
+                Try
                 If Not IsNothing(listafilecampi) Then
                     ' Attachments must be added before serializing, because this call adds the
                     ' "file" list to Pacchetto.
@@ -330,6 +332,9 @@ Partial Friend Class CPocketSell
                 zip.Save(PercorsoFile)
                 zip.Dispose()
                 zip = Nothing
+                Finally
+                    If zip IsNot Nothing Then zip.Dispose()
+                End Try
             ElseIf LCase(infofile.EstensioneFile) = "ec" & LCase(EstensionePacchetto) Then
                 Dim json As String = JsonConvert.SerializeObject(Pacchetto)
                 File.WriteAllText(PercorsoFile, json, Encoding.UTF8)

@@ -110,10 +110,23 @@ Partial Friend Class CPocketSell
 
     Public Function IncollaRigheTabellaGenerica(ByVal Tabella As CTabella, ByRef errore As CErrore) As Boolean
         errore.Reset()
+        Dim InAggiornamento As Boolean = False
         Try
             ' Grid refresh is suspended while rows are removed and re-added.
             Tabella.VistaGriglia.BeginDataUpdate()
+            InAggiornamento = True
             Dim NuoveRighe As New List(Of System.Data.DataRow)
+
+            ' The copied rows' values are taken before any row is moved below, since the copied
+            ' rows can be among the moved ones. A row deleted since copying is skipped.
+            Dim Sorgenti As New List(Of System.Data.DataRow)
+            For Each rc As System.Data.DataRow In RigheCopiate
+                If rc.RowState <> DataRowState.Deleted Then
+                    Dim cr As System.Data.DataRow = rc.Table.NewRow
+                    cr.ItemArray = rc.ItemArray
+                    Sorgenti.Add(cr)
+                End If
+            Next
 
             ' Rows after the focused one are cloned and removed so the pasted rows are appended
             ' directly after it, and the clones are added back at the end. With no focused row,
@@ -143,9 +156,7 @@ Partial Friend Class CPocketSell
                 Next
             End If
 
-            ' RigheCopiate holds references to the source rows, so values are read at paste time.
-            ' A row whose state has become Deleted since copying is skipped.
-            For Each riga In RigheCopiate
+            For Each riga In Sorgenti
                 If riga.RowState <> DataRowState.Deleted Then
                     Dim rig As System.Data.DataRow = Tabella.AggiungiRiga(True)
                     For Each col As System.Data.DataColumn In riga.Table.Columns
@@ -175,11 +186,12 @@ Partial Friend Class CPocketSell
                 Next
             End If
 
-            Tabella.VistaGriglia.EndDataUpdate()
         Catch ex As Exception
             errore.CodiceErrore = "E365"
             errore.MessaggioErrore = ex.Message
             Return False
+        Finally
+            If InAggiornamento Then Tabella.VistaGriglia.EndDataUpdate()
         End Try
 
         Return True
@@ -194,8 +206,10 @@ Partial Friend Class CPocketSell
     ''' <returns></returns>
     Public Function IncollaRigheTabella(ByVal Tabella As CTabella, ByRef errore As CErrore) As Boolean
         errore.Reset()
+        Dim InAggiornamento As Boolean = False
         Try
             Tabella.VistaGriglia.BeginDataUpdate()
+            InAggiornamento = True
             Dim NuoveRighe As New List(Of System.Data.DataRow)
 
             ' The reordering works as in IncollaRigheTabellaGenerica: rows after the focused one
@@ -285,11 +299,12 @@ Partial Friend Class CPocketSell
             Next
 
             If Not Tabella.ForzaRicalcoloEspressioni(errore) Then Return False
-            Tabella.VistaGriglia.EndDataUpdate()
         Catch ex As Exception
             errore.CodiceErrore = "E291"
             errore.MessaggioErrore = ex.Message
             Return False
+        Finally
+            If InAggiornamento Then Tabella.VistaGriglia.EndDataUpdate()
         End Try
 
         Return True
@@ -297,8 +312,10 @@ Partial Friend Class CPocketSell
 
     Public Function InserisciRiga(ByVal Tabella As CTabella, ByRef errore As CErrore) As Boolean
         errore.Reset()
+        Dim InAggiornamento As Boolean = False
         Try
             Tabella.VistaGriglia.BeginDataUpdate()
+            InAggiornamento = True
             Dim NuoveRighe As New List(Of System.Data.DataRow)
 
             Dim RigaCorrente As System.Data.DataRow = Tabella.VistaGriglia.GetDataRow(Tabella.VistaGriglia.FocusedRowHandle)
@@ -349,11 +366,12 @@ Partial Friend Class CPocketSell
             Next
 
             If Not Tabella.ForzaRicalcoloEspressioni(errore) Then Return False
-            Tabella.VistaGriglia.EndDataUpdate()
         Catch ex As Exception
             errore.CodiceErrore = "E366"
             errore.MessaggioErrore = ex.Message
             Return False
+        Finally
+            If InAggiornamento Then Tabella.VistaGriglia.EndDataUpdate()
         End Try
 
         Return True

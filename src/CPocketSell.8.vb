@@ -121,7 +121,7 @@ Partial Friend Class CPocketSell
             N = N - 1
         Loop
 
-        PercorsoFileMontato(3) = Mid(PercorsoFileMontato(1), N + 1)
+        PercorsoFileMontato(3) = If(N > 0, Mid(PercorsoFileMontato(1), N + 1), "")
 
         If N > 0 Then
             PercorsoFileMontato(4) = Left(PercorsoFileMontato(1), N - 1)
@@ -138,7 +138,7 @@ Partial Friend Class CPocketSell
         DatFileMontato.NomeFile = PercorsoFileMontato(4)
         DatFileMontato.PercorsoFile = PercorsoFileMontato(2)
 
-        DatFileMontato.NomeFileCompleto = DatFileMontato.NomeFile & "." & DatFileMontato.EstensioneFile
+        DatFileMontato.NomeFileCompleto = PercorsoFileMontato(1)
 
         Return DatFileMontato
     End Function
@@ -149,7 +149,11 @@ Partial Friend Class CPocketSell
 
             TempsFile = Directory.GetFiles(Mid(PercorsoTemp, 1, Len(PercorsoTemp) - 1))
             For P As Integer = 0 To UBound(TempsFile)
-                File.Delete(TempsFile(P))
+                Try
+                    File.Delete(TempsFile(P))
+                Catch exFile As Exception
+                    Debug.WriteLine(exFile.Message)
+                End Try
             Next
         Catch ex As Exception
         End Try
@@ -162,7 +166,11 @@ Partial Friend Class CPocketSell
 
             TempsFile = Directory.GetFiles(Mid(PercorsoTempUpdate, 1, Len(PercorsoTempUpdate) - 1))
             For P As Integer = 0 To UBound(TempsFile)
-                File.Delete(TempsFile(P))
+                Try
+                    File.Delete(TempsFile(P))
+                Catch exFile As Exception
+                    Debug.WriteLine(exFile.Message)
+                End Try
             Next
         Catch ex As Exception
         End Try

@@ -133,8 +133,8 @@ Partial Class CPocketSell
             ' unopened if the file is missing, or Nothing on error.
             _PercorsoCNP = value
             Try
+                If CNPRINTER IsNot Nothing AndAlso CNPRINTER.State <> 0 Then CNPRINTER.Close()
                 CNPRINTER = New OleDbConnection
-                If CNPRINTER.State <> 0 Then CNPRINTER.Close()
                 If IO.File.Exists(_PercorsoCNP) Then
                     CNPRINTER.ConnectionString = "Provider= Microsoft.Jet.OLEDB.4.0;Data Source=" & _PercorsoCNP & ";Persist Security Info=False;Jet OLEDB:Database Password=DB_PASSWORD_PLACEHOLDER"
                     CNPRINTER.Open()
@@ -155,8 +155,8 @@ Partial Class CPocketSell
             ' and State.
             _PercorsoMCP = value
             Try
+                If CNMCP IsNot Nothing AndAlso CNMCP.State <> 0 Then CNMCP.Close()
                 CNMCP = New OleDbConnection
-                If CNMCP.State <> 0 Then CNMCP.Close()
                 If IO.File.Exists(_PercorsoMCP) Then
                     CNMCP.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _PercorsoMCP & ";Persist Security Info=False;Jet OLEDB:Database Password=DB_PASSWORD_PLACEHOLDER"
                     CNMCP.Open()
@@ -259,6 +259,7 @@ Partial Class CPocketSell
     RimpiazzaCaratteri.Add("ù", "u")
     RimpiazzaCaratteri.Add("ú", "u")
     RimpiazzaCaratteri.Add("û", "u")
+    RimpiazzaCaratteri.Add("ü", "u")
     RimpiazzaCaratteri.Add("ý", "y")
     RimpiazzaCaratteri.Add("þ", "b")
     RimpiazzaCaratteri.Add("ÿ", "y")
@@ -280,7 +281,7 @@ Partial Class CPocketSell
     RimpiazzaCaratteri.Add("<", "")
     RimpiazzaCaratteri.Add("=", "")
     RimpiazzaCaratteri.Add(">", "")
-    RimpiazzaCaratteri.Add("? ", "")
+    RimpiazzaCaratteri.Add("?", "")
     RimpiazzaCaratteri.Add("@", "")
     RimpiazzaCaratteri.Add("[", "")
     RimpiazzaCaratteri.Add("\", "")

@@ -179,7 +179,11 @@ Partial Friend Class CPocketSell
                                     If Val.Type = DataType.Number Then
                                         Ritorno.Add(Replace(Dizio.Keys(X).ToString, """", ""), Val.Number)
                                     Else
-                                        Ritorno.Add(Replace(Dizio.Keys(X).ToString, """", ""), Val.String)
+                                        If Val.Type = DataType.Boolean Then
+                                            Ritorno.Add(Replace(Dizio.Keys(X).ToString, """", ""), Val.Boolean)
+                                        Else
+                                            Ritorno.Add(Replace(Dizio.Keys(X).ToString, """", ""), Val.String)
+                                        End If
                                     End If
                                 End If
 

@@ -49,6 +49,7 @@ Friend Class CPromemoria
 
                 'Barra Collassabile menu
                 AccordionControl2.BeginUpdate()
+                Try
 
                 'Rimuovo le voci se già presenti caricate precedentemente
                 For Each c As AccordionControlElement In Elenco
@@ -77,7 +78,9 @@ Friend Class CPromemoria
                     Elenco.Add(grp)
                 Next dr
 
-                AccordionControl2.EndUpdate()
+                Finally
+                    AccordionControl2.EndUpdate()
+                End Try
 
             End If
 

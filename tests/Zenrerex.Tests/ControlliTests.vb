@@ -271,6 +271,12 @@ Public Class ControlliTests
         Premi(Console.ButtonEdit1, 0)
         Assert.Equal("NO SQL UPDATE/INSERT/DELETE/DROP!", Editor.LabelErrore.Text)
         Assert.Equal(2, MMain.NT.Sistema.Tabella("SELECT * FROM so_lists").Rows.Count)
+        ' So is a change of the schema.
+        Editor.LabelErrore.Text = ""
+        Console.ButtonEdit1.Text = "CREATE TABLE t1 (a INT)"
+        Premi(Console.ButtonEdit1, 0)
+        Assert.Equal("NO SQL UPDATE/INSERT/DELETE/DROP!", Editor.LabelErrore.Text)
+        Assert.Null(MMain.NT.Sistema.Tabella("SELECT * FROM t1"))
         Editor.Dispose()
         Chiudi()
     End Sub

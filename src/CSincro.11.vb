@@ -107,8 +107,8 @@ Partial Friend Class CSincro
                 sql &= "'',"
                 sql &= "0,"
                 sql &= "'" & MMain.NT.CONVAP(Utente.Item("username").ToString) & "',"
-                sql &= ValoreNumericoSQL(Param.Item("is_admin").ToString) & ","
                 sql &= ValoreNumericoSQL(Param.Item("is_user").ToString) & ","
+                sql &= ValoreNumericoSQL(Param.Item("is_admin").ToString) & ","
                 sql &= "'" & MMain.NT.CONVAP(Utente.Item("param").ToString) & "',"
                 sql &= "'" & MMain.NT.CONVAP(Utente.Item("username").ToString) & "',"
                 sql &= "-1,"
@@ -466,9 +466,15 @@ Partial Friend Class CSincro
             End If
             richiesta.ContentType = "application/json"
             Dim risposta As Net.HttpWebResponse = richiesta.GetResponse()
-            Dim output As System.IO.StreamReader = New System.IO.StreamReader(risposta.GetResponseStream(), System.Text.Encoding.Default)
-            Dim Result As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(output.ReadToEnd)
-            output.Close() : risposta.Close() : output.Dispose() : risposta.Dispose()
+            Dim output As System.IO.StreamReader = Nothing
+            Dim Result As Dictionary(Of String, Object)
+            Try
+                output = New System.IO.StreamReader(risposta.GetResponseStream(), System.Text.Encoding.UTF8)
+                Result = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(output.ReadToEnd)
+            Finally
+                If output IsNot Nothing Then output.Close() : output.Dispose()
+                risposta.Close() : risposta.Dispose()
+            End Try
             risposta = Nothing : richiesta = Nothing
 
             If Result.Item("result") = "KO" Then

@@ -123,6 +123,8 @@ Public Class SincroTests
         Assert.True(A.EseguiSQL("INSERT INTO so_forms (gguid, ind, tid, eli, arc, tablename, formtype, formlabel, displayable, clienttype) VALUES ('m1', 1, " & MMain.NT.NTID & ", 0, 0, 'clienti', 2, 'Customers', -1, 3)", Errore, "T1"), Errore.MessaggioErrore)
         Assert.True(MMain.DB.InserisciFile(A, "*welcome*", "welcome", "welcome.png", New Bitmap(4, 4), CDati.CTEMPFile.TipoFile.Immagine, MMain.NT.NTID, Errore), Errore.MessaggioErrore)
         Assert.True(New CSincro().Sincronizza(AccountA, A, Errore), Errore.MessaggioErrore)
+        ' A guest given basic options only.
+        Assert.NotNull(New CSincro().AggiungiAccountOspite(AccountA, A, "basic@mail.example", 0, New Dictionary(Of String, Object) From {{"is_user", 1}}, Errore))
 
         ' Program B: the same account in another folder opens the cloud database as its login lists it (FMain.ApriDatabase).
         Programma(Path.Combine(Cartella, "B"))
@@ -133,8 +135,12 @@ Public Class SincroTests
         Assert.True(MMain.DB.CreaDataBaseBase(B, "", "", True, Errore, True), Errore.MessaggioErrore)
         Dim Nome = Function() B.Tabella("SELECT nome FROM clienti WHERE gguid=?", Riga("gguid")).Rows.Cast(Of DataRow).Select(Function(R) R("nome")).SingleOrDefault
         Dim Sincronizza = Sub(S As CSistema, Account As CPocketSell.CSettaggi) Assert.True(New CSincro().Sincronizza(Account, S, Errore), Errore.MessaggioErrore)
+        ' The owner's sign-in gives it the admin options, so its first download brings the users too.
+        B.OpzioniAdmin = True
         Sincronizza(B, AccountB)
         Assert.Equal("Rossi", Nome())
+        ' The guest's rights come down as given.
+        Assert.Equal({1, 0}, B.Tabella("SELECT optionsbase, optionsadmin FROM so_localusers WHERE username='basic@mail.example'").Rows(0).ItemArray.Select(Function(V) CInt(V)))
         Assert.Equal(1, B.Tabella("SELECT gguid FROM so_forms WHERE formlabel='Customers'").Rows.Count)
         ' After the first download the welcome images come down too (FMain.ApriDatabase).
         Assert.True(New CSincro().ScaricaWelcome(AccountB, B))

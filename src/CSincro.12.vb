@@ -446,16 +446,18 @@ Partial Friend Class CSincro
             response = CType(request.GetResponse(), HttpWebResponse)
 
             Dim reader As New StreamReader(response.GetResponseStream,
-                    System.Text.Encoding.Default)
+                    System.Text.Encoding.UTF8)
 
             Dim PostResponse As Dictionary(Of String, Object)
-            PostResponse = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(reader.ReadToEnd())
+            Try
+                PostResponse = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(reader.ReadToEnd())
+            Finally
+                reader.Close()
+                response.Close()
 
-            reader.Close()
-            response.Close()
-
-            reader.Dispose()
-            response.Dispose()
+                reader.Dispose()
+                response.Dispose()
+            End Try
 
             response = Nothing
 

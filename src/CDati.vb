@@ -391,7 +391,7 @@ Friend Class CDati
     End Function
 
     ''' <summary>A counter value in its mask: the run of '#' takes the number, zero-padded to its length.</summary>
-    Public Function FormattaMascheraContatore(Valore As Single, Maschera As String) As String
+    Public Function FormattaMascheraContatore(Valore As Double, Maschera As String) As String
         Dim Numero As String = CLng(Valore).ToString
         If IsNothing(Maschera) OrElse InStr(Maschera, "#") = 0 Then Return Maschera & Numero
         Dim Inizio As Integer = InStr(Maschera, "#")

@@ -115,6 +115,7 @@ Partial Friend Class CSincro
                         Catch ex As Exception
                             errore.CodiceErrore = "E267"
                             errore.MessaggioErrore = ex.Message
+                            Return False
                         End Try
                     End If
                 Next
@@ -502,10 +503,9 @@ Partial Friend Class CSincro
                 Return Nothing
             Else
                 Dim counter As JObject = DirectCast(objects("counter"), JObject)
-                ' The counter value is converted to Single, which stores integers exactly only up
-                ' to 16,777,216. A value of 16,777,217 comes back as 16,777,216 in both "valore"
-                ' and "numero".
-                Dim risultato As New Dictionary(Of String, Object) From {{"valore", DB.FormattaMascheraContatore(CSng(counter("countervalue")), counter("countermask").ToString)}, {"numero", CSng(counter("countervalue"))}, {"maschera", counter("countermask").ToString}}
+                ' The counter value is converted to Double, which stores integers exactly up to
+                ' 2^53, so consecutive values stay distinct in both "valore" and "numero".
+                Dim risultato As New Dictionary(Of String, Object) From {{"valore", DB.FormattaMascheraContatore(CDbl(counter("countervalue")), counter("countermask").ToString)}, {"numero", CDbl(counter("countervalue"))}, {"maschera", counter("countermask").ToString}}
                 ' TimeZone.ToLocalTime treats an Unspecified or UTC value as UTC and leaves a
                 ' Local one unchanged. A server time of 10:00 UTC is returned as 11:00 in a UTC+1
                 ' zone.

@@ -37,12 +37,17 @@ Partial Friend Class CSincro
             stream.Write(data, 0, data.Length)
             stream.Close()
             Dim response = request.GetResponse()
-            Dim streamReader = New StreamReader(response.GetResponseStream, Encoding.Default)
-            Dim valori As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(streamReader.ReadToEnd())
-            streamReader.Close()
-            response.Close()
-            streamReader.Dispose()
-            response.Dispose()
+            Dim streamReader As StreamReader = Nothing
+            Dim valori As Dictionary(Of String, Object) = Nothing
+            Try
+                streamReader = New StreamReader(response.GetResponseStream, Encoding.UTF8)
+                valori = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(streamReader.ReadToEnd())
+            Finally
+                If streamReader IsNot Nothing Then
+                    streamReader.Dispose()
+                End If
+                response.Dispose()
+            End Try
             response = Nothing
             stream.Dispose()
             stream = Nothing
@@ -197,6 +202,7 @@ Partial Friend Class CSincro
         Catch ex As Exception
             errore.CodiceErrore = "E061"
             errore.MessaggioErrore = ex.Message
+            Return False
         End Try
         Return True
     End Function

@@ -40,7 +40,7 @@ Partial Friend Class CSincro
                 TabelleEstratte = New List(Of String)
 
                 'Solo se è una pagina di lista o un dettaglios, non una DashBoard...
-                If dt.Rows(0)("formtype") <> CDati.TipoModulo.DashBoard And dt.Rows(0)("tablename") <> "" Then
+                If dt.Rows(0)("formtype") <> CDati.TipoModulo.DashBoard AndAlso dt.Rows(0)("tablename") <> "" Then
                     Dim itab = EstraiTabella(Sistema, dt.Rows(0)("tablename"), EsportazioneProfonda, False, errore)
                     If IsNothing(itab) Then Return Nothing
                     For Each l_t In itab("tables")

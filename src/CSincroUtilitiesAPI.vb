@@ -39,13 +39,16 @@ Partial Friend Class CSincro
             Dim response As HttpWebResponse = request.GetResponse()
             Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
             Dim ret As New Dictionary(Of String, Object)
-            Dim strResponse As String = responseStream.ReadToEnd()
-            ' Nested JSON objects deserialize as JObject and scalars as boxed values. So
-            ' ret("error") is late-bound to Boolean and ret("db") casts to JObject. A missing key
-            ' throws and ends in the catch below.
-            ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strResponse)
-            responseStream.Close()
-            response.Close()
+            Try
+                Dim strResponse As String = responseStream.ReadToEnd()
+                ' Nested JSON objects deserialize as JObject and scalars as boxed values. So
+                ' ret("error") is late-bound to Boolean and ret("db") casts to JObject. A missing key
+                ' throws and ends in the catch below.
+                ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strResponse)
+            Finally
+                responseStream.Close()
+                response.Close()
+            End Try
             responseStream.Dispose()
             response.Dispose()
             response = Nothing
@@ -100,8 +103,13 @@ Partial Friend Class CSincro
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(url)
             Dim response As HttpWebResponse = request.GetResponse()
             Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
-            Dim ret As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(responseStream.ReadToEnd())
-            response.Close()
+            Dim ret As Dictionary(Of String, Object)
+            Try
+                ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(responseStream.ReadToEnd())
+            Finally
+                responseStream.Close()
+                response.Close()
+            End Try
             ' True only when the server answers with an error flagged label_duplicate. A normal
             ' answer, any other error and any exception all give False, and errore is never
             ' filled.
@@ -166,10 +174,13 @@ Partial Friend Class CSincro
 
             Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
             Dim ret As New Dictionary(Of String, Object)
-            Dim strResponse As String = responseStream.ReadToEnd()
-            ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strResponse)
-            responseStream.Close()
-            response.Close()
+            Try
+                Dim strResponse As String = responseStream.ReadToEnd()
+                ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strResponse)
+            Finally
+                responseStream.Close()
+                response.Close()
+            End Try
             responseStream.Dispose()
             response.Dispose()
             response = Nothing
@@ -240,10 +251,13 @@ Partial Friend Class CSincro
             Dim response As HttpWebResponse = request.GetResponse()
             Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
             Dim ret As New Dictionary(Of String, Object)
-            Dim strResponse As String = responseStream.ReadToEnd()
-            ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strResponse)
-            responseStream.Close()
-            response.Close()
+            Try
+                Dim strResponse As String = responseStream.ReadToEnd()
+                ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strResponse)
+            Finally
+                responseStream.Close()
+                response.Close()
+            End Try
             responseStream.Dispose()
             response.Dispose()
             response = Nothing
@@ -338,10 +352,13 @@ Partial Friend Class CSincro
             Dim response As HttpWebResponse = request.GetResponse()
             Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
             Dim ret As New Dictionary(Of String, Object)
-            Dim strResponse As String = responseStream.ReadToEnd()
-            ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strResponse)
-            responseStream.Close()
-            response.Close()
+            Try
+                Dim strResponse As String = responseStream.ReadToEnd()
+                ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strResponse)
+            Finally
+                responseStream.Close()
+                response.Close()
+            End Try
             responseStream.Dispose()
             response.Dispose()
             response = Nothing
@@ -395,10 +412,13 @@ Partial Friend Class CSincro
             Dim response As HttpWebResponse = request.GetResponse()
             Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
             Dim ret As New Dictionary(Of String, Object)
-            Dim strResponse As String = responseStream.ReadToEnd()
-            ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strResponse)
-            responseStream.Close()
-            response.Close()
+            Try
+                Dim strResponse As String = responseStream.ReadToEnd()
+                ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strResponse)
+            Finally
+                responseStream.Close()
+                response.Close()
+            End Try
             responseStream.Dispose()
             response.Dispose()
             response = Nothing
@@ -448,10 +468,13 @@ Partial Friend Class CSincro
             Dim response As HttpWebResponse = request.GetResponse()
             Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
             Dim ret As New Dictionary(Of String, Object)
-            Dim strResponse As String = responseStream.ReadToEnd()
-            ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strResponse)
-            responseStream.Close()
-            response.Close()
+            Try
+                Dim strResponse As String = responseStream.ReadToEnd()
+                ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strResponse)
+            Finally
+                responseStream.Close()
+                response.Close()
+            End Try
             responseStream.Dispose()
             response.Dispose()
             response = Nothing
@@ -523,10 +546,13 @@ Partial Friend Class CSincro
             Dim response As HttpWebResponse = request.GetResponse()
             Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
             Dim ret As New Dictionary(Of String, Object)
-            Dim strResponse As String = responseStream.ReadToEnd()
-            ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strResponse)
-            responseStream.Close()
-            response.Close()
+            Try
+                Dim strResponse As String = responseStream.ReadToEnd()
+                ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(strResponse)
+            Finally
+                responseStream.Close()
+                response.Close()
+            End Try
             responseStream.Dispose()
             response.Dispose()
             response = Nothing

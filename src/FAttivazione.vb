@@ -33,6 +33,11 @@ Friend Class FAttivazione
     Label1.Text = MMain.NT.TR("INSERTCODEVIAMAIL") + ControlChars.CrLf + " (" + Username + ")"
     Timer2.Enabled = True
   End Sub
+  Private Sub FAttivazione_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
+    Timer1.Stop()
+    Timer2.Stop()
+  End Sub
+
   Private Sub NavChiudi_ElementClick(sender As Object, e As NavElementEventArgs) Handles NavChiudi.ElementClick
     Me.Close()
   End Sub

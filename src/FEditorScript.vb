@@ -161,7 +161,7 @@ Friend Class FEditorScript
             SD.FileName = MMain.NT.RimpiazzaCaratteriVietati(Label1.Text) & ".rtf"
             Dim R As DialogResult = SD.ShowDialog
             If SD.FileName = "" Or R <> DialogResult.OK Then Exit Sub
-            RC.SaveToFile(SD.FileName, System.Text.Encoding.UTF8)
+            System.IO.File.WriteAllText(SD.FileName, RC.Rtf)
         ElseIf Tag = "ESPORTATXT" Then
             Dim SD As SaveFileDialog = New SaveFileDialog
             SD.Filter = MMain.NT.TR("FILETYPETXT")
@@ -182,6 +182,7 @@ Friend Class FEditorScript
             PLK.Margins.Top = 38
             PLK.Margins.Bottom = 38
             PLK.CreateDocument(True)
+            PLK.ShowPreview()
         End If
         Exit Sub
     End Sub

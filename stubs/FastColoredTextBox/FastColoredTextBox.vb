@@ -36,6 +36,24 @@ Namespace FastColoredTextBoxNS
             IO.File.WriteAllText(fileName, testo, enc)
         End Sub
 
+        ''' <summary>The text as an RTF document, in plain text style (the stand-in keeps no colours).</summary>
+        Public ReadOnly Property Rtf As String
+            Get
+                Dim Documento As New System.Text.StringBuilder("{\rtf1\ansi\deff0{\fonttbl{\f0\fmodern Consolas;}}\f0 ")
+                For Each c As Char In Text.Replace(vbCrLf, vbLf)
+                    Select Case c
+                        Case "\"c, "{"c, "}"c : Documento.Append("\"c).Append(c)
+                        Case vbLf(0) : Documento.Append("\par" & vbCrLf)
+                        Case vbTab(0) : Documento.Append("\tab ")
+                        Case Else
+                            Dim Codice As Integer = AscW(c)
+                            If Codice < 128 Then Documento.Append(c) Else Documento.Append("\u" & If(Codice > 32767, Codice - 65536, Codice) & "?")
+                    End Select
+                Next
+                Return Documento.Append("}"c).ToString()
+            End Get
+        End Property
+
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
 

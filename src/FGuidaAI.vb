@@ -62,7 +62,7 @@ Public Class FGuidaAI
 
     Private Sub Core_NewWindowRequested(sender As Object, e As Microsoft.Web.WebView2.Core.CoreWebView2NewWindowRequestedEventArgs)
         Dim From_link As String = e.Uri
-        e.Handled = Not ControllaLink(From_link)
+        e.Handled = ControllaLink(From_link)
     End Sub
 
     Private Sub WebView_NavigationStarting(sender As Object, e As Microsoft.Web.WebView2.Core.CoreWebView2NavigationStartingEventArgs)
@@ -127,7 +127,7 @@ Public Class FGuidaAI
     Public Async Sub InizializzaWeb()
         Try
             ' This runs from the constructor without being awaited, so the form shows before the
-            ' page loads. Any error is swallowed and leaves the view blank.
+            ' page loads. Any error is shown in a message box.
             Await WebView21.EnsureCoreWebView2Async(Nothing)
             ' Impostazione del colore di sfondo a bianco
             WebView21.DefaultBackgroundColor = Color.White
@@ -170,6 +170,7 @@ Public Class FGuidaAI
 
             Await NavigatePostAsync(WebView21, "https://assistant.example/chat", postData)
         Catch ex As Exception
+            MessageBox.Show("Errore inizializzazione WebView2: " & ex.Message)
         End Try
     End Sub
 

@@ -405,6 +405,11 @@ Partial Class FMain
 
                                 Command.Parameters.Add(N)
                                 Command.ExecuteNonQuery()
+                                Command.Dispose()
+                                Immagine.Dispose()
+                                theImage.Dispose()
+                                imageFromStream.Dispose()
+                                MM.Dispose()
                             End If
                         End If
 

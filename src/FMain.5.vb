@@ -42,7 +42,7 @@ Partial Friend Class FMain
                             Dim Contenuto() As Byte = Sincro.ScaricaFile(MMain.NT.AccountMCP(MMain.NT.AccountAttuale), MMain.NT.Sistema, "info", JSON("gguidfile"), False, Errore)
                             If Not IsNothing(Contenuto) Then
                                 Dim img As Image = Image.FromStream(New IO.MemoryStream(Contenuto))
-                                If Not MMain.DB.InserisciFile(MMain.NT.Sistema, "info", JSON("gguidfile").ToString, JSON("nomefile").ToString, img, CDati.CTEMPFile.TipoFile.Immagine, MMain.NT.NTID, Errore) Then VisualizzaErrore(Errore.MessaggioErrore) : Exit Sub
+                                If Not MMain.DB.InserisciFile(MMain.NT.Sistema, "info", JSON("gguidfile").ToString, JSON("nomefile").ToString, img, CDati.CTEMPFile.TipoFile.Immagine, MMain.NT.NTID, Errore) Then VisualizzaErrore(Errore.MessaggioErrore)
                             End If
                             Me.Cursor = Cursors.Default
                             ' The downloaded file is stored locally first and then read back, so
@@ -74,10 +74,11 @@ Partial Friend Class FMain
 
     Function ImmagineLogo(array As Byte()) As Image
 
-        Dim img As Image = Image.FromStream(New MemoryStream(array))
-        ' Height is fixed at 28 and the other size keeps the aspect ratio. For example, a 300×100
-        ' image gives 28 and 84.
-        Return MMain.NT.ScalaImmagine(array, 28, 28 * img.Width / img.Height)
+        Using ms As New MemoryStream(array), img As Image = Image.FromStream(ms)
+            ' Height is fixed at 28 and the other size keeps the aspect ratio. For example, a 300×100
+            ' image gives 28 and 84.
+            Return MMain.NT.ScalaImmagine(array, 28, 28 * img.Width / img.Height)
+        End Using
 
     End Function
 
@@ -130,7 +131,7 @@ Partial Friend Class FMain
                         End If
                         For Each Opzione As IOpzioni In PaginaOpzioni.PannelliOpzioni
                             If Opzione.MODATT Then
-                                If Not Opzione.Salva(errore) Then VisualizzaErrore(errore.MessaggioErrore) : Return False
+                                If Not Opzione.Salva(errore) Then VisualizzaErrore(errore.MessaggioErrore) : errore.Reset() : Return False
                             End If
                         Next
                     End If
@@ -152,6 +153,7 @@ Partial Friend Class FMain
 
     Public Sub SelezioneVoceMenu(Voce As CVoceMenu)
         Errore.Reset()
+        Dim InAggiornamento As Boolean = False
         Try
             Cursor = Cursors.WaitCursor
             If Not SalvaPagineSpeciali(Errore) Then
@@ -163,6 +165,7 @@ Partial Friend Class FMain
                 Exit Sub
             End If
             AccordionControl1.BeginUpdate()
+            InAggiornamento = True
             For Each v As CVoceMenu In VociMenu
                 If v.Equals(Voce) Then
                     ' The accordion selection moves only for entries with an archive or bin
@@ -286,6 +289,9 @@ Partial Friend Class FMain
         Catch ex As Exception
             Errore.CodiceErrore = "E101B"
             Errore.MessaggioErrore = ex.Message
+            If InAggiornamento Then AccordionControl1.EndUpdate()
+            Cursor = Cursors.Default
+            VisualizzaErrore(Errore.MessaggioErrore)
         End Try
     End Sub
 
@@ -468,8 +474,8 @@ Partial Friend Class FMain
         errore.Reset()
         Try
             Dim Dettaglio = CaricaDettaglioSchema(NomeTabella, GGUID, GGUIDSchema, errore)
-            Dettaglio.IconaBianca = TrovaIconaBianca(NomeTabella)
             If IsNothing(Dettaglio) Then Return Nothing
+            Dettaglio.IconaBianca = TrovaIconaBianca(NomeTabella)
             Return Dettaglio
         Catch ex As Exception
             errore.CodiceErrore = "E261"

@@ -281,13 +281,17 @@ Partial Friend Class FMain
 
     ''' <summary>
     ''' Driven by tricona, a System.Timers.Timer whose ticks arrive off the UI thread. Once
-    ''' GiraIcona is False no further Invoke is made.
+    ''' GiraIcona is False the next tick stops the timer there and has the icon reset on the UI
+    ''' thread without waiting for it, so ticks never queue up behind a busy UI thread.
     ''' </summary>
     Private Sub AnimazioneIconaSinc()
         If InvokeRequired Then
+            Dim d As New CallBackIconaSinc(AddressOf AnimazioneIconaSinc)
             If GiraIcona = True Then
-                Dim d As New CallBackIconaSinc(AddressOf AnimazioneIconaSinc)
                 Me.Invoke(d)
+            Else
+                tricona.Stop()
+                Me.BeginInvoke(d)
             End If
             Exit Sub
         Else
@@ -405,6 +409,8 @@ Partial Friend Class FMain
                             If LinkStore = "" And Errore.CodiceErrore <> "" Then
                                 MMain.FM.VisualizzaErrore(Errore.MessaggioErrore)
                                 ' Leaves before the tab refresh and the exit scripts.
+                                LUA.Dispose()
+                                TRDSYNC = Nothing
                                 Exit Sub
                             ElseIf LinkStore = "" Then
                                 NT.CBOX(NT.TR("CONTACTDEALER"), FMessaggio.TipoPulsanti.OK, FMessaggio.TipoIcona.Info, "OK")
@@ -500,6 +506,8 @@ Partial Friend Class FMain
             ' NT.SINCRONIZZO.
             GiraIcona = False
             NT.SINCRONIZZO = False
+            If IsNothing(LUA) = False Then LUA.Dispose()
+            TRDSYNC = Nothing
             Exit Sub
         End Try
 

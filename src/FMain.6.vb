@@ -452,7 +452,7 @@ Partial Friend Class FMain
                 ' views get every changed table name, the welcome page is skipped, and other pages
                 ' reload only when they are a CAnagrafica for that table.
                 For Each pag As DevExpress.XtraTab.XtraTabPage In ContenitoreTAB.TabPages
-                    If TypeOf pag.Controls(0) Is IPagina Then
+                    If pag.Controls.Count > 0 AndAlso TypeOf pag.Controls(0) Is IPagina Then
                         Dim Pag1 As IPagina
                         Pag1 = pag.Controls(0)
 

@@ -70,7 +70,7 @@ Partial Class FMain
             'MODIFICA 26/08/2022
             If Sincro.Sincronizza(MMain.NT.AccountMCP(MMain.NT.AccountAttuale), MMain.NT.Sistema, errore, -1, NavEtichetta, BarraEtichetta, Invisibile) = False Then
                 Me.MessaggioSotto("", "") = False
-                If errore.CodiceErrore = "414" Or errore.CodiceErrore = "413" Or errore.CodiceErrore = "420" And Invisibile = False Then
+                If (errore.CodiceErrore = "414" Or errore.CodiceErrore = "413" Or errore.CodiceErrore = "420") And Invisibile = False Then
 
                     Dim CodiceErrore As String = errore.CodiceErrore
                     Me.VisualizzaErrore(errore.MessaggioErrore)
@@ -84,7 +84,7 @@ Partial Class FMain
                             Return False
                         ElseIf LinkStore = "" Then
                             MMain.NT.CBOX(MMain.NT.TR("CONTACTDEALER"), FMessaggio.TipoPulsanti.OK, FMessaggio.TipoIcona.Info, "OK")
-                            Return True
+                            Return False
                         End If
 
                         ' The out-of-space prompt opens only when no FVendita window is already
@@ -127,7 +127,7 @@ Partial Class FMain
 
                 ' The selected page is noted before the menu is rebuilt, so the same page can be
                 ' reopened afterwards.
-                If TableLayoutPanel1.Visible = True Then
+                If TableLayoutPanel1.Visible = True AndAlso ContenitoreTAB.SelectedTabPage.Controls.Count > 0 Then
 
                     Dim XtraTabPage1 As XtraTabPage = ContenitoreTAB.SelectedTabPage
 
@@ -284,6 +284,7 @@ Partial Class FMain
         Catch ex As Exception
             errore.CodiceErrore = "E102"
             errore.MessaggioErrore = ex.Message
+            Return False
         End Try
 
         Return True
@@ -306,7 +307,7 @@ Partial Class FMain
             Try
                 For Each XtraTabPage1 As XtraTabPage In Me.ContenitoreTAB.TabPages
 
-                    If TypeOf XtraTabPage1.Controls(0) Is IPagina Then
+                    If XtraTabPage1.Controls.Count > 0 AndAlso TypeOf XtraTabPage1.Controls(0) Is IPagina Then
 
                         Dim PaginaAttiva As IPagina = CType(XtraTabPage1.Controls(0), IPagina)
 
@@ -492,12 +493,12 @@ Partial Class FMain
 
         Try
 
-            Dim Guid As String = Riga.Item("gguid")
-
             ' A row that is already deleted or detached needs no refresh.
             If Riga.RowState = DataRowState.Deleted Or Riga.RowState = DataRowState.Detached Then
                 Return True
             End If
+
+            Dim Guid As String = Riga.Item("gguid")
 
             For Each XtraTabPage1 As XtraTabPage In Me.ContenitoreTAB.TabPages
                 ' Tab pages with no control are skipped.

@@ -197,7 +197,7 @@ Public Class SincroTests
                                         Messaggio = F.Label1.Text
                                         F.Close()
                                     End Sub)
-        MMain.FM.SincronizzaMAIN(Errore)
+        Assert.False(MMain.FM.SincronizzaMAIN(Errore))
         ' The replacement server sells nothing: no store link, the offer goes by mail and the user to the dealer.
         Assert.Equal(Replace(MMain.NT.TR("CONTACTDEALER"), "*D*", MMain.NomeProgramma), Messaggio)
         Assert.Contains(vbTab & "full@mail.example" & vbTab & "cloud space" & vbTab, File.ReadAllText(Path.Combine(Servizio.Cartella, "posta.txt")))

@@ -178,6 +178,7 @@ Partial Friend Class FMain
                     'importazione
                     If InStr(opzione, "import") > 0 Then
                         ApriOpzioni()
+                        If IsNothing(PaginaOpzioni) Then Exit Sub
                         Me.PaginaOpzioni.ContenitoreTAB.SelectedTabPage = Me.PaginaOpzioni.XtraTabPage21
                         Me.PaginaOpzioni.Refresh()
 
@@ -190,6 +191,7 @@ Partial Friend Class FMain
                     'info
                     If InStr(opzione, "info") > 0 Then
                         ApriOpzioni()
+                        If IsNothing(PaginaOpzioni) Then Exit Sub
                         Me.PaginaOpzioni.ContenitoreTAB.SelectedTabPage = Me.PaginaOpzioni.XtraTabPage15
 
                         If opzione <> "info" Then

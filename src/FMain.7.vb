@@ -238,14 +238,14 @@ Partial Class FMain
                 'MODIFICA 26/08/2022
                 If ApriOpz = True Then
                     ApriOpzioni()
-                    If Rigenv Then
+                    If Rigenv AndAlso Not IsNothing(PaginaOpzioni) Then
                         If PaginaOpzioni.CaricaOpzioni(errore) = False Then
                             Me.VisualizzaErrore(errore.MessaggioErrore)
                         End If
                     End If
                 ElseIf ApriRep = True Then
                     ApriReport()
-                    If PaginaReport.CaricaReport(errore) = False Then
+                    If Not IsNothing(PaginaReport) AndAlso PaginaReport.CaricaReport(errore) = False Then
                         Me.VisualizzaErrore(errore.MessaggioErrore)
                     End If
                 ElseIf ApriMyN = True Then

@@ -58,6 +58,7 @@ Partial Friend Class FMain
             If Not PaginaOpzioni.CaricaOpzioni(Errore) Then
                 Me.Cursor = Cursors.Default
                 VisualizzaErrore(Errore.MessaggioErrore)
+                PaginaOpzioni = Nothing
                 Exit Sub
             End If
 
@@ -194,12 +195,15 @@ Partial Friend Class FMain
                 VisualizzaErrore(CStr(RisultatoCeckDB("error_message")))
             Else
                 Process.Start(RisultatoCeckDB("url"))
+                ' This confirmation is shown only when there is no error.
+                VisualizzaConferma(NT.TR("REQUESTSEND"))
             End If
-            ' This confirmation is reached in both branches above.
-            VisualizzaConferma(NT.TR("REQUESTSEND"))
 
         Catch Errore As Exception
             VisualizzaErrore(Errore.Message)
+        Finally
+            If Not IsNothing(reader) Then reader.Dispose()
+            If Not IsNothing(Resp) Then Resp.Close()
         End Try
     End Sub
 
@@ -423,6 +427,7 @@ Partial Friend Class FMain
             If Not PaginaStore.CaricaStore(Errore) Then
                 Me.Cursor = Cursors.Default
                 VisualizzaErrore(Errore.MessaggioErrore)
+                PaginaStore = Nothing
                 Exit Sub
             End If
 
@@ -455,8 +460,10 @@ Partial Friend Class FMain
             If F.NuovoUtenteCloud Then
                 Aggiorna = True
             Else
+                F.Dispose()
                 Exit Sub
             End If
+            F.Dispose()
         End If
 
         Me.DeselezionaVoce()
@@ -525,6 +532,7 @@ Partial Friend Class FMain
             If PaginaReport.CaricaReport(Errore) = False Then
                 Me.Cursor = Cursors.Default
                 VisualizzaErrore(Errore.MessaggioErrore)
+                PaginaReport = Nothing
                 Exit Sub
             End If
 

@@ -247,6 +247,7 @@ Partial Class FStart
     End Sub
 
     Public Function LanciaScriptSetup(s As CSistema) As Object
+        Dim OLDD As CSistema = NT.Sistema
         Try
 
             Dim dt As DataTable = s.Tabella("SELECT * FROM so_scriptslua WHERE scripttype=50 and eli=0 order by ind")
@@ -254,7 +255,6 @@ Partial Class FStart
 
                 ' NT.Sistema and the Lua database manager point to the new system while its
                 ' scripts run. The previous system is put back after the loop.
-                Dim OLDD As CSistema = NT.Sistema
                 NT.Sistema = s
                 LUA.GestoreDataBase.Sistema = NT.Sistema
 
@@ -305,6 +305,8 @@ Partial Class FStart
 
 
         Catch ex As Exception
+            NT.Sistema = OLDD
+            LUA.GestoreDataBase.Sistema = NT.Sistema
 
         End Try
 
@@ -388,20 +390,17 @@ Partial Class FStart
             'caricamento file
             If dati.ContainsKey("file") Then
                 If Not NT.CaricaFileDaPacchetto(SAccount, S, dati("file"), errore) Then
+                    FUnicoLoading.Titolo("", "") = False
                     Return False
                 End If
             End If
 
 
             If Not S.SalvaSettaggiSO(errore) Then
+                FUnicoLoading.Titolo("", "") = False
                 Return False
             End If
 
-
-
-            ' The account is removed here and added back further down, so the Dictionary.Add there
-            ' does not throw on a duplicate key.
-            If NT.AccountMCP.ContainsKey(SAccount.NomeAccount) Then NT.AccountMCP.Remove(SAccount.NomeAccount)
 
 
             LanciaScriptSetup(S)
@@ -420,6 +419,9 @@ Partial Class FStart
                 End If
             End If
 
+            ' The account is removed here and added back at once, so the Dictionary.Add does not
+            ' throw on a duplicate key.
+            If NT.AccountMCP.ContainsKey(SAccount.NomeAccount) Then NT.AccountMCP.Remove(SAccount.NomeAccount)
             NT.AccountMCP.Add(SAccount.NomeAccount, SAccount)
             If Not NT.SalvaSettaggiMCP(NT.AccountMCP, NT.CNMCP, errore) Then
                 FUnicoLoading.Titolo("", "") = False
@@ -541,9 +543,10 @@ Partial Class FStart
         Catch ex As Exception
             FUnicoLoading.Titolo("", "") = False
             ' VB names are case-insensitive, so errore and Errore are the same member. The error
-            ' is stored here but not shown.
+            ' is stored here and shown.
             errore.CodiceErrore = "E315B"
             errore.MessaggioErrore = ex.Message
+            VisualizzaErrore(ex.Message)
 
         End Try
     End Sub

@@ -80,8 +80,8 @@ Partial Friend Class FStart
                 VisualizzaErrore(MMain.Errore.MessaggioErrore)
                 Return False
             End If
-            ' A template list without "url" throws here. The catch only stores E337X, so the
-            ' caller sees False but no message is shown.
+            ' A template list without "url" throws here. The catch stores E337X, shows the
+            ' message and the caller sees False.
             LinkInizialeSceltaTemplate = ListaTemplate("url").ToString
             Me.WebView21.Source = New Uri(LinkInizialeSceltaTemplate)
             ' The forward button stays hidden while templates are chosen inside the browser page.
@@ -92,6 +92,7 @@ Partial Friend Class FStart
         Catch ex As Exception
             MMain.Errore.CodiceErrore = "E337X"
             MMain.Errore.MessaggioErrore = ex.Message
+            VisualizzaErrore(MMain.Errore.MessaggioErrore)
             Return False
         End Try
 

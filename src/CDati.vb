@@ -1123,7 +1123,7 @@ Friend Class CDati
             DocumentiInSospesoDaControllare.Add(Dettaglio.NomeTabella & "|" & GGUID)
             If Not ControllaDocumentiInSospeso(Sistema, errore) Then Return False
             Dettaglio.MODATT = False
-            ' The open lists of the table show the saved record, and the card its title (FM-10).
+            ' The open lists of the table show the saved record, and the card its title.
             If Not IsNothing(MMain.FM) AndAlso Not MMain.FM.AggiornaAnagrafiche(Dettaglio, errore) Then Return False
         Catch ex As Exception
             errore.CodiceErrore = "EDB17"
@@ -1471,7 +1471,7 @@ Friend Class CDati
 
 #End Region
 
-#Region "Larger jobs (written with their issues)"
+#Region "Larger jobs"
 
     ''' <summary>
     ''' Adds a column for a field to a grid view: caption, width, colours, editability, and an editor

@@ -116,7 +116,7 @@ Public Class BoxTests
         Application.DoEvents()
     End Sub
 
-    ''' <summary>BM-2, BM-3, BM-5: a card's geographic field geocoded through the server (RECOVERGPS): one place is stored at once, several are offered in the candidate list.</summary>
+    ''' <summary>A card's geographic field geocoded through the server (RECOVERGPS): one place is stored at once, several are offered in the candidate list.</summary>
     <Fact>
     Public Sub PosizioneGeografica_RecuperaGPS_UnLuogoOPiuCandidati()
         Dim S As CSistema = Sistema()
@@ -145,7 +145,7 @@ Public Class BoxTests
         Chiudi(S)
     End Sub
 
-    ''' <summary>BM-1: the tree picker shows the subtree of its root; OK writes the node's name and gguid into the grid row, Reset clears them; a root that is missing or unreadable gives False.</summary>
+    ''' <summary>The tree picker shows the subtree of its root; OK writes the node's name and gguid into the grid row, Reset clears them; a root that is missing or unreadable gives False.</summary>
     <Fact>
     Public Sub Albero_OKScriveIlNodo_ResetLoCancella()
         Dim S As CSistema = Sistema()
@@ -168,7 +168,7 @@ Public Class BoxTests
         Chiudi(S)
     End Sub
 
-    ''' <summary>BM-1, sub-table picker: a card's tree field writes the node its tree box gives; its sub-table field's button opens the linked rows, a click on one writes it and gives the keys back to the field.</summary>
+    ''' <summary>Sub-table picker: a card's tree field writes the node its tree box gives; its sub-table field's button opens the linked rows, a click on one writes it and gives the keys back to the field.</summary>
     <Fact>
     Public Sub SchedaAlberoESottoTabella_IPickerScrivonoNellaScheda()
         Dim S As CSistema = Sistema()
@@ -199,7 +199,7 @@ Public Class BoxTests
         Chiudi(S)
     End Sub
 
-    ''' <summary>BM-7, BM-6: the report filter panel keeps its rows' values by key; a sub-table row's picker, searched and confirmed with Enter, gives the chosen record.</summary>
+    ''' <summary>The report filter panel keeps its rows' values by key; a sub-table row's picker, searched and confirmed with Enter, gives the chosen record.</summary>
     <Fact>
     Public Sub ReportBase_FiltriESottoTabella()
         Dim S As CSistema = Sistema()
@@ -224,7 +224,7 @@ Public Class BoxTests
         Chiudi(S)
     End Sub
 
-    ''' <summary>BM-8, BM-9, BM-10: the report page opens a script report (filter script), runs it, lists its actions, runs one, prints; a double click on a row with tap and gguid opens the record.</summary>
+    ''' <summary>The report page opens a script report (filter script), runs it, lists its actions, runs one, prints; a double click on a row with tap and gguid opens the record.</summary>
     <Fact>
     Public Sub ElencoReport_EseguiAzioniStampaEApreIlRecord()
         Dim Corpo As New JObject From {{"REP1", "print('filters ready')"}, {"REP2", "reporttable.VistaGriglia.GridControl.DataSource = database.Sistema.Tabella(""SELECT 'customers' AS tap, gguid, name FROM customers ORDER BY ind"")"}, {"REP3", ""}, {"NAME", "Visits"},
@@ -253,7 +253,7 @@ Public Class BoxTests
         Chiudi(S)
     End Sub
 
-    ''' <summary>BM-11: a printed report's layout, filled with a table, previewed.</summary>
+    ''' <summary>A printed report's layout, filled with a table, previewed.</summary>
     <Fact>
     Public Sub PrintedReport_AnteprimaConIDati()
         Dim Layout As String = Path.Combine(Cartella, "visits.repx")
@@ -274,7 +274,7 @@ Public Class BoxTests
         Assert.Contains("Rossi", Testo)
     End Sub
 
-    ''' <summary>BM-16, BM-12, BM-13, BM-14: the web module's page shows its HTML with the field placeholder filled; its record link opens the record.</summary>
+    ''' <summary>The web module's page shows its HTML with the field placeholder filled; its record link opens the record.</summary>
     <Fact>
     Public Sub WebView_PaginaConCampoELinkAlRecord()
         Dim S As CSistema = Sistema()
@@ -294,7 +294,7 @@ Public Class BoxTests
         Chiudi(S)
     End Sub
 
-    ''' <summary>BM-17, BM-18: the map module lists the reports of the whole range, to the last one's end the day after its start (one not yet dated aside), with a callout for each located one; a double click on a callout opens the report.</summary>
+    ''' <summary>The map module lists the reports of the whole range, to the last one's end the day after its start (one not yet dated aside), with a callout for each located one; a double click on a callout opens the report.</summary>
     <Fact>
     Public Sub Mappa_RapportiniNelPeriodoEApertura()
         Dim S As CSistema = Sistema()

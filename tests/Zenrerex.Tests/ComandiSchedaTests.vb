@@ -91,7 +91,7 @@ Public Class ComandiSchedaTests
         MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
         Assert.Equal({"ELIMINADEFINITIVAMENTE", "PASSSAABASIC", "INVIAMAIL", "DUPLICA", "PASSSAABASIC"}, Comandi())
 
-        ' PS-24: a cloud database has both editions (the check's own rule).
+        ' A cloud database has both editions (the check's own rule).
         MMain.NT.Sistema.Cloud = True
         MMain.NT.ControllaChiavi(MMain.NT.Sistema)
         MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
@@ -106,7 +106,7 @@ Public Class ComandiSchedaTests
         CType(D, Control).Controls.Add(Bottone)
         D.ElencoCampi("email")(False) = "anna@mail.example"
         MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
-        ' PS-7: the address's submenu: a plain mail, then the table's template (so_mails).
+        ' The address's submenu: a plain mail, then the table's template (so_mails).
         Assert.Contains(Voci, Function(V) V.Caption = "Welcome" AndAlso CStr(CType(V.Tag, Object())(1)) = "INVIAMAILTEMPLATE")
         Chiudi()
     End Sub
@@ -125,7 +125,7 @@ Public Class ComandiSchedaTests
                                    End Sub)
         Premi("NUOVOARCHIVIO")
         Assert.Equal(1, CInt(D.ElencoCampi("arc")(False)))
-        ' FM-3: the rebuilt menu keeps the open card's group.
+        ' The rebuilt menu keeps the open card's group.
         Assert.Contains(MMain.FM.MenuAperti, MMain.FM.AccordionControl1.Elements.Cast(Of DevExpress.XtraBars.Navigation.AccordionControlElement))
         Assert.True(D.Salva(Errore), Errore.MessaggioErrore)
         Assert.Equal(1L, MMain.NT.Sistema.Tabella("SELECT arc FROM contacts").Rows(0)(0))
@@ -253,7 +253,7 @@ Public Class ComandiSchedaTests
         Tabella.ElencoCampi.Add("price", New CDati.CCampoControllo With {.NomeCampo = "price", .TipoCampo = CDati.TipoCampo.Testo})
         Application.DoEvents()
 
-        ' PS-9: the row menu copies the row and pastes it after the focused one, tree link and all.
+        ' The row menu copies the row and pastes it after the focused one, tree link and all.
         Tabella.VistaGriglia.FocusedRowHandle = 0
         MMain.NT.ClickDestroRigaDettaglioTabella(Tabella, Dati.Rows(0), False, Nothing)
         Premi("COPIARIGHETABELLA")
@@ -262,7 +262,7 @@ Public Class ComandiSchedaTests
         Assert.Equal(2, Dati.Rows.Count)
         Assert.Equal({"Shoes", "node-1"}, {Dati.Rows(1)("cat"), Dati.Rows(1)("gguid_cat")})
 
-        ' PS-10: a +% modifier marks the selected rows.
+        ' A +% modifier marks the selected rows.
         Tabella.ModificatoriValori.Add(New JObject From {{"DESC", "Price"}, {"CPMOD", "[pmod]"}})
         Tabella.VistaGriglia.FocusedRowHandle = 1
         MMain.NT.PulsanteModificatoriTabella(Tabella)
@@ -277,7 +277,7 @@ Public Class ComandiSchedaTests
         Premi("ELIMINARIGHEDETTAGLIO")
         Assert.Equal(1, Dati.Select().Length)
 
-        ' PS-9: a row added with the grid's Add, its tree link empty, is copied and pasted too (E293).
+        ' A row added with the grid's Add, its tree link empty, is copied and pasted too (E293).
         Tabella.AggiungiRiga(False)("price") = "7"
         MMain.NT.ClickDestroRigaDettaglioTabella(Tabella, Dati.Rows(1), False, Nothing)
         Premi("COPIARIGHETABELLA")
@@ -285,7 +285,7 @@ Public Class ComandiSchedaTests
         Premi("INCOLLARIGHETABELLA")
         Assert.Equal({"10", "7", "7"}, Dati.Rows.Cast(Of DataRow).Select(Function(R) R("price")).ToArray)
 
-        ' PS-9: a right click on a row of the selection keeps the selection: two rows are copied and pasted, then deleted.
+        ' A right click on a row of the selection keeps the selection: two rows are copied and pasted, then deleted.
         Dim Griglia As DataGridView = Tabella.VistaGriglia.GridControl.Controls.OfType(Of DataGridView).First(Function(V) V.Dock = DockStyle.Fill)
         Dim Clic = Sub(Riga As Integer, Tasto As MouseButtons)
                        Dim R As Rectangle = Griglia.GetCellDisplayRectangle(Griglia.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.Visible).Index, Riga, False)
@@ -348,7 +348,7 @@ Public Class ComandiSchedaTests
         Chiudi()
     End Sub
 
-    ''' <summary>PS-12: a Lua function of the table is offered in the card's actions menu and runs on the card; a row function of a grid on the card, in the grid's Scripts menu, on its row.</summary>
+    ''' <summary>A Lua function of the table is offered in the card's actions menu and runs on the card; a row function of a grid on the card, in the grid's Scripts menu, on its row.</summary>
     <Fact>
     Public Sub FunzioneLua_DalMenuAzioniSiEsegue()
         Dim D = Scheda(Sub(J)
@@ -370,7 +370,7 @@ Public Class ComandiSchedaTests
         Chiudi()
     End Sub
 
-    ''' <summary>PS-20: the SQL console's export asks for a file and writes the grid there (CSV with ";").</summary>
+    ''' <summary>The SQL console's export asks for a file and writes the grid there (CSV with ";").</summary>
     <Fact>
     Public Sub EsportaGriglia_ScriveIlFileScelto()
         Scheda()
@@ -403,7 +403,7 @@ Public Class ComandiSchedaTests
         Chiudi()
     End Sub
 
-    ''' <summary>DA-1: the floating card asks to save before it closes with changes, then reopens at the size it was left at; the list shows the saved record, with its file's name and its picture (FM-10).</summary>
+    ''' <summary>The floating card asks to save before it closes with changes, then reopens at the size it was left at; the list shows the saved record, with its file's name and its picture.</summary>
     <Fact>
     Public Sub SchedaMobile_ChiedeDiSalvareERiapreAllaSuaDimensione()
         Dim Campo = Function(Nome As String, Etichetta As String, Tipo As CDati.TipoCampo) New JObject From {{"gguid", "f-" & Nome}, {"ind", 90 + Tipo}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "contacts"}, {"fieldname", Nome}, {"fieldlabel", Etichetta}, {"fieldtype", CInt(Tipo)}, {"displayable", -1}, {"editable", -1}, {"eliminable", -1}, {"param", "{}"}}
@@ -460,7 +460,7 @@ Public Class ComandiSchedaTests
         Chiudi()
     End Sub
 
-    ''' <summary>PS-21: the field picker lists the table's fields and gives back the one picked.</summary>
+    ''' <summary>The field picker lists the table's fields and gives back the one picked.</summary>
     <Fact>
     Public Sub SceltaCampo_DaIlCampoScelto()
         Scheda()
@@ -476,7 +476,7 @@ Public Class ComandiSchedaTests
         Chiudi()
     End Sub
 
-    ''' <summary>FM-24: closing the main window saves the settings, backs the database file up when asked to, and closes the database.</summary>
+    ''' <summary>Closing the main window saves the settings, backs the database file up when asked to, and closes the database.</summary>
     <Fact>
     Public Sub ChiusuraProgramma_FaIlBackupEChiudeIlDatabase()
         Scheda()
@@ -492,7 +492,7 @@ Public Class ComandiSchedaTests
         Chiudi()
     End Sub
 
-    ''' <summary>BM-17: on a database without reports the service map section stays out, and no error shows.</summary>
+    ''' <summary>On a database without reports the service map section stays out, and no error shows.</summary>
     <Fact>
     Public Sub Mappa_SenzaRapportiniNonMostraErrori()
         Scheda()

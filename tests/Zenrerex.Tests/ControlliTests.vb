@@ -84,7 +84,7 @@ Public Class ControlliTests
         Assert.True(Scheda IsNot Nothing, Errore.MessaggioErrore)
         Scheda.ElencoCampi("name")(False) = "Anna"
 
-        ' LV-1: the calendar drop-down writes the chosen day; typed text is read by the mask.
+        ' The calendar drop-down writes the chosen day; typed text is read by the mask.
         Dim Data As CDataV = Scheda.ElencoCampi("birthday").Controllo
         Premi(Data.TextEdit1, 0)
         Dim Calendario As ToolStripDropDown = GetType(Application).GetProperty("KeyboardCapture", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
@@ -93,7 +93,7 @@ Public Class ControlliTests
         Box.SimpleButton1.PerformClick()
         Assert.Equal(New Date(1990, 3, 4), Scheda.ElencoCampi("birthday")(False))
 
-        ' LV-2: the list shows the translation and stores the raw value; the clear button empties it.
+        ' The list shows the translation and stores the raw value; the clear button empties it.
         Dim Elenco As CElenco = Scheda.ElencoCampi("stato").Controllo
         Assert.Equal({"New", "Closed"}, Elenco.TextEdit1.Properties.Items.Cast(Of Object).Select(Function(I) I.ToString).ToArray)
         Elenco.TextEdit1.SelectedIndex = 1
@@ -103,12 +103,12 @@ Public Class ControlliTests
         Assert.Equal(MMain.NT.TR("ERRORKEYLIST"), SenzaLista.TextEdit1.Text)
         Assert.DoesNotContain(SenzaLista.TextEdit1.Properties.Buttons.Cast(Of DevExpress.XtraEditors.Controls.EditorButton), Function(B) B.Enabled)
 
-        ' LV-3: the checked codes are stored comma-separated.
+        ' The checked codes are stored comma-separated.
         Dim Multi As CElencoCheck = Scheda.ElencoCampi("tags").Controllo
         Multi.TextEdit1.Text = "A, C"
         Assert.Equal("A, C", Scheda.ElencoCampi("tags")(False))
 
-        ' LV-9: the allocator's button drops down the allocators; the drop-down leaves the arrow keys to the list; the one
+        ' The allocator's button drops down the allocators; the drop-down leaves the arrow keys to the list; the one
         ' clicked is stored by its name, not by its translation, and the field keeps the focus, so it takes keys again.
         Dim Rip As CRipartitore = Scheda.ElencoCampi("rip").Controllo
         Premi(Rip.TextEdit1, 0)
@@ -135,11 +135,11 @@ Public Class ControlliTests
         Scheda.ElencoCampi("name")(False) = "Anna"
         ' A state-list field is a list of its stored list.
         Assert.Equal(2, CType(Scheda.ElencoCampi("fase").Controllo, CElenco).TextEdit1.Properties.Items.Count)
-        ' LV-5: the additional-table field hosts the grid of the table its param names; its rows are saved with the record.
+        ' The additional-table field hosts the grid of the table its param names; its rows are saved with the record.
         Dim Griglia As CTabella = CType(Scheda.ElencoCampi("calls").Controllo, CTabellaAggiuntiva).Tabella
         Assert.Same(Scheda.TabelleAggiuntive("calls"), Griglia)
         Griglia.AggiungiRiga(False)("topic") = "Offer"
-        ' PS-14: the button field's button runs its actions, here writing the notes.
+        ' The button field's button runs its actions, here writing the notes.
         Premi(CType(Scheda.ElencoCampi("dial").Controllo, CTesto).TextEdit1, 0)
         Assert.Equal("Called", CType(Scheda.ElencoCampi("notes").Controllo, CTesto).TextEdit1.Text)
         ' Leaving the button field (it has no column, so no value) confirms it without an error.
@@ -155,7 +155,7 @@ Public Class ControlliTests
         MMain.Errore.Reset()
         GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(CType(Scheda.ElencoCampi("phone").Controllo, CTesto).TextEdit1, {EventArgs.Empty})
         Assert.NotEqual("E299", MMain.Errore.CodiceErrore)
-        ' PS-13: a saved row deleted goes with the save, after which the card has nothing to ask; one deleted and closed with No lets the card close (E136).
+        ' A saved row deleted goes with the save, after which the card has nothing to ask; one deleted and closed with No lets the card close (E136).
         Griglia.VistaGriglia.FocusedRowHandle = 0
         Griglia.EliminaRighe()
         Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
@@ -177,7 +177,7 @@ Public Class ControlliTests
         Scheda.ElencoCampi("name")(False) = "Anna"
         Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
 
-        ' LV-6: the module's menu entry opens its saved view, which reads its table.
+        ' The module's menu entry opens its saved view, which reads its table.
         MMain.FM.SelezioneVoceMenu(MMain.FM.VociMenu.First(Function(V) Not IsNothing(V.Modulo) AndAlso V.Modulo.TipoModulo = CDati.TipoModulo.Vista))
         Dim Pagina As CVista = MMain.FM.ContenitoreTAB.TabPages.Cast(Of DevExpress.XtraTab.XtraTabPage).Select(Function(P) P.Controls(0)).OfType(Of CVista).Single
         Dim Editor As CEditorVista = Pagina.XtraTabControl1.SelectedTabPage.Controls(0)
@@ -185,7 +185,7 @@ Public Class ControlliTests
         Assert.Equal({"Anna"}, Editor.CTabella3.TabellaDati.Rows.Cast(Of DataRow).Select(Function(R) R("name")).ToArray)
         Assert.Contains("contacts", Pagina.ElencoTabelle)
 
-        ' LV-6a: edit, then save: the views are written into the module's so_forms row.
+        ' Edit, then save: the views are written into the module's so_forms row.
         Dim Clic = Sub(B As Control) GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(B, {EventArgs.Empty})
         Clic(Pagina.SimpleButton2)
         Assert.Equal(MMain.NT.TR("SAVE"), Pagina.SimpleButton2.Text)
@@ -198,7 +198,7 @@ Public Class ControlliTests
     <Fact>
     Public Sub PaginaTabella_UnaCellaCambiataSiSalva()
         Programma()
-        ' FM-4: a Tabella module's list is edited in its grid; a changed cell is written to its record.
+        ' A Tabella module's list is edited in its grid; a changed cell is written to its record.
         Assert.True(MMain.NT.Sistema.EseguiSQL("INSERT INTO calls (gguid, tid, eli, arc, ind, topic, minutes) VALUES ('c1', 1, 0, 0, 1, 'Offer', 10), ('c2', 1, 0, 0, 2, 'Visit', 20)", Errore, "T1"), Errore.MessaggioErrore)
         MMain.FM.SelezioneVoceMenu(MMain.FM.VociMenu.First(Function(V) Not IsNothing(V.Modulo) AndAlso V.Modulo.TipoModulo = CDati.TipoModulo.Tabella))
         Dim Pagina As CAnagrafica = MMain.FM.ContenitoreTAB.TabPages.Cast(Of DevExpress.XtraTab.XtraTabPage).Select(Function(P) P.Controls(0)).OfType(Of CAnagrafica).First(Function(A) A.TipoModulo = CDati.TipoModulo.Tabella)
@@ -206,7 +206,7 @@ Public Class ControlliTests
         Griglia.Rows(0).Cells(Griglia.Columns.Cast(Of DataGridViewColumn).First(Function(C) C.DataPropertyName = "topic").Index).Value = "Order"
         Application.DoEvents()
         Assert.Equal("Order", MMain.NT.Sistema.Tabella("SELECT topic FROM calls WHERE gguid='c1'").Rows(0)(0))
-        ' FM-4: a link cell's button opens the picker of the linked table; the row picked is written to the record, with its gguid_.
+        ' A link cell's button opens the picker of the linked table; the row picked is written to the record, with its gguid_.
         Assert.True(MMain.NT.Sistema.EseguiSQL("INSERT INTO contacts (gguid, tid, eli, arc, ind, name) VALUES ('p1', 1, 0, 0, 1, 'Anna')", Errore, "T1"), Errore.MessaggioErrore)
         Pagina.Tabella.VistaGriglia.FocusedRowHandle = 0
         Dim Pulsante = CType(Pagina.Tabella.VistaGriglia.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn).Single(Function(C) C.FieldName = "caller").ColumnEdit, DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit)
@@ -245,7 +245,7 @@ Public Class ControlliTests
             Application.DoEvents()
             Assert.Equal({Atteso, If(Atteso = "", "", "k1")}, MMain.NT.Sistema.Tabella("SELECT kind, gguid_kind FROM calls WHERE gguid='c1'").Rows(0).ItemArray)
         Next
-        ' FM-5: a double click on another row's header opens that row's card.
+        ' A double click on another row's header opens that row's card.
         Dim Testata As Rectangle = Griglia.GetCellDisplayRectangle(-1, 1, False)
         For Each Evento In {"OnMouseDown", "OnMouseDoubleClick"}
             GetType(Control).GetMethod(Evento, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Griglia, {New MouseEventArgs(MouseButtons.Left, 1, Testata.X + 4, Testata.Y + Testata.Height \ 2, 0)})
@@ -259,7 +259,7 @@ Public Class ControlliTests
     <Fact>
     Public Sub ConsoleSQL_MostraLaSelect_RifiutaLaModificaSenzaSuperutente()
         Programma()
-        ' LV-8: the SQL console is a page of the Lua editor, whose status line shows its errors; Enter runs a SELECT into the grid.
+        ' The SQL console is a page of the Lua editor, whose status line shows its errors; Enter runs a SELECT into the grid.
         Dim Editor As New FEditorScriptLUA
         Dim Console As CSQL = Editor.CSQL1
         Console.ButtonEdit1.Text = "SELECT listname FROM so_lists ORDER BY listname"
@@ -287,7 +287,7 @@ Public Class ControlliTests
         Dim Scheda As IDettaglio = MMain.FM.AggiungiDettaglio(Nothing, "", MMain.FM.Moduli.First(Function(M) M.TipoModulo = CDati.TipoModulo.Anagrafica), Nothing, Nothing, Errore)
         Scheda.ElencoCampi("name")(False) = "Anna"
         Assert.True(Scheda.Salva(Errore), Errore.MessaggioErrore)
-        ' LV-7/7a: the card's reminders page; its add button opens FPromemoria, whose OK saves the reminder.
+        ' The card's reminders page; its add button opens FPromemoria, whose OK saves the reminder.
         Scheda.VisualizzaPromemoria()
         Dim Pannello As CPromemoria = CType(Scheda, Control).Controls.Find("AccordionControl2", True).Single.Parent
         Dim Avvisi As String = ""
@@ -307,7 +307,7 @@ Public Class ControlliTests
     <Fact>
     Public Sub SelettoreCampo_DoppioClic_RestituisceIlCampoDellaRiga()
         Programma()
-        ' LV-4: a row per field, resolved to its definition; a double-click hands it back.
+        ' A row per field, resolved to its definition; a double-click hands it back.
         Dim Selettore As New CSelettoreCampo
         Dim Scelto As Object() = Nothing
         AddHandler Selettore.ClickRiga, Sub(S, R, O) Scelto = O

@@ -31,7 +31,7 @@ Public Class FMainTests
         MMain.FM.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {Comando}}))
     End Sub
 
-    ''' <summary>FM-14: Help, "Ask for assistance" sends the server a support request with the user and the program's data.</summary>
+    ''' <summary>Help, "Ask for assistance" sends the server a support request with the user and the program's data.</summary>
     <Fact>
     Public Sub RichiediAssistenza_LaRichiestaArrivaAlServer()
         FinestraConSistema()
@@ -43,7 +43,7 @@ Public Class FMainTests
         Assert.Contains(""": ""Versione""", Richiesta)
     End Sub
 
-    ''' <summary>FM-14: Help, "Change user" asks the open database's sign-in: a wrong password (ES06), then closing the box, keep the user; the user who signs in becomes the current one.</summary>
+    ''' <summary>Help, "Change user" asks the open database's sign-in: a wrong password (ES06), then closing the box, keep the user; the user who signs in becomes the current one.</summary>
     <Fact>
     Public Sub CambioUtente_ChiEntraDiventaLUtenteAttuale()
         Dim Errore As New CPocketSell.CErrore
@@ -92,7 +92,7 @@ Public Class FMainTests
         MMain.FM = Nothing
     End Sub
 
-    ''' <summary>FM-13: a new cloud database made from the main window joins the account and its stored list; the user may leave it closed.</summary>
+    ''' <summary>A new cloud database made from the main window joins the account and its stored list; the user may leave it closed.</summary>
     <Fact>
     Public Sub GeneraCloudZero_IlNuovoDatabaseEntraNellAccount()
         Dim Errore As New CPocketSell.CErrore

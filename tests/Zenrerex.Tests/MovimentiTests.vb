@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>A document state with movements (CS-25): saving a document's card in a state with movements moves the stock; another state, or deleting it, undoes that.</summary>
+''' <summary>A document state with movements: saving a document's card in a state with movements moves the stock; another state, or deleting it, undoes that.</summary>
 Public Class MovimentiTests
 
     Private ReadOnly Cartella As String = Path.Combine(Path.GetTempPath(), "zenrerex-mov-" & Guid.NewGuid.ToString("N"))

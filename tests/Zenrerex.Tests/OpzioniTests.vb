@@ -59,7 +59,7 @@ Public Class OpzioniTests
         Assert.True(P.CaricaSettaggi(Errore), Errore.MessaggioErrore)
         Assert.False(P.MODATT)
         P.row32.Properties.Value = "it"
-        ' The backup type chosen in the same save (ED-16), as the list shows it in the language of before.
+        ' The backup type chosen in the same save, as the list shows it in the language of before.
         P.row24.Properties.Value = MMain.NT.TR("CLOSEPRBACKUP")
         ' The thumbnail size typed in its row's editor: Enter keeps it and the row; a key typed on the row opens the editor
         ' with that key over the value, and Escape drops it.
@@ -328,7 +328,7 @@ Public Class OpzioniTests
         Assert.Equal(36, CStr(Righe.Rows(0)("gguid")).Length)
         Assert.Equal("print('hello')", Righe.Rows(0)("scriptbody"))
         Assert.Equal("greet", Righe.Rows(0)("scriptname"))
-        ' Saved, it is among the scripts the system runs (SC-1).
+        ' Saved, it is among the scripts the system runs.
         Assert.Contains(MMain.NT.Sistema.ElencoScriptLUA, Function(S) S.NomeScript = "greet")
         F.Close()
         MMain.FM.Dispose()
@@ -363,7 +363,7 @@ Public Class OpzioniTests
         Return SalvaCliente(MMain.NT.Sistema, Riga, Nome, Errore)
     End Function
 
-    ''' <summary>ED-7: the users table's export button is within reach of a 620-pixel panel and writes the file chosen.</summary>
+    ''' <summary>The users table's export button is within reach of a 620-pixel panel and writes the file chosen.</summary>
     <Fact>
     Public Sub Utenti_EsportaTabella_IlPulsanteSiRaggiungeEScriveIlFile()
         MMain.FM = New FMain
@@ -403,7 +403,7 @@ Public Class OpzioniTests
         MMain.NT.Sistema.CN.Close()
     End Sub
 
-    ''' <summary>ED-18: the backup folder row takes the folder chosen in its dialog, and the settings keep it.</summary>
+    ''' <summary>The backup folder row takes the folder chosen in its dialog, and the settings keep it.</summary>
     <Fact>
     Public Sub Impostazioni_LaCartellaDiBackupSceltaSiSalva()
         MMain.FM = New FMain
@@ -421,7 +421,7 @@ Public Class OpzioniTests
         MMain.NT.Sistema.CN.Close()
     End Sub
 
-    ''' <summary>ED-23: exporting all files writes each record's image into an empty folder, under its table and record (its gguid, the table having no title).</summary>
+    ''' <summary>Exporting all files writes each record's image into an empty folder, under its table and record (its gguid, the table having no title).</summary>
     <Fact>
     Public Sub Impostazioni_EsportaTuttiIFile_ScriveLImmagineDelRecord()
         Dim Clienti As DataRow() = {ClienteConFoto(), ClienteConFoto("Bruno", "logo.png", 300)}
@@ -446,7 +446,7 @@ Public Class OpzioniTests
         MMain.NT.Sistema.CN.Close()
     End Sub
 
-    ''' <summary>ED-24: rebuilding the thumbnails writes each image, scaled to the thumbnail size, into its thumb_ column.</summary>
+    ''' <summary>Rebuilding the thumbnails writes each image, scaled to the thumbnail size, into its thumb_ column.</summary>
     <Fact>
     Public Sub Impostazioni_RicreaMiniature_ScriveLaMiniaturaInScala()
         ClienteConFoto()

@@ -181,7 +181,7 @@ Public Class SincroTests
         A.Amministratore = True
         MMain.LUA = New CLUA
         MMain.FM = New FMain
-        ' FM-8: a sync from the sync menu shows its own time in the title, also the third, which has nothing to send (the
+        ' A sync from the sync menu shows its own time in the title, also the third, which has nothing to send (the
         ' second, a second later, sends what the first wrote in its own second).
         Dim Menu = Sub(Voce As String) MMain.FM.PremoBottonePOP(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {Voce}}))
         Menu("SINCRONIZZA")

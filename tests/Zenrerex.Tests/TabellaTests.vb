@@ -50,7 +50,7 @@ Public Class TabellaTests
         Dim Errore As New CPocketSell.CErrore
         Tabella.VistaGriglia.FocusedRowHandle = 1
         Assert.True(MMain.NT.CopiaRigheTabella(Tabella, False, Errore))
-        ' PS-9: a row deleted before the paste leaves the grid, and the paste renumbers the rest (E291).
+        ' A row deleted before the paste leaves the grid, and the paste renumbers the rest (E291).
         Tabella.VistaGriglia.FocusedRowHandle = 2
         Tabella.EliminaRighe()
         Tabella.VistaGriglia.FocusedRowHandle = 0

@@ -630,31 +630,31 @@ Friend Class CBoxWebView
                                 ' Backslashes are doubled so that a single one, as in a Windows
                                 ' path, reaches the parser escaped: C:\a is read as C:\\a and
                                 ' comes back as C:\a.
-                                Dim jsonxx As Dictionary(Of String, Object) = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Replace(gguidfile, "\", "\\"))
+                                Dim DatiFile As Dictionary(Of String, Object) = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Replace(gguidfile, "\", "\\"))
                                 'Qui copia il file immagine giusto nel suo posto corretto
-                                If System.IO.File.Exists(MMain.NT.PercorsoProgramma & "webview\" & MMain.NT.Sistema.NomeSistema & "\" & jsonxx("gguidfile") & ".png") = False Then
+                                If System.IO.File.Exists(MMain.NT.PercorsoProgramma & "webview\" & MMain.NT.Sistema.NomeSistema & "\" & DatiFile("gguidfile") & ".png") = False Then
                                     ' The PNG is cached on disk under its gguidfile and is fetched
                                     ' and saved only when missing. A stored image changed under
                                     ' the same gguidfile keeps showing the old file.
-                                    Dim nuovBitmap As Bitmap = Nothing
-                                    nuovBitmap = MMain.DB.RecuperaEScaricaImmagine(MMain.NT.Sistema, jsonx(2)("NT").ToString, jsonx(2)("NC").ToString, jsonx(2)("gguid").ToString, jsonxx, "")
-                                    If IsNothing(nuovBitmap) = False Then
+                                    Dim NuovoBitmap As Bitmap = Nothing
+                                    NuovoBitmap = MMain.DB.RecuperaEScaricaImmagine(MMain.NT.Sistema, jsonx(2)("NT").ToString, jsonx(2)("NC").ToString, jsonx(2)("gguid").ToString, DatiFile, "")
+                                    If IsNothing(NuovoBitmap) = False Then
                                         Try
-                                            nuovBitmap.Save(MMain.NT.PercorsoProgramma & "webview\" & MMain.NT.Sistema.NomeSistema & "\" & jsonxx("gguidfile") & ".png")
+                                            NuovoBitmap.Save(MMain.NT.PercorsoProgramma & "webview\" & MMain.NT.Sistema.NomeSistema & "\" & DatiFile("gguidfile") & ".png")
                                         Finally
-                                            nuovBitmap.Dispose()
+                                            NuovoBitmap.Dispose()
                                         End Try
                                     End If
                                 End If
-                                If System.IO.File.Exists(MMain.NT.PercorsoProgramma & "webview\" & MMain.NT.Sistema.NomeSistema & "\" & jsonxx("gguidfile") & ".png") Then
+                                If System.IO.File.Exists(MMain.NT.PercorsoProgramma & "webview\" & MMain.NT.Sistema.NomeSistema & "\" & DatiFile("gguidfile") & ".png") Then
                                     Dim NomeUnico As String = Mid(jsonx(1), 1, InStr(jsonx(1), "}"))
-                                    Dim percorsofisico As String = MMain.NT.PercorsoProgramma & "webview\" & MMain.NT.Sistema.NomeSistema & "\" & jsonxx("gguidfile") & ".png"
+                                    Dim percorsofisico As String = MMain.NT.PercorsoProgramma & "webview\" & MMain.NT.Sistema.NomeSistema & "\" & DatiFile("gguidfile") & ".png"
                                     Dim pathUrlAssoluto As String = New System.Uri(percorsofisico).AbsoluteUri
-                                    Dim UrlImmagine As String = "http://risorse.local/" & MMain.NT.Sistema.NomeSistema & "/" & jsonxx("gguidfile") & ".png"
+                                    Dim UrlImmagine As String = "http://risorse.local/" & MMain.NT.Sistema.NomeSistema & "/" & DatiFile("gguidfile") & ".png"
                                     ' The whole matched tag becomes a bare img with the image
                                     ' embedded as a data URI, so any other attributes of the
                                     ' original tag are dropped.
-                                    corpohtml = Replace(corpohtml, CStr(jsonx(0).value), "<img src=""" & Me.ImmagineSuDiscoToBase64(MMain.NT.PercorsoProgramma & "webview\" & MMain.NT.Sistema.NomeSistema & "\" & jsonxx("gguidfile") & ".png") & """>")
+                                    corpohtml = Replace(corpohtml, CStr(jsonx(0).value), "<img src=""" & Me.ImmagineSuDiscoToBase64(MMain.NT.PercorsoProgramma & "webview\" & MMain.NT.Sistema.NomeSistema & "\" & DatiFile("gguidfile") & ".png") & """>")
 
                                 End If
                             Catch ex As Exception

@@ -411,26 +411,26 @@ Partial Friend Class CEDettaglioMobile
                 Dim indicebase As Integer = -1
                 Dim indice As Integer = 1
                 For t = 1 To UBound(CECAmpo.Schema.ElencoCampiLocali)
-                    Dim CCC As CCampoMobileDummy = CECAmpo.Schema.ElencoCampiLocali(t)
-                    If CCC.Equals(CECAmpo) Then
-                        indicebase = CCC.Campo.Indice
+                    Dim CampoLocale As CCampoMobileDummy = CECAmpo.Schema.ElencoCampiLocali(t)
+                    If CampoLocale.Equals(CECAmpo) Then
+                        indicebase = CampoLocale.Campo.Indice
                         indice = indicebase + 10
                     End If
                     If indicebase <> -1 Then
-                        CCC.MODATT = True
-                        CCC.Campo.Indice = indice
+                        CampoLocale.MODATT = True
+                        CampoLocale.Campo.Indice = indice
                         indice = indice + 10
                     End If
                 Next
-                Dim XX As Integer = UBound(CECAmpo.Schema.ElencoCampiLocali) + 1
-                ReDim Preserve CECAmpo.Schema.ElencoCampiLocali(XX)
-                CECAmpo.Schema.ElencoCampiLocali(XX) = CECAmpo.Schema.Dettaglio.ElencoCampi(NuovoNome)
+                Dim NuovoIndice As Integer = UBound(CECAmpo.Schema.ElencoCampiLocali) + 1
+                ReDim Preserve CECAmpo.Schema.ElencoCampiLocali(NuovoIndice)
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice) = CECAmpo.Schema.Dettaglio.ElencoCampi(NuovoNome)
                 CECAmpo.Schema.Dettaglio.ElencoCampi(NuovoNome).MODATT = True
-                CECAmpo.Schema.ElencoCampiLocali(XX).Campo.Indice = indicebase
-                CECAmpo.Schema.ElencoCampiLocali(XX).Campo.Pannello = CECAmpo.Campo.Pannello
-                CECAmpo.Schema.ElencoCampiLocali(XX).Campo.IndicePannello = CECAmpo.Campo.IndicePannello
-                CECAmpo.Schema.ElencoCampiLocali(XX).Schema = CECAmpo.Schema
-                CECAmpo.Schema.PannelloContenitore.Controls.Add(CECAmpo.Schema.ElencoCampiLocali(XX))
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Campo.Indice = indicebase
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Campo.Pannello = CECAmpo.Campo.Pannello
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Campo.IndicePannello = CECAmpo.Campo.IndicePannello
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Schema = CECAmpo.Schema
+                CECAmpo.Schema.PannelloContenitore.Controls.Add(CECAmpo.Schema.ElencoCampiLocali(NuovoIndice))
                 CECAmpo.Schema.RiallineaIndiciCampi()
             ElseIf IDMenu = "CPRIMA" Then
                 FaseDelProgramma = "18"
@@ -447,27 +447,27 @@ Partial Friend Class CEDettaglioMobile
                 Dim indicebase As Integer = -1
                 Dim indice As Integer = 1
                 For t = 1 To UBound(CECAmpo.Schema.ElencoCampiLocali)
-                    Dim CCC As CCampoMobileDummy = CECAmpo.Schema.ElencoCampiLocali(t)
-                    If CCC.Equals(CECAmpo) Then
-                        indicebase = CCC.Campo.Indice
+                    Dim CampoLocale As CCampoMobileDummy = CECAmpo.Schema.ElencoCampiLocali(t)
+                    If CampoLocale.Equals(CECAmpo) Then
+                        indicebase = CampoLocale.Campo.Indice
                         indice = indicebase + 10
-                        CCC.Campo.Indice = indice
+                        CampoLocale.Campo.Indice = indice
                     End If
                     If indicebase <> -1 Then
-                        CCC.MODATT = True
-                        CCC.Campo.Indice = indice
+                        CampoLocale.MODATT = True
+                        CampoLocale.Campo.Indice = indice
                         indice = indice + 10
                     End If
                 Next
-                Dim XX As Integer = UBound(CECAmpo.Schema.ElencoCampiLocali) + 1
-                ReDim Preserve CECAmpo.Schema.ElencoCampiLocali(XX)
-                CECAmpo.Schema.ElencoCampiLocali(XX) = CECAmpo.Schema.Dettaglio.ElencoCampi(NomeCampo)
+                Dim NuovoIndice As Integer = UBound(CECAmpo.Schema.ElencoCampiLocali) + 1
+                ReDim Preserve CECAmpo.Schema.ElencoCampiLocali(NuovoIndice)
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice) = CECAmpo.Schema.Dettaglio.ElencoCampi(NomeCampo)
                 CECAmpo.Schema.Dettaglio.ElencoCampi(NomeCampo).MODATT = True
-                CECAmpo.Schema.ElencoCampiLocali(XX).Campo.Indice = indicebase
-                CECAmpo.Schema.ElencoCampiLocali(XX).Campo.Pannello = CECAmpo.Campo.Pannello
-                CECAmpo.Schema.ElencoCampiLocali(XX).Campo.IndicePannello = CECAmpo.Campo.IndicePannello
-                CECAmpo.Schema.ElencoCampiLocali(XX).Schema = CECAmpo.Schema
-                CECAmpo.Schema.PannelloContenitore.Controls.Add(CECAmpo.Schema.ElencoCampiLocali(XX))
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Campo.Indice = indicebase
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Campo.Pannello = CECAmpo.Campo.Pannello
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Campo.IndicePannello = CECAmpo.Campo.IndicePannello
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Schema = CECAmpo.Schema
+                CECAmpo.Schema.PannelloContenitore.Controls.Add(CECAmpo.Schema.ElencoCampiLocali(NuovoIndice))
                 CECAmpo.Schema.RiallineaIndiciCampi()
             ElseIf IDMenu = "CREACDOPO" Then
                 FaseDelProgramma = "19"
@@ -487,26 +487,26 @@ Partial Friend Class CEDettaglioMobile
                 Dim indicebase As Integer = -1
                 Dim indice As Integer = 1
                 For t = 1 To UBound(CECAmpo.Schema.ElencoCampiLocali)
-                    Dim CCC As CCampoMobileDummy = CECAmpo.Schema.ElencoCampiLocali(t)
+                    Dim CampoLocale As CCampoMobileDummy = CECAmpo.Schema.ElencoCampiLocali(t)
                     If indicebase <> -1 Then
-                        CCC.MODATT = True
+                        CampoLocale.MODATT = True
                         indice = indice + 10
-                        CCC.Campo.Indice = indice
+                        CampoLocale.Campo.Indice = indice
                     End If
-                    If CCC.Equals(CECAmpo) Then
-                        indicebase = CCC.Campo.Indice + 10
+                    If CampoLocale.Equals(CECAmpo) Then
+                        indicebase = CampoLocale.Campo.Indice + 10
                         indice = indicebase + 10
                     End If
                 Next
-                Dim XX As Integer = UBound(CECAmpo.Schema.ElencoCampiLocali) + 1
-                ReDim Preserve CECAmpo.Schema.ElencoCampiLocali(XX)
-                CECAmpo.Schema.ElencoCampiLocali(XX) = CECAmpo.Schema.Dettaglio.ElencoCampi(NuovoNome)
+                Dim NuovoIndice As Integer = UBound(CECAmpo.Schema.ElencoCampiLocali) + 1
+                ReDim Preserve CECAmpo.Schema.ElencoCampiLocali(NuovoIndice)
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice) = CECAmpo.Schema.Dettaglio.ElencoCampi(NuovoNome)
                 CECAmpo.Schema.Dettaglio.ElencoCampi(NuovoNome).MODATT = True
-                CECAmpo.Schema.ElencoCampiLocali(XX).Campo.Indice = indicebase
-                CECAmpo.Schema.ElencoCampiLocali(XX).Campo.Pannello = CECAmpo.Campo.Pannello
-                CECAmpo.Schema.ElencoCampiLocali(XX).Campo.IndicePannello = CECAmpo.Campo.IndicePannello
-                CECAmpo.Schema.ElencoCampiLocali(XX).Schema = CECAmpo.Schema
-                CECAmpo.Schema.PannelloContenitore.Controls.Add(CECAmpo.Schema.ElencoCampiLocali(XX))
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Campo.Indice = indicebase
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Campo.Pannello = CECAmpo.Campo.Pannello
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Campo.IndicePannello = CECAmpo.Campo.IndicePannello
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Schema = CECAmpo.Schema
+                CECAmpo.Schema.PannelloContenitore.Controls.Add(CECAmpo.Schema.ElencoCampiLocali(NuovoIndice))
                 CECAmpo.Schema.RiallineaIndiciCampi()
             ElseIf IDMenu = "CDOPO" Then
                 FaseDelProgramma = "20"
@@ -523,26 +523,26 @@ Partial Friend Class CEDettaglioMobile
                 Dim indicebase As Integer = -1
                 Dim indice As Integer = 1
                 For t = 1 To UBound(CECAmpo.Schema.ElencoCampiLocali)
-                    Dim CCC As CCampoMobileDummy = CECAmpo.Schema.ElencoCampiLocali(t)
+                    Dim CampoLocale As CCampoMobileDummy = CECAmpo.Schema.ElencoCampiLocali(t)
                     If indicebase <> -1 Then
-                        CCC.MODATT = True
-                        CCC.Campo.Indice = indice
+                        CampoLocale.MODATT = True
+                        CampoLocale.Campo.Indice = indice
                         indice = indice + 10
                     End If
-                    If CCC.Equals(CECAmpo) Then
-                        indicebase = CCC.Campo.Indice + 10
+                    If CampoLocale.Equals(CECAmpo) Then
+                        indicebase = CampoLocale.Campo.Indice + 10
                         indice = indicebase + 10
                     End If
                 Next
-                Dim XX As Integer = UBound(CECAmpo.Schema.ElencoCampiLocali) + 1
-                ReDim Preserve CECAmpo.Schema.ElencoCampiLocali(XX)
-                CECAmpo.Schema.ElencoCampiLocali(XX) = CECAmpo.Schema.Dettaglio.ElencoCampi(NuovoNome)
+                Dim NuovoIndice As Integer = UBound(CECAmpo.Schema.ElencoCampiLocali) + 1
+                ReDim Preserve CECAmpo.Schema.ElencoCampiLocali(NuovoIndice)
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice) = CECAmpo.Schema.Dettaglio.ElencoCampi(NuovoNome)
                 CECAmpo.Schema.Dettaglio.ElencoCampi(NuovoNome).MODATT = True
-                CECAmpo.Schema.ElencoCampiLocali(XX).Campo.Indice = indicebase
-                CECAmpo.Schema.ElencoCampiLocali(XX).Campo.Pannello = CECAmpo.Campo.Pannello
-                CECAmpo.Schema.ElencoCampiLocali(XX).Campo.IndicePannello = CECAmpo.Campo.IndicePannello
-                CECAmpo.Schema.ElencoCampiLocali(XX).Schema = CECAmpo.Schema
-                CECAmpo.Schema.PannelloContenitore.Controls.Add(CECAmpo.Schema.ElencoCampiLocali(XX))
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Campo.Indice = indicebase
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Campo.Pannello = CECAmpo.Campo.Pannello
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Campo.IndicePannello = CECAmpo.Campo.IndicePannello
+                CECAmpo.Schema.ElencoCampiLocali(NuovoIndice).Schema = CECAmpo.Schema
+                CECAmpo.Schema.PannelloContenitore.Controls.Add(CECAmpo.Schema.ElencoCampiLocali(NuovoIndice))
                 CECAmpo.Schema.RiallineaIndiciCampi()
             ElseIf IDMenu = "FNORMALE" Then
                 FaseDelProgramma = "21"

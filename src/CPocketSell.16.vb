@@ -249,8 +249,8 @@ Partial Friend Class CPocketSell
 							AddHandler BottonePOP.ItemClick, AddressOf PremoBottonePOPDettaglio
 							SottoMenuPOP1.Add(BottonePOP)
 						Next
-						Dim kk = FM.AggiungiMenuPopMenu(Dettaglio.TabellaDB.EtichettaNuovo, My.Resources.Resources.table32, SottoMenuPOP1, False)
-						SottoMenuPOP.Add(kk)
+						Dim MenuSchemi = FM.AggiungiMenuPopMenu(Dettaglio.TabellaDB.EtichettaNuovo, My.Resources.Resources.table32, SottoMenuPOP1, False)
+						SottoMenuPOP.Add(MenuSchemi)
 					End If
 				End If
 				' Copying into other tables is offered only in PRO, to the superuser or on cloud.
@@ -288,8 +288,8 @@ Partial Friend Class CPocketSell
 										End If
 
 									Next
-									Dim kk = FM.AggiungiMenuPopMenu(TabellaDest(0), My.Resources.Resources.table32, SottoMenuPOP1, False)
-									SottoMenuPOP.Add(kk)
+									Dim MenuSchemi = FM.AggiungiMenuPopMenu(TabellaDest(0), My.Resources.Resources.table32, SottoMenuPOP1, False)
+									SottoMenuPOP.Add(MenuSchemi)
 								End If
 
 							End If

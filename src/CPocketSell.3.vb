@@ -364,8 +364,8 @@ Partial Friend Class CPocketSell
             'prendo l'elenco dei file
             Dim dt_file As DataTable = Sistema.Tabella("SELECT gguidrif,gguid,tid,uta,ut,arc,filename,tablename FROM lo_file")
 
-            For Each ttt In lista_tabelle
-                If ttt = "*logo*" Then
+            For Each TabellaFile In lista_tabelle
+                If TabellaFile = "*logo*" Then
                     ' Only the file linked to "logo1" is exported for the logo.
                     Dim filtro = dt_file.Select("gguidrif='logo1'")
                     If filtro.Count > 0 Then
@@ -383,22 +383,22 @@ Partial Friend Class CPocketSell
                                 z.AddEntry(filtro(0)("filename"), buf)
                             End If
 
-                            Dim vvv As New Dictionary(Of String, Object)
-                            vvv.Add("gguid", filtro(0)("gguid"))
-                            vvv.Add("tid", filtro(0)("tid"))
-                            vvv.Add("uta", filtro(0)("uta"))
-                            vvv.Add("ut", filtro(0)("ut"))
-                            vvv.Add("arc", filtro(0)("arc"))
-                            vvv.Add("tablename", "*logo*")
-                            vvv.Add("fieldname", "")
-                            vvv.Add("gguidrec", "")
-                            vvv.Add("gguidrif", "logo1")
-                            vvv.Add("type", CDati.CTEMPFile.TipoFile.Immagine)
-                            vvv.Add("filename", filtro(0)("filename"))
-                            Pacchetto("file").Add(vvv)
+                            Dim RecordFile As New Dictionary(Of String, Object)
+                            RecordFile.Add("gguid", filtro(0)("gguid"))
+                            RecordFile.Add("tid", filtro(0)("tid"))
+                            RecordFile.Add("uta", filtro(0)("uta"))
+                            RecordFile.Add("ut", filtro(0)("ut"))
+                            RecordFile.Add("arc", filtro(0)("arc"))
+                            RecordFile.Add("tablename", "*logo*")
+                            RecordFile.Add("fieldname", "")
+                            RecordFile.Add("gguidrec", "")
+                            RecordFile.Add("gguidrif", "logo1")
+                            RecordFile.Add("type", CDati.CTEMPFile.TipoFile.Immagine)
+                            RecordFile.Add("filename", filtro(0)("filename"))
+                            Pacchetto("file").Add(RecordFile)
                         End If
                     End If
-                ElseIf ttt = "*welcome*" Then
+                ElseIf TabellaFile = "*welcome*" Then
                     ' The welcome images occupy six fixed slots: "welcome", then "welcome1" to
                     ' "welcome5".
                     For n1 = 1 To 6
@@ -429,26 +429,26 @@ Partial Friend Class CPocketSell
                                     z.AddEntry(filtro(0)("filename"), buf)
                                 End If
 
-                                Dim vvv As New Dictionary(Of String, Object)
-                                vvv.Add("gguid", filtro(0)("gguid"))
-                                vvv.Add("tid", filtro(0)("tid"))
-                                vvv.Add("uta", filtro(0)("uta"))
-                                vvv.Add("ut", filtro(0)("ut"))
-                                vvv.Add("arc", filtro(0)("arc"))
-                                vvv.Add("tablename", "*welcome*")
-                                vvv.Add("fieldname", "")
-                                vvv.Add("gguidrec", "")
-                                vvv.Add("gguidrif", guidfoto)
-                                vvv.Add("type", CDati.CTEMPFile.TipoFile.Immagine)
-                                vvv.Add("filename", filtro(0)("filename"))
-                                Pacchetto("file").Add(vvv)
+                                Dim RecordFile As New Dictionary(Of String, Object)
+                                RecordFile.Add("gguid", filtro(0)("gguid"))
+                                RecordFile.Add("tid", filtro(0)("tid"))
+                                RecordFile.Add("uta", filtro(0)("uta"))
+                                RecordFile.Add("ut", filtro(0)("ut"))
+                                RecordFile.Add("arc", filtro(0)("arc"))
+                                RecordFile.Add("tablename", "*welcome*")
+                                RecordFile.Add("fieldname", "")
+                                RecordFile.Add("gguidrec", "")
+                                RecordFile.Add("gguidrif", guidfoto)
+                                RecordFile.Add("type", CDati.CTEMPFile.TipoFile.Immagine)
+                                RecordFile.Add("filename", filtro(0)("filename"))
+                                Pacchetto("file").Add(RecordFile)
                             End If
                         End If
                     Next
                 Else
-                    For Each Campo In listafilecampi(ttt)
+                    For Each Campo In listafilecampi(TabellaFile)
                         ' Only rows whose field is not empty are read.
-                        Dim dt_file_campo As DataTable = Sistema.Tabella("SELECT gguid," & Campo(0) & " FROM " & ttt & " WHERE " & Campo(0) & "<> ''")
+                        Dim dt_file_campo As DataTable = Sistema.Tabella("SELECT gguid," & Campo(0) & " FROM " & TabellaFile & " WHERE " & Campo(0) & "<> ''")
                         For Each riga As DataRow In dt_file_campo.Rows
                             ' The field value is JSON holding gguidfile. Backslashes are doubled
                             ' so that a value such as "C:\img\a.png" becomes "C:\\img\\a.png" and
@@ -457,7 +457,7 @@ Partial Friend Class CPocketSell
                             Dim filtro = dt_file.Select("gguidrif='" & nomefilecampo("gguidfile") & "'")
                             If filtro.Count > 0 Then
                                 'prendo il file da database
-                                Dim buf() As Byte = DB.RecuperaFile(Sistema, ttt, nomefilecampo("gguidfile"))
+                                Dim buf() As Byte = DB.RecuperaFile(Sistema, TabellaFile, nomefilecampo("gguidfile"))
                                 If Not IsNothing(buf) Then
                                     If Not Pacchetto.ContainsKey("file") Then
                                         Pacchetto.Add("file", New List(Of Object))
@@ -480,29 +480,29 @@ Partial Friend Class CPocketSell
                                         'scrivo il file nella consegna
                                         z.AddEntry(guidfoto, buf)
 
-                                        Dim vvv As New Dictionary(Of String, Object)
-                                        vvv.Add("gguid", filtro(0)("gguid"))
-                                        vvv.Add("tid", filtro(0)("tid"))
-                                        vvv.Add("uta", filtro(0)("uta"))
-                                        vvv.Add("ut", filtro(0)("ut"))
-                                        vvv.Add("arc", filtro(0)("arc"))
-                                        vvv.Add("tablename", Trim(filtro(0)("tablename")))
-                                        vvv.Add("fieldname", Campo(0))
-                                        vvv.Add("gguidrec", Trim(riga("gguid")))
-                                        vvv.Add("gguidrif", Trim(filtro(0)("gguidrif")))
+                                        Dim RecordFile As New Dictionary(Of String, Object)
+                                        RecordFile.Add("gguid", filtro(0)("gguid"))
+                                        RecordFile.Add("tid", filtro(0)("tid"))
+                                        RecordFile.Add("uta", filtro(0)("uta"))
+                                        RecordFile.Add("ut", filtro(0)("ut"))
+                                        RecordFile.Add("arc", filtro(0)("arc"))
+                                        RecordFile.Add("tablename", Trim(filtro(0)("tablename")))
+                                        RecordFile.Add("fieldname", Campo(0))
+                                        RecordFile.Add("gguidrec", Trim(riga("gguid")))
+                                        RecordFile.Add("gguidrif", Trim(filtro(0)("gguidrif")))
                                         ' Image and signature fields export as images and file
                                         ' fields as files; any other field keeps the type stored
                                         ' in lo_file.
                                         If Campo(1) = CDati.TipoCampo.Immagine Or Campo(1) = CDati.TipoCampo.Firma Then
-                                            vvv.Add("type", CDati.CTEMPFile.TipoFile.Immagine)
+                                            RecordFile.Add("type", CDati.CTEMPFile.TipoFile.Immagine)
                                         ElseIf Campo(1) = CDati.TipoCampo.File Then
-                                            vvv.Add("type", CDati.CTEMPFile.TipoFile.File)
+                                            RecordFile.Add("type", CDati.CTEMPFile.TipoFile.File)
                                         Else
-                                            vvv.Add("type", filtro(0)("type"))
+                                            RecordFile.Add("type", filtro(0)("type"))
                                         End If
 
-                                        vvv.Add("filename", Trim(filtro(0)("filename")))
-                                        Pacchetto("file").Add(vvv)
+                                        RecordFile.Add("filename", Trim(filtro(0)("filename")))
+                                        Pacchetto("file").Add(RecordFile)
                                     End If
                                 End If
                             End If

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The other names of the wait-window switch (VisualizzaAttesa, FStart.7.vb).
+''' The other names of the wait-window switch (VisualizzaAttesa, FStart.Eventi.vb).
 ''' </summary>
 Partial Friend Class FStart
 

@@ -210,9 +210,7 @@ Partial Friend Class CSincro
                 url &= "&tid_from=" & NT.TidToNum(DataInizio).ToString & "&tid_to=" & NT.TidToNum(Datafine)
             End If
             Dim wresp As HttpWebResponse = NT.CreaConnessioneHTTP(url).GetResponse()
-            ' The response is decoded with Encoding.Default, the machine's ANSI code page on .NET
-            ' Framework. RecuperaValoreContatore decodes UTF-8 instead.
-            Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.[Default])
+            Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.UTF8)
             Dim result As String = sr.ReadToEnd()
             Dim objects As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(result)
             sr.Close()
@@ -271,7 +269,7 @@ Partial Friend Class CSincro
 
 
             Dim wresp As HttpWebResponse = request.GetResponse()
-            Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.[Default])
+            Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.UTF8)
             Dim result As String = sr.ReadToEnd()
             Dim objects As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(result)
             sr.Close()
@@ -339,7 +337,7 @@ Partial Friend Class CSincro
             dataStream.Close()
 
             Dim wresp As HttpWebResponse = request.GetResponse()
-            Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.[Default])
+            Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.UTF8)
             Dim result As String = sr.ReadToEnd()
             Dim objects As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(result)
             sr.Close()
@@ -372,7 +370,7 @@ Partial Friend Class CSincro
             ' Only the email is URI-escaped. The database name, token and language go into the
             ' query string as they are.
             Dim wresp As HttpWebResponse = NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_master/?action=user_resend_invitation&db=" & Sistema.NomeSistema & "&email=" & Uri.EscapeDataString(NomeUtente) & "&token=" & Settaggi.TokenAccount & "&lang=" & NT.Lingua).GetResponse()
-            Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.[Default])
+            Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.UTF8)
             Dim result As String = sr.ReadToEnd()
             Dim objects As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(result)
             sr.Close()
@@ -410,7 +408,7 @@ Partial Friend Class CSincro
             dataStream.Write(postDataBytes, 0, postDataBytes.Length)
             dataStream.Close()
             Dim wresp As HttpWebResponse = request.GetResponse()
-            Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.[Default])
+            Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.UTF8)
             Dim result As String = sr.ReadToEnd()
             Dim objects As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(result)
             sr.Close()
@@ -469,7 +467,7 @@ Partial Friend Class CSincro
                 token &= "&all=1"
             End If
             Dim wresp As HttpWebResponse = NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_master/?action=products_template&system=" & LCase(SiglaProgramma) & "&lang=" & Lingua & "&country=" & NT.Localita & token).GetResponse()
-            Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.[Default])
+            Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.UTF8)
             Dim result As String = sr.ReadToEnd()
             Dim objects As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(result)
             sr.Close()
@@ -527,7 +525,7 @@ Partial Friend Class CSincro
             ServicePointManager.Expect100Continue = False
             Dim wresp As HttpWebResponse = NT.CreaConnessioneHTTP(My.Settings.IndirizzoServer & "_sync/?action=counters_get&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&dos=Windows&dmodel=desktop&system=" & LCase(SiglaProgramma)).GetResponse()
 
-            Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.Default)
+            Dim sr As New StreamReader(wresp.GetResponseStream(), System.Text.Encoding.UTF8)
             Dim result As String = sr.ReadToEnd()
             Dim objects As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(result)
             sr.Close()

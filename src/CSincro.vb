@@ -120,7 +120,7 @@ Partial Class CSincro
         Try
             Dim query As String = System.Uri.EscapeUriString(My.Settings.IndirizzoServer & "_master/?action=db_rename&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&label=" & Etichetta & "&system=" & LCase(SiglaProgramma))
             Dim response As Net.HttpWebResponse = CType(NT.CreaConnessioneHTTP(query).GetResponse, Net.HttpWebResponse)
-            Dim sr As System.IO.StreamReader = New System.IO.StreamReader(response.GetResponseStream(), System.Text.Encoding.Default)
+            Dim sr As System.IO.StreamReader = New System.IO.StreamReader(response.GetResponseStream(), System.Text.Encoding.UTF8)
             Dim Risultato As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(sr.ReadToEnd())
             sr.Close()
             response.Close()
@@ -251,7 +251,7 @@ Partial Class CSincro
             If Not Sistema.EliminatoCloud Then
                 Dim queryMailboxCloud As String = My.Settings.IndirizzoServer & "_master/?action=db_delete_flag&token=" & Settaggi.TokenAccount & "&db=" & Sistema.NomeSistema & "&system=" & LCase(SiglaProgramma)
                 Dim responseMailboxCloud As Net.HttpWebResponse = CType(NT.CreaConnessioneHTTP(queryMailboxCloud).GetResponse, Net.HttpWebResponse)
-                Dim srMailboxCloud As System.IO.StreamReader = New System.IO.StreamReader(responseMailboxCloud.GetResponseStream(), System.Text.Encoding.Default)
+                Dim srMailboxCloud As System.IO.StreamReader = New System.IO.StreamReader(responseMailboxCloud.GetResponseStream(), System.Text.Encoding.UTF8)
                 Dim Risultato As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(srMailboxCloud.ReadToEnd())
                 srMailboxCloud.Close()
                 responseMailboxCloud.Close()

@@ -37,7 +37,7 @@ Partial Friend Class CSincro
             ' GetResponse throws a WebException on a non-success HTTP status. That lands in the
             ' catch with E055AA, not a server error code.
             Dim response As HttpWebResponse = request.GetResponse()
-            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
+            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.UTF8)
             Dim ret As New Dictionary(Of String, Object)
             Try
                 Dim strResponse As String = responseStream.ReadToEnd()
@@ -102,7 +102,7 @@ Partial Friend Class CSincro
             Dim url As String = My.Settings.IndirizzoServer & "_master/?action=db_check_label&label=" & Uri.EscapeDataString(Etichetta) & "&seed=" & Seme & "&token=" & Settaggi.TokenAccount & "&system=" & LCase(SiglaProgramma)
             Dim request As HttpWebRequest = NT.CreaConnessioneHTTP(url)
             Dim response As HttpWebResponse = request.GetResponse()
-            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
+            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.UTF8)
             Dim ret As Dictionary(Of String, Object)
             Try
                 ret = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(responseStream.ReadToEnd())
@@ -172,7 +172,7 @@ Partial Friend Class CSincro
             dataStream.Close()
             Dim response As HttpWebResponse = request.GetResponse()
 
-            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
+            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.UTF8)
             Dim ret As New Dictionary(Of String, Object)
             Try
                 Dim strResponse As String = responseStream.ReadToEnd()
@@ -249,7 +249,7 @@ Partial Friend Class CSincro
             dataStream.Write(requestContent, 0, requestContent.Length)
             dataStream.Close()
             Dim response As HttpWebResponse = request.GetResponse()
-            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
+            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.UTF8)
             Dim ret As New Dictionary(Of String, Object)
             Try
                 Dim strResponse As String = responseStream.ReadToEnd()
@@ -350,7 +350,7 @@ Partial Friend Class CSincro
             dataStream.Write(requestContent, 0, requestContent.Length)
             dataStream.Close()
             Dim response As HttpWebResponse = request.GetResponse()
-            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
+            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.UTF8)
             Dim ret As New Dictionary(Of String, Object)
             Try
                 Dim strResponse As String = responseStream.ReadToEnd()
@@ -410,7 +410,7 @@ Partial Friend Class CSincro
             dataStream.Write(requestContent, 0, requestContent.Length)
             dataStream.Close()
             Dim response As HttpWebResponse = request.GetResponse()
-            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
+            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.UTF8)
             Dim ret As New Dictionary(Of String, Object)
             Try
                 Dim strResponse As String = responseStream.ReadToEnd()
@@ -466,7 +466,7 @@ Partial Friend Class CSincro
             dataStream.Write(requestContent, 0, requestContent.Length)
             dataStream.Close()
             Dim response As HttpWebResponse = request.GetResponse()
-            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
+            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.UTF8)
             Dim ret As New Dictionary(Of String, Object)
             Try
                 Dim strResponse As String = responseStream.ReadToEnd()
@@ -544,7 +544,7 @@ Partial Friend Class CSincro
             dataStream.Write(requestContent, 0, requestContent.Length)
             dataStream.Close()
             Dim response As HttpWebResponse = request.GetResponse()
-            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
+            Dim responseStream As StreamReader = New StreamReader(response.GetResponseStream, System.Text.Encoding.UTF8)
             Dim ret As New Dictionary(Of String, Object)
             Try
                 Dim strResponse As String = responseStream.ReadToEnd()

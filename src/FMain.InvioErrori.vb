@@ -105,7 +105,7 @@ Partial Friend Class FMain
                 newStream.Close()
 
                 Dim res = DirectCast(req.GetResponse(), HttpWebResponse)
-                Dim reader = New StreamReader(res.GetResponseStream(), System.Text.Encoding.Default)
+                Dim reader = New StreamReader(res.GetResponseStream(), System.Text.Encoding.UTF8)
 
                 reader.Close()
                 res.Close()

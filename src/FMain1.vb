@@ -178,9 +178,7 @@ Partial Friend Class FMain
             DataStream.Write(ByteArray, 0, ByteArray.Length)
             DataStream.Close()
             Resp = Connessione.GetResponse()
-            ' The response is decoded with Encoding.Default, the system ANSI code page, not with
-            ' UTF-8.
-            reader = New System.IO.StreamReader(Resp.GetResponseStream(), System.Text.Encoding.Default)
+            reader = New System.IO.StreamReader(Resp.GetResponseStream(), System.Text.Encoding.UTF8)
             RisultatoCeckDB = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(reader.ReadToEnd)
             reader.Close()
             Resp.Close()

@@ -37,15 +37,12 @@ Partial Friend Class CSincro
             stream.Write(data, 0, data.Length)
             stream.Close()
             Dim response = request.GetResponse()
-            Dim streamReader As StreamReader = Nothing
-            Dim valori As Dictionary(Of String, Object) = Nothing
+            Dim streamReader = New StreamReader(response.GetResponseStream, Encoding.UTF8)
+            Dim valori As Dictionary(Of String, Object)
             Try
-                streamReader = New StreamReader(response.GetResponseStream, Encoding.UTF8)
                 valori = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(streamReader.ReadToEnd())
             Finally
-                If streamReader IsNot Nothing Then
-                    streamReader.Dispose()
-                End If
+                streamReader.Dispose()
                 response.Dispose()
             End Try
             response = Nothing

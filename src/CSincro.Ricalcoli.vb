@@ -466,14 +466,12 @@ Partial Friend Class CSincro
             End If
             richiesta.ContentType = "application/json"
             Dim risposta As Net.HttpWebResponse = richiesta.GetResponse()
-            Dim output As System.IO.StreamReader = Nothing
+            Dim output As System.IO.StreamReader = New System.IO.StreamReader(risposta.GetResponseStream(), System.Text.Encoding.UTF8)
             Dim Result As Dictionary(Of String, Object)
             Try
-                output = New System.IO.StreamReader(risposta.GetResponseStream(), System.Text.Encoding.UTF8)
                 Result = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(output.ReadToEnd)
             Finally
-                If output IsNot Nothing Then output.Close() : output.Dispose()
-                risposta.Close() : risposta.Dispose()
+                output.Close() : risposta.Close() : output.Dispose() : risposta.Dispose()
             End Try
             risposta = Nothing : richiesta = Nothing
 

@@ -9,7 +9,8 @@ Partial Friend Class FMain
 
     ''' <summary>
     ''' Members without an explicit value continue from the previous one, so NuovoCloudM to
-    ''' NuovoCloudZero are 7, 8, 9, and NuovoCloudZero has CloudZero's value. Moving or inserting a member renumbers the ones after it.
+    ''' NuovoCloudZero are 7, 8, 9, and NuovoCloudZero has CloudZero's value. Moving or inserting
+    ''' a member renumbers the ones after it.
     ''' </summary>
     Public Enum TipoOrdine
         Nessuno

@@ -181,11 +181,13 @@ Class CDataV
 
     Private Sub TextEdit1_EditValueChanged(sender As Object, e As EventArgs) Handles TextEdit1.EditValueChanged
         If Not _Bloccato Then
-            ' A DateTime is stored as it is and an empty string becomes Nothing. Any other value,
-            ' including Nothing, leaves the stored value unchanged, yet it is still written to
-            ' Campo and the event still fires.
+            ' A DateTime is stored as it is, and a cleared field (Nothing or an empty string)
+            ' becomes Nothing. Any other value leaves the stored value unchanged, yet it is still
+            ' written to Campo and the event still fires.
             If TypeOf TextEdit1.EditValue Is DateTime Then
                 _ValoreCampo = TextEdit1.EditValue
+            ElseIf IsNothing(TextEdit1.EditValue) Then
+                _ValoreCampo = Nothing
             ElseIf TypeOf TextEdit1.EditValue Is String Then
                 If TextEdit1.EditValue = "" Then
                     _ValoreCampo = Nothing

@@ -301,9 +301,9 @@ Partial Friend Class CPocketSell
     Private Function FormattaCampoTemplateMail(Tipo As CDati.TipoCampo, Valore As Object, Maschera As String) As String
         Dim ValoreFormattato As String = ""
 
-        ' Nothing only arrives when the record lacks the column, because DataRow.Item returns
-        ' DBNull.Value rather than Nothing for a null cell.
-        If IsNothing(Valore) Then
+        ' Nothing arrives when the record lacks the column; a null cell (DBNull.Value) is formatted
+        ' the same way.
+        If IsNothing(Valore) OrElse IsDBNull(Valore) Then
             Select Case Tipo
                 Case CDati.TipoCampo.Testo, CDati.TipoCampo.Nota, CDati.TipoCampo.Elenco, CDati.TipoCampo.Email, CDati.TipoCampo.ContatoreGlobale, CDati.TipoCampo.SottoTabella, CDati.TipoCampo.RipartitoreValore, CDati.TipoCampo.ElencoCheck, CDati.TipoCampo.ElencoUtenti
                     ValoreFormattato = ""
@@ -311,14 +311,13 @@ Partial Friend Class CPocketSell
                     ValoreFormattato = ""
                 Case CDati.TipoCampo.Percentuale, CDati.TipoCampo.Valuta, CDati.TipoCampo.NumeroIntero, CDati.TipoCampo.NumeroVirgola, CDati.TipoCampo.NumeroInteroBIG
                     If Maschera <> "" Then
-                        ' On this path a currency mask is "digits|culture", for example "2|en-US",
-                        ' which gives "$0.00". The non-empty path below expects a JSON mask
-                        ' instead.
+                        ' A currency mask is JSON with ND as the .NET format and CU1 as the culture
+                        ' name, as on the path below; {"ND":"c2","CU1":"en-US"} gives "$0.00".
                         If Tipo = CDati.TipoCampo.Valuta Then
-                            Dim Campi() As String = Split(Maschera, "|")
-                            Dim culture As New System.Globalization.CultureInfo(Campi(1))
+                            Dim Campi As Dictionary(Of String, Object) = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Maschera)
+                            Dim culture As New System.Globalization.CultureInfo(Campi("CU1").ToString)
                             Dim MyZero As Integer = 0
-                            ValoreFormattato = MyZero.ToString("c" & Campi(0), culture)
+                            ValoreFormattato = MyZero.ToString(Campi("ND").ToString, culture)
                         Else
                             ValoreFormattato = Format(0, Maschera)
                         End If

@@ -616,9 +616,9 @@ Partial Friend Class CPocketSell
                         End If
                     Next
 
-                    ' The row is deleted by its gguid value. A failure here is only reported, and
-                    ' the steps below still run.
-                    If Not DB.EliminaDefinitivamente(NT.Sistema, Det.NomeTabella, Det.ElencoCampi("gguid")(False), Errore) Then FM.VisualizzaErrore(Errore.MessaggioErrore)
+                    ' The row is deleted by its gguid value. A failure here is reported and stops
+                    ' the command, so the card stays open on the row that is still there.
+                    If Not DB.EliminaDefinitivamente(NT.Sistema, Det.NomeTabella, Det.ElencoCampi("gguid")(False), Errore) Then FM.VisualizzaErrore(Errore.MessaggioErrore) : Exit Sub
                     If Not DB.ControllaDocumentiInSospeso(Sistema, Errore) Then
                         FM.VisualizzaErrore(Errore.MessaggioErrore)
                     End If

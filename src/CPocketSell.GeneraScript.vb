@@ -257,9 +257,9 @@ Friend Partial Class CPocketSell
                     ' Columns are read from index 0 up to the first empty cell. For example, with
                     ' A="x", B=5, C empty and D="y", the row is {0:"x", 1:5} and D is never read.
                     Do While Ciclo
-                        ' GetCellValue takes the column first, then the row. Cells are always read
-                        ' from the active sheet, whichever sheet the match was found on.
-                        Dim Cella = CType(MioDocumento.ActiveWorksheet, DevExpress.Spreadsheet.ExternalWorksheet).GetCellValue(Conta, CellaRiga.RowIndex)
+                        ' GetCellValue takes the column first, then the row. Cells are read from the
+                        ' sheet the match was found on.
+                        Dim Cella = CType(CellaRiga.Worksheet, DevExpress.Spreadsheet.ExternalWorksheet).GetCellValue(Conta, CellaRiga.RowIndex)
                         If Cella.IsEmpty Then
                             Ciclo = False
                         Else

@@ -18,7 +18,7 @@ Friend Class CSQL
             If ButtonEdit1.Text = "" Then Exit Sub
 
             Dim SQL As String = ButtonEdit1.Text
-            If InStr(LCase(SQL), "update") > 0 Or InStr(LCase(SQL), "insert") > 0 Or InStr(LCase(SQL), "delete") > 0 Or InStr(LCase(SQL), "drop") > 0 Or System.Text.RegularExpressions.Regex.IsMatch(SQL, "\b(alter|truncate|create|exec|execute|merge|grant|revoke)\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
+            If System.Text.RegularExpressions.Regex.IsMatch(SQL, "\b(update|insert|delete|drop|alter|truncate|create|exec|execute|merge|grant|revoke)\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
                 If Not MMain.NT.SuperU Then
                     visualizzaerrore("NO SQL UPDATE/INSERT/DELETE/DROP!")
                     Exit Sub
@@ -28,7 +28,7 @@ Friend Class CSQL
 
             VistaGriglia.Columns.Clear()
 
-            If InStr(LCase(SQL), "update") > 0 Or InStr(LCase(SQL), "insert") > 0 Or InStr(LCase(SQL), "delete") > 0 Then
+            If System.Text.RegularExpressions.Regex.IsMatch(SQL, "\b(update|insert|delete)\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
                 If Not MMain.NT.Sistema.EseguiSQL(SQL, MMain.Errore, "SQLERR", True) Then
                     visualizzaerrore(MMain.Errore.MessaggioErrore)
                 ElseIf Not IsNothing(MMain.FM) Then

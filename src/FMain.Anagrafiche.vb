@@ -295,9 +295,10 @@ Partial Class FMain
                                                             valore = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Dettaglio.ElencoCampi(el).ValoreRecord(False))
                                                             If Not IsNothing(valore) Then
                                                                 If Not IsNothing(Dettaglio.ElencoCampi(el).Controllo) Then
-                                                                    If Not IsNothing(CType(Dettaglio.ElencoCampi(el).Controllo, CImmagine).TextEdit1.Image) Then
+                                                                    ' A vertical-row card keeps the picture in its row control.
+                                                                    Dim img2 As Image = If(TypeOf Dettaglio.ElencoCampi(el).Controllo Is CRigaVerticale, CType(Dettaglio.ElencoCampi(el).Controllo, CRigaVerticale).Immagine, CType(Dettaglio.ElencoCampi(el).Controllo, CImmagine).TextEdit1.Image)
+                                                                    If Not IsNothing(img2) Then
                                                                         Using s1 = New IO.MemoryStream
-                                                                            Dim img2 As Image = CType(Dettaglio.ElencoCampi(el).Controllo, CImmagine).TextEdit1.Image
                                                                             img2 = NT.ScalaImmagine(img2, NT.Sistema.DimensioneThumb, NT.Sistema.DimensioneThumb, False)
                                                                             img2.Save(s1, NT.TipoImmagine(img2))
                                                                             rigatab("thumb_" & Dettaglio.ElencoCampi(el).NomeCampo) = s1.ToArray
@@ -320,9 +321,10 @@ Partial Class FMain
                                                                 valore = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Dettaglio.ElencoCampi(el).ValoreRecord(False))
                                                                 If Not IsNothing(valore) Then
                                                                     If Not IsNothing(Dettaglio.ElencoCampi(el).Controllo) Then
-                                                                        If Not IsNothing(CType(Dettaglio.ElencoCampi(el).Controllo, CFirma).TextEdit1.Image) Then
+                                                                        ' A vertical-row card keeps the picture in its row control.
+                                                                        Dim img2 As Image = If(TypeOf Dettaglio.ElencoCampi(el).Controllo Is CRigaVerticale, CType(Dettaglio.ElencoCampi(el).Controllo, CRigaVerticale).Immagine, CType(Dettaglio.ElencoCampi(el).Controllo, CFirma).TextEdit1.Image)
+                                                                        If Not IsNothing(img2) Then
                                                                             Using s1 = New IO.MemoryStream
-                                                                                Dim img2 As Image = CType(Dettaglio.ElencoCampi(el).Controllo, CFirma).TextEdit1.Image
                                                                                 img2 = NT.ScalaImmagine(img2, NT.Sistema.DimensioneThumb, NT.Sistema.DimensioneThumb, False)
                                                                                 img2.Save(s1, NT.TipoImmagine(img2))
                                                                                 rigatab("thumb_" & Dettaglio.ElencoCampi(el).NomeCampo) = s1.ToArray

@@ -42,7 +42,8 @@ Imports MoonSharp.Interpreter.CoreLib
 Partial Friend Class FMain
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Private Sub FMain_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    ' Runs once the close is certain: FormClosing may still cancel it (a save prompt, a failed save).
+    Private Sub FMain_Closing(sender As Object, e As System.EventArgs) Handles Me.FormClosed
 
 
         GiraIcona = False
@@ -124,7 +125,7 @@ Partial Friend Class FMain
             'SCRIPT CHE GLI ASSEGNO IO COME AZIONE SPECIALE NELLA SEZIONE SCRIPT
             Dim listazioneprogramma As New List(Of Object())
             For Each ElScript As Object() In MMain.NT.Sistema.ElencoScript
-                If Mid(ElScript(0), 1, 2) = "**" + MMain.NomeProgramma And ElScript(1) = CPocketSell.TipoScript.AzioneProgramma Then
+                If ElScript(0) = "**" + MMain.NomeProgramma And ElScript(1) = CPocketSell.TipoScript.AzioneProgramma Then
                     listazioneprogramma.Add(ElScript)
                 End If
             Next

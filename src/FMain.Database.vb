@@ -514,7 +514,8 @@ Partial Friend Class FMain
                 NT.Sistema.CN.Close()
                 DB.ElencoTabelleDB.Clear()
                 ApriDatabase(Sis.NomeSistema, NT.AccountAttuale, True)
-                NT.Sistema = Sis
+                ' ApriDatabase makes Sis the current system once it opens; else the current one goes on.
+                If NT.Sistema IsNot Sis Then NT.Sistema.CN.Open()
 
             End If
 

@@ -13,7 +13,7 @@ Partial Class FStart
 		If IndiceIN > 0 Then
 			e.Cancel = True
 
-			strURL = Replace(strURL, "install://", "http://")
+			strURL = Replace(strURL, "install://", "https://")
 			Try
 				Dim cliente As New System.Net.WebClient
 				Dim miStreamReader As New System.IO.StreamReader(cliente.OpenRead(strURL))
@@ -138,10 +138,16 @@ Partial Class FStart
 						Exit For
 					End If
 				Next
-				SistemaAttivo.ApriSistema(UserVecchioSistema, PasswordVecchioSistema, Errore, False, False)
-				NT.Sistema = SistemaAttivo
-				NT.SuperU = False
-				NT.SuperW = False
+				' A system no longer in the account's list, or one that fails to open, leaves the current one.
+				If Not IsNothing(SistemaAttivo) Then
+					If SistemaAttivo.ApriSistema(UserVecchioSistema, PasswordVecchioSistema, Errore, False, False) = False Then
+						VisualizzaErrore(Errore.MessaggioErrore)
+					Else
+						NT.Sistema = SistemaAttivo
+						NT.SuperU = False
+						NT.SuperW = False
+					End If
+				End If
 			End If
 		End If
 

@@ -50,7 +50,7 @@ Namespace DevExpress.Spreadsheet
                     For Each c As ICell In riga.Cells
                         Dim testo = fmt.FormatCellValue(c)
                         If testo IsNot Nothing AndAlso testo.IndexOf(text, StringComparison.CurrentCultureIgnoreCase) >= 0 Then
-                            trovate.Add(New Cell(c.RowIndex))
+                            trovate.Add(New Cell(c.RowIndex, foglio))
                         End If
                     Next
                 Next
@@ -79,11 +79,14 @@ Namespace DevExpress.Spreadsheet
     End Class
 
     Public Class Cell
-        Friend Sub New(riga As Integer)
+        Friend Sub New(riga As Integer, foglio As Worksheet)
             RowIndex = riga
+            Worksheet = foglio
         End Sub
         ''' <summary>The cell's row, from 0.</summary>
         Public ReadOnly Property RowIndex As Integer
+        ''' <summary>The sheet the cell stands on.</summary>
+        Public ReadOnly Property Worksheet As Worksheet
     End Class
 
     ''' <summary>A cell's value: empty, text, number, boolean or date (a formula gives its last computed value).</summary>

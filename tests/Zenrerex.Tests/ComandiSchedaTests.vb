@@ -184,7 +184,7 @@ Public Class ComandiSchedaTests
     End Sub
 
     <Fact>
-    Public Sub ArchivioERipristino_SeIlDatabaseRifiuta_MostranoLErrore()
+    Public Sub ArchivioRipristinoEliminazione_SeIlDatabaseRifiuta_MostranoLErrore()
         Dim D = Scheda()
         ' The card is the current one, as its window makes it when activated.
         MMain.DettaglioAttuale = D
@@ -196,6 +196,11 @@ Public Class ComandiSchedaTests
         Voce.Tag = New Object() {D, "RIPRISTINA"}
         MMain.NT.PremoBottonePOPDettaglio(Voce, New DevExpress.XtraBars.ItemClickEventArgs(Voce))
         Assert.NotEqual(MMain.NT.TR("RESTOREDCARD"), MMain.FM.NavButton2.Caption)
+        ' A refused permanent deletion leaves the card open and its row in the list.
+        Voce.Tag = New Object() {D, "ELIMINADEFINITIVAMENTE"}
+        MMain.NT.PremoBottonePOPDettaglio(Voce, New DevExpress.XtraBars.ItemClickEventArgs(Voce))
+        Assert.Contains(D, Schede())
+        Assert.Single(Elenco.Tabella.TabellaDati.Rows)
         MMain.NT.Sistema.CN.Open()
         MMain.DettaglioAttuale = Nothing
         Chiudi()
@@ -318,7 +323,10 @@ Public Class ComandiSchedaTests
 
     <Fact>
     Public Sub Stampa_RiempieICampiEApreLAnteprima()
-        Dim Corpo As String = "ZTXDOC1" & vbLf & "Dear " & ChrW(1) & "{""NC"":""name"",""TC"":1,""MS"":""""}" & ChrW(2) & "x" & ChrW(3) & "."
+        ' A currency of a column the card lacks prints its zero by its JSON mask; an empty date prints nothing.
+        Dim Corpo As String = "ZTXDOC1" & vbLf & "Dear " & ChrW(1) & "{""NC"":""name"",""TC"":1,""MS"":""""}" & ChrW(2) & "x" & ChrW(3) & " " &
+            ChrW(1) & "{""NC"":""nosuch"",""TC"":5,""MS"":""{\""ND\"":\""c2\"",\""CU1\"":\""en-US\""}""}" & ChrW(2) & "x" & ChrW(3) &
+            ChrW(1) & "{""NC"":""birthday"",""TC"":4,""MS"":""data""}" & ChrW(2) & "x" & ChrW(3) & "."
         Dim Param As String = New JObject From {{"body", Convert.ToBase64String(Text.Encoding.Unicode.GetBytes(Corpo))}}.ToString
         Dim D = Scheda(Sub(J) CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_prints"}, {"gguid", "P1"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 1}, {"eli", 0}, {"tablename", "contacts"}, {"printname", "Letter"}, {"printtype", 0}, {"param", Param}}}}))
         Dim Bottone As New Button
@@ -326,7 +334,7 @@ Public Class ComandiSchedaTests
         MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
         Premi("STAMPA")
         Dim Anteprima As FAnteprimaStampa = Application.OpenForms.OfType(Of FAnteprimaStampa).Single
-        Assert.Equal("Dear Anna Bianchi.", Anteprima.Testo.Text)
+        Assert.Equal("Dear Anna Bianchi $0.00.", Anteprima.Testo.Text)
         Assert.Equal({"anna@mail.example"}, Anteprima.ElencoMail)
         Anteprima.Close()
         Chiudi()
@@ -490,6 +498,22 @@ Public Class ComandiSchedaTests
         End Using
         Assert.Null(S.CN)
         Chiudi()
+    End Sub
+
+    ''' <summary>Closing the main window with a changed card asks first; cancelled, the window stays and its closing scripts don't run.</summary>
+    <Fact>
+    Public Sub ChiusuraProgramma_Annullata_NonEsegueLaChiusura()
+        Dim D = Scheda()
+        D.ElencoCampi("name").Controllo(False) = "Anna Rossi"
+        Dim Script As CLUA.CScriptLUA = MMain.LUA.GeneraScript("c1", "chiuso = 1", CPocketSell.TipoScript.ChiusuraProgramma, Errore)
+        MMain.NT.Sistema.IndiceScriptLUA("**" & MMain.NomeProgramma & "-28") = New List(Of CLUA.CScriptLUA) From {Script}
+        QuandoSiApre(Of FMessaggio)(Sub(F) F.Button1.PerformClick())
+        MMain.FM.Close()
+        Assert.True(MMain.FM.Visible)
+        Assert.Null(Script.Script.Globals("chiuso"))
+        D.MODATT = False
+        Chiudi()
+        Assert.Equal(1.0, Script.Script.Globals("chiuso"))
     End Sub
 
     ''' <summary>On a database without reports the service map section stays out, and no error shows.</summary>

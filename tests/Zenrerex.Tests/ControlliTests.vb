@@ -92,6 +92,10 @@ Public Class ControlliTests
         Box.CalendarControl1.EditValue = New Date(1990, 3, 4)
         Box.SimpleButton1.PerformClick()
         Assert.Equal(New Date(1990, 3, 4), Scheda.ElencoCampi("birthday")(False))
+        ' Clearing the text empties the field; typing a date sets it again.
+        Data.TextEdit1.Text = ""
+        Assert.True(IsNothing(Scheda.ElencoCampi("birthday")(False)))
+        Data.TextEdit1.Text = New Date(1990, 3, 4).ToShortDateString
 
         ' The list shows the translation and stores the raw value; the clear button empties it.
         Dim Elenco As CElenco = Scheda.ElencoCampi("stato").Controllo
@@ -267,6 +271,10 @@ Public Class ControlliTests
         Assert.Equal({"Status", "Tags"}, CType(Console.Griglia.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(R) R(0)).ToArray)
         ' A change needs the super user: refused, nothing runs.
         MMain.NT.SuperU = False
+        ' A read whose names only hold such a word still runs.
+        Console.ButtonEdit1.Text = "SELECT listname AS last_update FROM so_lists"
+        Premi(Console.ButtonEdit1, 0)
+        Assert.Equal("last_update", CType(Console.Griglia.DataSource, DataTable).Columns(0).ColumnName)
         Console.ButtonEdit1.Text = "DELETE FROM so_lists"
         Premi(Console.ButtonEdit1, 0)
         Assert.Equal("NO SQL UPDATE/INSERT/DELETE/DROP!", Editor.LabelErrore.Text)

@@ -109,6 +109,19 @@ Public Class FMainTests
         Dim Letti = MMain.NT.CaricaSettaggiMCP(MMain.NT.CNMCP, Errore)
         Assert.True(Letti IsNot Nothing, Errore.MessaggioErrore)
         Assert.Contains(Letti(Account.NomeAccount).Sistemi, Function(X) X.Etichetta = "Second")
+        ' Opened, but its sign-in closed: the current database goes on, open.
+        Dim Risposte As New Timer With {.Interval = 50}
+        AddHandler Risposte.Tick, Sub()
+                                      For Each F As Form In Application.OpenForms.Cast(Of Form).Where(Function(X) X.Visible).ToList
+                                          If TypeOf F Is FMessaggio Then CType(F, FMessaggio).Button2.PerformClick()
+                                          If TypeOf F Is FSceltaSuVGriglia Then F.Close()
+                                      Next
+                                  End Sub
+        Risposte.Start()
+        Assert.True(MMain.FM.GeneraCloudZero(S, False, "BASICEN", "Third", Errore), Errore.MessaggioErrore)
+        Risposte.Stop()
+        Assert.Same(S, MMain.NT.Sistema)
+        Assert.Equal(ConnectionState.Open, S.CN.State)
         MMain.FM.Close()
         MMain.FM = Nothing
     End Sub

@@ -56,6 +56,23 @@ Public Class ScriptTests
         Sistema.CN.Close()
     End Sub
 
+    ''' <summary>A script's Excel reading (NT.LeggiFileExcel): each row holding the key, read on the sheet where it stands.</summary>
+    <Fact>
+    Public Sub LeggiFileExcel_LeggeLaRigaSulFoglioDellaChiave()
+        Dim Percorso As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N") & ".xlsx")
+        Dim Libro As New NPOI.XSSF.UserModel.XSSFWorkbook
+        Libro.CreateSheet("First").CreateRow(0).CreateCell(0).SetCellValue("other")
+        Dim Riga = Libro.CreateSheet("Second").CreateRow(0)
+        Riga.CreateCell(0).SetCellValue("code7")
+        Riga.CreateCell(1).SetCellValue(12.5)
+        Using F As New FileStream(Percorso, FileMode.Create)
+            Libro.Write(F)
+        End Using
+        Dim Righe = MMain.NT.LeggiFileExcel(Percorso, Errore, "code7")
+        Assert.Equal(New Object() {"code7", 12.5}, Righe.Single.Values.ToArray)
+        File.Delete(Percorso)
+    End Sub
+
     <Fact>
     Public Sub ScriptConErrore_DaRigaEMessaggio()
         Dim Corpo As String = "Public Class CScript_Card" & vbLf & "    Sub Prova()" & vbLf & "        Dim x As Integer =" & vbLf & "    End Sub" & vbLf & "End Class"

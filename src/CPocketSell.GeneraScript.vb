@@ -244,37 +244,36 @@ Friend Partial Class CPocketSell
         Try
             Dim MioDocumento As New DevExpress.XtraSpreadsheet.SpreadsheetControl
             MioDocumento.LoadDocument(PercorsoFile)
-            ' With an empty search key the result is an empty list, not Nothing.
-            If ChiaveRicerca <> "" Then
-
-                Dim qwe = MioDocumento.Document.Search(ChiaveRicerca)
-                ' Each matching cell yields one row, so two matches in the same row add that row
-                ' twice.
-                For Each CellaRiga As DevExpress.Spreadsheet.Cell In qwe
-                    Dim RigaElemento = New Dictionary(Of Integer, Object)
-                    Dim Conta As Integer = 0
-                    Dim Ciclo As Boolean = True
-                    ' Columns are read from index 0 up to the first empty cell. For example, with
-                    ' A="x", B=5, C empty and D="y", the row is {0:"x", 1:5} and D is never read.
-                    Do While Ciclo
-                        ' GetCellValue takes the column first, then the row. Cells are read from the
-                        ' sheet the match was found on.
-                        Dim Cella = CType(CellaRiga.Worksheet, DevExpress.Spreadsheet.ExternalWorksheet).GetCellValue(Conta, CellaRiga.RowIndex)
-                        If Cella.IsEmpty Then
-                            Ciclo = False
-                        Else
-                            ' A cell that is none of these four types adds no key, but reading
-                            ' continues past it.
-                            If Cella.IsText Then RigaElemento.Add(Conta, Cella.TextValue)
-                            If Cella.IsNumeric Then RigaElemento.Add(Conta, Cella.NumericValue)
-                            If Cella.IsBoolean Then RigaElemento.Add(Conta, Cella.BooleanValue)
-                            If Cella.IsDateTime Then RigaElemento.Add(Conta, Cella.DateTimeValue)
-                        End If
-                        Conta += 1
-                    Loop
-                    Ritorno.Add(RigaElemento)
-                Next
-            End If
+            ' Without a search key every used row of the active sheet is read, from its cell in the
+            ' first column.
+            Dim Usate As DevExpress.Spreadsheet.CellRange = MioDocumento.ActiveWorksheet.GetUsedRange()
+            Dim qwe As IEnumerable(Of DevExpress.Spreadsheet.Cell) = If(ChiaveRicerca <> "", MioDocumento.Document.Search(ChiaveRicerca), Enumerable.Range(Usate.TopRowIndex, Usate.RowCount).Select(Function(R) MioDocumento.ActiveWorksheet.Cells(R, 0)))
+            ' Each matching cell yields one row, so two matches in the same row add that row
+            ' twice.
+            For Each CellaRiga As DevExpress.Spreadsheet.Cell In qwe
+                Dim RigaElemento = New Dictionary(Of Integer, Object)
+                Dim Conta As Integer = 0
+                Dim Ciclo As Boolean = True
+                ' Columns are read from index 0 up to the first empty cell. For example, with
+                ' A="x", B=5, C empty and D="y", the row is {0:"x", 1:5} and D is never read.
+                Do While Ciclo
+                    ' GetCellValue takes the column first, then the row. Cells are read from the
+                    ' sheet where the match, or the row's first cell, stands.
+                    Dim Cella = CType(CellaRiga.Worksheet, DevExpress.Spreadsheet.ExternalWorksheet).GetCellValue(Conta, CellaRiga.RowIndex)
+                    If Cella.IsEmpty Then
+                        Ciclo = False
+                    Else
+                        ' A cell that is none of these four types adds no key, but reading
+                        ' continues past it.
+                        If Cella.IsText Then RigaElemento.Add(Conta, Cella.TextValue)
+                        If Cella.IsNumeric Then RigaElemento.Add(Conta, Cella.NumericValue)
+                        If Cella.IsBoolean Then RigaElemento.Add(Conta, Cella.BooleanValue)
+                        If Cella.IsDateTime Then RigaElemento.Add(Conta, Cella.DateTimeValue)
+                    End If
+                    Conta += 1
+                Loop
+                Ritorno.Add(RigaElemento)
+            Next
 
             MioDocumento.Dispose()
             MioDocumento = Nothing

@@ -76,6 +76,18 @@ Namespace DevExpress.Spreadsheet
             Dim riga = Foglio.GetRow(rowIndex)
             Return CellValue.Da(If(riga Is Nothing, Nothing, riga.GetCell(columnIndex)))
         End Function
+
+        ''' <summary>The rows from the first to the last that hold cells (the first row of an empty sheet).</summary>
+        Public Function GetUsedRange() As CellRange
+            Return New CellRange(Math.Max(0, Foglio.FirstRowNum), Math.Max(0, Foglio.LastRowNum) - Math.Max(0, Foglio.FirstRowNum) + 1)
+        End Function
+
+        ''' <summary>The cell at this row and column (both from 0).</summary>
+        Public ReadOnly Property Cells(rowIndex As Integer, columnIndex As Integer) As Cell
+            Get
+                Return New Cell(rowIndex, Me)
+            End Get
+        End Property
     End Class
 
     Public Class Cell
@@ -87,6 +99,16 @@ Namespace DevExpress.Spreadsheet
         Public ReadOnly Property RowIndex As Integer
         ''' <summary>The sheet the cell stands on.</summary>
         Public ReadOnly Property Worksheet As Worksheet
+    End Class
+
+    ''' <summary>A block of rows of a sheet.</summary>
+    Public Class CellRange
+        Friend Sub New(primaRiga As Integer, righe As Integer)
+            TopRowIndex = primaRiga
+            RowCount = righe
+        End Sub
+        Public ReadOnly Property TopRowIndex As Integer
+        Public ReadOnly Property RowCount As Integer
     End Class
 
     ''' <summary>A cell's value: empty, text, number, boolean or date (a formula gives its last computed value).</summary>

@@ -468,6 +468,32 @@ Public Class ComandiSchedaTests
         Chiudi()
     End Sub
 
+    ''' <summary>A new document whose picture and signature stand in a lower section's rows joins the list with their thumbnails.</summary>
+    <Fact>
+    Public Sub SchedaDocumento_ImmaginiNellaSezioneVerticale_EntranoNellElenco()
+        Dim Campo = Function(Nome As String, Tipo As CDati.TipoCampo) New JObject From {{"gguid", "f-" & Nome}, {"ind", 90 + Tipo}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "contacts"}, {"fieldname", Nome}, {"fieldlabel", Nome}, {"fieldtype", CInt(Tipo)}, {"displayable", -1}, {"editable", -1}, {"eliminable", -1}, {"param", "{""PAN"":""-4""}"}}
+        Scheda(Sub(J)
+                   J("tables")(0)("tabletype") = CInt(CDati.TipoModulo.Documento)
+                   CType(J("tables"), JArray).Add(New JObject From {{"gguid", "t-rows"}, {"ind", 2}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "contacts_rows"}, {"tablelabel", "Rows"}, {"tabletype", 0}, {"displayable", -1}, {"editable", -1}, {"eliminable", -1}, {"syncyes", -1}, {"syncsel", -1}, {"param", "{}"}})
+                   CType(J("fields"), JArray).Add(Campo("photo", CDati.TipoCampo.Immagine))
+                   CType(J("fields"), JArray).Add(Campo("sign", CDati.TipoCampo.Firma))
+               End Sub)
+        Dim Dn = MMain.FM.AggiungiDettaglio(Nothing, "", MMain.FM.Moduli.Single(Function(M) M.NomeTabella = "contacts"), Nothing, Nothing, Errore)
+        Dn.ElencoCampi("name").Controllo(False) = "Luca Verdi"
+        Using Rosso As New Bitmap(40, 30)
+            Graphics.FromImage(Rosso).Clear(Color.Red)
+            For Each Nome In {"photo", "sign"}
+                Dn.ElencoCampi(Nome)(False) = "{""gguidfile"":""" & Nome & "1"",""nomefile"":""red.png""}"
+                CType(Dn.ElencoCampi(Nome).Controllo, CRigaVerticale).Immagine = Rosso
+            Next
+            Assert.True(Dn.Salva(Errore), Errore.MessaggioErrore)
+        End Using
+        Dim Riga As DataRow = Elenco.Tabella.TabellaDati.Select("gguid='" & Dn.ElencoCampi("gguid")(False) & "'").Single
+        Assert.IsType(Of Byte())(Riga("thumb_photo"))
+        Assert.IsType(Of Byte())(Riga("thumb_sign"))
+        Chiudi()
+    End Sub
+
     ''' <summary>The field picker lists the table's fields and gives back the one picked.</summary>
     <Fact>
     Public Sub SceltaCampo_DaIlCampoScelto()

@@ -43,6 +43,22 @@ Public Class FMainTests
         Assert.Contains(""": ""Versione""", Richiesta)
     End Sub
 
+    ''' <summary>The program-actions button lists this program's action scripts.</summary>
+    <Fact>
+    Public Sub AzioniProgramma_ElencaGliScriptDelProgramma()
+        FinestraConSistema()
+        MMain.NT.Sistema.ElencoScript.Add(New Object() {"**" & MMain.NomeProgramma, CPocketSell.TipoScript.AzioneProgramma, "Tidy up", Nothing})
+        MMain.FM.VisualizzaPulsanteScript()
+        ' A click on the button, where the pointer stands.
+        Dim Pannello = MMain.FM.TileNavPane2
+        Dim Punto As Point = Enumerable.Range(0, Pannello.Width).Select(Function(X) New Point(X, Pannello.Height \ 2)).First(Function(P) Pannello.ViewInfo.CalcHitInfo(P).InButton AndAlso Pannello.ViewInfo.CalcHitInfo(P).ButtonInfo.Button Is MMain.FM.NavButton6)
+        Cursor.Position = Pannello.PointToScreen(Punto)
+        GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Pannello, {New MouseEventArgs(MouseButtons.Left, 1, Punto.X, Punto.Y, 0)})
+        Assert.Contains("Tidy up", MMain.FM.BottoniMenuPop.Select(Function(B) B.Caption))
+        MMain.FM.Close()
+        MMain.FM = Nothing
+    End Sub
+
     ''' <summary>Help, "Change user" asks the open database's sign-in: a wrong password (ES06), then closing the box, keep the user; the user who signs in becomes the current one.</summary>
     <Fact>
     Public Sub CambioUtente_ChiEntraDiventaLUtenteAttuale()

@@ -136,6 +136,22 @@ Public Class FStartTests
         Assert.Equal({"contacts"}, F.SSistema.ElencoTabelle().Keys.Where(Function(T) Not T.StartsWith("so_")))
     End Sub
 
+    ''' <summary>Closing the wizard when the database open before it is no longer the account's keeps the current one.</summary>
+    <Fact>
+    Public Sub Chiusura_SenzaIlDatabaseDiPrima_TieneQuelloAttuale()
+        Dim A As CPocketSell.CSettaggi = Account("before@mail.example")
+        Dim Prima As CSistema = SistemaConClienti(A, "Strong-Pass-123", Errore)
+        MMain.NT.Sistema = Prima
+        Dim F As New FStart With {.Storia = FStart.TipoStoria.AggiungiDataBase, .SAccount = A}
+        F.Show()
+        Application.DoEvents()
+        A.Sistemi.Remove(Prima)
+        Dim Attuale As New CSistema With {.NomeSistema = "current"}
+        MMain.NT.Sistema = Attuale
+        F.Close()
+        Assert.Same(Attuale, MMain.NT.Sistema)
+    End Sub
+
     <Fact>
     Public Sub CollegaUnMdbEsistente()
         Dim A As CPocketSell.CSettaggi = Account("linked@mail.example")

@@ -56,7 +56,7 @@ Public Class ScriptTests
         Sistema.CN.Close()
     End Sub
 
-    ''' <summary>A script's Excel reading (NT.LeggiFileExcel): each row holding the key, read on the sheet where it stands.</summary>
+    ''' <summary>A script's Excel reading (NT.LeggiFileExcel): each row holding the key, read on the sheet where it stands, or every row of the active sheet.</summary>
     <Fact>
     Public Sub LeggiFileExcel_LeggeLaRigaSulFoglioDellaChiave()
         Dim Percorso As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N") & ".xlsx")
@@ -70,6 +70,8 @@ Public Class ScriptTests
         End Using
         Dim Righe = MMain.NT.LeggiFileExcel(Percorso, Errore, "code7")
         Assert.Equal(New Object() {"code7", 12.5}, Righe.Single.Values.ToArray)
+        ' Without a key, every row of the active sheet.
+        Assert.Equal(New Object() {"other"}, MMain.NT.LeggiFileExcel(Percorso, Errore).Single.Values.ToArray)
         File.Delete(Percorso)
     End Sub
 

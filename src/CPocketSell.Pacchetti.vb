@@ -123,6 +123,8 @@ Partial Friend Class CPocketSell
                     Sistema.SalvaSettaggi(errore)
                     Sistema.CN.Close()
                     FM.ApriDatabase(FNS.SSistema.NomeSistema, NT.AccountAttuale, controllonuovo)
+                    ' ApriDatabase makes the new system the current one once it opens; else the one open before goes on.
+                    If NT.Sistema IsNot FNS.SSistema Then Sistema.CN.Open()
                     Sistema = FNS.SSistema
                 End If
                 End Using

@@ -336,6 +336,18 @@ Public Class FStartTests
                                     QuandoSiApre(Of FMessaggio)(Sub(M) M.Button1.PerformClick())
                                 End Sub)
         Assert.True(MMain.NT.InstallaFilePacchetto(A, Aperto, Modello, Errore), Errore.MessaggioErrore)
+        ' Opened, but its sign-in closed: the database open before goes on, open.
+        QuandoSiApre(Of FStart)(Sub(F)
+                                    F.CTestone7.TestoInserito = "Shop 3"
+                                    Avanti(F)
+                                    QuandoSiApre(Of FMessaggio)(Sub(M)
+                                                                    QuandoSiApre(Of FSceltaSuVGriglia)(Sub(G) G.Close())
+                                                                    M.Button2.PerformClick()
+                                                                End Sub)
+                                End Sub)
+        Assert.True(MMain.NT.InstallaFilePacchetto(A, Aperto, Modello, Errore), Errore.MessaggioErrore)
+        Assert.Same(Aperto, MMain.NT.Sistema)
+        Assert.Equal(ConnectionState.Open, Aperto.CN.State)
         MMain.FM.Dispose()
         MMain.FM = Nothing
         Assert.Equal("SHOPEN", A.Sistemi.Single(Function(S) S.Etichetta = "Shop 2").Seme)

@@ -49,7 +49,10 @@ Public Class FMainTests
         FinestraConSistema()
         MMain.NT.Sistema.ElencoScript.Add(New Object() {"**" & MMain.NomeProgramma, CPocketSell.TipoScript.AzioneProgramma, "Tidy up", Nothing})
         MMain.FM.VisualizzaPulsanteScript()
-        ' A click on the button, where the pointer stands.
+        ' A click on the button, where the pointer stands; the window within the virtual screen, so the pointer can stand there.
+        MMain.FM.WindowState = FormWindowState.Normal
+        MMain.FM.Bounds = New Rectangle(0, 0, 600, 400)
+        Application.DoEvents()
         Dim Pannello = MMain.FM.TileNavPane2
         Dim Punto As Point = Enumerable.Range(0, Pannello.Width).Select(Function(X) New Point(X, Pannello.Height \ 2)).First(Function(P) Pannello.ViewInfo.CalcHitInfo(P).InButton AndAlso Pannello.ViewInfo.CalcHitInfo(P).ButtonInfo.Button Is MMain.FM.NavButton6)
         Cursor.Position = Pannello.PointToScreen(Punto)

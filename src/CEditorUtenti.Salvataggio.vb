@@ -299,6 +299,8 @@ Partial Friend Class CEditorUtenti
 
             CTabella1.VistaGriglia.EndDataUpdate()
         Catch ex As Exception
+            ' The grid's update opened above is closed on a failure too.
+            CTabella1.VistaGriglia.EndDataUpdate()
             errore.CodiceErrore = "E216"
             errore.MessaggioErrore = ex.Message
             Return False

@@ -189,7 +189,7 @@ Partial Friend Class CLRipartitore
             If PrimaNota = "" Then Return ListaRighe
             Dim DataD As Date = RigaDettaglio(CampoData)
             ' Non-numeric text gives 0, which produces no rows.
-            Dim ValoreD As Single = Val(RigaDettaglio(CampoValore))
+            Dim ValoreD As Double = Val(RigaDettaglio(CampoValore))
             If Ribalta Then ValoreD = -ValoreD
             Dim Confermato As Boolean = RigaDettaglio(CampoConferma)
 
@@ -213,7 +213,7 @@ Partial Friend Class CLRipartitore
             For Each R As JObject In tab
                 ' Instalments with a zero share get no row, so the row count equals the number of
                 ' non-zero percentages. For example, 1000 at P=30 gives 300.
-                If ValoreD / 100 * R("P").ToObject(Of Single) <> 0 Then
+                If ValoreD / 100 * R("P").ToObject(Of Double) <> 0 Then
                     Dim RigaN As DataRow = CTabella1.AggiungiRiga(True)
                     RigaN("NN") = True
                     RigaN("ind") = i
@@ -223,7 +223,7 @@ Partial Friend Class CLRipartitore
                     ' and going back 1 day gives 28 Feb (29 in a leap year).
                     If R("F").ToObject(Of Integer) = 1 Then NewData = NewData.Date.AddDays(-(NewData.Day - 1)).AddMonths(1).AddDays(-1)
                     RigaN.Item(CData) = NewData
-                    RigaN.Item(CValore) = ValoreD / 100 * R("P").ToObject(Of Single)
+                    RigaN.Item(CValore) = ValoreD / 100 * R("P").ToObject(Of Double)
                     RigaN.Item(CConferma) = RigaDettaglio(CampoConferma)
 
                     'ABBINAMENTI
@@ -234,9 +234,9 @@ Partial Friend Class CLRipartitore
                     For Each ab As Object() In ListaAbbinamentiValori
                         ' Paired amounts are split by the same percentage as the total, e.g. 50 at
                         ' P=30 gives 15, negated when Ribalta is set.
-                        Dim v As Single = Val(RigaDettaglio.Item(ab(1)))
+                        Dim v As Double = Val(RigaDettaglio.Item(ab(1)))
                         If Ribalta Then v = -v
-                        RigaN.Item(ab(0)) = v / 100 * R("P").ToObject(Of Single)
+                        RigaN.Item(ab(0)) = v / 100 * R("P").ToObject(Of Double)
                     Next
 
                     ListaRighe.Add(RigaN)
@@ -311,7 +311,7 @@ Partial Friend Class CLRipartitore
                 Label1.Visible = False
 
                 Dim DataD As Date = _Dettaglio.ElencoCampi(CampoData).Item(False)
-                Dim ValoreD As Single = Val(_Dettaglio.ElencoCampi(CampoValore).Item(False))
+                Dim ValoreD As Double = Val(_Dettaglio.ElencoCampi(CampoValore).Item(False))
                 Dim Confermato As Boolean = _Dettaglio.ElencoCampi(CampoConferma).Item(False)
                 Dim PrimaNota As String = _Dettaglio.ElencoCampi(CampoRipartitore).Item(False)
 
@@ -363,7 +363,7 @@ Partial Friend Class CLRipartitore
                     For Each R As JObject In tab
                         ' A zero share adds no row. With Ribalta set, ValoreD is already negated
                         ' here, so shares carry the flipped sign.
-                        If ValoreD / 100 * R("P").ToObject(Of Single) <> 0 Then
+                        If ValoreD / 100 * R("P").ToObject(Of Double) <> 0 Then
                             Dim RigaN As DataRow
                             ' Existing rows are reused in order before new ones are added; any
                             ' rows left over are removed below.
@@ -380,7 +380,7 @@ Partial Friend Class CLRipartitore
                             If R("F").ToObject(Of Integer) = 1 Then NewData = NewData.Date.AddDays(-(NewData.Day - 1)).AddMonths(1).AddDays(-1)
 
                             RigaN.Item(CData) = NewData
-                            RigaN.Item(CValore) = ValoreD / 100 * R("P").ToObject(Of Single)
+                            RigaN.Item(CValore) = ValoreD / 100 * R("P").ToObject(Of Double)
                             RigaN.Item(CConferma) = _Dettaglio.ElencoCampi(CampoConferma).Item(False)
 
                             'ABBINAMENTI
@@ -389,9 +389,9 @@ Partial Friend Class CLRipartitore
                             Next
                             'ABBINAMENTI VALORI
                             For Each ab As Object() In ListaAbbinamentiValori
-                                Dim v As Single = Val(_Dettaglio.ElencoCampi(ab(1)).Item(False))
+                                Dim v As Double = Val(_Dettaglio.ElencoCampi(ab(1)).Item(False))
                                 If Ribalta Then v = -v
-                                RigaN.Item(ab(0)) = v / 100 * R("P").ToObject(Of Single)
+                                RigaN.Item(ab(0)) = v / 100 * R("P").ToObject(Of Double)
                             Next
 
                             RigheUtilizzate = RigheUtilizzate + 1

@@ -336,9 +336,8 @@ Partial Friend Class CPocketSell
                 Case CDati.TipoCampo.NumeroVirgola
                     Dim Base As String = "n2"
                     If Maschera <> "" Then Base = Maschera
-                    ' A zero value prints as an empty string. Single keeps only about seven
-                    ' significant digits, so larger amounts are rounded before formatting.
-                    Dim Tmp1 As Single = CType(Valore, Single)
+                    ' A zero value prints as an empty string.
+                    Dim Tmp1 As Double = CType(Valore, Double)
                     If Tmp1 = 0 Then
                         ValoreFormattato = ""
                     Else
@@ -359,7 +358,7 @@ Partial Friend Class CPocketSell
                 Case CDati.TipoCampo.Valuta
                     Dim ND As String = "c2"
                     Dim CU1 As String = "it-IT"
-                    Dim Tmp As Single = CType(Valore, Single)
+                    Dim Tmp As Double = CType(Valore, Double)
                     If Maschera <> "" Then
                         ' The mask is JSON with ND as the .NET format and CU1 as the culture name.
                         ' Without a mask the format is c2 in it-IT, so 12.5 gives "12,50 €".

@@ -348,11 +348,11 @@ Partial Class FMain
                                     ' for one record.
                                     Dim RigheAnagrafica = TabellaDati.Select("gguid='" & Riga("gguid") & "'")
                                     If RigheAnagrafica.Count > 0 Then
-                                        ' When the record's "eli" flag still matches the page's
-                                        ' Cestino, the matching rows are overwritten in place.
-                                        ' Otherwise the record has moved into or out of the trash
-                                        ' view, so its rows are removed.
-                                        If Riga.Item("eli") = PaginaAnagrafica.Cestino Then
+                                        ' When the record's "eli" and "arc" still match the page's
+                                        ' Cestino and NumeroArchivio, the matching rows are
+                                        ' overwritten in place. Otherwise the record has moved into
+                                        ' or out of the trash or archive view, so its rows are removed.
+                                        If Riga.Item("eli") = PaginaAnagrafica.Cestino And Riga.Item("arc") = PaginaAnagrafica.NumeroArchivio Then
                                             For Each Rigaa As DataRow In RigheAnagrafica
                                                 ' The incoming row itself is skipped, since it may
                                                 ' already be the row held in this table.

@@ -536,17 +536,20 @@ Partial Friend Class FStart
                         If Sincro.InstallaPacchetto(SAccount, SSistema, False, Dizio, False, True, False, False, MMain.Errore, Nothing, Nothing, False) = False Then
                             Me("", "") = False
                             VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                            Exit Sub
                         End If
 
                         If Sincro.CambiaCampiValuta(SSistema, MMain.Errore) = False Then
                             Me("", "") = False
                             VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                            Exit Sub
                         End If
 
                         'devo forzare che alla prossma partenza faccia aggiornamento db
                         If SSistema.EseguiSQL("DELETE FROM so_dbversion", MMain.Errore, "214", False) = False Then
                             Me("", "") = False
                             VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                            Exit Sub
                         End If
 
                         If GGUIDAcquisto <> "" Then
@@ -558,7 +561,9 @@ Partial Friend Class FStart
 
 
                         If SSistema.SalvaSettaggiSO(MMain.Errore) = False Then
+                            Me("", "") = False
                             VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                            Exit Sub
                         End If
 
                         Me("", "") = False
@@ -1674,6 +1679,7 @@ Partial Friend Class FStart
 
                         PictureBox17.Image = My.Resources.database256
                         CTestone8.Visible = False
+                        NavAvanti.Visible = True
                         XtraTabControl1.SelectedTabPage = XtraTabPage4
                         Exit Sub
                     End If

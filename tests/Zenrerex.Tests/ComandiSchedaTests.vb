@@ -323,18 +323,23 @@ Public Class ComandiSchedaTests
 
     <Fact>
     Public Sub Stampa_RiempieICampiEApreLAnteprima()
-        ' A currency of a column the card lacks prints its zero by its JSON mask; an empty date prints nothing.
+        ' A currency of a column the card lacks prints its zero by its JSON mask; an empty date prints nothing; a total with cents keeps every digit.
         Dim Corpo As String = "ZTXDOC1" & vbLf & "Dear " & ChrW(1) & "{""NC"":""name"",""TC"":1,""MS"":""""}" & ChrW(2) & "x" & ChrW(3) & " " &
             ChrW(1) & "{""NC"":""nosuch"",""TC"":5,""MS"":""{\""ND\"":\""c2\"",\""CU1\"":\""en-US\""}""}" & ChrW(2) & "x" & ChrW(3) &
-            ChrW(1) & "{""NC"":""birthday"",""TC"":4,""MS"":""data""}" & ChrW(2) & "x" & ChrW(3) & "."
+            ChrW(1) & "{""NC"":""birthday"",""TC"":4,""MS"":""data""}" & ChrW(2) & "x" & ChrW(3) & " " &
+            ChrW(1) & "{""NC"":""total"",""TC"":5,""MS"":""""}" & ChrW(2) & "x" & ChrW(3) & "."
         Dim Param As String = New JObject From {{"body", Convert.ToBase64String(Text.Encoding.Unicode.GetBytes(Corpo))}}.ToString
-        Dim D = Scheda(Sub(J) CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_prints"}, {"gguid", "P1"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 1}, {"eli", 0}, {"tablename", "contacts"}, {"printname", "Letter"}, {"printtype", 0}, {"param", Param}}}}))
+        Dim D = Scheda(Sub(J)
+                           CType(J("sync_box"), JArray).Add(New JObject From {{"tablename", "so_prints"}, {"gguid", "P1"}, {"command", "insert"}, {"cvalues", New JObject From {{"ind", 1}, {"eli", 0}, {"tablename", "contacts"}, {"printname", "Letter"}, {"printtype", 0}, {"param", Param}}}})
+                           CType(J("fields"), JArray).Add(New JObject From {{"gguid", "f-total"}, {"ind", 90}, {"eli", 0}, {"arc", 0}, {"tid", 1}, {"tablename", "contacts"}, {"fieldname", "total"}, {"fieldlabel", "Total"}, {"fieldtype", CInt(CDati.TipoCampo.Valuta)}, {"displayable", -1}, {"editable", -1}, {"eliminable", -1}, {"param", "{}"}})
+                       End Sub)
+        D.ElencoCampi("total")(False) = 1234567.89
         Dim Bottone As New Button
         CType(D, Control).Controls.Add(Bottone)
         MMain.NT.PulsanteAzioniDettaglio(D, Bottone)
         Premi("STAMPA")
         Dim Anteprima As FAnteprimaStampa = Application.OpenForms.OfType(Of FAnteprimaStampa).Single
-        Assert.Equal("Dear Anna Bianchi $0.00.", Anteprima.Testo.Text)
+        Assert.Equal("Dear Anna Bianchi $0.00 " & 1234567.89.ToString("c2", New Globalization.CultureInfo("it-IT")) & ".", Anteprima.Testo.Text)
         Assert.Equal({"anna@mail.example"}, Anteprima.ElencoMail)
         Anteprima.Close()
         Chiudi()

@@ -177,7 +177,31 @@ Public Class FStartTests
         Dim Riga As New Newtonsoft.Json.Linq.JObject From {{"gguid", "c1"}, {"tid", 1}, {"arc", 0}, {"ut", 0}, {"uta", 0}, {"client", 0}, {"tablename", "so_counters"}, {"command", "insert"}, {"cvalues", Contatore.ToString}}
         Dim Modello As String = Pacchetto("counters", Function(J) J.Replace("""sync_box"": [", """sync_box"": [" & Riga.ToString & ","))
         File.Copy(Path.Combine(Cartella, "Data", "DUMMY.mdb"), Path.Combine(Cartella, "adv.mdb"))
+        File.Copy(Path.Combine(Cartella, "Data", "DUMMY.mdb"), Path.Combine(Cartella, "broken.mdb"))
+        ' The catalogue offers a template whose install fails: a field without its name.
+        Dim Catalogo As String = Path.Combine(Servizio.Cartella, "template", "EN")
+        Directory.CreateDirectory(Catalogo)
+        File.Copy(Pacchetto("broken", Function(J) J.Replace("""fieldname"": ""notes""", """field"": ""notes""")), Path.Combine(Catalogo, "BARSEN.zenrerex"), True)
+        ' The online template picked in the catalogue: its failed install shows its error and the wizard stays.
         Dim F As New FStart With {.Storia = FStart.TipoStoria.AggiungiDataBase, .SAccount = A}
+        Guida(F, Sub()
+                     F.RadioGroup2.SelectedIndex = 2
+                     Avanti(F)
+                     F.RadioGroup3.SelectedIndex = 2
+                     Avanti(F)
+                     Dim Core = F.WebView21.CoreWebView2
+                     Dim Link As Object = Activator.CreateInstance(GetType(Microsoft.Web.WebView2.Core.CoreWebView2NavigationStartingEventArgs), Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic, Nothing, {"template://BARSEN"}, Nothing)
+                     CType(Core.GetType().GetField("NavigationStartingEvent", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Core), [Delegate]).DynamicInvoke(Core, Link)
+                     F.CTestone10.TestoInserito = "Broken"
+                     F.MemoEdit1.Text = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Path.Combine(Cartella, "broken.mdb")
+                     Avanti(F)
+                     Assert.True(F.Visible)
+                     Assert.Same(F.XtraTabPage4, F.XtraTabControl1.SelectedTabPage)
+                     Assert.Equal(Color.IndianRed, F.TileNavPane1.Appearance.BackColor)
+                 End Sub)
+        Directory.Delete(Catalogo, True)
+        ' A template from a file.
+        F = New FStart With {.Storia = FStart.TipoStoria.AggiungiDataBase, .SAccount = A}
         Guida(F, Sub()
                      F.RadioGroup2.SelectedIndex = 2
                      Avanti(F)

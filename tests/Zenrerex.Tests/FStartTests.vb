@@ -56,6 +56,13 @@ Public Class FStartTests
         Utente.Clicca(F.TileNavPane1, F.NavAvanti)
     End Sub
 
+    ''' <summary>The catalogue page's link to a template, as the browser reports it.</summary>
+    Private Shared Sub Scegli(F As FStart, Seme As String)
+        Dim Core = F.WebView21.CoreWebView2
+        Dim Link As Object = Activator.CreateInstance(GetType(Microsoft.Web.WebView2.Core.CoreWebView2NavigationStartingEventArgs), Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic, Nothing, {"template://" & Seme}, Nothing)
+        CType(Core.GetType().GetField("NavigationStartingEvent", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Core), [Delegate]).DynamicInvoke(Core, Link)
+    End Sub
+
     <Fact>
     Public Sub NuovaInstallazione_ApreLaPrimaPaginaDiBenvenuto()
         MMain.NT = New CPocketSell
@@ -124,10 +131,7 @@ Public Class FStartTests
                      F.RadioGroup3.SelectedIndex = 2
                      Avanti(F)
                      Assert.Same(F.XtraTabPage16, F.XtraTabControl1.SelectedTabPage)
-                     ' The catalogue page's link to a template, as the browser reports it.
-                     Dim Core = F.WebView21.CoreWebView2
-                     Dim Link As Object = Activator.CreateInstance(GetType(Microsoft.Web.WebView2.Core.CoreWebView2NavigationStartingEventArgs), Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic, Nothing, {"template://SHOPEN"}, Nothing)
-                     CType(Core.GetType().GetField("NavigationStartingEvent", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Core), [Delegate]).DynamicInvoke(Core, Link)
+                     Scegli(F, "SHOPEN")
                      Assert.Equal("SHOPEN", F.CTestone7.TestoInserito)
                      Avanti(F)
                  End Sub)
@@ -189,9 +193,7 @@ Public Class FStartTests
                      Avanti(F)
                      F.RadioGroup3.SelectedIndex = 2
                      Avanti(F)
-                     Dim Core = F.WebView21.CoreWebView2
-                     Dim Link As Object = Activator.CreateInstance(GetType(Microsoft.Web.WebView2.Core.CoreWebView2NavigationStartingEventArgs), Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic, Nothing, {"template://BARSEN"}, Nothing)
-                     CType(Core.GetType().GetField("NavigationStartingEvent", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Core), [Delegate]).DynamicInvoke(Core, Link)
+                     Scegli(F, "BARSEN")
                      F.CTestone10.TestoInserito = "Broken"
                      F.MemoEdit1.Text = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Path.Combine(Cartella, "broken.mdb")
                      Avanti(F)
